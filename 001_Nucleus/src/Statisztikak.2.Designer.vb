@@ -1,0 +1,55 @@
+Partial Class Statisztikak
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
+    Friend WithEvents OK_Button As Button
+    Friend WithEvents Cancel_Button As Button
+    Friend WithEvents RB_KARTYASZAM As RadioButton
+    Friend WithEvents DT_KARTYAK As DateTimePicker
+    Friend WithEvents FROM_RCPT As DateTimePicker
+    Friend WithEvents RB_Receptek As RadioButton
+    Friend WithEvents TO_RCPT As DateTimePicker
+    Friend WithEvents Label1 As Label
+    Friend WithEvents Label2 As Label
+    Friend WithEvents TO_ELL As DateTimePicker
+    Friend WithEvents FROM_ELL As DateTimePicker
+    Friend WithEvents RB_ELLATAS As RadioButton
+    Friend WithEvents Label3 As Label
+    Friend WithEvents TO_FORG As DateTimePicker
+    Friend WithEvents FROM_FORG As DateTimePicker
+    Friend WithEvents RB_FORG As RadioButton
+    Friend WithEvents RB_BNO As RadioButton
+    Friend WithEvents B_BNO As Button
+    Friend WithEvents DT_KARTYAK2 As DateTimePicker
+    Friend WithEvents RB_KARTYASZAM2 As RadioButton
+    Friend WithEvents TO_NOV As DateTimePicker
+    Friend WithEvents FROM_NOV As DateTimePicker
+    Friend WithEvents RB_NOVFORG As RadioButton
+    Friend WithEvents Label4 As Label
+    Friend WithEvents RB_BETGY As RadioButton
+    Friend WithEvents RB_BETFELN As RadioButton
+    Friend WithEvents RB_InfluHeti As RadioButton
+    Friend WithEvents INFL_EV As MaskedTextBox
+    Friend WithEvents INFL_HET As MaskedTextBox
+    Friend WithEvents RB_HMAP As RadioButton
+    Friend WithEvents HMAP_EV As MaskedTextBox
+    Friend WithEvents ELLSZER_EV As MaskedTextBox
+    Friend WithEvents ELLSZER_HO As MaskedTextBox
+    Friend WithEvents RB_ELLSZER As RadioButton
+    Friend WithEvents RB_Daganat As RadioButton
+    Friend WithEvents RB_GOND As RadioButton
+    Friend WithEvents RB_InfluInf As RadioButton
+    Friend WithEvents OSAPXML As Button
+    Friend WithEvents Label5 As Label
+    Friend WithEvents TO_FORG2 As DateTimePicker
+    Friend WithEvents FROM_FORG2 As DateTimePicker
+    Friend WithEvents RB_FORG2 As RadioButton
+    Friend WithEvents ANAPL_EV As MaskedTextBox
+    Friend WithEvents ANAPL_HO As MaskedTextBox
+    Friend WithEvents RB_ANAPLO As RadioButton
+    Friend WithEvents OLIG_EV As MaskedTextBox
+    Friend WithEvents OLIG_NEV As MaskedTextBox
+    Friend WithEvents RB_OltasIgeny As RadioButton
+    Friend WithEvents RB_SZURELO As RadioButton
+    Friend WithEvents SZ_EV As MaskedTextBox
+End Class

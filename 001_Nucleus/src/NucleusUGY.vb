@@ -11,36 +11,6 @@ Imports telroZo.Nucleus.nedRecept
 Imports telroZo.Nucleus.EESZT
 
 Partial Public Class NucleusUGY
-    Private EESZT As EESZTService
-    Private ERCPS As ERcptSender
-
-    ReadOnly NucleusApp As NucleusApplication
-    Dim Testing As Boolean
-
-    ReadOnly TAJELL As ButtonItem
-    ReadOnly TAJELL_OFF As ButtonItem
-    ReadOnly TAJELL_STATUS As ButtonItem
-    ReadOnly EHRDLR As ButtonItem
-    Friend MainMenu As NucleusMenubar
-
-    Friend OpenFileDialog As System.Windows.Forms.OpenFileDialog
-    Friend FolderBrowserDialog As System.Windows.Forms.FolderBrowserDialog
-    Friend HivasNaploW As CallLog
-    Friend BeutContextMenu As System.Windows.Forms.ContextMenu
-
-    Friend commonBinVersion As String
-    Friend OJOTEUser As String
-    Friend OJOTEPwd As String
-    Friend EJELUser As String
-    Friend EJELPwd As String
-
-    Friend OrvosAdatok As Orvos
-    Friend ReceptFormat As Integer
-    Friend Asszisztens As String
-    Friend Ugyeletvezeto As Orvos
-    Friend UgyeletTipus As String
-
-    Friend UserList As List(Of Object)
 
 #Region "CallbackHandler"
     ''' <summary>

@@ -49,9 +49,15 @@ Namespace telroZo.Nucleus.Common
             End Set
         End Property
 
+        ''' <summary>The open window at the index that <see cref="Add"/> gave.</summary>
+        Default Public ReadOnly Property Item(index As Integer) As Form
+            Get
+                Return _forms(index)
+            End Get
+        End Property
+
         ''' <summary>
-        ''' Takes a window into the list; it leaves the list when it closes. Returns the number of
-        ''' open windows.
+        ''' Takes a window into the list; it leaves the list when it closes. Returns its index.
         ''' </summary>
         Public Function Add(form As Form) As Integer
             If form IsNot Nothing AndAlso Not _forms.Contains(form) Then
@@ -60,7 +66,7 @@ Namespace telroZo.Nucleus.Common
                 AddHandler form.Activated, AddressOf Form_Activated
                 _active = form
             End If
-            Return _forms.Count
+            Return _forms.IndexOf(form)
         End Function
 
         Private Sub Form_Closed(sender As Object, e As FormClosedEventArgs)

@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.IO
+Imports telroZo.Common.nedReports.RtfWriter
 
 Namespace telroZo.Nucleus
 
@@ -90,22 +91,11 @@ Namespace telroZo.Nucleus
         ''' set), for fields that keep both the text and its RTF.
         ''' </summary>
         Public Function TextToRtf(text As String) As String
-            ' Written here rather than through RichTextBox.Rtf, which Mono escapes wrongly.
+            ' Written with the RTF writer rather than through RichTextBox.Rtf, which Mono escapes wrongly.
             Dim f = If(GUI.RTBDefaultFont, Control.DefaultFont)
-            Dim sb As New Text.StringBuilder
-            sb.Append("{\rtf1\ansi\ansicpg1250\deff0{\fonttbl{\f0\fnil ").Append(f.Name).Append(";}}")
-            sb.Append("\pard\f0\fs").Append(CInt(Math.Round(f.SizeInPoints * 2))).Append(" ")
-            Dim s = If(text, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
-            For Each c In s
-                Select Case c
-                    Case "\"c, "{"c, "}"c : sb.Append("\"c).Append(c)
-                    Case ControlChars.Lf : sb.Append("\par" & vbCrLf)
-                    Case ControlChars.Tab : sb.Append("\tab ")
-                    Case Else
-                        If AscW(c) < 128 Then sb.Append(c) Else sb.Append("\u").Append(CShort(AscW(c) - If(AscW(c) > 32767, 65536, 0))).Append("?")
-                End Select
-            Next
-            Return sb.Append("\par" & vbCrLf & "}").ToString()
+            Dim doc As New RtfDocument(PaperSize.A4, PaperOrientation.Portrait, Lcid.Default, f.Name, f.SizeInPoints)
+            doc.addParagraph().AddText(If(text, ""))
+            Return doc.render()
         End Function
 
         ''' <summary>

@@ -207,11 +207,11 @@ Namespace telroZo.DBConn
                             rows.Add(vals)
                         End While
                         For i As Integer = 0 To r.FieldCount - 1
-                            Dim name = r.GetName(i), n = 0
+                            Dim name = r.GetName(i), n = 0, col = i
                             While dt.Columns.Contains(If(n = 0, name, name & n))
                                 n += 1
                             End While
-                            Dim types = rows.Select(Function(v) v(i)).Where(Function(v) v IsNot Nothing AndAlso Not IsDBNull(v)).Select(Function(v) v.GetType()).Distinct().ToList()
+                            Dim types = rows.Select(Function(v) v(col)).Where(Function(v) v IsNot Nothing AndAlso Not IsDBNull(v)).Select(Function(v) v.GetType()).Distinct().ToList()
                             dt.Columns.Add(If(n = 0, name, name & n), If(types.Count = 1, types(0), If(types.Count = 0, FieldType(r, i), GetType(Object))))
                         Next
                         For Each vals In rows

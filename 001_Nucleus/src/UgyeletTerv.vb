@@ -67,8 +67,9 @@ Public Class UgyeletTerv
     Private Sub LoadPlan()
         Dim XMLData As String
 
-        XMLData = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT XML FROM Data WHERE RecordType='{0}'" &
-                    " AND RecordKey='{1}'", "UgyeletiTv", EV & HET)).ToString
+        ' A week without a record gives Nothing, which reads as "".
+        XMLData = Convert.ToString(NucleusApp.DBConn.RunScalarQry(String.Format("SELECT XML FROM Data WHERE RecordType='{0}'" &
+                    " AND RecordKey='{1}'", "UgyeletiTv", EV & HET)))
 
         If Not String.IsNullOrEmpty(XMLData) Then
             Dim Pattern As String

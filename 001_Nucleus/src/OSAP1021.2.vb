@@ -3,7 +3,7 @@ Imports telroZo.Nucleus.Common
 Partial Public Class OSAP1021
     Inherits System.Windows.Forms.Form
 
-    Private Sub OSAP1021_Load(sender As System.Object, e As System.EventArgs)
+    Private Sub OSAP1021_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
         ' Column widths are fractions of the list view's width when the form loads, so resizing
         ' later does not rescale them. Here the fractions add up to 0.99.

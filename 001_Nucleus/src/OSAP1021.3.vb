@@ -501,7 +501,7 @@ Partial Public Class OSAP1021
         NucleusApplication.OpenLinkExt(e.Link.LinkData.ToString)
     End Sub
 
-    Private Sub OSAP1021_HelpButtonClicked(ByVal sender As Object, ByVal e As CancelEventArgs)
+    Private Sub OSAP1021_HelpButtonClicked(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MyBase.HelpButtonClicked
         NucleusApp.ShowHelp(True, My.Resources.WebResources & "help/osap1021.html", "Nucleus GP - On-line segítség", "OSAP 1021 statisztika xml készítése és feladása", False)
         ' Cancelling keeps the form from entering help cursor mode after the help page opens.
         e.Cancel = True

@@ -54,5 +54,5 @@ Partial Public Class OSAP1021
     ''' Being ReadOnly, this can be assigned only in its declaration or in a constructor of this
     ''' class, so every member sees the same instance for the life of the form.
     ''' </summary>
-    Private ReadOnly NucleusApp As NucleusApplication
+    Private ReadOnly NucleusApp As NucleusApplication = NucleusApplication.NucleusApp
 End Class

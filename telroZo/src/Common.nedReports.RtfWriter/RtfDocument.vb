@@ -223,6 +223,9 @@ Namespace telroZo.Common.nedReports.RtfWriter
             Public Style As FontStyleFlag
         End Class
 
+        ''' <summary>Ready RTF (a table) written in place of the paragraph's text runs.</summary>
+        Friend RawRtf As String
+
         ''' <summary>The paragraph's alignment.</summary>
         Public Property Alignment As Align = Align.ParaLeft
 
@@ -271,6 +274,10 @@ Namespace telroZo.Common.nedReports.RtfWriter
         End Sub
 
         Friend Sub Render(sb As StringBuilder)
+            If RawRtf IsNot Nothing Then
+                sb.Append(RawRtf)
+                Return
+            End If
             sb.Append("\pard")
             Select Case Alignment
                 Case Align.Center : sb.Append("\qc")

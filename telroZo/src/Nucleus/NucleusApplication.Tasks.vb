@@ -1,5 +1,7 @@
 Imports System.IO
 Imports System.Threading
+Imports telroZo.Common
+Imports telroZo.Common.nedReports
 Imports telroZo.Nucleus.Common
 
 Namespace telroZo.Nucleus
@@ -279,10 +281,34 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' The shared part of the front-ends' callback: handles the events that the common windows
         ''' raise. True when the event was handled; the front-end handles the rest.
+        ''' The statistics and lists hand over a table (RTFTable), an RTF writer document or
+        ''' ready RTF in Content with the title in Details ("title|tag" for Text); it is shown in a
+        ''' document window at once, as the caller disposes the table's data when the call returns.
         ''' </summary>
         Public Function CallBackHandler(sender As Object, e As EventArgs) As Boolean
-            ' The module events (nedEventArgs) come with the forms part; until then every event is
-            ' left to the front-end.
+            Dim ne = TryCast(e, nedEventArgs)
+            If ne Is Nothing Then Return False
+            Select Case ne.EventType
+                Case EventTypes.ShowRTFTable, EventTypes.Statisztika, EventTypes.OpenInForms, EventTypes.RTFDocument,
+                     EventTypes.ShowInfo, EventTypes.ShowTableStat, EventTypes.Text
+                    Dim body As String
+                    If TypeOf ne.Content Is RTFTable Then
+                        body = CType(ne.Content, RTFTable).GenerateNextPage()
+                    ElseIf TypeOf ne.Content Is RtfWriter.RtfDocument Then
+                        body = CType(ne.Content, RtfWriter.RtfDocument).render()
+                    ElseIf TypeOf ne.Content Is String Then
+                        body = CStr(ne.Content)
+                    Else
+                        Return False
+                    End If
+                    Dim title = If(ne.Details, "").Split("|"c)(0)
+                    Dim doc As New ReportWindows.RTFDocument(GUI.DPIScale, False, False, ExtCallBackHandler)
+                    FormMgr.Add(doc)
+                    doc.LoadContent(title, Nothing, body)
+                    doc.Show()
+                    doc.HideSaveButton = True
+                    Return True
+            End Select
             Return False
         End Function
 

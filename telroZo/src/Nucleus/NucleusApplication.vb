@@ -207,7 +207,7 @@ Namespace telroZo.Nucleus
         Public Property SzolgaltatoAdatok As Szolgaltato = New Szolgaltato(0, Nothing)
 
         ''' <summary>The front-end's callback, which shared windows call with their events.</summary>
-        Public Property ExtCallBackHandler As EventHandler
+        Public ExtCallBackHandler As EventHandler
 
 #End Region
 

@@ -1,0 +1,53 @@
+Imports System.Globalization
+Imports System.IO
+
+Namespace telroZo.Nucleus
+
+    Partial Public Class NucleusApplication
+
+#Region "Document archive"
+
+        ''' <summary>
+        ''' Stores a file in the patient's document archive: the file is copied into the current
+        ''' archive file (ArchiveFolder\ArchiveFile, see <see cref="SetArchiveFile"/>) under a new
+        ''' unique name with its own extension, and a Dokumentumok row is added for it. The row's
+        ''' ArchiveFile holds the copy's path relative to the archive folder ("A2024\….pdf");
+        ''' ReportRecordID stays NULL, which marks a stored file (it opens through GetDocument).
+        ''' Created is now, LastUpdated the document's own date. The source file is left in place.
+        ''' </summary>
+        ''' <param name="root">The patient (root record) the document belongs to.</param>
+        ''' <param name="parent">The owner record (card, sheet), 0 for none.</param>
+        ''' <param name="file">The file to store.</param>
+        ''' <param name="docType">The document type shown in the list (e.g. "Laborlelet").</param>
+        ''' <param name="descr">The document's title.</param>
+        ''' <param name="dateString">The document's date, yyyy.MM.dd (today when it is not a date).</param>
+        ''' <param name="state">The document's status flags (Dokumentumok.Status).</param>
+        ''' <returns>The ID of the new document (&gt; 0); -1 when it could not be stored.</returns>
+        Public Function AddFileToArchive(root As Long, parent As Long, file As String, docType As String, descr As String, dateString As String, state As Integer) As Long
+            If DBConn Is Nothing Then Return -1
+            If String.IsNullOrEmpty(ArchiveFile) Then SetArchiveFile()
+            Dim docDate As Date
+            If Not Date.TryParseExact(If(dateString, "").Trim(), "yyyy.MM.dd", CultureInfo.InvariantCulture, DateTimeStyles.None, docDate) Then docDate = Today
+            Dim relName = $"{ArchiveFile}\{System.Guid.NewGuid():N}{Path.GetExtension(file)}"
+            Dim target = $"{ArchiveFolder}\{relName}"
+            Try
+                Directory.CreateDirectory($"{ArchiveFolder}\{ArchiveFile}")
+                IO.File.Copy(file, target)
+            Catch ex As Exception
+                AddLogEntry(2, $"A dokumentum nem archiválható ({file}): {ex.Message}")
+                Return -1
+            End Try
+            Dim id = DBConn.DBClient.RunSqlCmdID("INSERT INTO Dokumentumok (Root,Parent,Description,ArchiveFile,DocType,Status,Created,LastUpdated) VALUES (@Root,@Parent,@Description,@ArchiveFile,@DocType,@Status,@Created,@LastUpdated)",
+                "@Root", root, "@Parent", parent, "@Description", If(descr, ""), "@ArchiveFile", relName, "@DocType", If(docType, ""), "@Status", state, "@Created", Date.Now, "@LastUpdated", docDate)
+            If id <= 0 Then
+                IO.File.Delete(target)
+                Return -1
+            End If
+            Return id
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace

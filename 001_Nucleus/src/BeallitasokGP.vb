@@ -5,7 +5,7 @@ Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
 
 ''' <summary>
-''' The settings dialog of the GP front-end. GetConfig reads the machine's configuration into the
+''' The settings dialog of the GP front-end (and, through BeallitasokMD, of the MD one). GetConfig reads the machine's configuration into the
 ''' fields, Load copies them into the controls, OK_Button_Click reads them back and
 ''' UpdateAndSaveConfig writes them (NucleusApp.AppConfig and the configuration file). Tabs: screen
 ''' (menu, cards, fonts, ask on save), database (SQL Server Compact file 3.5/4.0 or SQL Server

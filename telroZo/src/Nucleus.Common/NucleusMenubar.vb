@@ -372,7 +372,7 @@ Namespace telroZo.Nucleus.Common
         End Sub
 
         Private Sub LoadFeed(title As String, url As String)
-            Dim wc As New Net.WebClient With {.Encoding = System.Text.Encoding.UTF8}
+            Dim wc As New System.Net.WebClient With {.Encoding = System.Text.Encoding.UTF8}
             AddHandler wc.DownloadStringCompleted,
                 Sub(s, e)
                     wc.Dispose()

@@ -1,0 +1,151 @@
+' Stand-in for the NEAK TAJ entitlement web service (OJOTE): answers TAJ checks from a small table of known TAJ numbers.
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+
+Namespace NEAKService
+
+    ''' <summary>
+    ''' The entitlement service on loopback. Every request is XML posted (text/xml, UTF-8) to any path:
+    ''' &lt;TAJInfoKeres&gt;&lt;Felhasznalo/&gt;&lt;Jelszo/&gt;&lt;TAJ/&gt;&lt;/TAJInfoKeres&gt; is answered by
+    ''' &lt;TAJInfoValasz&gt;&lt;TranKod/&gt;&lt;HibaKod&gt;0&lt;/HibaKod&gt;&lt;Kozlemeny/&gt;&lt;Jogviszony/&gt;&lt;/TAJInfoValasz&gt;
+    ''' (a TAJ missing from the table gets Jogviszony "0", no entitlement), and
+    ''' &lt;SorkivKeres&gt;&lt;Felhasznalo/&gt;&lt;Jelszo/&gt;&lt;TranKod/&gt;&lt;/SorkivKeres&gt; (the out-of-turn referral
+    ''' right of the patient of an earlier check) by &lt;SorkivValasz&gt;&lt;HibaKod/&gt;&lt;Kozlemeny/&gt;&lt;Jogosult/&gt;&lt;/SorkivValasz&gt;
+    ''' (HibaKod "1" for a transaction code it never gave). A wrong user or password gets HTTP 401 and a
+    ''' malformed request HTTP 400, both with &lt;Hiba&gt;&lt;Kozlemeny/&gt;&lt;/Hiba&gt;.
+    ''' The table has a line per TAJ: "TAJ;Jogviszony[;Sorkiv]", e.g. "111 111 110;Z;1" (Sorkiv 1 = entitled);
+    ''' blank lines and lines starting with # are skipped.
+    ''' </summary>
+    Public Class NEAKService
+        Implements IDisposable
+
+        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Table As New Dictionary(Of String, String())
+        Private ReadOnly _Checks As New Dictionary(Of String, String)
+        Private _Counter As Integer
+
+        ''' <summary>The port (the one chosen when 0 was asked for).</summary>
+        Public ReadOnly Property Port As Integer
+        ''' <summary>The address the client's Config row OjoteURL names.</summary>
+        Public ReadOnly Property Url As String
+            Get
+                Return $"http://127.0.0.1:{Port}/ojote"
+            End Get
+        End Property
+        ''' <summary>The one accepted OJOTE login.</summary>
+        Public ReadOnly Property User As String
+        Public ReadOnly Property Password As String
+
+        ''' <summary>Starts on 127.0.0.1; port 0 takes a free port. tableLines are lines of the table above.</summary>
+        Public Sub New(port As Integer, user As String, password As String, tableLines As IEnumerable(Of String))
+            Me.User = user
+            Me.Password = password
+            For Each line In tableLines
+                Dim f = line.Split(";"c)
+                If line.Trim() = "" OrElse line.TrimStart().StartsWith("#") OrElse f.Length < 2 Then Continue For
+                _Table(Digits(f(0))) = {f(1).Trim(), If(f.Length > 2, f(2).Trim(), "0")}
+            Next
+            If port = 0 Then
+                Dim t As New TcpListener(IPAddress.Loopback, 0)
+                t.Start()
+                port = CType(t.LocalEndpoint, IPEndPoint).Port
+                t.Stop()
+            End If
+            Me.Port = port
+            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
+            _Listener.Start()
+            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
+            th.Start()
+        End Sub
+
+        Private Shared Function Digits(taj As String) As String
+            Return New String(taj.Where(AddressOf Char.IsDigit).ToArray())
+        End Function
+
+        Private Sub Serve()
+            Do
+                Dim ctx As HttpListenerContext
+                Try
+                    ctx = _Listener.GetContext()
+                Catch
+                    Return
+                End Try
+                Try
+                    Dim status = 200
+                    Dim ans = Answer(ctx.Request, status)
+                    Dim bytes = Encoding.UTF8.GetBytes(ans.ToString(SaveOptions.DisableFormatting))
+                    ctx.Response.StatusCode = status
+                    ctx.Response.ContentType = "text/xml; charset=utf-8"
+                    ctx.Response.ContentLength64 = bytes.Length
+                    ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                    ctx.Response.Close()
+                Catch
+                    ctx.Response.Abort()
+                End Try
+            Loop
+        End Sub
+
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As XElement
+            Dim req As XElement
+            Try
+                Using r As New StreamReader(request.InputStream, Encoding.UTF8)
+                    req = XElement.Parse(r.ReadToEnd())
+                End Using
+            Catch
+                status = 400
+                Return <Hiba><Kozlemeny>Hibás kérés.</Kozlemeny></Hiba>
+            End Try
+            If req.<Felhasznalo>.Value <> User OrElse req.<Jelszo>.Value <> Password Then
+                status = 401
+                Return <Hiba><Kozlemeny>Hibás felhasználónév vagy jelszó.</Kozlemeny></Hiba>
+            End If
+            SyncLock _Checks
+                Select Case req.Name.LocalName
+                    Case "TAJInfoKeres"
+                        Dim taj = Digits(If(req.<TAJ>.Value, ""))
+                        _Counter += 1
+                        Dim tran = $"{Date.Now:yyyyMMddHHmmss}{_Counter:000000}"
+                        _Checks(tran) = taj
+                        Dim row As String() = Nothing
+                        If _Table.TryGetValue(taj, row) Then
+                            Return <TAJInfoValasz><TranKod><%= tran %></TranKod><HibaKod>0</HibaKod><Kozlemeny>Érvényes jogviszony.</Kozlemeny><Jogviszony><%= row(0) %></Jogviszony></TAJInfoValasz>
+                        End If
+                        Return <TAJInfoValasz><TranKod><%= tran %></TranKod><HibaKod>0</HibaKod><Kozlemeny>A TAJ számhoz nem tartozik jogviszony.</Kozlemeny><Jogviszony>0</Jogviszony></TAJInfoValasz>
+                    Case "SorkivKeres"
+                        Dim taj As String = Nothing
+                        If Not _Checks.TryGetValue(If(req.<TranKod>.Value, ""), taj) Then
+                            Return <SorkivValasz><HibaKod>1</HibaKod><Kozlemeny>Ismeretlen tranzakciókód.</Kozlemeny><Jogosult>0</Jogosult></SorkivValasz>
+                        End If
+                        Dim row As String() = Nothing
+                        Dim jog = If(_Table.TryGetValue(taj, row), row(1), "0")
+                        Return <SorkivValasz><HibaKod>0</HibaKod><Kozlemeny></Kozlemeny><Jogosult><%= jog %></Jogosult></SorkivValasz>
+                End Select
+            End SyncLock
+            status = 400
+            Return <Hiba><Kozlemeny>Ismeretlen kérés: <%= req.Name.LocalName %></Kozlemeny></Hiba>
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Listener.Close()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' NEAKService.exe [table-file] [port] [user] [password]; defaults tajok.txt, 18093, OBVN-00000USER, ojote.
+    ''' Enter stops it.
+    ''' </summary>
+    Module Program
+        Sub Main(args As String())
+            Dim file = If(args.Length > 0, args(0), "tajok.txt")
+            Dim lines = If(IO.File.Exists(file), IO.File.ReadAllLines(file), New String() {})
+            Using s As New NEAKService(If(args.Length > 1, CInt(args(1)), 18093), If(args.Length > 2, args(2), "OBVN-00000USER"), If(args.Length > 3, args(3), "ojote"), lines)
+                Console.WriteLine($"NEAK TAJ stand-in on {s.Url} ({lines.Length} table lines from {file}); Enter stops it.")
+                Console.ReadLine()
+            End Using
+        End Sub
+    End Module
+
+End Namespace

@@ -35,8 +35,20 @@ Namespace telroZo.DBConn
         Public Sub New(type As DBTypes, providerName As String, connString As String)
             ConnectionType = type
             ConnectionString = connString
-            Factory = DbProviderFactories.GetFactory(providerName)
+            Dim registered = ConfiguredProvider(providerName)
+            Factory = If(registered Is Nothing, DbProviderFactories.GetFactory(providerName), DbProviderFactories.GetFactory(registered))
         End Sub
+
+        ''' <summary>
+        ''' The program's own registration of the provider (the system.data section of its
+        ''' configuration file), or Nothing. It comes first, as on .NET Framework; Mono would
+        ''' otherwise hand out its built-in providers (SqlClient) whatever the file registers.
+        ''' </summary>
+        Private Shared Function ConfiguredProvider(invariant As String) As DataRow
+            Dim section = TryCast(Configuration.ConfigurationManager.GetSection("system.data"), DataSet)
+            If section Is Nothing OrElse section.Tables.Count = 0 Then Return Nothing
+            Return section.Tables(0).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) String.Equals(CStr(r("InvariantName")), invariant, StringComparison.OrdinalIgnoreCase))
+        End Function
 
         ''' <summary>True while the connection is open.</summary>
         Public ReadOnly Property IsOpen As Boolean

@@ -9,7 +9,7 @@ namespace NucleusNetService.Tests
 {
   /// <summary>
   /// The service started from a console with its folder and configuration, as the README says:
-  /// NET job 1 (start, Enter stops), 2 (HTTP listener) and 4 (remote TAJ check).
+  /// NET job 1 (start, Enter stops), 2 (HTTP listener), 4 (remote TAJ check) and 5 (EESZT technical user).
   /// </summary>
   public class NucleusNetServiceTests
   {
@@ -44,6 +44,20 @@ namespace NucleusNetService.Tests
         run.Stop();
         Assert.Equal(1L, Convert.ToInt64(run.Scalar("SELECT Valid FROM TAJ WHERE Root=1")));
         Assert.Equal("Z", run.Scalar("SELECT Jogviszony FROM TAJCheck WHERE HibaKod='0'"));
+      }
+    }
+
+    [Fact]
+    public void EESZTTechnicalUserLogsInAtStart()
+    {
+      using (var eeszt = new EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai felhasználó"))
+      using (var run = new ServiceRun($"('NucleusNETEnabled','true','LocalService',{FreePort()})", "('EESZTTechUser','active',NULL,NULL)",
+        "('TechUser','TECHUSER',NULL,NULL)", $"('EESZTURL','http://127.0.0.1:{eeszt.Port}/',NULL,NULL)"))
+      {
+        run.Start();
+        Assert.StartsWith("Technikai user bejelentkezve: ", run.WaitFor("Technikai user"));
+        Assert.Equal("EESZT technikai user funkciók inicializálva.", run.WaitFor("EESZT technikai"));
+        run.Stop();
       }
     }
 

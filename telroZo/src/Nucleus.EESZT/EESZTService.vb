@@ -181,14 +181,6 @@ Namespace telroZo.Nucleus.EESZT
 
 #Region "Task queue"
 
-        ''' <summary>Creates the queue table when the database has none yet.</summary>
-        Private Shared Sub EnsureQueue()
-            Dim db = NucleusApplication.NucleusApp.DBConn
-            If Not db.IsTableExists("EESZTTasks") Then
-                db.RunSqlCmd("CREATE TABLE EESZTTasks (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, TaskType NVARCHAR(2) NOT NULL, RefID BIGINT NOT NULL, ImgID BIGINT NOT NULL DEFAULT 0, Praxis INT NOT NULL DEFAULT 0, Status INT NOT NULL DEFAULT 0, Created DATETIME NULL, Processed DATETIME NULL, EID NVARCHAR(100) NULL, Message NVARCHAR(MAX) NULL)")
-            End If
-        End Sub
-
         ''' <summary>
         ''' Queues a task of kind <paramref name="taskType"/> for record <paramref name="id"/>;
         ''' False when one is queued or done already (or on error).
@@ -202,7 +194,6 @@ Namespace telroZo.Nucleus.EESZT
         ''' <paramref name="id"/>; False when the task exists already (or on error).
         ''' </summary>
         Public Shared Function QueueTask(taskType As String, id As Long, imgid As Long, praxis As Integer) As Boolean
-            EnsureQueue()
             Dim db = NucleusApplication.NucleusApp.DBConn
             If EESZTTask(taskType, id, False) Then Return False
             Return db.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, ImgID, Praxis, Status, Created) VALUES (@Type, @Ref, @Img, @Praxis, 0, @Now)",
@@ -214,7 +205,6 @@ Namespace telroZo.Nucleus.EESZT
         ''' when it was sent successfully.
         ''' </summary>
         Public Shared Function EESZTTask(taskType As String, id As Long, done As Boolean) As Boolean
-            EnsureQueue()
             Dim n = NucleusApplication.NucleusApp.DBConn.DBClient.RunParametricScalar(
                 "SELECT COUNT(*) FROM EESZTTasks WHERE TaskType=@Type AND RefID=@Ref" & If(done, " AND Status=1", ""), "@Type", taskType, "@Ref", id)
             Return n IsNot Nothing AndAlso Not IsDBNull(n) AndAlso CInt(n) > 0
@@ -230,7 +220,6 @@ Namespace telroZo.Nucleus.EESZT
         End Sub
 
         Private Sub DoProcessTasks(sender As Object, e As DoWorkEventArgs)
-            EnsureQueue()
             Dim db = NucleusApplication.NucleusApp.DBConn
             Dim url = BaseURL()
             Dim tasks = db.DBClient.RunSqlToTable("SELECT ID, TaskType, RefID, ImgID, Praxis FROM EESZTTasks WHERE Status=0 ORDER BY ID")

@@ -297,17 +297,7 @@ Namespace telroZo.DBConn
                 If _trans Is Nothing Then Return False
                 _transDepth -= 1
                 If _transDepth > 0 Then Return True
-                Try
-                    _trans.Commit()
-                    Return True
-                Catch ex As Exception
-                    LastError = ex.Message
-                    Return False
-                Finally
-                    _trans.Dispose()
-                    _trans = Nothing
-                    _transDepth = 0
-                End Try
+                Return EndTransaction(AddressOf _trans.Commit)
             End SyncLock
         End Function
 
@@ -315,18 +305,23 @@ Namespace telroZo.DBConn
         Public Function RollbackTransaction() As Boolean
             SyncLock _lock
                 If _trans Is Nothing Then Return False
-                Try
-                    _trans.Rollback()
-                    Return True
-                Catch ex As Exception
-                    LastError = ex.Message
-                    Return False
-                Finally
-                    _trans.Dispose()
-                    _trans = Nothing
-                    _transDepth = 0
-                End Try
+                Return EndTransaction(AddressOf _trans.Rollback)
             End SyncLock
+        End Function
+
+        ''' <summary>Ends the open transaction by commit or rollback; it is gone afterwards either way.</summary>
+        Private Function EndTransaction(finish As Action) As Boolean
+            Try
+                finish()
+                Return True
+            Catch ex As Exception
+                LastError = ex.Message
+                Return False
+            Finally
+                _trans.Dispose()
+                _trans = Nothing
+                _transDepth = 0
+            End Try
         End Function
 
         ''' <summary>Closes the connection.</summary>

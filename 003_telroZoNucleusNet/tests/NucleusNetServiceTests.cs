@@ -41,8 +41,12 @@ namespace NucleusNetService.Tests
         run.Sql("INSERT INTO TAJCheck (TAJ,Prx,Created) VALUES ('111111110',0,GETDATE())");
         run.Start();
         Assert.Contains("Válasz:", run.WaitFor("[Távoli TAJ ell.] V"));
+        // The answer is logged before it is written back; wait (at most 10 s) for the write.
+        object valid = DBNull.Value;
+        for (int i = 0; i < 50 && valid is DBNull; i++, System.Threading.Thread.Sleep(200))
+          valid = run.Scalar("SELECT Valid FROM TAJ WHERE Root=1");
         run.Stop();
-        Assert.Equal(1L, Convert.ToInt64(run.Scalar("SELECT Valid FROM TAJ WHERE Root=1")));
+        Assert.Equal(1L, Convert.ToInt64(valid));
         Assert.Equal("Z", run.Scalar("SELECT Jogviszony FROM TAJCheck WHERE HibaKod='0'"));
       }
     }

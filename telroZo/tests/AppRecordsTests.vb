@@ -28,9 +28,7 @@ Public Class AppRecordsTests
         Assert.Equal("", NucleusApplication.GetTextDataPart(keroadat, "Lelet"))
 
         ' A physiotherapy case is open until closing sets Status 2 or writes DateClose.
-        Dim app = NucleusApplication.NucleusApp
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-rec-{Guid.NewGuid():N}.sdf")
-        Assert.True(app.DBConnect("4.0", file, "pwd"), app.DBConnectError)
+        Dim app = NewTestDatabase()
         Dim db = app.DBConn
         db.RunSqlCmd("INSERT INTO Kartonok (RecordID, ROOT, Type, DateOpen, ExtraID) VALUES(11, 5, 'FIZIO1', '20240101', 1)")
         db.RunSqlCmd("INSERT INTO Kartonok (RecordID, ROOT, Type, DateOpen, ExtraID) VALUES(12, 5, 'FIZIO1', '20240301', 1)")

@@ -12,9 +12,7 @@ Public Class BNOStatTests
 
     <Fact>
     Public Sub RiskSplitAtSixtyFiveAndOwnListBreakdownSwitch()
-        Dim app = NucleusApplication.NucleusApp
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-bno-{Guid.NewGuid():N}.sdf")
-        Assert.True(app.DBConnect("4.0", file, "pwd"), app.DBConnectError)
+        Dim app = NewTestDatabase()
         app.LoggedInUser.Praxis = 0
         Dim db = app.DBConn
         Assert.True(db.RunSqlCmd("CREATE TABLE [DIAG] ([DID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1),[PID] BIGINT NOT NULL,[DGT] NCHAR(1) NOT NULL,[REF] BIGINT NULL,[BNO] NCHAR(5) NOT NULL,[BNT] NVARCHAR(100) NULL,[DTM] NCHAR(10) NULL,[RCD] NCHAR(1) NULL,[CMT] NVARCHAR(200) NULL,[RCR] datetime NOT NULL,[RCH] datetime NOT NULL)"))

@@ -24,9 +24,7 @@ Public Class DBConnTests
 
     ''' <summary>A new database file, opened as the programs open DBFile; it gets the base schema.</summary>
     Private Shared Function NewDBFile() As NucleusDBConn
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-db-{Guid.NewGuid():N}.sdf")
-        Assert.True(NucleusApplication.NucleusApp.DBConnect("4.0", file, "pwd"), NucleusApplication.NucleusApp.DBConnectError)
-        Return NucleusApplication.NucleusApp.DBConn
+        Return NewTestDatabase().DBConn
     End Function
 
     <Fact>

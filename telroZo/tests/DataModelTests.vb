@@ -12,9 +12,7 @@ Imports Xunit
 Public Class DataModelTests
 
     Private Shared Function NewDB() As NucleusDBConn
-        Dim app = NucleusApplication.NucleusApp
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-dm-{Guid.NewGuid():N}.sdf")
-        Assert.True(app.DBConnect("4.0", file, "pwd"), app.DBConnectError)
+        Dim app = NewTestDatabase()
         Return app.DBConn
     End Function
 

@@ -15,9 +15,7 @@ Public Class EESZTServiceTests
 
     <Fact>
     Public Sub TechnicalUserLogsInAndProcessesTheQueue()
-        Dim app = NucleusApplication.NucleusApp
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-eeszt-{Guid.NewGuid():N}.sdf")
-        Assert.True(app.DBConnect("4.0", file, "pwd"), app.DBConnectError)
+        Dim app = NewTestDatabase()
         Using server As New EESZTStandIn.EESZTServer(0, "T123456", "Technikai Felhasználó")
             app.DBConn.SetConfig("EESZTURL", server.URL)
             Dim eeszt As New EESZTService("", New UserInfo("T123456"), False, "MD", "E200087", "U1", 0, "", False)

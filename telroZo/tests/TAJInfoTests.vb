@@ -13,9 +13,7 @@ Public Class TAJInfoTests
 
     <Fact>
     Public Sub TajCheckAnswersEntitlementAndMapsFailures()
-        Dim app = NucleusApplication.NucleusApp
-        Dim file = Path.Combine(Path.GetTempPath(), $"nucleus-oep-{Guid.NewGuid():N}.sdf")
-        Assert.True(app.DBConnect("4.0", file, "pwd"), app.DBConnectError)
+        Dim app = NewTestDatabase()
         Dim usr = "OBVN-12345USER", pwd = "titok"
         Using neak As New NEAKService.NEAKService(0, usr, pwd, {"# TAJ;Jogviszony;Sorkiv", "111 111 110;Z;1"})
             app.DBConn.SetConfig("OjoteURL", neak.Url)

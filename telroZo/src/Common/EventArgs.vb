@@ -140,11 +140,11 @@ Namespace telroZo.Common
         Public Property EventType As EventTypes
         Public Property Id As Long
         Public Property Content As Object
-        Public Property Details As String
+        Public Property Details As Object
         Public Property Refer As String = ""
         Public Property Cancel As Boolean
 
-        Public Sub New(eventType As EventTypes, Optional id As Long = 0, Optional content As Object = Nothing, Optional details As String = "")
+        Public Sub New(eventType As EventTypes, Optional id As Long = 0, Optional content As Object = Nothing, Optional details As Object = "")
             Me.EventType = eventType
             Me.Id = id
             Me.Content = content

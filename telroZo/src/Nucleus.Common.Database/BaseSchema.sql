@@ -137,3 +137,10 @@ GO
 -- The EESZT task queue that the front-ends fill and EESZTService sends.
 CREATE TABLE EESZTTasks (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, TaskType NVARCHAR(2) NOT NULL, RefID BIGINT NOT NULL, ImgID BIGINT NOT NULL DEFAULT 0, Praxis INT NOT NULL DEFAULT 0, Status INT NOT NULL DEFAULT 0, Created DATETIME NULL, Processed DATETIME NULL, EID NVARCHAR(100) NULL, Message NVARCHAR(MAX) NULL)
 GO
+-- Access lists (UseACLs). One row per card (ObjType 'K', ObjID the Kartonok RecordID) or
+-- document (ObjType 'D', ObjID the Dokumentumok ID): the user who made it and the form version.
+CREATE TABLE ACL (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, ObjType NCHAR(1) NOT NULL, ObjID BIGINT NOT NULL, UserID BIGINT NOT NULL DEFAULT 0,
+    Prx INT NOT NULL DEFAULT 0, Version INT NOT NULL DEFAULT 0, Created DATETIME NULL)
+GO
+CREATE INDEX IX_ACL_Obj ON ACL (ObjType, ObjID)
+GO

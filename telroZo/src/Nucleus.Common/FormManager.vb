@@ -24,7 +24,7 @@ Namespace telroZo.Nucleus.Common
             Betegadat
             Eletut
             BetegForgalmiNaplo
-            Kapcsolo
+            Kapcsolo_Napló
             FormFrame
             Legacyform
         End Enum

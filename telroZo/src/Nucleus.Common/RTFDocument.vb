@@ -119,6 +119,128 @@ Namespace telroZo.Nucleus.Common
                 End If
             End Sub
 
+            ''' <summary>The template's version.</summary>
+            Public Property DocVersion As Integer
+            ''' <summary>The patient (root record).</summary>
+            Public Property RootID As Long
+            ''' <summary>The owner record (the exam sheet, a case), 0 for none.</summary>
+            Public Property ParentID As Long
+            ''' <summary>The exam sheet a copy of the document would belong to (-1 or 0: none).</summary>
+            Public Property NewParentID As Long
+            ''' <summary>The document type the document is listed under ("" until set).</summary>
+            Public Property DocumentType As String = ""
+            ''' <summary>The description the document is listed under ("" until set).</summary>
+            Public Property DocumentTitle As String = ""
+
+            ''' <summary>The document as RTF, as the window shows it.</summary>
+            Public ReadOnly Property Rtf As String
+                Get
+                    Return _box.Rtf
+                End Get
+            End Property
+
+            ''' <summary>
+            ''' The name of the document's data panel. A document of an RTF template carries no
+            ''' panel (its data are its text fields), so this is "".
+            ''' </summary>
+            Public Function GetPanelName() As String
+                Return ""
+            End Function
+
+            ''' <summary>The text can (False) or cannot (True) be edited.</summary>
+            Public Sub SetReadonly(value As Boolean)
+                _box.ReadOnly = value
+                _box.BackColor = Color.White
+            End Sub
+
+            ''' <summary>Shows a stored document as it was saved (its RTF already holds the title).</summary>
+            Public Sub LoadRtf(title As String, content As String)
+                Me.Title = If(title, "")
+                Text = Me.Title
+                _template = Nothing
+                _box.Clear()
+                AppendPart(content)
+                _box.Select(0, 0)
+            End Sub
+
+#Region "Text fields"
+
+            ' A text field of a template is written <#NAME> (or <#NAME,xxx> for a fixed width):
+            ' the marker is three characters longer than the entry, which is the width the
+            ' program pads a fixed-width value to. A value that is itself RTF goes in as it is.
+            Private Shared ReadOnly FieldPattern As New Text.RegularExpressions.Regex("<#([^<>#]+)>")
+            Private _template As String
+            Private ReadOnly _fieldValues As New Dictionary(Of String, String)
+
+            ''' <summary>
+            ''' Shows a template: its RTF (<paramref name="rtf"/>) under the title, its text fields
+            ''' empty until <see cref="PopulateTextFields"/> or <see cref="SetTextField"/> fills them.
+            ''' </summary>
+            Public Sub LoadTemplate(title As String, rtf As String)
+                _template = If(rtf, "")
+                _fieldValues.Clear()
+                Me.Title = If(title, "")
+                RenderTemplate()
+            End Sub
+
+            ''' <summary>The text fields of the template in order of appearance (each once).</summary>
+            Public Function GetTextFields() As List(Of String)
+                Dim l As New List(Of String)
+                If _template Is Nothing Then Return l
+                For Each m As Text.RegularExpressions.Match In FieldPattern.Matches(_template)
+                    If Not l.Contains(m.Groups(1).Value) Then l.Add(m.Groups(1).Value)
+                Next
+                Return l
+            End Function
+
+            ''' <summary>Fills the text fields with the values in the order of <see cref="GetTextFields"/>.</summary>
+            Public Sub PopulateTextFields(values As String())
+                Dim names = GetTextFields()
+                For i = 0 To Math.Min(names.Count, If(values Is Nothing, 0, values.Length)) - 1
+                    _fieldValues(names(i)) = values(i)
+                Next
+                RenderTemplate()
+            End Sub
+
+            ''' <summary>
+            ''' Sets one text field (a fixed-width field "NAME,xxx" is found by its NAME). The
+            ''' document is drawn again from its template, so text typed in meanwhile is lost.
+            ''' </summary>
+            Public Sub SetTextField(name As String, value As String)
+                For Each f In GetTextFields()
+                    If f = name OrElse f.Split(","c)(0) = name Then _fieldValues(f) = value
+                Next
+                RenderTemplate()
+            End Sub
+
+            Private Sub RenderTemplate()
+                If _template Is Nothing Then Return
+                Dim body = FieldPattern.Replace(_template, Function(m)
+                                                               Dim v As String = Nothing
+                                                               _fieldValues.TryGetValue(m.Groups(1).Value, v)
+                                                               Return If(If(v, "").StartsWith("{\rtf"), v, RtfEscape(v))
+                                                           End Function)
+                LoadContent(Title, "", body)
+            End Sub
+
+            ''' <summary>Plain text as RTF text: backslashes and braces escaped, line breaks as \par, other than ASCII as \u.</summary>
+            Public Shared Function RtfEscape(value As String) As String
+                Dim sb As New Text.StringBuilder
+                For Each ch In If(value, "").Replace(vbCrLf, vbLf)
+                    Select Case ch
+                        Case "\"c, "{"c, "}"c
+                            sb.Append("\"c).Append(ch)
+                        Case ControlChars.Lf
+                            sb.Append("\par ")
+                        Case Else
+                            If AscW(ch) < 128 Then sb.Append(ch) Else sb.Append("\u").Append(CShort(AscW(ch) - If(AscW(ch) > 32767, 65536, 0))).Append("?")
+                    End Select
+                Next
+                Return sb.ToString()
+            End Function
+
+#End Region
+
             ''' <summary>Turns the page to landscape A4: the window widens and prints across.</summary>
             Public Sub SetToA4L()
                 SetPage(True)
@@ -137,6 +259,11 @@ Namespace telroZo.Nucleus.Common
             End Sub
 
             ''' <summary>Prints the document's text in the text box's font, via the print preview.</summary>
+            ''' <summary>Prints the document (through the print preview).</summary>
+            Public Sub PrintDocument()
+                PrintDoc(Me, EventArgs.Empty)
+            End Sub
+
             Private Sub PrintDoc(sender As Object, e As EventArgs)
                 Using pd As New PrintDocument, dlg As New PrintPreviewDialog
                     pd.DocumentName = Title

@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.IO
+Imports telroZo.Common.nedForms
 
 Namespace telroZo.Nucleus
 
@@ -44,6 +45,25 @@ Namespace telroZo.Nucleus
                 Return -1
             End If
             Return id
+        End Function
+
+        ''' <summary>
+        ''' Stores a file handed to a panel's document list (<paramref name="refer"/>: the file's
+        ''' path; when it names no file the user picks one) in the archive of the panel's patient
+        ''' (its window's ExtraID), under the panel's record, dated today.
+        ''' </summary>
+        ''' <returns>The ID of the new document; -1 when nothing was stored.</returns>
+        Public Function AddFileToArchive(panel As nedFormPanel, refer As String) As Long
+            Dim file = If(refer, "")
+            If Not IO.File.Exists(file) Then
+                Using dlg As New OpenFileDialog With {.Title = "Dokumentum csatolása"}
+                    If dlg.ShowDialog() <> DialogResult.OK Then Return -1
+                    file = dlg.FileName
+                End Using
+            End If
+            Dim form = TryCast(panel?.FindForm(), nedForm)
+            Dim root = If(form IsNot Nothing, form.ExtraID, If(panel?.RecordRoot, 0L))
+            Return AddFileToArchive(root, If(panel?.RecordID, 0L), file, "Csatolt dokumentum", Path.GetFileNameWithoutExtension(file), Today.ToString("yyyy.MM.dd"), 0)
         End Function
 
 #End Region

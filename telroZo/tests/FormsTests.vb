@@ -6,7 +6,7 @@ Imports Xunit
 
 ''' <summary>
 ''' Cards built from their definitions: saving the panels as Data records and reading them back,
-''' and the document fields collected from a card's panel.
+''' the document fields collected from a card's panel, and the F2 lists' levels.
 ''' </summary>
 <Collection("NucleusApp")>
 Public Class FormsTests
@@ -64,6 +64,27 @@ Public Class FormsTests
         Assert.Equal({"Minta Anna", "május", "111 111 110", "sürgős", "", ""}, r)
         Assert.Equal("123456789", pnl.GetControlValue("KGY_KOD"))
         Assert.Equal("Minta", p.CsaladiNev)
+    End Sub
+
+    <Fact>
+    Public Sub BnoListGoesFromGroupToSubgroupToCodeAndFillsTheField()
+        Dim app = NewTestDatabase()
+        Dim db = app.DBConn
+        Assert.True(db.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL, FCS, ACS) VALUES ('A00-A09', 'Bélfertőző betegségek', 'FCS', NULL, NULL)"))
+        Assert.True(db.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL, FCS, ACS) VALUES ('A00', 'Kolera', 'ACS', 'A00-A09', NULL)"))
+        Assert.True(db.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL, FCS, ACS) VALUES ('A000', 'Klasszikus kolera', '', 'A00-A09', 'A00')"))
+        Dim target As New Windows.Forms.TextBox With {.Name = "BNO"}
+        Dim popup As New nedPopup(nedPopup.ListMode.Selection, {"A00-A09 - Bélfertőző betegségek"}, "BNO_P", target, nedPopup.SelectionAction.Replace, AddressOf app.F2PopupCallback)
+        Dim pick = Sub(text As String) app.F2PopupCallback(popup, New telroZo.Common.nedEventArgs(telroZo.Common.EventTypes.ItemSelected) With {.Details = New Object() {target, popup.Name, text}})
+
+        ' A main group opens its subgroups, a subgroup its codes (each level adds "_P"); a code fills the field.
+        pick("A00-A09 - Bélfertőző betegségek")
+        Assert.Equal("BNO_P_P", popup.Name)
+        pick("A00 - Kolera")
+        Assert.Equal("BNO_P_P_P", popup.Name)
+        Assert.Equal("", target.Text)
+        pick("A000 - Klasszikus kolera")
+        Assert.Equal("A000 - Klasszikus kolera", target.Text)
     End Sub
 
 End Class

@@ -1,4 +1,4 @@
-Imports telroZo.Common.galbeVik
+Imports telroZo.Common.nedReports
 Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
 

@@ -24,7 +24,7 @@ Partial Class CsoportosValt
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(CsoportosValt))
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.DolgozokList = New telroZo.Common.velnelixForms.velnelixListView()
+        Me.DolgozokList = New telroZo.Common.nedForms.nedListView()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.CB_Aktualis = New System.Windows.Forms.CheckBox()
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog()
@@ -493,7 +493,7 @@ Partial Class CsoportosValt
 
     End Sub
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents DolgozokList As telroZo.Common.velnelixForms.velnelixListView
+    Friend WithEvents DolgozokList As telroZo.Common.nedForms.nedListView
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents CB_Aktualis As System.Windows.Forms.CheckBox
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog

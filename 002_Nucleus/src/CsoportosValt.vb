@@ -1,5 +1,5 @@
 Imports telroZo.Nucleus
-Imports telroZo.Common.velnelixForms
+Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel
 Public Class CsoportosValt
@@ -158,7 +158,7 @@ Public Class CsoportosValt
 
     Private Sub B_ChgDiv_Click(sender As Object, e As EventArgs) Handles B_ChgDiv.Click
         If DIVLSOLD IsNot Nothing AndAlso DIVLSOLD.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, DIVLSOLD, TELEPH, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, DIVLSOLD, TELEPH, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 
@@ -172,7 +172,7 @@ Public Class CsoportosValt
 
     Private Sub B_ChgMhely_Click(sender As Object, e As EventArgs) Handles B_ChgMhely.Click
         If MHELYLSOLD IsNot Nothing AndAlso MHELYLSOLD.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, MHELYLSOLD, MHELY, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, MHELYLSOLD, MHELY, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 
@@ -216,25 +216,25 @@ Public Class CsoportosValt
 
     Private Sub B_ChgBeoszt_Click(sender As Object, e As EventArgs) Handles B_ChgBeoszt.Click
         If BEOSZTLSOLD IsNot Nothing AndAlso BEOSZTLSOLD.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, BEOSZTLSOLD, BEOSZT, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, BEOSZTLSOLD, BEOSZT, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 
     Private Sub B_UjDiv_Click(sender As Object, e As EventArgs) Handles B_UjDiv.Click
         If DIVLSNEW IsNot Nothing AndAlso DIVLSNEW.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, DIVLSNEW, UjDiv, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, DIVLSNEW, UjDiv, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 
     Private Sub B_UjMhely_Click(sender As Object, e As EventArgs) Handles B_UjMhely.Click
         If MHELYLSNEW IsNot Nothing AndAlso MHELYLSNEW.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, MHELYLSNEW, UjMhely, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, MHELYLSNEW, UjMhely, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 
     Private Sub B_UjBeoszt_Click(sender As Object, e As EventArgs) Handles B_UjBeoszt.Click
         If BEOSZTLSNEW IsNot Nothing AndAlso BEOSZTLSNEW.Count > 0 Then
-            NucleusApplication.ShowPopup(velnelixPopup.ListMode.SIMPLE, BEOSZTLSNEW, UjBeoszt, velnelixPopup.SelectionAction.REPLACE, True)
+            NucleusApplication.ShowPopup(nedPopup.ListMode.SIMPLE, BEOSZTLSNEW, UjBeoszt, nedPopup.SelectionAction.REPLACE, True)
         End If
     End Sub
 

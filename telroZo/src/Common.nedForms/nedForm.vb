@@ -1,18 +1,25 @@
+Imports telroZo.Nucleus
+
 Namespace telroZo.Common.nedForms
 
     ''' <summary>
-    ''' A card window built from a form definition (Resources, type 'nedForm'): a column of panels
+    ''' A card window built from a form definition (Resources, type 'nedForm'): pages of panels
     ''' under a row of buttons. The definition is XML of the form
     ''' <code>
-    ''' &lt;nedForm Text="title" Width="900" Height="700" RootPanel="BETEGFORGNAPLO"&gt;
+    ''' &lt;nedForm Text="title" Width="900" Height="700" RootPanel="BETEGFORGNAPLO" TitleRecKey="SzemAdatok"&gt;
     '''   &lt;Button Name="BtnSave" Text="Mentés" Event="DocSave" /&gt;
     '''   &lt;Panel Name="BETEGFORGNAPLO" Panel="BETEGFORGNAPLO" Version="1" RecordType="Vizsgalat" /&gt;
-    '''   &lt;Panel Name="DIAG" Panel="DIAGNOZISOK" Version="1" RecordType="Diagnozis" ParentPanel="BETEGFORGNAPLO" /&gt;
+    '''   &lt;Page Text="Diagnózisok"&gt;
+    '''     &lt;Panel Name="DIAG" Panel="DIAGNOZISOK" Version="1" RecordType="Diagnozis" ParentPanel="BETEGFORGNAPLO" Param="x" Visible="False" /&gt;
+    '''   &lt;/Page&gt;
     ''' &lt;/nedForm&gt;
     ''' </code>
     ''' Panel names the panel definition (nedPanel; default: the panel's Name, version 1);
-    ''' RecordType (default: the definition's) and ParentPanel say how its values are saved.
-    ''' RootPanel defaults to the first panel. A button sends its Event (an
+    ''' RecordType (default: the definition's) and ParentPanel say how its values are saved,
+    ''' Param is handed to the program (<see cref="nedFormPanel.Param"/>), Visible="False" hides
+    ''' the panel at first. Panels outside a Page stand on the first page (captioned with the
+    ''' form's Text). RootPanel defaults to the first panel; TitleRecKey names the record type
+    ''' whose key the program shows as the window's title. A button sends its Event (an
     ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback.
     ''' </summary>
     Partial Public Class nedForm
@@ -32,8 +39,17 @@ Namespace telroZo.Common.nedForms
         Public ReadOnly Property Panels As New ArrayList
         ''' <summary>False while the card is only shown: its panels are read-only.</summary>
         Public ReadOnly Property EditMode As Boolean
+        ''' <summary>The record type whose key is the window's title ("" = none).</summary>
+        Public ReadOnly Property TitleRecKey As String = ""
+        ''' <summary>The data object the program keeps with the card (a VizsgalatiLap, a Torzskarton …).</summary>
+        Public Property Content As Object
+        ''' <summary>True once the program has filled the card (<see cref="Initialized"/>); value events before that are set-up.</summary>
+        Public ReadOnly Property IsInitialized As Boolean
 
         Private ReadOnly _callback As EventHandler
+        Private ReadOnly _pages As New TabControl With {.Dock = DockStyle.Fill}
+        Private ReadOnly _bar As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 32}
+        Private ReadOnly _tips As New ToolTip
 
         ''' <summary>
         ''' Builds the window and its (not yet initialized) panels from the definition.
@@ -54,16 +70,15 @@ Namespace telroZo.Common.nedForms
             _callback = callback
             Dim def = XElement.Parse(xml)
             Text = If(def.Attribute("Text")?.Value, resourceName)
+            TitleRecKey = If(def.Attribute("TitleRecKey")?.Value, "")
             Size = New Size(If(CType(def.Attribute("Width"), Integer?), 900), If(CType(def.Attribute("Height"), Integer?), 700))
             StartPosition = FormStartPosition.CenterScreen
-            Dim body As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown, .WrapContents = False}
-            Dim bar As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 32}
             For Each b In def.Elements("Button")
                 Dim evName = If(b.Attribute("Event")?.Value, "")
                 Dim evType = CType([Enum].Parse(GetType(EventTypes), evName, True), EventTypes)
                 Dim btn As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, evName), .AutoSize = True}
                 AddHandler btn.Click, Sub() _callback?.Invoke(Me, New nedEventArgs(evType, Me.RecID))
-                bar.Controls.Add(btn)
+                _bar.Controls.Add(btn)
             Next
             If Not editMode Then
                 Dim edit As New Button With {.Name = "BtnEdit", .Text = "Szerkesztés", .AutoSize = True}
@@ -74,25 +89,42 @@ Namespace telroZo.Common.nedForms
                                            Next
                                            edit.Enabled = False
                                        End Sub
-                bar.Controls.Add(edit)
+                _bar.Controls.Add(edit)
             End If
-            For Each p In def.Elements("Panel")
-                Dim name = If(p.Attribute("Name")?.Value, "")
-                Dim pnl As New nedFormPanel With {
-                    .Name = name,
-                    .PanelXMLName = If(p.Attribute("Panel")?.Value, name),
-                    .PanelXMLVersion = If(CType(p.Attribute("Version"), Integer?), 1),
-                    .RecordType = If(p.Attribute("RecordType")?.Value, ""),
-                    .ParentPanel = If(p.Attribute("ParentPanel")?.Value, ""),
-                    .RecordRoot = root,
-                    .ReadOnly = Not editMode}
-                Panels.Add(pnl)
-                body.Controls.Add(pnl)
+            Dim first As New nedTabPage(Text)
+            _pages.TabPages.Add(first)
+            For Each el In def.Elements()
+                If el.Name = "Panel" Then
+                    AddPanel(el, first, root, editMode)
+                ElseIf el.Name = "Page" Then
+                    Dim page As New nedTabPage(If(el.Attribute("Text")?.Value, ""))
+                    _pages.TabPages.Add(page)
+                    For Each p In el.Elements("Panel")
+                        AddPanel(p, page, root, editMode)
+                    Next
+                End If
             Next
+            If first.Controls.Count = 0 AndAlso _pages.TabPages.Count > 1 Then _pages.TabPages.Remove(first)
             RootPanel = If(def.Attribute("RootPanel")?.Value, If(Panels.Count > 0, CType(Panels(0), nedFormPanel).Name, ""))
-            Controls.Add(body)
-            Controls.Add(bar)
+            Controls.Add(_pages)
+            Controls.Add(_bar)
             AddHandler FormClosed, Sub() _callback?.Invoke(Me, New nedEventArgs(EventTypes.DocClose, Me.RecID))
+        End Sub
+
+        Private Sub AddPanel(p As XElement, page As nedTabPage, root As Long, editMode As Boolean)
+            Dim name = If(p.Attribute("Name")?.Value, "")
+            Dim pnl As New nedFormPanel With {
+                .Name = name,
+                .PanelXMLName = If(p.Attribute("Panel")?.Value, name),
+                .PanelXMLVersion = If(CType(p.Attribute("Version"), Integer?), 1),
+                .RecordType = If(p.Attribute("RecordType")?.Value, ""),
+                .ParentPanel = If(p.Attribute("ParentPanel")?.Value, ""),
+                .Param = If(p.Attribute("Param")?.Value, ""),
+                .RecordRoot = root,
+                .ReadOnly = Not editMode}
+            If String.Equals(p.Attribute("Visible")?.Value, "False", StringComparison.OrdinalIgnoreCase) Then pnl.Visible = False
+            Panels.Add(pnl)
+            page.AddPanel(pnl)
         End Sub
 
         ''' <summary>The panel with that name; Nothing when the form has none.</summary>
@@ -101,6 +133,85 @@ Namespace telroZo.Common.nedForms
                 If String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase) Then Return p
             Next
             Return Nothing
+        End Function
+
+        ''' <summary>The page shown (the one the user is on).</summary>
+        Public ReadOnly Property CurrentPage As nedTabPage
+            Get
+                Return TryCast(_pages.SelectedTab, nedTabPage)
+            End Get
+        End Property
+
+        ''' <summary>The value of a control of a panel ("" when the panel or the control is missing).</summary>
+        Public Function GetControlValue(panelName As String, controlName As String) As String
+            Dim p = FindPanel(panelName)
+            Return If(p Is Nothing, "", p.GetControlValue(controlName))
+        End Function
+
+        ''' <summary>Sets the value of a control of a panel; a missing panel or control is left alone.</summary>
+        Public Sub SetControlValue(panelName As String, controlName As String, value As Object)
+            FindPanel(panelName)?.SetControlValue(controlName, value)
+        End Sub
+
+        ''' <summary>
+        ''' Hides (or with hide = False shows) a panel, a button of the form or, failing those, the
+        ''' first control of that name on any panel.
+        ''' </summary>
+        Public Sub HideControl(name As String, Optional hide As Boolean = True)
+            Dim p = FindPanel(name)
+            If p IsNot Nothing Then
+                p.Visible = Not hide
+                Return
+            End If
+            Dim btn = _bar.Controls.Find(name, False)
+            If btn.Length > 0 Then
+                btn(0).Visible = Not hide
+                Return
+            End If
+            For Each pnl As nedFormPanel In Panels
+                If pnl.GetControl(name, True) IsNot Nothing Then
+                    pnl.HideControl(name, hide)
+                    Return
+                End If
+            Next
+        End Sub
+
+        ''' <summary>The program has filled the card: from now on its value events count as the user's.</summary>
+        Public Sub Initialized()
+            _IsInitialized = True
+            For Each p As nedFormPanel In Panels
+                p.HasChanged = False
+            Next
+        End Sub
+
+        ''' <summary>Shows text as the tool tip of a control of the card.</summary>
+        Public Sub SetToolTip(ctl As Control, text As String)
+            If ctl IsNot Nothing Then _tips.SetToolTip(ctl, text)
+        End Sub
+
+        ''' <summary>
+        ''' Saves the card: the root panel's record under the card's root (<see cref="ExtraID"/>),
+        ''' its ID becoming <see cref="RecID"/>, then every other panel with a RecordType under the
+        ''' root record, its parent being its ParentPanel's record (the root record by default).
+        ''' False when a record could not be saved.
+        ''' </summary>
+        Public Function SaveForm() As Boolean
+            Dim app = NucleusApplication.NucleusApp
+            Dim rootPnl = FindPanel(RootPanel)
+            If rootPnl Is Nothing Then Return False
+            Dim id = app.SavePanelToDB(rootPnl, ExtraID, 0)
+            If id <= 0 Then Return False
+            RecID = id
+            Dim ok = True
+            For Each p As nedFormPanel In Panels
+                If p Is rootPnl OrElse p.RecordType = "" Then Continue For
+                Dim parent = If(p.ParentPanel = "", rootPnl, FindPanel(p.ParentPanel))
+                If app.SavePanelToDB(p, RecID, If(parent?.RecordID, RecID)) <= 0 Then ok = False
+            Next
+            For Each p As nedFormPanel In Panels
+                If ok Then p.HasChanged = False
+            Next
+            Return ok
         End Function
 
     End Class

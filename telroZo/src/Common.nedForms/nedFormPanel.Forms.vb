@@ -1,4 +1,6 @@
 Imports System.Text.RegularExpressions
+Imports System.Xml
+Imports telroZo.Nucleus.Common
 
 Namespace telroZo.Common.nedForms
 
@@ -32,16 +34,26 @@ Namespace telroZo.Common.nedForms
 
         Private _callback As EventHandler
         Private _readOnly As Boolean
+        Private _loading As Boolean
+        ''' <summary>The caption label of each input that has one, by the input's name.</summary>
+        Private ReadOnly _captions As New Dictionary(Of String, Label)(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>The names of the inputs that must be filled (<see cref="Validate"/>).</summary>
+        Private ReadOnly _mandatory As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
-        ''' callback: Event/Verify of a control, a button's click, and F1/F2/F3/Alt+F1 on an input
-        ''' ("F1Pressed" …, Source = the control's List or name).
+        ''' callback: Event/Verify of a control, a button's click, F1/F2/F3/Alt+F1 on an input
+        ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
+        ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
+        ''' fills it (<see cref="AddComboSource"/>).
         ''' </summary>
         Public Sub Initialize(callback As EventHandler)
             _callback = callback
+            _loading = True
             SuspendLayout()
             Controls.Clear()
+            _captions.Clear()
+            _mandatory.Clear()
             Dim def = If(Descriptor?.Definition, New XElement("nedPanel"))
             If Descriptor IsNot Nothing AndAlso Not Descriptor.BackColor.IsEmpty Then BackColor = Descriptor.BackColor
             If RecordType = "" Then RecordType = If(def.Attribute("RecordType")?.Value, "")
@@ -50,9 +62,10 @@ Namespace telroZo.Common.nedForms
                 Controls.Add(New Label With {.Text = def.Attribute("Text").Value, .Location = New Point(4, 4), .AutoSize = True, .Font = New Font(Font, FontStyle.Bold)})
                 y = 24
             End If
+            Dim sources As New List(Of KeyValuePair(Of Control, String))
             For Each c In def.Elements("Control")
                 Dim a = Function(n As String) If(c.Attribute(n)?.Value, "")
-                Dim ctl = MakeControl(a("Type"), a("Name"), a("Items"))
+                Dim ctl = MakeControl(a("Type"), a("Name"), a("Items"), a("Columns"))
                 Dim x = If(a("X") = "", 4, CInt(a("X")))
                 Dim cy = If(a("Y") = "", y, CInt(a("Y")))
                 If a("Label") = "" Then
@@ -60,26 +73,37 @@ Namespace telroZo.Common.nedForms
                     ctl.Text = a("Label")
                 Else
                     ' The caption stands left of the input.
-                    Controls.Add(New Label With {.Text = a("Label"), .Location = New Point(x, cy + 3), .Size = New Size(152, 16)})
+                    Dim cap As New Label With {.Text = a("Label"), .Location = New Point(x, cy + 3), .Size = New Size(152, 16)}
+                    Controls.Add(cap)
+                    _captions(ctl.Name) = cap
                     x += 156
                 End If
                 ctl.Location = New Point(x, cy)
                 If a("Width") <> "" Then ctl.Width = CInt(a("Width"))
                 If a("Height") <> "" Then ctl.Height = CInt(a("Height"))
+                If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
                 ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
+                If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
+                If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
                 right = Math.Max(right, ctl.Right)
                 y = bottom + 4
+                If a("Visible").Equals("False", StringComparison.OrdinalIgnoreCase) Then HideControl(ctl.Name, True)
             Next
             Size = New Size(If(def.Attribute("Width") Is Nothing, right + 8, CInt(def.Attribute("Width").Value)), bottom + 8)
             ResumeLayout()
             _IsInitialized = True
             [ReadOnly] = _readOnly
+            For Each s In sources
+                _callback?.Invoke(Me, New oEventArgs("ComboBoxPopulate", s.Key, s.Value, ""))
+            Next
+            _loading = False
+            HasChanged = False
         End Sub
 
-        Private Shared Function MakeControl(type As String, name As String, items As String) As Control
+        Private Shared Function MakeControl(type As String, name As String, items As String, columns As String) As Control
             Dim ctl As Control
             Select Case type
                 Case "Memo" : ctl = New RichTextBox With {.Size = New Size(400, 60)}
@@ -90,6 +114,15 @@ Namespace telroZo.Common.nedForms
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
+                Case "ListView"
+                    Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
+                    If columns <> "" Then
+                        For Each col In columns.Split("|"c)
+                            lv.Columns.Add(col, col, 100)
+                        Next
+                    End If
+                    lv.EnableSortOnColumnClick()
+                    ctl = lv
                 Case Else : ctl = New TextBox With {.Width = 200}
             End Select
             ctl.Name = name
@@ -100,6 +133,12 @@ Namespace telroZo.Common.nedForms
             If TypeOf ctl Is Button Then
                 AddHandler ctl.Click, Sub() Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
                 Return
+            End If
+            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView Then Return
+            If TypeOf ctl Is CheckBox Then
+                AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
+            Else
+                AddHandler ctl.TextChanged, Sub() If Not _loading Then HasChanged = True
             End If
             If changeMsg <> "" Then
                 If TypeOf ctl Is CheckBox Then
@@ -153,7 +192,10 @@ Namespace telroZo.Common.nedForms
             Return If(found.Length = 0, Nothing, found(0))
         End Function
 
-        ''' <summary>The value of a control as text (a check box: "True"/"False"); "" when there is no such control.</summary>
+        ''' <summary>
+        ''' The value of a control as text (a check box: "True"/"False", a combo box: the text
+        ''' shown); "" when there is no such control.
+        ''' </summary>
         Public Function GetControlValue(name As String) As String
             Dim c = GetControl(name, True)
             If c Is Nothing Then Return ""
@@ -161,48 +203,110 @@ Namespace telroZo.Common.nedForms
             Return c.Text
         End Function
 
-        ''' <summary>Sets the value of a control (a check box takes "True"/"1"); a missing control is left alone.</summary>
+        ''' <summary>
+        ''' Sets the value of a control (a check box takes "True"/"1", a combo box filled with
+        ''' code/text entries takes a code); a missing control is left alone.
+        ''' </summary>
         Public Sub SetControlValue(name As String, value As Object)
             Dim c = GetControl(name, True)
             If c Is Nothing Then Return
             Dim s = If(value Is Nothing OrElse IsDBNull(value), "", value.ToString())
             If TypeOf c Is CheckBox Then
                 CType(c, CheckBox).Checked = s.Equals("True", StringComparison.OrdinalIgnoreCase) OrElse s = "1"
+            ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.OfType(Of ComboItem)().Any() Then
+                SetComboValue(name, s)
             Else
                 c.Text = s
             End If
         End Sub
 
+        ''' <summary>The inputs whose values are saved: named ones whose name does not start with "_".</summary>
         Private Function ValueControls() As IEnumerable(Of Control)
-            Return Controls.Cast(Of Control)().Where(Function(c) c.Name <> "" AndAlso (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox))
+            Return Controls.Cast(Of Control)().Where(Function(c) c.Name <> "" AndAlso Not c.Name.StartsWith("_") AndAlso
+                (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView))
         End Function
 
-        ''' <summary>The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;.</summary>
+        ''' <summary>The key of a list column: its Name, else its header text.</summary>
+        Private Shared Function ColumnKey(col As ColumnHeader) As String
+            Return If(String.IsNullOrEmpty(col.Name), col.Text, col.Name)
+        End Function
+
+        ''' <summary>
+        ''' The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;;
+        ''' a combo box filled with code/text entries gives its code, a list its rows as
+        ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
+        ''' name starts with "_" only show data and are left out.
+        ''' </summary>
         Public Function CreateXML() As String
             Dim rec As New XElement("Record")
             For Each c In ValueControls()
-                rec.SetAttributeValue(c.Name, GetControlValue(c.Name))
+                If TypeOf c Is ListView Then
+                    Dim lv = CType(c, ListView)
+                    Dim list As New XElement("List", New XAttribute("Name", c.Name))
+                    For Each it As ListViewItem In lv.Items
+                        Dim li As New XElement("ListItem")
+                        For i = 0 To Math.Min(lv.Columns.Count, it.SubItems.Count) - 1
+                            Dim key = XmlConvert.EncodeLocalName(ColumnKey(lv.Columns(i)))
+                            If li.Attribute(key) Is Nothing Then li.Add(New XAttribute(key, it.SubItems(i).Text))
+                        Next
+                        list.Add(li)
+                    Next
+                    rec.Add(list)
+                ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.OfType(Of ComboItem)().Any() Then
+                    rec.SetAttributeValue(c.Name, GetComboValue(c.Name))
+                Else
+                    rec.SetAttributeValue(c.Name, GetControlValue(c.Name))
+                End If
             Next
             Return rec.ToString(SaveOptions.DisableFormatting)
         End Function
 
-        ''' <summary>Fills the inputs from a Data record's XML (attributes of its root element by control name).</summary>
+        ''' <summary>
+        ''' Fills the inputs from a Data record's XML (attributes of its root element by control
+        ''' name, lists from its List elements) and keeps the XML as <see cref="DataXML"/>.
+        ''' </summary>
         Public Sub PopulatePanel(xml As String)
             If String.IsNullOrEmpty(xml) Then Return
             Dim rec = XElement.Parse(xml)
-            For Each c In ValueControls()
-                Dim a = rec.Attribute(c.Name)
-                If a IsNot Nothing Then SetControlValue(c.Name, a.Value)
+            DataXML = xml
+            _loading = True
+            For Each c In ValueControls().ToList()
+                If TypeOf c Is ListView Then
+                    Dim list = rec.Elements("List").FirstOrDefault(Function(l) CStr(l.Attribute("Name")) = c.Name)
+                    If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
+                Else
+                    Dim a = rec.Attribute(c.Name)
+                    If a IsNot Nothing Then SetControlValue(c.Name, a.Value)
+                End If
             Next
+            _loading = False
+            HasChanged = False
         End Sub
 
         ''' <summary>
+        ''' Fills the panel from a Data row: takes the row's record type (when given), version, ID,
+        ''' key, root and parent, then its XML (<see cref="PopulatePanel(String)"/>).
+        ''' </summary>
+        Public Sub PopulatePanel(recordType As String, version As Integer, id As Long, recordKey As String, root As Long, parent As Long, xml As String)
+            If Not String.IsNullOrEmpty(recordType) Then Me.RecordType = recordType
+            RecordVersion = If(version > 0, version, RecordVersion)
+            RecordID = id
+            RecordRoot = root
+            RecordParent = parent
+            _loadedKey = If(recordKey, "")
+            PopulatePanel(xml)
+        End Sub
+
+        Private _loadedKey As String = ""
+
+        ''' <summary>
         ''' The record's key: the definition's RecordKey with each {NAME} replaced by that control's
-        ''' value ("" without a RecordKey).
+        ''' value; without a RecordKey the key of the record the panel was filled from ("" for none).
         ''' </summary>
         Public Function GetRecordKey() As String
-            If Descriptor Is Nothing Then Return ""
-            Return Regex.Replace(Descriptor.Attr("RecordKey"), "\{([^}]+)\}", Function(m) GetControlValue(m.Groups(1).Value)).Trim()
+            Dim pattern = If(Descriptor?.Attr("RecordKey"), "")
+            If pattern = "" Then Return _loadedKey
+            Return Regex.Replace(pattern, "\{([^}]+)\}", Function(m) GetControlValue(m.Groups(1).Value)).Trim()
         End Function
 
     End Class

@@ -10,7 +10,7 @@ Namespace telroZo.Common.nedReports
     ''' column of labelled elements whose values are stored as one record element
     ''' (&lt;Record NAME="value" … /&gt;, see <see cref="CreateXML"/>).
     ''' The template is the XML of the Resources row (ResourceType 'nedReport'):
-    ''' &lt;nedReport Title="…"&gt;&lt;Element Name="…" Type="TextBox|MultiLine|ComboBox|CheckBox|Button"
+    ''' &lt;nedReport Title="…"&gt;&lt;Element Name="…" Type="TextBox|MultiLine|RichText|ComboBox|CheckBox|Button"
     ''' Label="…" Items="a|b|c" Value="…" /&gt;…&lt;/nedReport&gt;; Type TextBox is the default.
     ''' The window raises its events through the program's callback
     ''' (<see cref="NucleusApplication.ExtCallBackHandler"/>): "SaveReport" from the save button
@@ -68,12 +68,13 @@ Namespace telroZo.Common.nedReports
             _layout.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
             _layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
             _loading = True
+            AddReportPanel(root)
             For Each el In root.Elements("Element")
                 AddElement(el)
             Next
             _loading = False
             Dim tools As New ToolStrip
-            tools.Items.Add(New ToolStripButton("Mentés", Nothing, Sub() Raise("SaveReport", Me.ReportName, Me)))
+            _saveButton = tools.Items.Add("Mentés", Nothing, Sub() Raise("SaveReport", Me.ReportName, Me))
             tools.Items.Add(New ToolStripButton("Nyomtatás", Nothing, AddressOf PrintReport))
             Controls.Add(_layout)
             Controls.Add(tools)
@@ -86,6 +87,9 @@ Namespace telroZo.Common.nedReports
             Select Case If(el.Attribute("Type")?.Value, "TextBox")
                 Case "MultiLine"
                     ctl = New TextBox With {.Multiline = True, .Height = 80, .ScrollBars = ScrollBars.Vertical}
+                Case "RichText"
+                    ctl = New nedRichTextBoxCtlr With {.Height = 300}
+                    _pages.Add(CType(ctl, RichTextBox))
                 Case "ComboBox"
                     Dim cb As New ComboBox
                     cb.Items.AddRange(If(el.Attribute("Items")?.Value, "").Split("|"c))

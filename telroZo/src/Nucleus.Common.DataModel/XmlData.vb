@@ -7,7 +7,7 @@ Namespace telroZo.Nucleus.Common.DataModel
     ''' the two-letter type such as 'MH' workplace, 'ST' status, 'OL' vaccination, REF the record
     ''' it belongs to, KEY, XML, RCR created, RCH changed).
     ''' </summary>
-    Public Class XmlData
+    Partial Public Class XmlData
 
         ''' <summary>Deletes the row with that XID; True when the statement ran.</summary>
         Public Shared Function Delete(client As DBClient, xid As String) As Boolean

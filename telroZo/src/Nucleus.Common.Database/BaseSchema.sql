@@ -144,3 +144,11 @@ CREATE TABLE ACL (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, ObjType NCHAR(1)
 GO
 CREATE INDEX IX_ACL_Obj ON ACL (ObjType, ObjID)
 GO
+
+-- the practice calendar (PraxisCalendar). SrcType/SrcID name the record an automatic
+-- event belongs to ('G' prescription advice, 'J' driving licence, 'K' master card); Status 1 = past.
+CREATE TABLE Naptar (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, EventDate DATETIME NOT NULL, Duration INT NOT NULL DEFAULT 0, Subject NVARCHAR(500) NULL,
+    SrcType NCHAR(1) NULL, SrcID BIGINT NOT NULL DEFAULT 0, Root BIGINT NOT NULL DEFAULT 0, Orvos NVARCHAR(10) NULL, Reminder INT NOT NULL DEFAULT 0, Status INT NOT NULL DEFAULT 0)
+GO
+CREATE INDEX IX_Naptar_EventDate ON Naptar (EventDate)
+GO

@@ -1,3 +1,5 @@
+Imports telroZo.Common
+
 Namespace telroZo.Nucleus.Common
 
     ''' <summary>
@@ -61,6 +63,19 @@ Namespace telroZo.Nucleus.Common
             Return Client.RunSqlCmdID($"INSERT INTO {t} (Name, ListType, Code, Value) VALUES (@Name, @Type, @Code, @Value)",
                                       "@Name", If(name, ""), "@Type", If(listType, ""), "@Code", If(code, ""), "@Value", If(value, "")) > 0
         End Function
+
+        ''' <summary>
+        ''' F1 choice of an institution (a school): the entry "name - address" of the list goes
+        ''' into the field as the name with the address in a new line. The event's Details are the
+        ''' field, its name and the chosen entry.
+        ''' </summary>
+        Public Shared Sub IntezmAddress(sender As Object, e As EventArgs)
+            Dim d = TryCast(TryCast(e, nedEventArgs)?.Details, IList)
+            If d Is Nothing OrElse d.Count < 3 OrElse TypeOf d(0) IsNot Control Then Return
+            Dim entry = If(d(2)?.ToString(), "")
+            Dim cut = entry.IndexOf(" - ", StringComparison.Ordinal)
+            CType(d(0), Control).Text = If(cut < 0, entry, entry.Substring(0, cut).Trim() & vbCrLf & entry.Substring(cut + 3).Trim())
+        End Sub
 
     End Class
 

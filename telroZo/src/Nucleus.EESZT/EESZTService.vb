@@ -145,6 +145,8 @@ Namespace telroZo.Nucleus.EESZT
                 SAMLUserID = CStr(t.Element("UserID"))
                 SAMLUserName = CStr(t.Element("UserName"))
                 SAMLExpiration = Date.Parse(CStr(t.Element("Expires")), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.RoundtripKind).ToLocalTime()
+                BCPMode = String.Equals(CStr(t.Element("BCP")), "true", StringComparison.OrdinalIgnoreCase)
+                Active = Me
                 Return True
             Catch ex As Exception
                 _SAMLTicket = ""
@@ -234,7 +236,7 @@ Namespace telroZo.Nucleus.EESZT
                 ' the queue submits each task by kind, record and image.
                 Dim task As New XElement("Task", New XAttribute("Type", args.TaskType), New XAttribute("RefID", args.RefId),
                                          New XAttribute("ImgID", args.Flag), New XAttribute("Praxis", prx),
-                                         New XAttribute("Institution", Intezmeny), New XAttribute("Unit", UnitID), New XAttribute("User", SAMLUserID))
+                                         New XAttribute("Institution", Intezmeny), New XAttribute("Unit", UnitID), New XAttribute("User", SAMLUserID), New XAttribute("UID", _UID))
                 Try
                     Dim ans = XElement.Parse(Post(url & "tasks", "text/xml; charset=utf-8", task.ToString(), _SAMLTicket))
                     args.Result = 1

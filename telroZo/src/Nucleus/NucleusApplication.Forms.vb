@@ -215,6 +215,14 @@ Namespace telroZo.Nucleus
         End Sub
 
         ''' <summary>
+        ''' Opens a list popup under the target whose pick replaces the target's text as the action
+        ''' says (<paramref name="applyPick"/> True) or is only shown (False).
+        ''' </summary>
+        Public Shared Sub ShowPopup(mode As nedPopup.ListMode, items As List(Of String), target As Control, action As nedPopup.SelectionAction, applyPick As Boolean)
+            ShowPopup(If(applyPick, mode, nedPopup.ListMode.ShowList), items, target, action)
+        End Sub
+
+        ''' <summary>
         ''' Opens a list popup (<see cref="nedPopup"/>) named name under the target; nothing
         ''' happens for an empty list.
         ''' </summary>

@@ -386,15 +386,37 @@ Namespace telroZo.Nucleus
                         box.Text = Mid(text, 9)
                     End If
                 Case "GOND_KEZD_OKA", "GOND_VEGE_OKA", "ELL_OK"
-                    If text.Trim() = "" OrElse text.Contains(" - ") Then Return
-                    Dim v = DBConn?.DBClient.RunParametricScalar("SELECT Code + ' - ' + Value FROM Lists WHERE Name=@Name AND Code=@Code", "@Name", boxName, "@Code", text.Trim())
-                    If v Is Nothing OrElse IsDBNull(v) Then
-                        ShowWarrning("Kód hiba", "A beírt kód nem létezik!", NLV.FindForm())
-                        lv.SetColumnText(boxName, "")
-                    Else
-                        lv.SetColumnText(boxName, CStr(v))
-                    End If
+                    CompleteListCode(NLV, boxName, text, boxName)
             End Select
+        End Sub
+
+        ''' <summary>
+        ''' Completes what was typed into the edit box of a driving-licence restriction list
+        ''' (ALKKORL, KORFELT): a bare code becomes "code - text" from the list JOGS_KORL (Lists);
+        ''' an unknown code empties the column.
+        ''' </summary>
+        ''' <param name="NLV">The list (its EditBox, SetColumnText).</param>
+        ''' <param name="e">The list's event (unused).</param>
+        Public Sub ProcessJogsKorl(NLV As nedListView, e As nedEventArgs)
+            Dim box As Object = NLV?.EditBox
+            If box Is Nothing Then Return
+            CompleteListCode(NLV, CStr(box.Name), If(CStr(box.Text), ""), "JOGS_KORL")
+        End Sub
+
+        ''' <summary>
+        ''' Puts "code - text" of the list <paramref name="listName"/> for a bare typed code into the
+        ''' column; an unknown code empties the column with a warning. A picked line is left alone.
+        ''' </summary>
+        Private Sub CompleteListCode(NLV As nedListView, column As String, text As String, listName As String)
+            If text.Trim() = "" OrElse text.Contains(" - ") Then Return
+            Dim lv As Object = NLV
+            Dim v = DBConn?.DBClient.RunParametricScalar("SELECT Code + ' - ' + Value FROM Lists WHERE Name=@Name AND Code=@Code", "@Name", listName, "@Code", text.Trim())
+            If v Is Nothing OrElse IsDBNull(v) Then
+                ShowWarrning("Kód hiba", "A beírt kód nem létezik!", NLV.FindForm())
+                lv.SetColumnText(column, "")
+            Else
+                lv.SetColumnText(column, CStr(v))
+            End If
         End Sub
 
         ''' <summary>

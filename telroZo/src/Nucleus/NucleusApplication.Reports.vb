@@ -3,6 +3,7 @@ Imports System.IO
 Imports System.Net.Mail
 Imports System.Runtime.CompilerServices
 Imports telroZo.Common
+Imports telroZo.Common.nedForms.Controls
 Imports telroZo.Common.nedReports
 Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel
@@ -229,6 +230,43 @@ Namespace telroZo.Nucleus
             If DBConn.IsTableExists("EETD") Then c.RunParametricSql("DELETE FROM EETD WHERE ETY='EG' AND REF=@ID", "@ID", id)
             c.RunParametricSql("DELETE FROM Dokumentumok WHERE ID=@ID", "@ID", id)
             If TypeOf tv Is Control Then RefreshDokumentumList(CType(tv, Control).FindForm())
+            Return True
+        End Function
+
+        ''' <summary>Deletes a stored document and its records without asking (the caller has asked); see <see cref="DokDelete"/>.</summary>
+        Public Function DeleteDocAndData(id As Long) As Boolean
+            Return DokDelete(Nothing, id)
+        End Function
+
+        ''' <summary>Deletes a structured (OMSZ) referral: its 'OMSZBeu' Data record and the records under it.</summary>
+        Public Function DeleteStructuredBeu(id As Long) As Boolean
+            If DBConn Is Nothing OrElse id <= 0 Then Return False
+            If DBConn.DBClient.RunParametricScalar("SELECT ID FROM Data WHERE ID=@ID AND RecordType='OMSZBeu'", "@ID", id) Is Nothing Then Return False
+            Return DBConn.DBClient.RunParametricSql("DELETE FROM Data WHERE ID=@ID OR Parent=@ID", "@ID", id)
+        End Function
+
+        ''' <summary>
+        ''' Deletes the visit of the selected row of a visit list (_MEGJELENESEK) after asking: the
+        ''' card's Kartonok row and its Data records (the card's record and those under it); the row
+        ''' leaves the list. A rapid-test row (negative ID) has no card: it only leaves the list, its
+        ''' record is the caller's to remove. True when the row was deleted.
+        ''' </summary>
+        Public Function DeleteKarton(table As nedTableView) As Boolean
+            If DBConn Is Nothing OrElse table Is Nothing OrElse table.SelectedID = 0 Then Return False
+            Dim id = table.SelectedID
+            If Not ShowYesNoQuestion("Törlés", "Biztos, hogy törölni akarja a kijelölt megjelenést?", table.FindForm()) Then Return False
+            If id > 0 Then
+                DBConn.BeginTransaction()
+                Dim ok = DBConn.DBClient.RunParametricSql("DELETE FROM Data WHERE ID=@ID OR Root=@ID", "@ID", id) AndAlso
+                         DBConn.DBClient.RunParametricSql("DELETE FROM Kartonok WHERE RecordID=@ID", "@ID", id)
+                If Not ok Then
+                    DBConn.RollbackTransaction()
+                    ShowError("Törlés", $"A megjelenés nem törölhető: {DBConn.LastError}", table.FindForm())
+                    Return False
+                End If
+                DBConn.CommitTransaction()
+            End If
+            table.DeleteTableRow(id)
             Return True
         End Function
 

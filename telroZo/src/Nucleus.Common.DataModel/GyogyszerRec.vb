@@ -1,0 +1,16 @@
+Imports telroZo.Common.Models
+
+Namespace telroZo.Nucleus.Common.DataModel
+
+    ''' <summary>A prescription row of the medication tables (ID: the prescription's Data record).</summary>
+    Partial Public Class GyogyszerRec
+        Inherits EESZTRec
+
+        ''' <summary>The day the prescription was written.</summary>
+        Public Property Feliras As New FieldView("")
+        ''' <summary>True for permanent medication (Receptek type 'A'), False for an acute one ('T').</summary>
+        Public Property Allando As Boolean
+
+    End Class
+
+End Namespace

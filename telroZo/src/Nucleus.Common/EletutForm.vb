@@ -1,0 +1,126 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Net
+Imports System.Text
+Imports telroZo.Nucleus.Common.DataModel
+Imports telroZo.Nucleus.Common.OEP
+
+Namespace telroZo.Nucleus.Common
+
+    ''' <summary>
+    ''' The life path (eletút) of a patient: the stored rows of table Eletut, and the request of
+    ''' the NEAK history, posted with the TAJ console's OJOTE login to the Config row OjoteURL
+    ''' (&lt;EletutKeres&gt;&lt;Felhasznalo/&gt;&lt;Jelszo/&gt;&lt;TAJ/&gt;&lt;/EletutKeres&gt;, answered by
+    ''' &lt;EletutValasz&gt;&lt;TranKod/&gt;&lt;HibaKod/&gt;&lt;Kozlemeny/&gt;&lt;Ellatas …/&gt;&lt;Veny …/&gt;&lt;/EletutValasz&gt;).
+    ''' The console's life-path handler gets {root, ticket (Long)}, then {root, Eredmeny} or
+    ''' {root, error text}; it stores the answer and calls JegyOK, EredmenyOK or Error.
+    ''' </summary>
+    Public Class EletutForm
+        Inherits Form
+
+        Private ReadOnly _Console As TAJCheckConsole
+        Private ReadOnly _List As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True}
+        Private ReadOnly _Status As New Label With {.Dock = DockStyle.Bottom, .Height = 22}
+        Private ReadOnly _Ask As New Button With {.Text = "Lekérdezés (NEAK)", .Dock = DockStyle.Top, .Height = 28}
+
+        ''' <summary>The patient (root).</summary>
+        Public ReadOnly Property ExtraID As Long
+
+        ''' <summary>The life path of patient <paramref name="root"/>; <paramref name="tajKonzol"/> gives the login and the answer handler.</summary>
+        Public Sub New(tajKonzol As Object, root As Long)
+            _Console = TryCast(tajKonzol, TAJCheckConsole)
+            ExtraID = root
+            Dim p = Person.GetPerson(root, True)
+            Text = "Életút - " & If(p?.Nev, "")
+            Size = New Size(900, 520)
+            For Each c In {"Forrás", "Típus", "Kezdete", "Vége", "Megnevezés", "Orvos", "Intézmény"}
+                _List.Columns.Add(c, 110)
+            Next
+            AddHandler _Ask.Click, AddressOf AskNEAK
+            _Ask.Enabled = _Console IsNot Nothing
+            Controls.Add(_List)
+            Controls.Add(_Ask)
+            Controls.Add(_Status)
+            LoadRows()
+        End Sub
+
+        Private Sub LoadRows()
+            _List.Items.Clear()
+            Dim t = NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(
+                "SELECT Source, Type, FromDt, ToDt, Title, Orv_nev, Int_nev FROM Eletut WHERE Root=@Root ORDER BY FromDt DESC", "@Root", ExtraID)
+            If t Is Nothing Then Return
+            For Each r As DataRow In t.Rows
+                _List.Items.Add(New ListViewItem(r.ItemArray.Select(Function(v) If(IsDBNull(v), "", If(TypeOf v Is Date, CDate(v).ToString("yyyy.MM.dd"), v.ToString()))).ToArray()))
+            Next
+        End Sub
+
+        ''' <summary>The request was taken with ticket <paramref name="jegy"/>.</summary>
+        Public Sub JegyOK(jegy As Long)
+            _Status.Text = $"A NEAK átvette a kérést (jegy: {jegy}), a válasz feldolgozása folyik..."
+        End Sub
+
+        ''' <summary>The answer was stored: the rows are read again.</summary>
+        Public Sub EredmenyOK()
+            _Ask.Enabled = True
+            _Status.Text = "Az életút adatai frissítve."
+            LoadRows()
+        End Sub
+
+        ''' <summary>The request failed with <paramref name="msg"/>.</summary>
+        Public Sub [Error](msg As Object)
+            _Ask.Enabled = True
+            _Status.Text = "Hiba: " & Convert.ToString(msg)
+        End Sub
+
+        Private Sub AskNEAK(sender As Object, e As EventArgs)
+            Dim handler = _Console.EletutHandler
+            If handler Is Nothing Then
+                [Error]("Nincs életút-feldolgozó beállítva.")
+                Return
+            End If
+            Dim url = NucleusApplication.NucleusApp.DBConn.GetConfig(TAJInfo.AddressConfig)
+            Dim req As New XElement("EletutKeres", New XElement("Felhasznalo", _Console.User), New XElement("Jelszo", _Console.Pwd),
+                                    New XElement("TAJ", Person.GetTAJ(ExtraID).Replace(" ", "")))
+            _Ask.Enabled = False
+            _Status.Text = "Lekérdezés folyamatban..."
+            Dim w As New BackgroundWorker With {.WorkerReportsProgress = True}
+            AddHandler w.DoWork, Sub(s, a)
+                                     If url = "" Then Throw New InvalidOperationException("A NEAK címe (OjoteURL) nincs beállítva.")
+                                     Dim ans = XElement.Parse(Post(url, req.ToString()))
+                                     Dim hiba = If(CStr(ans.Element("HibaKod")), "0")
+                                     If hiba <> "0" Then Throw New InvalidOperationException(If(CStr(ans.Element("Kozlemeny")), "Hibakód: " & hiba))
+                                     Dim jegy As Long
+                                     If Long.TryParse(CStr(ans.Element("TranKod")), jegy) Then w.ReportProgress(0, jegy)
+                                     a.Result = hu.oep.eletut.Eredmeny.FromXml(ans)
+                                 End Sub
+            AddHandler w.ProgressChanged, Sub(s, a) handler(New Object() {ExtraID, a.UserState}, EventArgs.Empty)
+            AddHandler w.RunWorkerCompleted, Sub(s, a)
+                                                 handler(New Object() {ExtraID, If(a.Error Is Nothing, a.Result, a.Error.Message)}, EventArgs.Empty)
+                                                 w.Dispose()
+                                             End Sub
+            w.RunWorkerAsync()
+        End Sub
+
+        Private Shared Function Post(url As String, body As String) As String
+            Dim req = DirectCast(WebRequest.Create(url), HttpWebRequest)
+            req.Method = "POST"
+            req.ContentType = "text/xml; charset=utf-8"
+            Dim data = Encoding.UTF8.GetBytes(body)
+            Using s = req.GetRequestStream()
+                s.Write(data, 0, data.Length)
+            End Using
+            Try
+                Using resp = req.GetResponse(), r As New StreamReader(resp.GetResponseStream(), Encoding.UTF8)
+                    Return r.ReadToEnd()
+                End Using
+            Catch ex As WebException When ex.Response IsNot Nothing
+                Using r As New StreamReader(ex.Response.GetResponseStream(), Encoding.UTF8)
+                    Dim x = r.ReadToEnd()
+                    Throw New WebException(If(x.Contains("<Kozlemeny>"), XElement.Parse(x).Descendants("Kozlemeny").FirstOrDefault()?.Value, ex.Message), ex)
+                End Using
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

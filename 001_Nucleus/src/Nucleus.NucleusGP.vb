@@ -42,7 +42,7 @@ Partial Public Class NucleusGP
 
 #End Region
 
-	Private Function GetKorelozmenyStr(ByVal RootID As Long, ByVal ReturnAsRtf As Boolean) As String
+	Private Function GetKorelozmenyStr(ByVal RootID As Long, Optional ByVal ReturnAsRtf As Boolean = True) As String
 		Dim korXML As String = NucleusApp.DBConn.GetDataXML("RecordType='Korelozm' and Root = " & RootID)
 		Dim retVal = ""
 		If Not String.IsNullOrEmpty(korXML) Then

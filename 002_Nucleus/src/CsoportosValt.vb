@@ -27,13 +27,13 @@ Public Class CsoportosValt
 
         ' The widths are fractions of the list width and add up to 1.41, so the columns overflow
         ' into a horizontal scroll. At 490 px the widths are 29, 245, 122, 147 and 147.
-        DolgozokList.Columns.Add("", DolgozokList.Width * 0.06, HorizontalAlignment.Right)
+        DolgozokList.Columns.Add("", CInt(DolgozokList.Width * 0.06), HorizontalAlignment.Right)
         ' Width 0 hides the ID column, but its text is still parsed as the employee root.
         DolgozokList.Columns.Add("ID", 0, HorizontalAlignment.Right)
-        DolgozokList.Columns.Add("Név (szül.idő)", DolgozokList.Width * 0.5, HorizontalAlignment.Left)
-        DolgozokList.Columns.Add("Beosztás", DolgozokList.Width * 0.25, HorizontalAlignment.Left)
-        DolgozokList.Columns.Add("Telephely", DolgozokList.Width * 0.3, HorizontalAlignment.Left)
-        DolgozokList.Columns.Add("Munkahely", DolgozokList.Width * 0.3, HorizontalAlignment.Left)
+        DolgozokList.Columns.Add("Név (szül.idő)", CInt(DolgozokList.Width * 0.5), HorizontalAlignment.Left)
+        DolgozokList.Columns.Add("Beosztás", CInt(DolgozokList.Width * 0.25), HorizontalAlignment.Left)
+        DolgozokList.Columns.Add("Telephely", CInt(DolgozokList.Width * 0.3), HorizontalAlignment.Left)
+        DolgozokList.Columns.Add("Munkahely", CInt(DolgozokList.Width * 0.3), HorizontalAlignment.Left)
         DolgozokList.HeaderStyle = ColumnHeaderStyle.Clickable
         DolgozokList.EnableSortOnColumnClick()
 

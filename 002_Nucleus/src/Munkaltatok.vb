@@ -7,7 +7,7 @@ Public Class Munkaltatok
     Private Initialized As Boolean = False
     Private SELECTED As Integer = 0
 
-    Public Function ShowDlg(ShowCtl As Boolean) As Long
+    Public Function ShowDlg(Optional ShowCtl As Boolean = False) As Long
         B_TorlMunkaltato.Visible = ShowCtl
         B_UjMunkaltato.Visible = ShowCtl
         Me.ShowDialog()

@@ -105,7 +105,7 @@ Partial Public Class NucleusMD
         End If
     End Sub
 
-    Friend Function UjEset(ID As Long, ellType As String, ebeut As String) As nedForm
+    Friend Function UjEset(ID As Long, ellType As String, Optional ebeut As String = Nothing) As nedForm
         ' And binds tighter than OrElse. The check therefore reads: PATO1 outside specialty 5402,
         ' or FIZIO1 outside any specialty starting with 57. In testing mode the warning still
         ' appears, but the form opens anyway.
@@ -210,7 +210,7 @@ Partial Public Class NucleusMD
         End If
     End Sub
 
-    Friend Sub UjEllatas(ID As Long, ellType As String, ebeut As String)
+    Friend Sub UjEllatas(ID As Long, ellType As String, Optional ebeut As String = Nothing)
         Dim sControl As nedFormPanel
         Dim sForm As nedForm
         Dim cp As New NucleusApplication.ConfigPar(ellType)
@@ -289,7 +289,7 @@ Partial Public Class NucleusMD
         Return True
     End Function
 
-    Friend Sub UjVizsgalatiLap(ID As Long, ebeut As String, extazon As String)
+    Friend Sub UjVizsgalatiLap(ID As Long, Optional ebeut As String = Nothing, Optional extazon As String = Nothing)
         If Not CheckVLAPPermissions() Then Return
 
         Dim sControl As nedFormPanel

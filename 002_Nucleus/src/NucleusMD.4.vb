@@ -153,7 +153,7 @@ Partial Public Class NucleusMD
 		End If
 	End Function
 
-	Friend Function NewReport(ByVal sender As Object, ByVal RName As String, ByVal RVersion As Integer, ByVal VizsglapNeeded As Boolean, ByVal ReportTitle As String) As nedReportForm
+	Friend Function NewReport(ByVal sender As Object, ByVal RName As String, Optional ByVal RVersion As Integer = 1, Optional ByVal VizsglapNeeded As Boolean = False, Optional ByVal ReportTitle As String = Nothing) As nedReportForm
 		Dim RootID As Long
 		Dim SourceID As Long
 		Dim nPanel As nedFormPanel
@@ -204,7 +204,7 @@ Partial Public Class NucleusMD
 	End Function
 
 
-	Friend Function NewRtfDoc(ByVal sender As Object, ByVal RName As String, ByVal RVersion As Integer, ByVal VizsglapNeeded As Boolean, ByVal ReportTitle As String) As RTFDocument
+	Friend Function NewRtfDoc(ByVal sender As Object, ByVal RName As String, ByVal RVersion As Integer, ByVal VizsglapNeeded As Boolean, Optional ByVal ReportTitle As String = Nothing) As RTFDocument
 		Dim RootID As Long
 		Dim SourceID As Long
 		Dim nPanel As nedFormPanel

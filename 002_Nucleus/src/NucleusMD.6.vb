@@ -9,7 +9,7 @@ Imports telroZo.Common.nedForms.Controls
 
 Partial Public Class NucleusMD
 
-    Friend Function OpenDocument(caller As Control, ID As Long, NewParentID As Long) As Boolean
+    Friend Function OpenDocument(caller As Control, ID As Long, Optional NewParentID As Long = 0) As Boolean
         Dim ACLOK As Boolean = False
         Dim bRet As Boolean = False
 

@@ -328,7 +328,7 @@ Partial Public Class NucleusMD
         PP.Dispose()
     End Sub
 
-    Private Sub PrintRecept(ByVal sender As Object, ByVal send As Boolean, ByVal print As Boolean)
+    Private Sub PrintRecept(ByVal sender As Object, Optional ByVal send As Boolean = False, Optional ByVal print As Boolean = True)
         Dim myForm As nedForm
         Dim Printing As nedRecept.ReceptPrintQueue
 

@@ -1,3 +1,5 @@
+Imports telroZo.Common.nedForms.Controls
+
 Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
     ''' <summary>
@@ -27,6 +29,24 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Return _PersonalData
             End Get
         End Property
+
+        ''' <summary>The patient's permanent medication.</summary>
+        Public ReadOnly Property AllGyogyszerek As New RecordList
+        ''' <summary>The documents shown on the sheet.</summary>
+        Public ReadOnly Property Dokumentumok As New RecordList
+
+        ''' <summary>The patient's permanent medication into the table (Nothing: the one shown before); <paramref name="refID"/> &gt; 0: as it was on that sheet.</summary>
+        Public Sub LoadAllGyogyszerLista(table As nedTableView, Optional refID As Long = 0)
+            Dim recs = If(refID > 0,
+                KartonData.Gyogyszerek("R.Root=@Root AND R.Type='A' AND R.Status=0 AND (R.FromID IS NULL OR R.FromID<=@Ref) AND (R.ToID IS NULL OR R.ToID>@Ref)", "@Root", Root, "@Ref", refID),
+                KartonData.Gyogyszerek("R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL", "@Root", Root))
+            AllGyogyszerek.Show(recs, table)
+        End Sub
+
+        ''' <summary>The patient's documents chosen by <paramref name="filter"/> ("A vizs…" the sheet's, "Minden…" or "" all, else a type) into the table.</summary>
+        Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
+            Dokumentumok.Show(KartonData.Dokumentumok(Root, ID, filter), table)
+        End Sub
 
     End Class
 

@@ -1,3 +1,5 @@
+Imports telroZo.Common.nedForms
+
 Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
     ''' <summary>
@@ -27,6 +29,12 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Return _PersonalData
             End Get
         End Property
+
+        ''' <summary>Fills the lab sheet's header for the patient <paramref name="rootID"/> (as the exam sheet's) and returns its text.</summary>
+        Public Function SetHeader(rootID As Long, regiszter As String, torzskartKey As Object, hdrPanel As nedFormPanel) As String
+            Root = rootID
+            Return VizsgalatiLap.FillHeader(rootID, regiszter, torzskartKey, Nothing, hdrPanel)
+        End Function
 
     End Class
 

@@ -1,3 +1,5 @@
+Imports telroZo.Common.nedForms.Controls
+
 Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
     ''' <summary>
@@ -12,6 +14,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' <summary>The card of the employer <paramref name="root"/>.</summary>
         Public Sub New(root As Long)
             Me.Root = root
+        End Sub
+
+        ''' <summary>The employer's documents.</summary>
+        Public ReadOnly Property Dokumentumok As New RecordList
+
+        ''' <summary>The employer's documents chosen by <paramref name="filter"/> ("Minden…" or "" all, else a type) into the table.</summary>
+        Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
+            Dokumentumok.Show(KartonData.Dokumentumok(Root, 0, filter), table)
         End Sub
 
     End Class

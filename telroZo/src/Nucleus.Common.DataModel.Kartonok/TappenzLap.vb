@@ -54,6 +54,32 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Return Data.DeleteAll(recID)
         End Function
 
+        ''' <summary>
+        ''' The patient's sick-leave days in the year of <paramref name="kezdo"/> (both ends
+        ''' counted, from 1 January on): those of the other sick-leave sheets of the patient (an open
+        ''' one up to today) and of this sheet (<paramref name="tpID"/>) from <paramref name="kezdo"/> to today.
+        ''' </summary>
+        Public Shared Function CalcTPEv(root As Long, tpID As Long, kezdo As Date) As Integer
+            Dim jan1 As New Date(kezdo.Year, 1, 1), dec31 As New Date(kezdo.Year, 12, 31)
+            Dim napok = Function(a As Date, b As Date) As Integer
+                            If a < jan1 Then a = jan1
+                            If b > dec31 Then b = dec31
+                            Return If(b < a, 0, CInt((b - a).TotalDays) + 1)
+                        End Function
+            Dim total = napok(kezdo, Today)
+            Dim dt = NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(
+                "SELECT DateOpen, DateClose FROM Kartonok WHERE Root=@Root AND Type LIKE 'TáppénzesLap%' AND RecordID<>@ID AND DateOpen<=@Last AND (DateClose IS NULL OR DateClose='' OR DateClose>=@First)",
+                "@Root", root, "@ID", tpID, "@First", jan1.ToString("yyyyMMdd"), "@Last", dec31.ToString("yyyyMMdd"))
+            If dt Is Nothing Then Return total
+            For Each r As DataRow In dt.Rows
+                Dim a, b As Date
+                If Not Date.TryParseExact(CStr(r(0)).Trim(), "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, a) Then Continue For
+                If IsDBNull(r(1)) OrElse Not Date.TryParseExact(CStr(r(1)).Trim(), "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, b) Then b = Today
+                total += napok(a, b)
+            Next
+            Return total
+        End Function
+
     End Class
 
 End Namespace

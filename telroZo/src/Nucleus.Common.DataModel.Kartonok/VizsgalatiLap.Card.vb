@@ -5,24 +5,34 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
     Partial Public Class VizsgalatiLap
 
-        ''' <summary>The patient's root ID (the same as <see cref="Root"/>).</summary>
+        Private _PID As Long
+
+        ''' <summary>
+        ''' The ID the sheet's own records hang under: the patient's root, or the sheet itself
+        ''' after <see cref="SetPIDasID"/>.
+        ''' </summary>
         Public ReadOnly Property PID As Long
             Get
-                Return Root
+                Return If(_PID > 0, _PID, Root)
             End Get
         End Property
+
+        ''' <summary>The sheet's own records hang under the sheet (its saved ID) from now on.</summary>
+        Public Sub SetPIDasID()
+            _PID = ID
+        End Sub
 
         ''' <summary>The panel of the sheet window that shows the care data (header, place and kind of care).</summary>
         Public Property EllInfoPanel As nedFormPanel
 
         ''' <summary>
-        ''' The patient's drug allergies (the GYOGYSZ_ALLERGIAK list of the 'Allergiak' record),
-        ''' comma separated; "" when none.
+        ''' The patient's drug allergies (the allergens of the master card's drug allergies, XMLSD
+        ''' rows 'AL' with KEY "G"), comma separated; "" when none.
         ''' </summary>
         Public ReadOnly Property GyAllergiak As String
             Get
-                Dim xml = NucleusApplication.NucleusApp.DBConn.GetDataXML(Root, "Allergiak")
-                Return String.Join(", ", XmlFunctions.GetXMLAllListItemsFormatted(xml, "GYOGYSZ_ALLERGIAK", "{0}", "Gyógyszerallergiák").Where(Function(s) s.Trim() <> ""))
+                Dim xmls = KartonData.Db.RunSqlToList("SELECT [XML] FROM XMLSD WHERE PID=@PID AND XTY='AL' AND [KEY]='G' ORDER BY XID", "@PID", Root)
+                Return String.Join(", ", xmls.Select(Function(x) CStr((New DataXml(x))("ALLERGEN")).Trim()).Where(Function(t) t <> ""))
             End Get
         End Property
 

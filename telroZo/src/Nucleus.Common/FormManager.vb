@@ -39,12 +39,15 @@ Namespace telroZo.Nucleus.Common
             End Get
         End Property
 
-        ''' <summary>The window last activated (Nothing when it closed).</summary>
-        Public Property ActiveForm As Form
+        ''' <summary>
+        ''' The window last activated (Nothing when it closed); typed Object so that a card's
+        ''' members (ExtraID …) are reached through it.
+        ''' </summary>
+        Public Property ActiveForm As Object
             Get
                 Return _active
             End Get
-            Set(value As Form)
+            Set(value As Object)
                 _active = value
             End Set
         End Property

@@ -22,9 +22,21 @@ Namespace telroZo.Nucleus.Common
 
         ''' <summary>
         ''' The list's own data source: -1 = the front-end fills it on the refresh event;
-        ''' 2 = the CoVid cases (<see cref="NucleusApplication.FillCoVidNaplo"/>).
+        ''' 1 = the practice community's activities (<see cref="NucleusApplication.FillPraxKozNaplo"/>); 2 = the CoVid cases (<see cref="NucleusApplication.FillCoVidNaplo"/>).
         ''' </summary>
         Public ReadOnly Property Connection As Integer
+
+        ''' <summary>The doctor's stamp number of the practice-community journal (Connection 1).</summary>
+        Public Property PraxisPecset As String = ""
+        ''' <summary>The EESZT unit of the practice-community journal (Connection 1).</summary>
+        Public Property PraxisUnit As String = ""
+
+        ''' <summary>Sets the practice whose community activities the journal lists, and fills the list.</summary>
+        Public Sub Praxis(pecset As String, unitID As Object)
+            PraxisPecset = If(pecset, "")
+            PraxisUnit = Convert.ToString(unitID)
+            ReloadData()
+        End Sub
 
         Private ReadOnly _checks As CheckBox() = New CheckBox(3) {}
         Private ReadOnly _from As New DateTimePicker With {.Format = DateTimePickerFormat.Custom, .CustomFormat = "yyyy.MM.dd", .Width = 100}
@@ -191,6 +203,8 @@ Namespace telroZo.Nucleus.Common
             Try
                 If Connection = 2 Then
                     NucleusApplication.NucleusApp.FillCoVidNaplo(Me)
+                ElseIf Connection = 1 Then
+                    NucleusApplication.NucleusApp.FillPraxKozNaplo(Me)
                 Else
                     Dim details As Object() = {Grid, StartDate, EndDate, Connection, If(_search?.Text, ""), IsChecked(0), IsChecked(1), IsChecked(2), IsChecked(3), CbValue}
                     Dim kind = If(NucleusApplication.NucleusApp.FrontEnd = NucleusApplication.FE.CO, EventTypes.onSavePanel, EventTypes.RefreshNaplo)

@@ -712,7 +712,7 @@ Namespace telroZo.Nucleus.Common
             End Sub
 
             ''' <summary>Inserts text (plain or a whole RTF document) at the caret, with a line break after it when lineEnd is set.</summary>
-            Public Sub InsertText(text As String, style As FontStyle, lineEnd As Boolean)
+            Public Sub InsertText(text As String, Optional style As FontStyle = FontStyle.Default_Style, Optional lineEnd As Boolean = False)
                 InsertAt(-1, text, StyleFont(style), lineEnd)
             End Sub
 

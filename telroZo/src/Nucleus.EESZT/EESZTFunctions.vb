@@ -7,7 +7,7 @@ Namespace telroZo.Nucleus.EESZT
     ''' The EESZT helpers the front-ends share: whether EESZT is in use, whether the connection is
     ''' ready, and the sends started from the menus and tables.
     ''' </summary>
-    Public NotInheritable Class EESZTFunctions
+    Partial Public NotInheritable Class EESZTFunctions
 
         Friend Shared ReadOnly Instance As New EESZTFunctions
 

@@ -7,11 +7,12 @@ Namespace telroZo.Nucleus.nedRecept
     ''' <summary>
     ''' The medication bookkeeping of the prescriptions: the Receptek rows that tie a prescription
     ''' record to the sheets it is written on (Type "A" permanent with FromID/ToID the sheets its
-    ''' therapy runs from/to, "T" acute; Status 0 open, bit 1 printed, bit 2 reported; Nap the days
+    ''' therapy runs from/to, "T" acute, "F" a permanent drug
+    ''' prescribed on a sheet; Status 0 open, bit 1 printed, bit 2 reported; Nap the days
     ''' supplied), the eRecept sends (EESZTTasks "RS") and the supply dates in Gyogyszereles
     ''' (ELLATVA, yyyy.MM.dd, the day the patient has the drug until).
     ''' </summary>
-    Public Class Gyogyszereles
+    Partial Public Class Gyogyszereles
 
         ''' <summary>Only derived (alias) classes are made.</summary>
         Protected Sub New()

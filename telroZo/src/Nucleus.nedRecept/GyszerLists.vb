@@ -7,7 +7,7 @@ Namespace telroZo.Nucleus.nedRecept
     ''' The patient's drug and medical-aid lists as RTF, for cards, certificates and reports.
     ''' A list row's first column is the record ID; the other filled cells make its line.
     ''' </summary>
-    Public Class GyszerLists
+    Partial Public Class GyszerLists
 
         ''' <summary>Only derived (alias) classes are made.</summary>
         Protected Sub New()

@@ -7,7 +7,7 @@ Namespace telroZo.Nucleus.nedRecept
     ''' printer and layout, the prescriptions to print are queued with <see cref="Enqueue"/>, and
     ''' <see cref="StartPrinting"/> prints them (one page each, the copy for the patient too when set).
     ''' </summary>
-    Public Class ReceptPrintQueue
+    Partial Public Class ReceptPrintQueue
 
         ''' <summary>The one print queue of the program.</summary>
         Public Shared ReadOnly Property RcptPrintQueue As New ReceptPrintQueue

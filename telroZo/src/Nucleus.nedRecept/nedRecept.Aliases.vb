@@ -42,6 +42,16 @@ Namespace telroZo.Nucleus.nedRecept
             End Sub
         End Class
 
+        ''' <summary>The prescription reports (see <see cref="Global.telroZo.Nucleus.nedRecept.Riports"/>).</summary>
+        Public Class Riports
+            Inherits Global.telroZo.Nucleus.nedRecept.Riports
+        End Class
+
+        ''' <summary>The drug change (see <see cref="Global.telroZo.Nucleus.nedRecept.Gyogyszercsere"/>).</summary>
+        Public Class Gyogyszercsere
+            Inherits Global.telroZo.Nucleus.nedRecept.Gyogyszercsere
+        End Class
+
     End Class
 
 End Namespace

@@ -133,6 +133,35 @@ Namespace telroZo.Nucleus
             naplo.SetData(t)
         End Sub
 
+        ''' <summary>
+        ''' Fills the practice-community journal (Connection 1) with the activities recorded by
+        ''' <see cref="CollectPKTev"/> in the period: with "Részletes lista" (check box 4) one row per
+        ''' exam sheet, else one row per patient with the number of sheets. Keys: the sheet (or the
+        ''' patient's last one) and the patient.
+        ''' </summary>
+        Friend Sub FillPraxKozNaplo(naplo As Naplo)
+            Dim t As New DataTable
+            t.Columns.Add("_ID", GetType(Long))
+            t.Columns.Add("_Root", GetType(Long))
+            For Each c In {"Név", "TAJ", "Dátum", "Alkalom", "Orvos", "Egység"}
+                t.Columns.Add(c, GetType(String))
+            Next
+            If DBConn IsNot Nothing AndAlso DBConn.IsTableExists("EVNT") Then
+                Dim rows = DBConn.DBClient.RunSqlToTable("SELECT E.REF, E.PID, E.DTM, D.XML FROM EVNT E LEFT JOIN Data D ON D.Root=E.PID AND D.RecordType='SzemAdatok' " &
+                                                         "WHERE E.EVG='PK' AND E.EVT='V' AND E.DTM>=@From AND E.DTM<@To ORDER BY E.PID, E.DTM", "@From", naplo.StartDate, "@To", naplo.EndDate.AddDays(1))
+                For Each g In If(rows?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)()).GroupBy(Function(r) CLng(r("PID")))
+                    Dim p = Convert.ToString(g.First()("XML"))
+                    Dim name = $"{XmlAttr(p, "CSALADI_NEV")} {XmlAttr(p, "KERESZTNEV")}".Trim()
+                    Dim items = If(naplo.IsChecked(3), g.Select(Function(r) {r}), {g.ToArray()})
+                    For Each rs In items
+                        Dim last = rs.Last()
+                        t.Rows.Add(last("REF"), g.Key, name, XmlAttr(p, "TAJSZAM"), Convert.ToDateTime(last("DTM")).ToString("yyyy.MM.dd"), rs.Length.ToString(), naplo.PraxisPecset, naplo.PraxisUnit)
+                    Next
+                Next
+            End If
+            naplo.SetData(t)
+        End Sub
+
 #End Region
 
 #Region "Access lists"

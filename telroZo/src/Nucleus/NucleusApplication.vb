@@ -164,20 +164,20 @@ Namespace telroZo.Nucleus
             Public Property Naptar As Form
             Public Property GyogyszerKereso As Form
             Public Property EHRDldr As Form
-            Public Property EMedworksKomm As Form
+            Public Property EMedworksKomm As MedworksComm
             Public Property NucleusKomm As Form
             Public Property EDocuments As Form
             Public Property EBEUSrc As Form
-            Public Property Gondozasok As Form
+            Public Property Gondozasok As Naplo
             Public Property TPNaplo As Form
             Public Property NetKonzol As Form
             Public Property TeljesKereso As Form
             Public Property DokumentumKereso As Form
-            Public Property Praxiskoz As Form
-            Public Property OnkocytNaplo As Form
+            Public Property Praxiskoz As Naplo
+            Public Property OnkocytNaplo As Naplo
             Public Property MunkltKereso As Form
             Public Property Indikatorok As Form
-            Public Property CoVidGond As Form
+            Public Property CoVidGond As Naplo
             Public Property EJelentes As Form
             Public Property Szamlak As Form
         End Class

@@ -1,0 +1,146 @@
+Imports telroZo.Common.Models
+Imports telroZo.Common.nedForms
+Imports telroZo.Common.nedForms.Controls
+
+Namespace telroZo.Nucleus.Common.DataModel.Kartonok
+
+    Partial Public Class Torzskarton
+
+        ''' <summary>The general allergies (XMLSD rows 'AL' with KEY "A").</summary>
+        Public ReadOnly Property Allergiak As New RecordList
+        ''' <summary>The drug allergies (XMLSD rows 'AL' with KEY "G").</summary>
+        Public ReadOnly Property GyAllergiak As New RecordList
+        ''' <summary>The chronic diseases (DIAG rows 'K').</summary>
+        Public ReadOnly Property KronBetegsegek As New RecordList
+        ''' <summary>The past diseases (DIAG rows 'A').</summary>
+        Public ReadOnly Property KorBetegsegek As New RecordList
+        ''' <summary>The vaccinations (XMLSD rows 'OL').</summary>
+        Public ReadOnly Property Oltasok As New RecordList
+        ''' <summary>The attendances: the patient's exam sheets, sent to the eKatalógus ("KS").</summary>
+        Public ReadOnly Property Megjelenesek As New RecordList
+        ''' <summary>The patient's permanent medication.</summary>
+        Public ReadOnly Property AllGyogyszerek As New RecordList
+        ''' <summary>The patient's documents.</summary>
+        Public ReadOnly Property Dokumentumok As New RecordList
+
+        ''' <summary>The card's record ID (Kartonok.RecordID; 0 while it is not saved).</summary>
+        Public Property ID As Long
+
+        ''' <summary>The card got its record ID on its first saving.</summary>
+        Public Sub UpdateId(newID As Long)
+            ID = newID
+        End Sub
+
+        ''' <summary>
+        ''' The patient's allergies into the two tables (Nothing: the ones shown before): drug
+        ''' allergies (KEY "G") and general ones, from the XMLSD rows 'AL' (&lt;Record ALLERGEN
+        ''' REAKCIO MEGJEGYZES/&gt;); the EESZT mark follows the profile task ("PA").
+        ''' </summary>
+        Public Sub LoadAllergiak(gyTable As nedTableView, altTable As nedTableView)
+            Dim gy As New List(Of RecordView), alt As New List(Of RecordView)
+            Dim dt = KartonData.Db.RunSqlToTable("SELECT XID, [KEY], [XML] FROM XMLSD WHERE PID=@PID AND XTY='AL' ORDER BY XID", "@PID", Root)
+            If dt IsNot Nothing Then
+                For Each r As DataRow In dt.Rows
+                    Dim x As New DataXml(KartonData.Txt(r("XML")))
+                    Dim csop = KartonData.Txt(r("KEY")).Trim()
+                    Dim rec As New AllergRec(csop, CStr(x("ALLERGEN")), CStr(x("REAKCIO")), "", CStr(x("MEGJEGYZES"))) With {.ID = CLng(r("XID"))}
+                    KartonData.SetMark(rec, KartonData.EESZTMark("PA", rec.ID, "+", "?"))
+                    If csop = "G" Then gy.Add(rec) Else alt.Add(rec)
+                Next
+            End If
+            GyAllergiak.Show(gy, gyTable)
+            Allergiak.Show(alt, altTable)
+        End Sub
+
+        ''' <summary>The patient's DIAG rows of one kind as disease records; the EESZT mark follows the profile task.</summary>
+        Private Function Diags(tipus As String, taskType As String) As List(Of RecordView)
+            Dim list As New List(Of RecordView)
+            Dim dt = KartonData.Db.RunSqlToTable("SELECT DID, BNO, BNT, DTM, CMT FROM DIAG WHERE PID=@PID AND DGT=@DGT ORDER BY DTM, DID", "@PID", Root, "@DGT", tipus)
+            If dt Is Nothing Then Return list
+            For Each r As DataRow In dt.Rows
+                Dim rec As New BetegsegRec(CLng(r("DID")), KartonData.Txt(r("BNO")).Trim(), KartonData.Txt(r("BNT")), KartonData.Txt(r("DTM")), KartonData.Txt(r("CMT")))
+                KartonData.SetMark(rec, KartonData.EESZTMark(taskType, rec.ID, "+", "?"))
+                list.Add(rec)
+            Next
+            Return list
+        End Function
+
+        ''' <summary>The chronic ("PB") and past ("PK") diseases into the two tables (Nothing: the ones shown before).</summary>
+        Public Sub LoadDiags(kronTable As nedTableView, korTable As nedTableView)
+            KronBetegsegek.Show(Diags("K", "PB"), kronTable)
+            KorBetegsegek.Show(Diags("A", "PK"), korTable)
+        End Sub
+
+        ''' <summary>Every vaccination of the patient (XMLSD rows 'OL'), oldest first, into the table (Nothing: the one shown before).</summary>
+        Public Sub LoadOltasok(table As nedTableView)
+            Dim list As New List(Of RecordView)
+            Dim dt = KartonData.Db.RunSqlToTable("SELECT XID, [XML] FROM XMLSD WHERE PID=@PID AND XTY='OL' ORDER BY XID", "@PID", Root)
+            If dt IsNot Nothing Then
+                For Each r As DataRow In dt.Rows
+                    list.Add(VizsgalatiLap.ReadOltas(CLng(r("XID")), KartonData.Txt(r("XML"))))
+                Next
+            End If
+            Oltasok.Show(list.OrderBy(Function(o) CType(o, OltasRec).Datum).ToList(), table)
+        End Sub
+
+        ''' <summary>
+        ''' The attendances into the table (Nothing: the one shown before): the patient's exam
+        ''' sheets (ID the sheet), newest first; <paramref name="osszes"/> False keeps those of the
+        ''' last year. The EESZT mark follows the eKatalógus entry ("KS").
+        ''' </summary>
+        Public Sub LoadMegjelenesek(table As nedTableView, Optional osszes As Boolean = False)
+            Dim list As New List(Of RecordView)
+            Dim ids = KartonData.Db.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Root=@Root AND Type='VizsgalatiLap'" & If(osszes, "", " AND DateOpen>=@From") & " ORDER BY DateOpen DESC, RecordID DESC",
+                                                 "@Root", Root, "@From", Today.AddYears(-1).ToString("yyyyMMdd"))
+            For Each s In ids
+                Dim rec As New MegjelenesRec With {.ID = CLng(s)}
+                KartonData.SetMark(rec, KartonData.EESZTMark("KS", rec.ID, "", "+"))
+                list.Add(rec)
+            Next
+            Megjelenesek.Show(list, table)
+        End Sub
+
+        ''' <summary>The patient's permanent medication into the table (Nothing: the one shown before).</summary>
+        Public Sub LoadAllGyogyszerLista(table As nedTableView)
+            AllGyogyszerek.Show(KartonData.Gyogyszerek("R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL", "@Root", Root), table)
+        End Sub
+
+        ''' <summary>The patient's documents chosen by <paramref name="filter"/> ("Minden…" or "" all, else a type) into the table.</summary>
+        Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
+            Dokumentumok.Show(KartonData.Dokumentumok(Root, 0, filter), table)
+        End Sub
+
+        ''' <summary>
+        ''' Saves what the card's lists hold besides its panels: the allergies (new ones added,
+        ''' the others rewritten, those taken off a shown table deleted) and the workplace panel.
+        ''' </summary>
+        Public Sub SaveAll()
+            If Root <= 0 Then Return
+            Dim db = KartonData.Db
+            For Each lst In {GyAllergiak, Allergiak}
+                If lst.Table Is Nothing Then Continue For
+                Dim kept As New List(Of Long)
+                For Each rec In lst.Records.OfType(Of AllergRec)()
+                    Dim xml = New XElement("Record", New XAttribute("ALLERGEN", rec.Allergen.ToString()), New XAttribute("REAKCIO", rec.Reakcio.ToString()),
+                                           New XAttribute("MEGJEGYZES", rec.Megjegyzes.ToString())).ToString(SaveOptions.DisableFormatting)
+                    If rec.ID > 0 Then
+                        db.RunParametricSql("UPDATE XMLSD SET [XML]=@XML, RCH=@Now WHERE XID=@XID", "@XML", xml, "@Now", Date.Now, "@XID", rec.ID)
+                    Else
+                        Dim xid = db.RunSqlCmdID("INSERT INTO XMLSD (PID, XTY, [REF], [KEY], [XML], RCR, RCH) VALUES (@PID, 'AL', 0, @KEY, @XML, @Now, @Now)",
+                                                 "@PID", Root, "@KEY", If(lst Is GyAllergiak, "G", "A"), "@XML", xml, "@Now", Date.Now)
+                        If xid > 0 Then rec.ID = xid : rec.EESZT.Value = "+"
+                    End If
+                    If rec.ID > 0 Then kept.Add(rec.ID)
+                Next
+                Dim old = db.RunSqlToList("SELECT XID FROM XMLSD WHERE PID=@PID AND XTY='AL' AND [KEY]=@KEY", "@PID", Root, "@KEY", If(lst Is GyAllergiak, "G", "A"))
+                For Each x In old.Select(Function(s) CLng(s)).Where(Function(v) Not kept.Contains(v))
+                    db.RunParametricSql("DELETE FROM XMLSD WHERE XID=@XID", "@XID", x)
+                Next
+                lst.Table.RefreshTable()
+            Next
+            SaveMunkahely()
+        End Sub
+
+    End Class
+
+End Namespace

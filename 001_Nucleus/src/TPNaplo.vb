@@ -381,7 +381,7 @@ Public Class TPNaplo
                 ListDatatable.Rows.Add("0", Request.ItemArray(2), Request.ItemArray(3), Request.ItemArray(8), Request.ItemArray(4), Request.ItemArray(5),
                                           Request.ItemArray(6), Request.ItemArray(7), Request.ItemArray(9))
             Else
-                s = (Program.GP.CalcEletkor(Request.ItemArray(3)) + 1).ToString
+                s = (Person.CalcEletkor(Request.ItemArray(3), DateIntervals.Year) + 1).ToString
                 ListDatatable.Rows.Add("0", Request.ItemArray(2), Request.ItemArray(3), Request.ItemArray(8), s, Request.ItemArray(5),
                                   Request.ItemArray(6), Request.ItemArray(7), Request.ItemArray(9))
             End If

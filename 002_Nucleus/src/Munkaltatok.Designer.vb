@@ -144,7 +144,6 @@ Partial Class Munkaltatok
         Me.MNKSRCH.Border.PaddingLeft = 2
         Me.MNKSRCH.Border.PaddingRight = 2
         Me.MNKSRCH.Border.PaddingTop = 4
-        Me.MNKSRCH.Editable = False
         Me.MNKSRCH.Location = New System.Drawing.Point(151, 45)
         Me.MNKSRCH.Mandatory = False
         Me.MNKSRCH.Mask = ""

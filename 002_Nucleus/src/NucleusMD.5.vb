@@ -97,7 +97,7 @@ Partial Public Class NucleusMD
             If md_panel.CBStat("P7") Then
                 RTFPar = RTF.addParagraph()
                 RTFPar.AddText("A paciens ismert krónikus megbetegedései:" & vbCrLf, MDFont, 10, telroZo.Common.nedReports.RtfWriter.FontStyleFlag.fsBold)
-                RTFPar.AddText(FormatKronbetegsList(Person.GetKronbetegsList(RootID), False) & vbCrLf)
+                RTFPar.AddText(FormatKronbetegsList(GetKronbetegsList(RootID), False) & vbCrLf)
             End If
 
             ' 8. rész - gyógyszereklista (összes)

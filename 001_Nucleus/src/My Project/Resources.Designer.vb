@@ -43,6 +43,27 @@ Namespace My.Resources
             End Get
         End Property
 
+        ''' <summary>The header panel of an adult practice's exam sheet (nedPanel XML).</summary>
+        Friend ReadOnly Property VKartHDRFV() As String
+            Get
+                Return ResourceManager.GetString("VKartHDRFV")
+            End Get
+        End Property
+
+        ''' <summary>The header panel of a child practice's exam sheet (nedPanel XML).</summary>
+        Friend ReadOnly Property VKartHDRGY() As String
+            Get
+                Return ResourceManager.GetString("VKartHDRGY")
+            End Get
+        End Property
+
+        ''' <summary>The header panel of the mini-lab sheet (nedPanel XML).</summary>
+        Friend ReadOnly Property MLHDR() As String
+            Get
+                Return ResourceManager.GetString("MLHDR")
+            End Get
+        End Property
+
     End Module
 
 End Namespace

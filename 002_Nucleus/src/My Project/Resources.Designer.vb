@@ -43,6 +43,13 @@ Namespace My.Resources
             End Get
         End Property
 
+        ''' <summary>The header panel of the exam sheet (nedPanel XML).</summary>
+        Friend ReadOnly Property VKartHDR() As String
+            Get
+                Return ResourceManager.GetString("VKartHDR")
+            End Get
+        End Property
+
     End Module
 
 End Namespace

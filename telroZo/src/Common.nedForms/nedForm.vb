@@ -16,7 +16,7 @@ Namespace telroZo.Common.nedForms
     ''' </code>
     ''' Panel names the panel definition (nedPanel; default: the panel's Name, version 1);
     ''' RecordType (default: the definition's) and ParentPanel say how its values are saved,
-    ''' Param is handed to the program (<see cref="nedFormPanel.Param"/>), Visible="False" hides
+    ''' Param is handed to the program (<see cref="nedFormPanel.Param"/>), Visible="False" hides (and disables)
     ''' the panel at first. Panels outside a Page stand on the first page (captioned with the
     ''' form's Text). RootPanel defaults to the first panel; TitleRecKey names the record type
     ''' whose key the program shows as the window's title. A button sends its Event (an
@@ -122,7 +122,7 @@ Namespace telroZo.Common.nedForms
                 .Param = If(p.Attribute("Param")?.Value, ""),
                 .RecordRoot = root,
                 .ReadOnly = Not editMode}
-            If String.Equals(p.Attribute("Visible")?.Value, "False", StringComparison.OrdinalIgnoreCase) Then pnl.Visible = False
+            If String.Equals(p.Attribute("Visible")?.Value, "False", StringComparison.OrdinalIgnoreCase) Then pnl.Visible = False : pnl.Enabled = False
             Panels.Add(pnl)
             page.AddPanel(pnl)
         End Sub
@@ -161,6 +161,7 @@ Namespace telroZo.Common.nedForms
             Dim p = FindPanel(name)
             If p IsNot Nothing Then
                 p.Visible = Not hide
+                p.Enabled = Not hide
                 Return
             End If
             Dim btn = _bar.Controls.Find(name, False)

@@ -1,4 +1,6 @@
+Imports System.Reflection
 Imports System.Text
+Imports telroZo.Common.Models
 Imports telroZo.Common.nedReports.RtfWriter
 
 Namespace telroZo.Common.nedReports
@@ -37,6 +39,49 @@ Namespace telroZo.Common.nedReports
             _fontSize = fontSize
             _width = width
         End Sub
+
+        ''' <summary>
+        ''' A table of the records (e.g. a card's vaccinations) in the given font, at most width cm
+        ''' wide. Its columns are the public properties of the records' type: the type's own in the
+        ''' order they are declared, then those of its base types. A date shows as yyyy.MM.dd, a cell
+        ''' (a value with a Value, e.g. a FieldView) as its value.
+        ''' </summary>
+        Public Sub New(records As List(Of RecordView), fontName As String, fontSize As Single, width As Single)
+            Me.New(RecordTable(records).DefaultView, fontName, fontSize, width)
+        End Sub
+
+        ''' <summary>The records as a table of texts, one column per property (see the constructor).</summary>
+        Private Shared Function RecordTable(records As List(Of RecordView)) As DataTable
+            Dim dt As New DataTable
+            Dim first = records?.FirstOrDefault(Function(r) r IsNot Nothing)
+            If first Is Nothing Then Return dt
+            Dim props As New List(Of PropertyInfo)
+            Dim t = first.GetType()
+            While t IsNot Nothing AndAlso t IsNot GetType(Object)
+                For Each p In t.GetProperties(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).OrderBy(Function(x) x.MetadataToken)
+                    If p.CanRead AndAlso p.GetIndexParameters().Length = 0 AndAlso Not dt.Columns.Contains(p.Name) Then
+                        props.Add(p)
+                        dt.Columns.Add(p.Name, GetType(String))
+                    End If
+                Next
+                t = t.BaseType
+            End While
+            For Each r In records
+                If r Is Nothing Then Continue For
+                dt.Rows.Add(props.Select(Function(p) CObj(CellValue(If(p.DeclaringType.IsInstanceOfType(r), p.GetValue(r, Nothing), Nothing)))).ToArray())
+            Next
+            Return dt
+        End Function
+
+        ''' <summary>A record's value as the table prints it.</summary>
+        Private Shared Function CellValue(v As Object) As String
+            If v Is Nothing OrElse IsDBNull(v) Then Return ""
+            If TypeOf v Is Date Then Return CDate(v).ToString("yyyy.MM.dd")
+            If TypeOf v Is String Then Return CStr(v)
+            Dim inner = v.GetType().GetProperty("Value", Type.EmptyTypes)
+            If inner IsNot Nothing Then Return CellValue(inner.GetValue(v, Nothing))
+            Return v.ToString()
+        End Function
 
         ''' <summary>The headings of the printed columns, in order.</summary>
         Public Sub SetColumns(ParamArray headings As String())

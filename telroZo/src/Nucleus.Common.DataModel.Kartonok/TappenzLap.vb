@@ -45,11 +45,16 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' Deletes the sick-leave sheet <paramref name="recID"/> after the user agrees: its
-        ''' Kartonok row and its Data records. True when it was deleted.
+        ''' Kartonok row and its Data records; a sheet whose start is already reported is marked
+        ''' for deletion (Status bit 32, T) instead, for the next report. True when it was done.
         ''' </summary>
         Public Shared Function Delete(recID As Long) As Boolean
             If recID <= 0 OrElse Not NucleusApplication.ShowYesNoQuestion("Táppénzes lap törlése", "Biztos, hogy törölni akarja a kiválasztott táppénzes lapot?") Then Return False
             Dim client = NucleusApplication.NucleusApp.DBConn.DBClient
+            If client.RunParametricCount("UPDATE Kartonok SET Status=(Status & 143) | 32 WHERE RecordID=@ID AND Type LIKE 'TáppénzesLap%' AND (Status & 1)=1", "@ID", recID) > 0 Then
+                NucleusApplication.ShowInfo("Táppénzes lap törlése", "A táppénzes lap már le lett jelentve, ezért törlésre jelöltük: a törlés a következő táppénzes jelentéssel kerül elküldésre.", Nothing)
+                Return True
+            End If
             If Not client.RunParametricSql("DELETE FROM Kartonok WHERE RecordID=@ID AND Type LIKE 'TáppénzesLap%'", "@ID", recID) Then Return False
             Return Data.DeleteAll(recID)
         End Function

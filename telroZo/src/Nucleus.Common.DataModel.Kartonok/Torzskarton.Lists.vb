@@ -100,6 +100,42 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Megjelenesek.Show(list, table)
         End Sub
 
+        ''' <summary>A care (gondozás) of the patient: a DIAG row of kind 'G' (ID = DID), its comment "kind|start|end".</summary>
+        Public Class GondozasRec
+            Inherits RecordView
+
+            ''' <summary>The BNO code of the care.</summary>
+            Public Property BNO As FieldView
+            ''' <summary>The name of the disease.</summary>
+            Public Property BNO_NEV As FieldView
+            ''' <summary>The kind of care.</summary>
+            Public Property Gondozas As FieldView
+            ''' <summary>The day the care began (the DIAG day when the comment has none).</summary>
+            Public Property Kezdete As FieldView
+            ''' <summary>The day the care ended ("" while it goes on).</summary>
+            Public Property Vege As FieldView
+        End Class
+
+        ''' <summary>The patient's cares (gondozások).</summary>
+        Public ReadOnly Property Gondozasok As New RecordList
+
+        ''' <summary>
+        ''' The patient's cares into the table (Nothing: the one shown before): the DIAG rows of
+        ''' kind 'G', oldest first, the comment "kind|start|end" split into its columns.
+        ''' </summary>
+        Public Sub LoadGondozasok(table As nedTableView)
+            Dim list As New List(Of RecordView)
+            Dim dt = KartonData.Db.RunSqlToTable("SELECT DID, BNO, BNT, DTM, CMT FROM DIAG WHERE PID=@PID AND DGT='G' ORDER BY DTM, DID", "@PID", Root)
+            If dt IsNot Nothing Then
+                For Each r As DataRow In dt.Rows
+                    Dim parts = (KartonData.Txt(r("CMT")) & "||").Split("|"c)
+                    list.Add(New GondozasRec With {.ID = CLng(r("DID")), .BNO = New FieldView(KartonData.Txt(r("BNO")).Trim()), .BNO_NEV = New FieldView(KartonData.Txt(r("BNT"))),
+                             .Gondozas = New FieldView(parts(0)), .Kezdete = New FieldView(If(parts(1).Trim() <> "", parts(1), KartonData.Txt(r("DTM")))), .Vege = New FieldView(parts(2))})
+                Next
+            End If
+            Gondozasok.Show(list, table)
+        End Sub
+
         ''' <summary>The patient's permanent medication into the table (Nothing: the one shown before).</summary>
         Public Sub LoadAllGyogyszerLista(table As nedTableView)
             AllGyogyszerek.Show(KartonData.Gyogyszerek("R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL", "@Root", Root), table)

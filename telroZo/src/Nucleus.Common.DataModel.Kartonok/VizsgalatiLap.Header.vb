@@ -53,7 +53,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         End Function
 
         ''' <summary>Fills the sheet's header (see <see cref="FillHeader"/>) for the patient <paramref name="rootID"/> and returns its text.</summary>
-        Public Function SetHeader(rootID As Long, regiszter As String, torzskartKey As Object, Optional fejlec As String = Nothing, Optional hdrPanel As nedFormPanel = Nothing) As String
+        Public Function SetHeader(rootID As Long, regiszter As String, Optional torzskartKey As Object = Nothing, Optional fejlec As String = Nothing, Optional hdrPanel As nedFormPanel = Nothing) As String
             Root = rootID
             Return FillHeader(rootID, regiszter, torzskartKey, fejlec, hdrPanel)
         End Function

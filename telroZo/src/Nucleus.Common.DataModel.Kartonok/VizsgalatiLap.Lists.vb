@@ -98,7 +98,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' Saves what the sheet's lists hold besides its panels: the vaccinations (new and changed
-        ''' ones written, those marked for deletion removed).
+        ''' ones written, those marked for deletion removed) and the basic status panel.
         ''' </summary>
         Public Sub SaveAll()
             If ID <= 0 Then Return
@@ -111,6 +111,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 End If
             Next
             BeadottOltasok.Table?.RefreshTable()
+            SaveStatusLap()
         End Sub
 
     End Class

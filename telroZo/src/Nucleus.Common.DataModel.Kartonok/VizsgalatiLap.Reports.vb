@@ -33,6 +33,42 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Return Ellatasok(praxis, firstDay, lastDay, rendeloben).Count
         End Function
 
+        ''' <summary>
+        ''' The exam sheets opened between the two days (yyyyMMdd) in practice
+        ''' <paramref name="praxis"/> (0 = every practice), by day: RecordID (the sheet), ROOT (the
+        ''' patient), DateOpen. The NEAK reports read each sheet's record for what they send.
+        ''' </summary>
+        Private Shared Function Lapok(praxis As Integer, firstDay As String, lastDay As String) As DataTable
+            Return NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(
+                "SELECT RecordID, Root AS ROOT, DateOpen FROM Kartonok WHERE Type='VizsgalatiLap' AND DateOpen BETWEEN @First AND @Last AND (@Prx=0 OR Prx=@Prx) ORDER BY DateOpen, RecordID",
+                "@First", firstDay, "@Last", lastDay, "@Prx", praxis)
+        End Function
+
+        ''' <summary>The sheets of the ambulatory log (A_100) of the period: RecordID, ROOT, DateOpen (see <see cref="Lapok"/>).</summary>
+        Public Shared Function AMBJelentes(praxis As Integer, firstDay As String, lastDay As String) As DataTable
+            Return Lapok(praxis, firstDay, lastDay)
+        End Function
+
+        ''' <summary>The sheets the EU report of the period is made from: RecordID, ROOT, DateOpen (see <see cref="Lapok"/>).</summary>
+        Public Shared Function EUJelentes(praxis As Integer, firstDay As String, lastDay As String) As DataTable
+            Return Lapok(praxis, firstDay, lastDay)
+        End Function
+
+        ''' <summary>
+        ''' The sheets of the B300 report between the two days (yyyyMMdd): RecordID (the sheet),
+        ''' ROOT (the patient), RecordKey (the patient's register number, "Ambuláns" for an
+        ''' outpatient card), XML1 (the sheet's record), XML2 (the patient's 'SzemAdatok' record),
+        ''' DateOpen; by day.
+        ''' </summary>
+        Public Shared Function B300Jelentes(praxis As Integer, firstDay As String, lastDay As String) As DataTable
+            Return NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(
+                "SELECT K.RecordID, K.Root AS ROOT, R.RecordKey, D1.XML AS XML1, D2.XML AS XML2, K.DateOpen FROM Kartonok K " &
+                "INNER JOIN Data D1 ON D1.ID=K.RecordID LEFT JOIN Data R ON R.ID=K.Root " &
+                "LEFT JOIN Data D2 ON D2.Root=K.Root AND D2.RecordType='SzemAdatok' " &
+                "WHERE K.Type='VizsgalatiLap' AND K.DateOpen BETWEEN @First AND @Last AND (@Prx=0 OR K.Prx=@Prx) ORDER BY K.DateOpen, K.RecordID",
+                "@First", firstDay, "@Last", lastDay, "@Prx", praxis)
+        End Function
+
     End Class
 
 End Namespace

@@ -67,6 +67,46 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Return doc.render()
         End Function
 
+        ''' <summary>The fields of a basic status record ('ST' row) with their labels, in the order they are written ("" label: the value alone).</summary>
+        Private Shared ReadOnly StatusFields As String(,) = {
+            {"MAGASSAG", "Testmagasság"}, {"TESTSULY", "Testsúly"}, {"DEREKKORF", "Derékkörfogat"}, {"FEJKORFOGAT", "Fejkörfogat"},
+            {"MELLKORFOGAT", "Mellkas körfogat"}, {"VERCSOPORT", "Vércsoport"}, {"STATUS_KOLDOK", "Köldök"}, {"STATUS_BOR", "Bőr"},
+            {"STATUS_NYHARTYA", "Nyálkahártya"}, {"STATUS_NYCSOMOK", "Nyirokcsomók"}, {"STATUS_GARAT", "Garat"}, {"STATUS_FOGAZAT", "Fogazat"},
+            {"STATUS_HALLAS", "Hallás"}, {"STATUS_LATAS", "Látás"}, {"STATUS_EMLO", "Emlő"}, {"STATUS_MELLKAS", "Mellkas"},
+            {"STATUS_SZIV", "Szív"}, {"STATUS_TUDO", "Tüdő"}, {"STATUS_HAS", "Has"}, {"STATUS_MAJ", "Máj"}, {"STATUS_LEP", "Lép"},
+            {"STATUS_EREK", "Erek"}, {"STATUS_ERZEKSZ", "Érzékszervek"}, {"STATUS_MOZGASSZ", "Mozgásszervek"}, {"STATUS_CSIPOK", "Csípők"},
+            {"STATUS_CSONTR", "Csontrendszer"}, {"STATUS_IZOMZAT", "Izomzat"}, {"STATUS_IVARSZ", "Húgy- és ivarszervek"},
+            {"STATUS_IDEGRSZ", "Idegrendszer"}, {"STATUS_PSYCHOM", "Psychomotoros fejlettség"}, {"FEJL_REND", "Fejlődési rendellenességek"},
+            {"STATUS_EGYEB", ""}}
+
+        ''' <summary>
+        ''' The basic status (the XML of an 'ST' row, e.g. <see cref="Person.GetStatus"/>) as text:
+        ''' one "label: value" line per field filled in (the blood group with its Rh factor), under
+        ''' the heading "Alapstátusz:" when <paramref name="withTitle"/>; "" when nothing is filled
+        ''' in. As RTF the heading is bold.
+        ''' </summary>
+        ''' <param name="programOptions">The program options (Config ProgramOptions); the text does not depend on them.</param>
+        Public Shared Function GetStatuszText(statusXml As String, returnAsRtf As Boolean, programOptions As String, withTitle As Boolean) As String
+            If String.IsNullOrEmpty(statusXml) Then Return ""
+            Dim rec As New DataXml(statusXml)
+            Dim lines As New List(Of String)
+            For i = 0 To StatusFields.GetLength(0) - 1
+                Dim v = CStr(rec(StatusFields(i, 0))).Trim()
+                If v = "" Then Continue For
+                If StatusFields(i, 0) = "VERCSOPORT" Then v &= " RH. fakt.: " & CStr(rec("RHFAKTOR")).Trim()
+                lines.Add(If(StatusFields(i, 1) = "", v, StatusFields(i, 1) & ": " & v))
+            Next
+            If lines.Count = 0 Then Return ""
+            Dim text = String.Join(vbCrLf, lines) & vbCrLf
+            If Not returnAsRtf Then Return If(withTitle, "Alapstátusz:" & vbCrLf, "") & text
+            Dim f = NucleusApplication.NucleusApp.GUI.RTFDocDefaultFont
+            Dim doc As New Rtf.RtfDocument(Rtf.PaperSize.A4, Rtf.PaperOrientation.Portrait, Rtf.Lcid.Hungarian, f.FontFamily.Name, f.Size)
+            Dim para = doc.addParagraph()
+            If withTitle Then para.AddText("Alapstátusz:" & vbCrLf, doc.createFont(f.FontFamily.Name), f.Size, Rtf.FontStyleFlag.Bold)
+            para.AddText(text)
+            Return doc.render()
+        End Function
+
         ''' <summary>The diagnoses of the sheet (Diagnozis record, DIAGNOZIS list) as "BNO - name" lines.</summary>
         Public Shared Function GetAktualisDiagList(recID As Long) As List(Of String)
             Return XmlFunctions.GetXMLAllListItemsFormatted(DB.GetDataXML(recID, "Diagnozis"), "DIAGNOZIS", "{0} - {1}", "BNO", "BNO_NEV")

@@ -74,6 +74,16 @@ Namespace telroZo.Nucleus.Common.DataModel
             Return ""
         End Function
 
+        ''' <summary>
+        ''' Shows the BNO codes by their Latin names: the name of each BNO row becomes the Latin
+        ''' name that the dictionary 'BNOLat' (Lists: Code the BNO code, Value the Latin name) holds
+        ''' for it; codes without one keep their name.
+        ''' </summary>
+        Public Shared Sub UpdtBNOLat()
+            NucleusApplication.NucleusApp.DBConn?.DBClient.RunParametricSql(
+                "UPDATE BNO SET NEV=(SELECT MAX(L.Value) FROM Lists L WHERE L.Name=@Name AND L.Code=BNO.BNO) WHERE EXISTS (SELECT 1 FROM Lists L WHERE L.Name=@Name AND L.Code=BNO.BNO)", "@Name", "BNOLat")
+        End Sub
+
     End Class
 
 End Namespace

@@ -10,12 +10,12 @@ Namespace telroZo.Nucleus.Common.DataModel
     Partial Public Class OltasRec
         Inherits EESZTRec
 
+        ''' <summary>The day of the vaccination (first: the printed list's first column).</summary>
+        Public Property Datum As Date = Date.Today
         ''' <summary>The vaccine (Oltóanyag).</summary>
         Public Property OltoanyagNev As String = ""
         ''' <summary>The batch number (OLT_A_SZ).</summary>
         Public Property OltoaSzam As String = ""
-        ''' <summary>The day of the vaccination.</summary>
-        Public Property Datum As Date = Date.Today
         ''' <summary>The remark.</summary>
         Public Property Megjegyzes As String = ""
         ''' <summary>True when the row is to be deleted on saving the sheet.</summary>

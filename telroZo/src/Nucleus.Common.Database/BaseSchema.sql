@@ -27,7 +27,7 @@ GO
 -- Patient cards and sheets; dates as yyyyMMdd text.
 CREATE TABLE Kartonok (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, RecordID BIGINT NOT NULL, Root BIGINT NOT NULL, Type NVARCHAR(50) NOT NULL,
     Status INT NOT NULL DEFAULT 0, DateOpen NCHAR(8) NULL, DateClose NCHAR(8) NULL, DateMod NCHAR(8) NULL, ExtraID BIGINT NOT NULL DEFAULT 0,
-    CFileName NVARCHAR(255) NULL, Prx INT NOT NULL DEFAULT 0)
+    CFileName NVARCHAR(255) NULL, OFileName NVARCHAR(255) NULL, Prx INT NOT NULL DEFAULT 0)
 GO
 CREATE INDEX IX_Kartonok_Root_Type ON Kartonok (Root, Type)
 GO
@@ -153,3 +153,8 @@ GO
 CREATE INDEX IX_Naptar_EventDate ON Naptar (EventDate)
 GO
 
+-- The growth reference of the children's percentiles (Calc.CalcPercentil): by sex (F/L), measure
+-- (H height cm, T weight kg) and age in months, the 3rd…97th percentile values. No data ships.
+CREATE TABLE PERCENTIL (NEM NCHAR(1) NOT NULL, TIPUS NCHAR(1) NOT NULL, HONAP INT NOT NULL, P3 FLOAT NOT NULL, P10 FLOAT NOT NULL, P25 FLOAT NOT NULL,
+    P50 FLOAT NOT NULL, P75 FLOAT NOT NULL, P90 FLOAT NOT NULL, P97 FLOAT NOT NULL)
+GO

@@ -4,7 +4,7 @@ Imports telroZo.Common.nedForms
 Namespace telroZo.Nucleus.Common
 
     ''' <summary>
-    ''' Calculations of the status fields: BMI, body fat and the dates of a pregnancy. A module:
+    ''' Calculations of the status fields: BMI, body fat, the dates of a pregnancy and growth percentiles. A module:
     ''' the front-ends call it as Calc.X where they import telroZo.Nucleus.Common.
     ''' </summary>
     Public Module Calc
@@ -87,6 +87,25 @@ Namespace telroZo.Nucleus.Common
             fp.SetControlValue("SZTERHH", $"{napok \ 7} hét")
             fp.SetControlValue("SZTERHN", (napok Mod 7).ToString())
         End Sub
+
+        ''' <summary>
+        ''' The growth percentile band of a child's measured value: the reference table PERCENTIL
+        ''' holds, by sex (NEM 'F' boy, 'L' girl), measure (TIPUS 'H' height in cm, 'T' weight in
+        ''' kg) and age in completed months (HONAP), the values of the 3rd, 10th, 25th, 50th,
+        ''' 75th, 90th and 97th percentiles; the row of the nearest age not above the child's is
+        ''' used. Returns "&lt;3", "3-10" … "90-97", "&gt;97"; "" when the table has no row for it.
+        ''' </summary>
+        Public Function CalcPercentil(honap As Integer, nem As Char, tipus As Char, ertek As Double) As String
+            Dim row = NucleusApplication.NucleusApp.DBConn?.DBClient.RunSqlToRow(
+                "SELECT TOP(1) P3, P10, P25, P50, P75, P90, P97 FROM PERCENTIL WHERE NEM=@Nem AND TIPUS=@Tipus AND HONAP<=@Honap ORDER BY HONAP DESC",
+                "@Nem", nem.ToString(), "@Tipus", tipus.ToString(), "@Honap", honap)
+            If row Is Nothing Then Return ""
+            Dim bands = {3, 10, 25, 50, 75, 90, 97}
+            For i = 0 To bands.Length - 1
+                If ertek < Convert.ToDouble(row(i)) Then Return If(i = 0, "<3", $"{bands(i - 1)}-{bands(i)}")
+            Next
+            Return ">97"
+        End Function
 
     End Module
 

@@ -89,9 +89,9 @@ Namespace telroZo.Nucleus.Common
 
         ''' <summary>
         ''' The open window of the kind with the ID (for Patient: any window of the patient), or
-        ''' Nothing.
+        ''' Nothing; typed Object so that the window's own members are reached through it.
         ''' </summary>
-        Public Function FindForm(type As FormTypes, id As Long, Optional extra As Object = Nothing) As Form
+        Public Function FindForm(type As FormTypes, id As Long, Optional extra As Object = Nothing) As Object
             For Each f In _forms.ToArray()
                 If f.IsDisposed Then Continue For
                 If type = FormTypes.Patient Then

@@ -367,6 +367,14 @@ Namespace telroZo.Nucleus.Common
                 SetReadonly(Not editable)
             End Sub
 
+            ''' <summary>
+            ''' Shows the RTF template read from <paramref name="template"/> (without a title
+            ''' line); whether the text can be edited stays as it was.
+            ''' </summary>
+            Public Sub LoadTemplate(template As StreamReader)
+                LoadTemplate(template, Not _box.ReadOnly)
+            End Sub
+
             Private Sub SetTemplate(rtf As String)
                 _template = If(rtf, "")
                 _fieldValues.Clear()
@@ -1019,6 +1027,22 @@ Namespace telroZo.Nucleus.Common
                 If file <> "" Then _callBack?.Invoke(Me, New oEventArgs(message, Me, file))
             End Sub
 
+            ''' <summary>The PDF made of the document opens with the patient's personal password (<see cref="DataModel.Person.CreatePersPwd"/>).</summary>
+            Public Property SetPersPwd As Boolean
+
+            ''' <summary>The PDF locked with the patient's personal password when <see cref="SetPersPwd"/> is set (as it is without a password).</summary>
+            Private Function Protect(pdf As Byte()) As Byte()
+                Dim pwd = If(SetPersPwd, DataModel.Person.CreatePersPwd(RootID, 0), Nothing)
+                If String.IsNullOrEmpty(pwd) Then Return pdf
+                Using src As New MemoryStream(pdf), dst As New MemoryStream
+                    Using doc = PdfSharp.Pdf.IO.PdfReader.Open(src, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
+                        doc.SecuritySettings.UserPassword = pwd
+                        doc.Save(dst)
+                    End Using
+                    Return dst.ToArray()
+                End Using
+            End Function
+
             ''' <summary>
             ''' Writes the document's text as a PDF (A4 or A5) into the temporary folder and returns
             ''' its path ("" on failure). With <paramref name="archive"/> the PDF goes into the
@@ -1029,7 +1053,7 @@ Namespace telroZo.Nucleus.Common
                 Dim safe = String.Join("_", If(DocumentTitle = "", Title, DocumentTitle).Split(Path.GetInvalidFileNameChars()))
                 Dim file = Path.Combine(Path.GetTempPath(), $"{If(safe = "", "dokumentum", safe)}_{Now:yyyyMMddHHmmss}.pdf")
                 Try
-                    IO.File.WriteAllBytes(file, BuildPdf())
+                    IO.File.WriteAllBytes(file, Protect(BuildPdf()))
                 Catch ex As Exception
                     NucleusApplication.NucleusApp.AddLogEntry(2, "A PDF nem készíthető el: " & ex.Message)
                     Return ""

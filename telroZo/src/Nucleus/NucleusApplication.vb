@@ -171,8 +171,8 @@ Namespace telroZo.Nucleus
             Public Property Gondozasok As Naplo
             Public Property TPNaplo As Form
             Public Property NetKonzol As Form
-            Public Property TeljesKereso As Form
-            Public Property DokumentumKereso As Form
+            Public Property TeljesKereso As TeljesKereso
+            Public Property DokumentumKereso As DokumentumKereso
             Public Property Praxiskoz As Naplo
             Public Property OnkocytNaplo As Naplo
             Public Property MunkltKereso As Form

@@ -6,31 +6,12 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
     ''' patient <see cref="Root"/>.
     ''' </summary>
     Partial Public Class VizsgalatiLap
-        Implements IKarton
-
-        Private _PersonalData As Person
-
-        ''' <summary>The sheet's record ID (0 = not saved yet).</summary>
-        Public Property ID As Long
-        ''' <summary>The patient's root ID.</summary>
-        Public Property Root As Long
+        Inherits KartonBase
 
         ''' <summary>The sheet <paramref name="id"/> of the patient <paramref name="root"/>.</summary>
         Public Sub New(id As Long, root As Long)
-            Me.ID = id
-            Me.Root = root
+            MyBase.New(id, root)
         End Sub
-
-        ''' <summary>
-        ''' The patient of the sheet, read on first use from the master records of
-        ''' <see cref="Root"/>; an empty person when the patient has no personal data.
-        ''' </summary>
-        Public ReadOnly Property PersonalData As Person Implements IKarton.PersonalData
-            Get
-                If _PersonalData Is Nothing Then _PersonalData = If(Person.GetPerson(Root, True), New Person())
-                Return _PersonalData
-            End Get
-        End Property
 
         ''' <summary>
         ''' The day of the exam on sheet <paramref name="recID"/>: the card's opening date

@@ -81,11 +81,7 @@ Partial Public Class NucleusMD
                 t.Rows.Add(id, r("Root"), datum.ToString("yyyy.MM.dd"), nev, taj, azon, kenetszam, tipus, If(kiert, "Kiértékelt", "Kiértékeletlen"))
             Next
         End If
-        If naplo IsNot Nothing Then
-            naplo.SetData(t)
-        ElseIf grid IsNot Nothing Then
-            grid.DataSource = t
-        End If
+        telroZo.Nucleus.NucleusApplication.ShowInJournal(naplo, grid, t)
     End Sub
 
 #End Region

@@ -170,11 +170,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>Closes the popup (and the window hosting it).</summary>
         Public Sub Close()
-            Dim p = Parent
-            While p IsNot Nothing AndAlso TypeOf p IsNot ToolStripDropDown
-                p = p.Parent
-            End While
-            If p IsNot Nothing Then CType(p, ToolStripDropDown).Close() Else Hide()
+            Nucleus.Common.FieldHistoryCtl.ClosePopup(Me)
             _target?.Focus()
         End Sub
 

@@ -25,17 +25,10 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
         End Sub
 
         Private Sub Import(sender As Object, e As EventArgs)
-            Dim file As String
-            Using dlg As New OpenFileDialog With {.Title = "Az átadó praxis adatbázisa", .Filter = "Nucleus adatbázis (*.sdf)|*.sdf|Minden fájl (*.*)|*.*"}
-                If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
-                file = dlg.FileName
-            End Using
-            Dim err = ""
-            Using src = OpenDatabase(file, err)
-                If src Is Nothing Then
-                    AddLog(_Log, "Az adatbázis nem nyitható meg: " & err)
-                    Return
-                End If
+            Dim file = ChooseDatabase(Me, "Az átadó praxis adatbázisa")
+            If file Is Nothing Then Return
+            Using src = OpenDatabase(file, _Log, "Az adatbázis nem nyitható meg: ")
+                If src Is Nothing Then Return
                 Dim orvos As New Orvos(CStr(If(src.RunParametricScalar("SELECT XML FROM Data WHERE RecordType=@T AND Version=1", "@T", "Orvos"), "")))
                 If orvos.PecsetSzam <> "" AndAlso _PecsetSzam <> "" AndAlso orvos.PecsetSzam <> _PecsetSzam AndAlso
                    Not NucleusApplication.ShowYesNoQuestion(Text, $"Az adatbázis orvosa {orvos} (pecsétszám: {orvos.PecsetSzam}), nem az átvevő orvos ({_PecsetSzam}).<br/>Átveszi az adatait?", Me) Then Return

@@ -26,13 +26,9 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
 
         Private Sub Sync(sender As Object, e As EventArgs)
             Dim app = NucleusApplication.NucleusApp
-            Dim err = ""
             AddLog(_Log, "Kapcsolódás a fő rendszerhez ...")
-            Using src = OpenDatabase(app.DBConn.GetConfig("MainSystem"), err)
-                If src Is Nothing Then
-                    AddLog(_Log, "A fő rendszer nem érhető el: " & err)
-                    Return
-                End If
+            Using src = OpenDatabase(app.DBConn.GetConfig("MainSystem"), _Log, "A fő rendszer nem érhető el: ")
+                If src Is Nothing Then Return
                 Cursor = Cursors.WaitCursor
                 Dim prx = app.LoggedInUser.Praxis
                 Dim n = TakeOverAll(src, src.RunSqlToList(PraxisPatients, "@Prx", prx).Select(Function(s) CLng(s)), _Log)

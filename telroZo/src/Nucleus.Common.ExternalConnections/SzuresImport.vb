@@ -25,17 +25,10 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
         End Sub
 
         Private Sub Import(sender As Object, e As EventArgs)
-            Dim file As String
-            Using dlg As New OpenFileDialog With {.Title = "A szűréseket tartalmazó adatbázis", .Filter = "Nucleus adatbázis (*.sdf)|*.sdf|Minden fájl (*.*)|*.*"}
-                If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
-                file = dlg.FileName
-            End Using
-            Dim err = ""
-            Using src = OpenDatabase(file, err)
-                If src Is Nothing Then
-                    AddLog(_Log, "Az adatbázis nem nyitható meg: " & err)
-                    Return
-                End If
+            Dim file = ChooseDatabase(Me, "A szűréseket tartalmazó adatbázis")
+            If file Is Nothing Then Return
+            Using src = OpenDatabase(file, _Log, "Az adatbázis nem nyitható meg: ")
+                If src Is Nothing Then Return
                 Dim cards = src.RunSqlToTable("SELECT RecordID, Root, Status, DateOpen, DateClose, DateMod, ExtraID, Prx FROM Kartonok WHERE Type='SZURES1' ORDER BY RecordID")
                 If cards Is Nothing Then
                     AddLog(_Log, "Az adatbázisban nincs szűrés.")

@@ -24,10 +24,25 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
     Friend Module TKAtvetel
 
         ''' <summary>
-        ''' Opens the Nucleus database named by <paramref name="spec"/>; Nothing with
-        ''' <paramref name="err"/> set when it does not open or is not a Nucleus database.
+        ''' Opens the Nucleus database named by <paramref name="spec"/>; Nothing, with
+        ''' <paramref name="failText"/> and the reason written to the log, when it does not open or
+        ''' is not a Nucleus database.
         ''' </summary>
-        Friend Function OpenDatabase(spec As String, ByRef err As String) As DBClient
+        Friend Function OpenDatabase(spec As String, log As TextBox, failText As String) As DBClient
+            Dim err = ""
+            Dim src = OpenDatabase(spec, err)
+            If src Is Nothing Then AddLog(log, failText & err)
+            Return src
+        End Function
+
+        ''' <summary>The database file the user picks (<paramref name="title"/> as the dialog's caption); Nothing when cancelled.</summary>
+        Friend Function ChooseDatabase(owner As Form, title As String) As String
+            Using dlg As New OpenFileDialog With {.Title = title, .Filter = "Nucleus adatbázis (*.sdf)|*.sdf|Minden fájl (*.*)|*.*"}
+                Return If(dlg.ShowDialog(owner) = DialogResult.OK, dlg.FileName, Nothing)
+            End Using
+        End Function
+
+        Private Function OpenDatabase(spec As String, ByRef err As String) As DBClient
             spec = If(spec, "").Trim()
             If spec = "" Then
                 err = "Nincs megadva az adatbázis."

@@ -151,7 +151,7 @@ Namespace telroZo.Nucleus.Common.OEP
         ''' Posts the request and returns the answer's root element; a refusal with a body
         ''' (HTTP error status) returns its &lt;Hiba&gt; element, anything else throws.
         ''' </summary>
-        Private Shared Function Post(url As String, req As XElement) As XElement
+        Friend Shared Function Post(url As String, req As XElement) As XElement
             If url = "" Then Throw New InvalidOperationException($"Nincs megadva a NEAK szolgáltatás címe (Config: {AddressConfig}).")
             Dim body = Encoding.UTF8.GetBytes(req.ToString(SaveOptions.DisableFormatting))
             Dim wr = CType(WebRequest.Create(url), HttpWebRequest)

@@ -23,23 +23,10 @@ Namespace telroZo.Nucleus.Common
             Controls.Add(_list)
             Controls.Add(_search)
             AddHandler _search.TextChanged, Sub() Search(_search.Text)
-            AddHandler _search.KeyDown, AddressOf Search_KeyDown
+            AddHandler _search.KeyDown, Sub(s, e) FieldHistoryCtl.SearchBoxKeys(Me, _list, AddressOf Pick, e)
             AddHandler _list.ItemActivate, Sub() Pick()
             ActiveControl = _search
             If TypeOf target Is TextBoxBase AndAlso target.Text.Trim() <> "" Then _search.Text = target.Text.Trim()
-        End Sub
-
-        Private Sub Search_KeyDown(sender As Object, e As KeyEventArgs)
-            Select Case e.KeyCode
-                Case Keys.Down
-                    If _list.Items.Count > 0 Then _list.Focus() : _list.Items(0).Selected = True
-                    e.Handled = True
-                Case Keys.Enter
-                    If _list.Items.Count > 0 Then _list.Items(0).Selected = True : Pick()
-                    e.Handled = True
-                Case Keys.Escape
-                    FieldHistoryCtl.ClosePopup(Me)
-            End Select
         End Sub
 
         ''' <summary>Lists the codes starting with the text and the names containing it (at most 200).</summary>
@@ -61,11 +48,7 @@ Namespace telroZo.Nucleus.Common
         Private Sub Pick()
             If _list.SelectedItems.Count = 0 OrElse _target Is Nothing Then Return
             Dim code = _list.SelectedItems(0).Text, name = _list.SelectedItems(0).SubItems(1).Text
-            Dim host = Parent
-            While host IsNot Nothing AndAlso TypeOf host IsNot ToolStripDropDown
-                host = host.Parent
-            End While
-            Dim nameField = If(TryCast(host?.Tag, String), "")
+            Dim nameField = If(TryCast(FieldHistoryCtl.PopupHost(Me)?.Tag, String), "")
             If TypeOf _target Is TextBoxBase OrElse TypeOf _target Is ComboBox OrElse _target.GetType().GetMethod("SetTextField") Is Nothing Then
                 _target.Text = code
                 If nameField <> "" AndAlso _target.Parent IsNot Nothing Then

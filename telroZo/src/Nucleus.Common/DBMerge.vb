@@ -25,18 +25,13 @@ Namespace telroZo.Nucleus.Common
         End Sub
 
         Private Sub Browse_Click(sender As Object, e As EventArgs)
-            Using dlg As New OpenFileDialog With {.Title = "Az átvett adatbázis", .Filter = "Nucleus adatbázis (*.sdf)|*.sdf|Minden fájl (*.*)|*.*"}
-                If dlg.ShowDialog(Me) = DialogResult.OK Then _Source.Text = dlg.FileName
-            End Using
+            Dim file = ChooseDatabase(Me, "Az átvett adatbázis")
+            If file IsNot Nothing Then _Source.Text = file
         End Sub
 
         Private Sub Merge(sender As Object, e As EventArgs)
-            Dim err = ""
-            Using src = OpenDatabase(_Source.Text, err)
-                If src Is Nothing Then
-                    AddLog(_Log, "Az adatbázis nem nyitható meg: " & err)
-                    Return
-                End If
+            Using src = OpenDatabase(_Source.Text, _Log, "Az adatbázis nem nyitható meg: ")
+                If src Is Nothing Then Return
                 If Not NucleusApplication.ShowYesNoQuestion(Text, "A megadott adatbázis páciensei, akik ebben az adatbázisban nem szerepelnek, átkerülnek ide.<br/>Indulhat az összefésülés?", Me) Then Return
                 Cursor = Cursors.WaitCursor
                 Dim n = TakeOverAll(src, AllPatients(src), _Log)

@@ -1,7 +1,5 @@
 Imports System.ComponentModel
-Imports System.IO
 Imports System.Net
-Imports System.Text
 Imports telroZo.Nucleus.Common.DataModel
 Imports telroZo.Nucleus.Common.OEP
 
@@ -86,7 +84,8 @@ Namespace telroZo.Nucleus.Common
             Dim w As New BackgroundWorker With {.WorkerReportsProgress = True}
             AddHandler w.DoWork, Sub(s, a)
                                      If url = "" Then Throw New InvalidOperationException("A NEAK címe (OjoteURL) nincs beállítva.")
-                                     Dim ans = XElement.Parse(Post(url, req.ToString()))
+                                     Dim ans = TAJInfo.Post(url, req)
+                                     If ans.Name.LocalName = "Hiba" Then Throw New WebException(If(CStr(ans.Element("Kozlemeny")), "A NEAK szolgáltatás hibát jelzett."))
                                      Dim hiba = If(CStr(ans.Element("HibaKod")), "0")
                                      If hiba <> "0" Then Throw New InvalidOperationException(If(CStr(ans.Element("Kozlemeny")), "Hibakód: " & hiba))
                                      Dim jegy As Long
@@ -100,26 +99,6 @@ Namespace telroZo.Nucleus.Common
                                              End Sub
             w.RunWorkerAsync()
         End Sub
-
-        Private Shared Function Post(url As String, body As String) As String
-            Dim req = DirectCast(WebRequest.Create(url), HttpWebRequest)
-            req.Method = "POST"
-            req.ContentType = "text/xml; charset=utf-8"
-            Dim data = Encoding.UTF8.GetBytes(body)
-            Using s = req.GetRequestStream()
-                s.Write(data, 0, data.Length)
-            End Using
-            Try
-                Using resp = req.GetResponse(), r As New StreamReader(resp.GetResponseStream(), Encoding.UTF8)
-                    Return r.ReadToEnd()
-                End Using
-            Catch ex As WebException When ex.Response IsNot Nothing
-                Using r As New StreamReader(ex.Response.GetResponseStream(), Encoding.UTF8)
-                    Dim x = r.ReadToEnd()
-                    Throw New WebException(If(x.Contains("<Kozlemeny>"), XElement.Parse(x).Descendants("Kozlemeny").FirstOrDefault()?.Value, ex.Message), ex)
-                End Using
-            End Try
-        End Function
 
     End Class
 

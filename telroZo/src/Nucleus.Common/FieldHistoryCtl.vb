@@ -55,13 +55,36 @@ Namespace telroZo.Nucleus.Common
             ClosePopup(Me)
         End Sub
 
-        ''' <summary>Closes the popup window hosting a control (or hides the control).</summary>
-        Friend Shared Sub ClosePopup(ctl As Control)
+        ''' <summary>The popup window hosting a control; Nothing when it is not in one.</summary>
+        Friend Shared Function PopupHost(ctl As Control) As ToolStripDropDown
             Dim p = ctl.Parent
             While p IsNot Nothing AndAlso TypeOf p IsNot ToolStripDropDown
                 p = p.Parent
             End While
-            If p IsNot Nothing Then CType(p, ToolStripDropDown).Close() Else ctl.Hide()
+            Return CType(p, ToolStripDropDown)
+        End Function
+
+        ''' <summary>Closes the popup window hosting a control (or hides the control).</summary>
+        Friend Shared Sub ClosePopup(ctl As Control)
+            Dim p = PopupHost(ctl)
+            If p IsNot Nothing Then p.Close() Else ctl.Hide()
+        End Sub
+
+        ''' <summary>
+        ''' The keys of a search popup's text box: Down moves into the list, Enter picks the first
+        ''' row, Escape closes the popup.
+        ''' </summary>
+        Friend Shared Sub SearchBoxKeys(popup As Control, list As ListView, pick As Action, e As KeyEventArgs)
+            Select Case e.KeyCode
+                Case Keys.Down
+                    If list.Items.Count > 0 Then list.Focus() : list.Items(0).Selected = True
+                    e.Handled = True
+                Case Keys.Enter
+                    If list.Items.Count > 0 Then list.Items(0).Selected = True : pick()
+                    e.Handled = True
+                Case Keys.Escape
+                    ClosePopup(popup)
+            End Select
         End Sub
 
     End Class

@@ -21,23 +21,10 @@ Namespace telroZo.Nucleus.Common
             Controls.Add(_list)
             Controls.Add(_search)
             AddHandler _search.TextChanged, Sub() Search(_search.Text)
-            AddHandler _search.KeyDown, AddressOf Search_KeyDown
+            AddHandler _search.KeyDown, Sub(s, e) FieldHistoryCtl.SearchBoxKeys(Me, _list, AddressOf Pick, e)
             AddHandler _list.ItemActivate, Sub() Pick()
             ActiveControl = _search
             If doc IsNot Nothing Then _search.Text = doc.GetTextField("ISO").Trim()
-        End Sub
-
-        Private Sub Search_KeyDown(sender As Object, e As KeyEventArgs)
-            Select Case e.KeyCode
-                Case Keys.Down
-                    If _list.Items.Count > 0 Then _list.Focus() : _list.Items(0).Selected = True
-                    e.Handled = True
-                Case Keys.Enter
-                    If _list.Items.Count > 0 Then _list.Items(0).Selected = True : Pick()
-                    e.Handled = True
-                Case Keys.Escape
-                    FieldHistoryCtl.ClosePopup(Me)
-            End Select
         End Sub
 
         ''' <summary>Lists the products whose ISO code starts with, or whose name contains, the text (at most 200).</summary>

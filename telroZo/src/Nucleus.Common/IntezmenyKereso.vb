@@ -36,23 +36,10 @@ Namespace telroZo.Nucleus.Common
             If target IsNot Nothing AndAlso TypeOf target IsNot Button Then _search.Text = target.Text.Trim()
             AddHandler _megye.SelectedIndexChanged, Sub() Search()
             AddHandler _search.TextChanged, Sub() Search()
-            AddHandler _search.KeyDown, AddressOf Search_KeyDown
+            AddHandler _search.KeyDown, Sub(s, e) FieldHistoryCtl.SearchBoxKeys(Me, _list, AddressOf Pick, e)
             AddHandler _list.ItemActivate, Sub() Pick()
             ActiveControl = _search
             Search()
-        End Sub
-
-        Private Sub Search_KeyDown(sender As Object, e As KeyEventArgs)
-            Select Case e.KeyCode
-                Case Keys.Down
-                    If _list.Items.Count > 0 Then _list.Focus() : _list.Items(0).Selected = True
-                    e.Handled = True
-                Case Keys.Enter
-                    If _list.Items.Count > 0 Then _list.Items(0).Selected = True : Pick()
-                    e.Handled = True
-                Case Keys.Escape
-                    FieldHistoryCtl.ClosePopup(Me)
-            End Select
         End Sub
 
         ''' <summary>Lists the matching institutions (at most 300).</summary>

@@ -428,7 +428,8 @@ Namespace telroZo.Nucleus
             ShowInJournal(naplo, grid, t)
         End Sub
 
-        Private Shared Sub ShowInJournal(naplo As Naplo, grid As DataGridView, t As DataTable)
+        ''' <summary>Shows a journal's rows: in the journal window when there is one, else in the grid given.</summary>
+        Public Shared Sub ShowInJournal(naplo As Naplo, grid As DataGridView, t As DataTable)
             If naplo IsNot Nothing Then
                 naplo.SetData(t)
             ElseIf grid IsNot Nothing Then

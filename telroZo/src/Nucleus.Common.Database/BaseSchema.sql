@@ -9,6 +9,9 @@ CREATE INDEX IX_Config_ConfigPar ON Config (ConfigPar)
 GO
 INSERT INTO Config (ConfigPar, ConfigString) VALUES ('DBVersion', '1.0')
 GO
+-- The work place's code (the first character counts: numbers of log books and registers).
+INSERT INTO Config (ConfigPar, ConfigString) VALUES ('WorkPlaceCode', '1')
+GO
 
 -- Every record of a patient (and of the practice) as XML; Root is the patient's record, Parent the owner.
 CREATE TABLE Data (ID BIGINT IDENTITY(1,1) NOT NULL PRIMARY KEY, RecordType NVARCHAR(50) NOT NULL, Version INT NULL, RecordKey NVARCHAR(255) NULL,

@@ -1,0 +1,67 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' Answers the modal windows that a job opens, as a user would: the test queues an answer for each
+''' window it expects (<see cref="Answer"/>); a message box that no answer waits for is closed with
+''' its first button. The text of every message box is kept in <see cref="Messages"/>.
+''' </summary>
+Friend Module Dialogs
+
+    ''' <summary>The text of each message box shown since <see cref="Reset"/>, title first.</summary>
+    Friend ReadOnly Messages As New List(Of String)
+    Private ReadOnly Answers As New Queue(Of Action(Of Form))
+    Private ReadOnly Seen As New HashSet(Of Form)
+    Private WithEvents Watch As Timer
+
+    Friend Sub Reset()
+        Messages.Clear()
+        Answers.Clear()
+        Watch?.Dispose()
+        Watch = New Timer With {.Interval = 50}
+        Watch.Start()
+    End Sub
+
+    ''' <summary>Queues the answer to the next modal window.</summary>
+    Friend Sub Answer(action As Action(Of Form))
+        Answers.Enqueue(action)
+    End Sub
+
+    ''' <summary>Queues a button click for the next message box: DialogResult.Yes, No, OK, Cancel …</summary>
+    Friend Sub Answer(result As DialogResult)
+        Answer(Sub(f) f.DialogResult = result)
+    End Sub
+
+    Friend Function IsMessageBox(f As Form) As Boolean
+        Return f.GetType().Name = "MessageBoxForm"
+    End Function
+
+    ''' <summary>The text of a message box.</summary>
+    Friend Function TextOf(f As Form) As String
+        Dim t = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Return f.Text & ": " & If(t Is Nothing, "", CStr(t.GetValue(f)))
+    End Function
+
+    Private Sub Watch_Tick(sender As Object, e As EventArgs) Handles Watch.Tick
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Modal OrElse Not f.Visible OrElse Seen.Contains(f) Then Continue For
+            Seen.Add(f)
+            If IsMessageBox(f) Then Messages.Add(TextOf(f))
+            If Answers.Count > 0 Then
+                Answers.Dequeue()(f)
+            ElseIf IsMessageBox(f) Then
+                f.Controls.OfType(Of Button)().OrderBy(Function(b) b.Left).First().PerformClick()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Runs the UI's messages until the condition holds (10 s at most).</summary>
+    Friend Function WaitFor(condition As Func(Of Boolean)) As Boolean
+        Dim deadline = Date.Now.AddSeconds(10)
+        While Not condition() AndAlso Date.Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+End Module

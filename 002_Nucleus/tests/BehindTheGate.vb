@@ -1,0 +1,94 @@
+Imports System.IO
+Imports Nucleus
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' Begins the MD and CO front-ends behind the licence gate: does what Sub Main sets, creates the
+''' controller as Program does, keeps MainMenu_FormLoaded (which holds the licence check) from
+''' running and runs the steps that follow the check, in the same order, through the controller's
+''' own members (the shared part is <see cref="Gate"/>). The update site is not reached, so the
+''' steps the start skips then stay skipped. No password is stored, so the doctor of the practice
+''' is the user, as the start makes it. Modal windows are answered by <see cref="Dialogs"/>.
+''' </summary>
+Friend Module BehindTheGate
+
+    ''' <summary>The MD front-end behind the gate.</summary>
+    Friend Function BeginMD() As Global.Nucleus.NucleusMD
+        NewPractice(NucleusApplication.FE.MD, "MD")
+        Program.MD = New Global.Nucleus.NucleusMD
+        Dim md = Program.MD
+        ShowMenu(md.MainMenu, Handler(md, "CallBack"))
+        App.UseACLs = App.DBConn.GetConfigTrue("UseACLs")
+        App.LoadPraxisData(False, md.OrvosAdatok, md.Asszisztens, True)
+        For i = 1 To 6
+            Run(md, $"Upgrade{i}")
+        Next
+        App.PuphaDBDate = App.DBConn.RunScalarQry("SELECT ConfigString From Config WHERE ConfigPar='PUPHA_Dátum'")
+        Run(md, "CheckDBVer")
+        Run(md, "DataConv")
+        App.LoggedInUser = New UserInfo(md.OrvosAdatok, True)
+        App.VizsgLapVersion = App.DBConn.RunScalarQry("SELECT Version FROM Config WHERE Configpar='VizsgalatiLap'")
+        If App.ProgramOptions.Length = 0 Then App.ProgramOptions = App.DBConn.GetConfig("ProgramOptions")
+        If App.ProgramOptions.Length > 1 Then md.MainMenu.EnableMDExtraOptions(App.ProgramOptions)
+        md.MainMenu.ApplyCustomization(App.ProgramOptions)
+        Run(md, "RendelesValtas", New Object() {Nothing})
+        App.AppConfig.Workplacecode = App.DBConn.GetConfig("WorkPlaceCode")(0)
+        App.ResMgr.AddPanel("VLapHDR", 1, Global.Nucleus.My.Resources.Resources.VKartHDR, App.GUI.Colors)
+        App.UserOptions = App.DBConn.GetConfig(md.OrvosAdatok.PecsetSzam)
+        App.IDPrinter = New NucleusApplication.ConfigPar("IDPrinter")
+        App.HL7 = New NucleusApplication.ConfigPar("HL7Lab")
+        Run(md, "StartMDTajell")
+        App.NetServerURL = App.DBConn.GetConfig("NucleusNetURL")
+        App.SetArchiveFile()
+        PraxisCalendar.ProcessCalendarStatus()
+        SetField(md, "CommEnabled", App.DBConn.GetConfigTrue("NucleusCOMMEnabled"))
+        CType(Field(md, "NUCKOMM"), DevComponents.DotNetBar.ButtonItem).Enabled = CBool(Field(md, "CommEnabled"))
+        md.UpdateBackupInfo()
+        App.LoadUserPars(md.OrvosAdatok.Nev, "MD")
+        App.MainUnitID = App.DBConn.GetConfig("SzuroUnitID")
+        Run(md, "EESZTInit")
+        App.AppForms.BetegKereso = New Betegkereso
+        AddHandler DirectCast(App.AppForms.BetegKereso, Betegkereso).NewPatient, Handler(md, "NewPatient")
+        App.EGYSEEnabled = True
+        App.EDOCEnabled = True
+        App.AppConfig.KeepEESZTFiles = App.DBConn.GetConfigTrue("KeepEESZTFiles")
+        If String.IsNullOrEmpty(App.AppConfig.TemplateFolder) Then App.AppConfig.TemplateFolder = App.DBConn.GetConfig("Templates")
+        App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
+        App.Idopontfoglalo = New NucleusApplication.ConfigPar("Idopontfoglalo")
+        Return md
+    End Function
+
+    ''' <summary>The CO front-end behind the gate.</summary>
+    Friend Function BeginCO() As Global.Nucleus.NucleusCO
+        NewPractice(NucleusApplication.FE.CO, "CO")
+        Program.CO = New Global.Nucleus.NucleusCO
+        Dim co = Program.CO
+        ShowMenu(co.MainMenu, Handler(co, "CallBack"))
+        App.UseACLs = App.DBConn.GetConfigTrue("UseACLs")
+        App.LoadPraxisData(False, co.OrvosAdatok, co.Asszisztens, True)
+        For i = 1 To 5
+            Run(co, $"Upgrade{i}")
+        Next
+        App.PuphaDBDate = App.DBConn.RunScalarQry("SELECT ConfigString From Config WHERE ConfigPar='PUPHA_Dátum'")
+        Run(co, "CheckDBVer")
+        Run(co, "DataConv")
+        App.LoggedInUser = New UserInfo(co.OrvosAdatok, True)
+        Run(co, "RendelesValtas", New Object() {Nothing})
+        App.AppConfig.Workplacecode = App.DBConn.GetConfig("WorkPlaceCode")(0)
+        Run(co, "StartCOTajell")
+        App.NetServerURL = App.DBConn.GetConfig("NucleusNetURL")
+        App.SetArchiveFile()
+        PraxisCalendar.ProcessCalendarStatus()
+        co.UpdateBackupInfo()
+        App.LoadUserPars(co.OrvosAdatok.Nev, "CO")
+        Run(co, "EESZTInit")
+        App.AppForms.BetegKereso = New Betegkereso
+        App.AppForms.MunkltKereso = New Munkaltatok
+        App.EGYSEEnabled = True
+        App.EDOCEnabled = True
+        Return co
+    End Function
+
+End Module

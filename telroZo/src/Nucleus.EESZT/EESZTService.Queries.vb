@@ -124,7 +124,8 @@ Namespace telroZo.Nucleus.EESZT
 
         ''' <summary>
         ''' Asks EESZT (EESZTURL + "query") with the ticket: the query <paramref name="type"/> and
-        ''' its attributes (name, value pairs). Returns the answer; throws when refused.
+        ''' its attributes (name, value pairs; an XElement value goes in as an element). Returns
+        ''' the answer; throws with EESZT's message when refused.
         ''' </summary>
         Public Function Query(type As String, ParamArray attrs() As Object) As XElement
             Dim url = BaseURL()
@@ -133,7 +134,11 @@ Namespace telroZo.Nucleus.EESZT
             Dim q As New XElement("Query", New XAttribute("Type", type), New XAttribute("Institution", Intezmeny), New XAttribute("Unit", UnitID),
                                   New XAttribute("User", SAMLUserID), New XAttribute("UID", _UID))
             For i = 0 To attrs.Length - 2 Step 2
-                If attrs(i + 1) IsNot Nothing Then q.SetAttributeValue(CStr(attrs(i)), attrs(i + 1))
+                If TypeOf attrs(i + 1) Is XElement Then
+                    q.Add(attrs(i + 1))
+                ElseIf attrs(i + 1) IsNot Nothing Then
+                    q.SetAttributeValue(CStr(attrs(i)), attrs(i + 1))
+                End If
             Next
             Return XElement.Parse(Post(url & "query", "text/xml; charset=utf-8", q.ToString(), _SAMLTicket))
         End Function
@@ -144,24 +149,32 @@ Namespace telroZo.Nucleus.EESZT
         ''' document, RR/RK prescription revoke/hand dispensing, BD referral delete …) in the
         ''' background for record <paramref name="id"/> (EESZT id <paramref name="eid"/>). The answer
         ''' goes to <paramref name="target"/> (a WebBrowser gets its HTML, a list item or control
-        ''' its message) and <see cref="ProgressChanged"/> reports it.
+        ''' its message; the eHR document EG opens in a window) and <see cref="ProgressChanged"/>
+        ''' reports it. An eDocument send (DS) submits the document's record; each run is kept as
+        ''' a task of its kind (EESZTTasks, EETD) with the EESZT identifier or the error.
         ''' </summary>
         Public Sub StartAsyncTask(taskType As String, eid As String, id As Long, target As Object, breakglass As Boolean)
-            Dim root = If(taskType = "PG", NucleusApplication.NucleusApp.DBConn.DBClient.RunParametricScalar("SELECT Root FROM Data WHERE ID=@ID", "@ID", id), Nothing)
-            Dim taj = If(root Is Nothing OrElse IsDBNull(root), If(taskType.EndsWith("C"), Person.GetTAJ(id), Nothing), Person.GetTAJ(CLng(root)))
+            Dim db = NucleusApplication.NucleusApp.DBConn
+            Dim root = If(taskType = "PG", db.DBClient.RunParametricScalar("SELECT Root FROM Data WHERE ID=@ID", "@ID", id), Nothing)
+            Dim taj = If(root Is Nothing OrElse IsDBNull(root), If({"KC", "EC", "RC"}.Contains(taskType), Person.GetTAJ(id), Nothing), Person.GetTAJ(CLng(root)))
+            Dim rec = If(taskType = "DS", TaskRecord(taskType, id, 0), Nothing)
             Dim w As New BackgroundWorker
             AddHandler w.DoWork, Sub(s, e)
                                      Dim args As New EESZTTaskEventArgs With {.TaskType = taskType, .RefId = id}
-                                     Dim html As String = Nothing
+                                     Dim html As String = Nothing, sentEid As String = Nothing
                                      Try
-                                         Dim ans = Query(taskType, "EID", eid, "ID", id, "TAJ", taj, "BreakGlass", If(breakglass, "true", Nothing))
+                                         Dim ans = Query(taskType, "EID", eid, "ID", id, "TAJ", taj, "BreakGlass", If(breakglass, "true", Nothing), "Record", rec)
                                          args.Result = 1
-                                         args.Message = If(CStr(ans.Element("Message")), If(CStr(ans.Element("EID")), ""))
-                                         html = CStr(ans.Element("Html"))
+                                         sentEid = If(CStr(ans.Element("EID")), eid)
+                                         args.Message = If(CStr(ans.Element("Message")), If(sentEid, ""))
+                                         html = AnswerHtml(taskType, ans)
                                      Catch ex As Exception
                                          args.Result = -1
                                          args.Message = ex.Message
                                      End Try
+                                     db.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, Praxis, Status, Created, Processed, EID, Message) VALUES (@Type, @Ref, @Praxis, @St, @Now, @Now, @EID, @Msg)",
+                                                         "@Type", taskType, "@Ref", id, "@Praxis", Praxis, "@St", args.Result, "@Now", Date.Now, "@EID", sentEid, "@Msg", If(args.Result < 0, args.Message, Nothing))
+                                     LogEETD(taskType, id, 0, args.Result, sentEid, args.Message, SAMLUserID)
                                      e.Result = Tuple.Create(args, html)
                                  End Sub
             AddHandler w.RunWorkerCompleted, Sub(s, e)
@@ -184,9 +197,25 @@ Namespace telroZo.Nucleus.EESZT
                 End With
             ElseIf TypeOf target Is Control Then
                 NucleusApplication.ShowToast(CType(target, Control), text, If(args.Result < 0, "Red", Nothing))
+            ElseIf args.TaskType = "EG" AndAlso html IsNot Nothing Then
+                ShowHtml("eHR dokumentum", html, False)
             ElseIf TaskExecutor IsNot Nothing Then
                 NucleusApplication.ShowToast(TaskExecutor, text, If(args.Result < 0, "Red", Nothing))
             End If
+        End Sub
+
+        ''' <summary>Shows <paramref name="html"/> in a window titled <paramref name="title"/>, with <paramref name="modal"/> as a dialog.</summary>
+        Friend Shared Sub ShowHtml(title As String, html As String, modal As Boolean)
+            Dim f As New Form With {.Text = title, .Size = New Size(800, 600), .StartPosition = FormStartPosition.CenterParent}
+            Dim wb As New WebBrowser With {.Dock = DockStyle.Fill}
+            f.Controls.Add(wb)
+            wb.DocumentText = html
+            If Not modal Then
+                f.Show()
+                Return
+            End If
+            f.ShowDialog()
+            f.Dispose()
         End Sub
 
 #End Region

@@ -232,21 +232,24 @@ Namespace telroZo.Nucleus.EESZT
                 If _SzolgPerm.Length > 0 AndAlso Not _SzolgPerm.Contains(prx) Then Continue For
                 If Not HasValidSAML Then Exit For
                 Dim args As New EESZTTaskEventArgs With {.TaskType = CStr(row("TaskType")), .RefId = CLng(row("RefID")), .Flag = CLng(row("ImgID"))}
-                ' The kinds' own content (documents, profiles, events) is built by their senders;
-                ' the queue submits each task by kind, record and image.
+                ' The task submits its kind, record and image with what they hold (TaskRecord).
                 Dim task As New XElement("Task", New XAttribute("Type", args.TaskType), New XAttribute("RefID", args.RefId),
                                          New XAttribute("ImgID", args.Flag), New XAttribute("Praxis", prx),
                                          New XAttribute("Institution", Intezmeny), New XAttribute("Unit", UnitID), New XAttribute("User", SAMLUserID), New XAttribute("UID", _UID))
+                Dim answer As String = Nothing
                 Try
+                    task.Add(TaskRecord(args.TaskType, args.RefId, args.Flag))
                     Dim ans = XElement.Parse(Post(url & "tasks", "text/xml; charset=utf-8", task.ToString(), _SAMLTicket))
                     args.Result = 1
                     args.Message = If(CStr(ans.Element("EID")), "")
+                    answer = CStr(ans.Element("Message"))
                     db.RunParametricSql("UPDATE EESZTTasks SET Status=1, Processed=@Now, EID=@EID, Message=NULL WHERE ID=@ID", "@Now", Date.Now, "@EID", args.Message, "@ID", CLng(row("ID")))
                 Catch ex As Exception
                     args.Result = -1
                     args.Message = ex.Message
                     db.RunParametricSql("UPDATE EESZTTasks SET Status=-1, Processed=@Now, Message=@Msg WHERE ID=@ID", "@Now", Date.Now, "@Msg", ex.Message, "@ID", CLng(row("ID")))
                 End Try
+                LogEETD(args.TaskType, args.RefId, args.Flag, args.Result, args.Message, If(answer, args.Message), SAMLUserID)
                 _Worker.ReportProgress(0, args)
             Next
         End Sub

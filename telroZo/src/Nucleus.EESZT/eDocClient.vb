@@ -33,12 +33,7 @@ Namespace telroZo.Nucleus.EESZT
         Public Sub OpenEDoc(id As Long)
             Try
                 Dim ans = _EESZT.Query("DG", "EID", EESZTService.EESZTGetEID("DS", id), "ID", id)
-                Using f As New Form With {.Text = "eDokumentum", .Size = New Size(800, 600), .StartPosition = FormStartPosition.CenterParent},
-                      wb As New WebBrowser With {.Dock = DockStyle.Fill}
-                    f.Controls.Add(wb)
-                    wb.DocumentText = If(CStr(ans.Element("Html")), "<html><body><pre>" & Net.WebUtility.HtmlEncode(ans.ToString()) & "</pre></body></html>")
-                    f.ShowDialog()
-                End Using
+                EESZTService.ShowHtml("eDokumentum", If(EESZTService.AnswerHtml("DG", ans), "<html><body><pre>" & Net.WebUtility.HtmlEncode(ans.ToString()) & "</pre></body></html>"), True)
             Catch ex As Exception
                 NucleusApplication.ShowError("eDokumentum", ex.Message)
             End Try

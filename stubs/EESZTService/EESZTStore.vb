@@ -28,7 +28,7 @@ Namespace EESZTStandIn
     ''' IDOPONT (a free appointment slot) with the specialty (KGY) code. The pairs become the
     ''' entry's attributes; EID= gives its identifier (else one is made), Allapot= its state.</item>
     ''' </list>
-    ''' A submission (task RS, BS, KS, ES, XS, PA, PB, PK, PO, PR, RT, SZ; query DS, PW) becomes an
+    ''' A submission (task RS, BS, KS, ES, MS, ZS, XS, PA, PB, PK, PO, PR, RT, SZ; query DS, PW) becomes an
     ''' entry with a new EID, its sender, record and the patient's TAJ; sending the same record
     ''' again makes a new version. Queries list a patient's entries (RQ, BQ, EQ, KQ, JQ, PG; RC,
     ''' KC, EC count them), read one by EID or by the sender's record (BG, EG, PE, PS, DC, DG),
@@ -61,7 +61,7 @@ Namespace EESZTStandIn
         Public Property BCP As Boolean
 
         Private Shared ReadOnly SentKind As New Dictionary(Of String, String) From {
-            {"RS", "RECEPT"}, {"BS", "BEUTALO"}, {"KS", "KATALOGUS"}, {"ES", "EHR"}, {"XS", "EHR"}, {"PA", "PROFIL"}, {"PB", "PROFIL"},
+            {"RS", "RECEPT"}, {"BS", "BEUTALO"}, {"KS", "KATALOGUS"}, {"ES", "EHR"}, {"MS", "EHR"}, {"ZS", "EHR"}, {"XS", "EHR"}, {"PA", "PROFIL"}, {"PB", "PROFIL"},
             {"PK", "PROFIL"}, {"PO", "PROFIL"}, {"PR", "PROFIL"}, {"PW", "PROFIL"}, {"RT", "COVID"}, {"SZ", "FERTOZO"}, {"DS", "EDOK"}}
         Private Shared ReadOnly FirstState As New Dictionary(Of String, String) From {
             {"RECEPT", "Felírt"}, {"BEUTALO", "Beküldött"}, {"KATALOGUS", "Nyitott"}, {"EHR", "Beküldött"}, {"PROFIL", "Aktív"},
@@ -176,7 +176,7 @@ Namespace EESZTStandIn
         End Function
 
         Private Shared Function Capital(s As String) As String
-            Return If(s = "", s, Char.ToUpper(s(0)) & s.Substring(1))
+            Return If(s.Length < 2 OrElse Char.IsUpper(s(1)), s, Char.ToUpper(s(0)) & s.Substring(1))
         End Function
 
 #End Region

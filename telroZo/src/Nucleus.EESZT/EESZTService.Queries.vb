@@ -158,9 +158,11 @@ Namespace telroZo.Nucleus.EESZT
             Dim root = If(taskType = "PG", db.DBClient.RunParametricScalar("SELECT Root FROM Data WHERE ID=@ID", "@ID", id), Nothing)
             Dim taj = If(root Is Nothing OrElse IsDBNull(root), If({"KC", "EC", "RC"}.Contains(taskType), Person.GetTAJ(id), Nothing), Person.GetTAJ(CLng(root)))
             Dim rec = If(taskType = "DS", TaskRecord(taskType, id, 0), Nothing)
+            ' BG and EG name their record by the target (id being the version).
+            Dim refId = If(TypeOf target Is Long OrElse TypeOf target Is Integer, CLng(target), id)
             Dim w As New BackgroundWorker
             AddHandler w.DoWork, Sub(s, e)
-                                     Dim args As New EESZTTaskEventArgs With {.TaskType = taskType, .RefId = id}
+                                     Dim args As New EESZTTaskEventArgs With {.TaskType = taskType, .RefId = refId}
                                      Dim html As String = Nothing, sentEid As String = Nothing
                                      Try
                                          Dim ans = Query(taskType, "EID", eid, "ID", id, "TAJ", taj, "BreakGlass", If(breakglass, "true", Nothing), "Record", rec)
@@ -173,8 +175,8 @@ Namespace telroZo.Nucleus.EESZT
                                          args.Message = ex.Message
                                      End Try
                                      db.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, Praxis, Status, Created, Processed, EID, Message) VALUES (@Type, @Ref, @Praxis, @St, @Now, @Now, @EID, @Msg)",
-                                                         "@Type", taskType, "@Ref", id, "@Praxis", Praxis, "@St", args.Result, "@Now", Date.Now, "@EID", sentEid, "@Msg", If(args.Result < 0, args.Message, Nothing))
-                                     LogEETD(taskType, id, 0, args.Result, sentEid, args.Message, SAMLUserID)
+                                                         "@Type", taskType, "@Ref", refId, "@Praxis", Praxis, "@St", args.Result, "@Now", Date.Now, "@EID", sentEid, "@Msg", If(args.Result < 0, args.Message, Nothing))
+                                     LogEETD(taskType, refId, 0, args.Result, sentEid, args.Message, SAMLUserID)
                                      e.Result = Tuple.Create(args, html)
                                  End Sub
             AddHandler w.RunWorkerCompleted, Sub(s, e)

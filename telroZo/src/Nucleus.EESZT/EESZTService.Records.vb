@@ -9,7 +9,8 @@ Namespace telroZo.Nucleus.EESZT
         ''' <summary>
         ''' What a task submits: the record it belongs to as a Record element (its row's columns
         ''' and its XML's attributes and elements) with the patient's TAJ, and its image (the
-        ''' stored document, Data <paramref name="imgId"/>) as a Document element. The record is
+        ''' stored document: the structured EESZTDoc record <paramref name="imgId"/>, else the
+        ''' archived document of that Dokumentumok ID) as a Document element. The record is
         ''' the XMLSD row of PA, PO, SZ, the DIAG row of PB, PK, the Receptek row of RS (with its
         ''' drug's data), the Dokumentumok row of DS and the Data row otherwise.
         ''' </summary>
@@ -34,7 +35,14 @@ Namespace telroZo.Nucleus.EESZT
             End If
             If imgId > 0 Then
                 Dim doc As New XElement("Document")
-                AddXml(doc, Convert.ToString(db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID", "@ID", imgId)))
+                Dim x = db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID AND RecordType='EESZTDoc'", "@ID", imgId)
+                Dim d = If(x Is Nothing, db.DBClient.RunSqlToRow("SELECT Description, DocType, ArchiveFile FROM Dokumentumok WHERE ID=@ID", "@ID", imgId), Nothing)
+                If x IsNot Nothing Then AddXml(doc, Convert.ToString(x))
+                If d IsNot Nothing Then
+                    For i = 0 To 2
+                        If Not IsDBNull(d(i)) Then doc.SetAttributeValue({"Description", "DocType", "ArchiveFile"}(i), If(i = 2, IO.Path.GetFileName(CStr(d(i))), CStr(d(i))))
+                    Next
+                End If
                 rec.Add(doc)
             End If
             Dim taj = If(root > 0, Person.GetTAJ(root), "")

@@ -15,8 +15,12 @@ Imports Xunit
 Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
-    Friend Function BeginGP() As Global.Nucleus.NucleusGP
+    Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
         NewPractice(NucleusApplication.FE.GP, "GP")
+        ' The practice's Config rows ("name=value") as the settings store them before the start.
+        For Each s In settings
+            App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+        Next
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
         ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))

@@ -1,0 +1,95 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Nucleus
+Imports Xunit
+
+''' <summary>
+''' GP jobs of the Program and Funkciók menus behind the licence gate: settings (33), about (34),
+''' help and release notes (35), exit (36).
+''' </summary>
+Public Class GPAdminMenuTests
+
+    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>Clicks the button of that caption anywhere in the window.</summary>
+    Friend Shared Sub Press(f As Control, caption As String)
+        Descendants(f).OfType(Of Button)().First(Function(x) x.Text = caption).PerformClick()
+    End Sub
+
+    Friend Shared Iterator Function Descendants(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y In Descendants(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    <Fact>
+    Public Sub GP33_Settings_SavesTheProviderData()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim opened As Form = Nothing
+        Dialogs.Answer(Sub(f)
+                           opened = f
+                           Find(Of TextBox)(f, "SzolgTelefon").Text = "06-1-234-5678"
+                           Find(Of CheckBox)(f, "CB_AskOnSave").Checked = True
+                           f.BeginInvoke(Sub() Find(Of Button)(f, "OK_Button").PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Setup")
+        Assert.IsType(Of BeallitasokGP)(opened)
+        Assert.True(App.AppConfig.AskOnSave)
+        Assert.Contains("06-1-234-5678", App.DBConn.GetSzolgXml(0))
+        Assert.Empty(Dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub GP34_About_ShowsTheVersions()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim text = ""
+        Dialogs.Answer(Sub(f)
+                           text = f.Text & "|" & String.Join("|", f.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+                           f.Close()
+                       End Sub)
+        Click(gp.MainMenu, "Btn14")
+        Assert.StartsWith("Névjegy", text)
+        Assert.Contains("EESZT modul:", text)
+    End Sub
+
+    <Fact>
+    Public Sub GP35_HelpAndReleaseNotes_OpenTheirPages()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim titles As New List(Of String)
+        For Each item In {"Help", "VerInfo"}
+            Dialogs.Answer(Sub(f)
+                               titles.Add(f.Text)
+                               f.Close()
+                           End Sub)
+            Click(gp.MainMenu, item)
+        Next
+        Assert.Equal({"Nucleus felhasználói segédlet - On-line segítség", $"Változások a Nucleus GP programban - {My.Application.Info.Version}"}, titles)
+    End Sub
+
+    <Fact>
+    Public Sub GP36_Exit_RemindsOfTheBackupAndMakesIt()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dialogs.Answer(DialogResult.Yes)        ' quit?
+        Dim reminder = ""
+        Dialogs.Answer(Sub(f)
+                           reminder = f.Text
+                           Press(f, "Biztonsági mentés most")
+                       End Sub)
+        Dialogs.Answer(DialogResult.Yes)        ' make the full backup?
+        Click(gp.MainMenu, "Exit")
+        Assert.Equal("Hiányzó biztonsági mentés", reminder)
+        Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
+        Assert.True(gp.MainMenu.Visible)
+    End Sub
+
+End Class

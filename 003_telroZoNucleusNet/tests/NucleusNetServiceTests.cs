@@ -1,15 +1,21 @@
 using System;
+using System.Collections;
+using System.Configuration.Install;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
+using System.ServiceProcess;
 using telroZo.Nucleus;
+using telroZo.Nucleus.Net;
 using Xunit;
 
 namespace NucleusNetService.Tests
 {
   /// <summary>
   /// The service started from a console with its folder and configuration, as the README says:
-  /// NET job 1 (start, Enter stops), 2 (HTTP listener), 4 (remote TAJ check) and 5 (EESZT technical user).
+  /// NET job 1 (start, Enter stops), 2 (HTTP listener), 3 (scheduled SQL job), 4 (remote TAJ check), 5 (EESZT technical
+  /// user), 6 (Medio connection); and job 7, the installer.
   /// </summary>
   public class NucleusNetServiceTests
   {
@@ -63,6 +69,52 @@ namespace NucleusNetService.Tests
         Assert.Equal("EESZT technikai user funkciók inicializálva.", run.WaitFor("EESZT technikai"));
         run.Stop();
       }
+    }
+
+    [Fact]
+    public void NET03_NetSchedulerRunsTheNamedProcedureOnItsTimer()
+    {
+      using (var run = new ServiceRun($"('NucleusNETEnabled','true','LocalService',{FreePort()})", "('NetScheduler','true','spNapiFeladat',300)",
+        "('Futasok',NULL,NULL,0)"))
+      {
+        run.Sql("CREATE PROCEDURE spNapiFeladat AS UPDATE Config SET Version = Version + 1 WHERE ConfigPar = 'Futasok'");
+        run.Start();
+        Assert.Equal("Ütemezett feladatok végrehajtva.", run.WaitFor("Ütemezett"));
+        Assert.Equal("Ütemezett feladatok végrehajtva.", run.WaitFor("Ütemezett"));
+        run.Stop();
+        Assert.True(Convert.ToInt32(run.Scalar("SELECT Version FROM Config WHERE ConfigPar = 'Futasok'")) >= 2);
+      }
+    }
+
+    [Fact]
+    public void NET06_MedioConnectsToItsStandIn()
+    {
+      using (var medio = new Medio.MedioServer(0))
+      using (var run = new ServiceRun($"('NucleusNETEnabled','true','LocalService',{FreePort()})", $"('Medio','','{medio.Url}',3)"))
+      {
+        run.Start();
+        Assert.Equal("Medio GlobalAPI csatlakozva.", run.WaitFor("Medio"));
+        run.Stop();
+        Assert.Equal(new[] { "GET /globalapi/" }, medio.Requests());
+      }
+    }
+
+    [Fact]
+    public void NET07_InstallerNamesTheServiceAfterServicename()
+    {
+      // installutil /servicename=… hands the switch to the installer as the context's "servicename" (Mono's
+      // InstallContext keeps switches unparsed, so the context is given as parsed). Mono has no service manager:
+      // the base installers register nothing here.
+      var installer = new ProjectInstaller { Context = new InstallContext() };
+      installer.Context.Parameters["servicename"] = "Nucleus Net Rendelo2";
+      installer.Install(new Hashtable());
+      ServiceInstaller service = installer.Installers.OfType<ServiceInstaller>().Single();
+      Assert.Equal(new[] { "Nucleus Net Rendelo2", "Nucleus Net Rendelo2" }, new[] { service.ServiceName, service.DisplayName });
+
+      // Without the switch the service keeps its own name.
+      var plain = new ProjectInstaller { Context = new InstallContext() };
+      plain.Install(new Hashtable());
+      Assert.Equal("Nucleus Net Service", plain.Installers.OfType<ServiceInstaller>().Single().ServiceName);
     }
 
     private static int FreePort()

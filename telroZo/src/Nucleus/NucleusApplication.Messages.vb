@@ -151,9 +151,9 @@ Namespace telroZo.Nucleus
 #Region "Help pages"
 
         ''' <summary>
-        ''' Shows a help page, release notes or a message page in a window titled
-        ''' "title - subtitle". Where no browser control is available the page opens in the
-        ''' system's browser.
+        ''' Shows a help page, release notes or a message page in a window titled "title - subtitle". The page is
+        ''' fetched first: one that can't be had is told in a warning. A browser control shows it; where the
+        ''' browser has no engine (Mono's has none) the page's text is shown.
         ''' </summary>
         ''' <param name="modal">Wait until the window is closed.</param>
         ''' <param name="url">The page's address.</param>
@@ -162,10 +162,23 @@ Namespace telroZo.Nucleus
         ''' <param name="toolbar">Show back/forward buttons for browsing a table of contents.</param>
         Public Sub ShowHelp(modal As Boolean, url As String, title As String, subtitle As String, toolbar As Boolean)
             If String.IsNullOrEmpty(url) Then Return
-            Dim frm As Form = Nothing
+            Dim html As String
             Try
-                frm = New Form With {.Text = If(String.IsNullOrEmpty(subtitle), title, $"{title} - {subtitle}"),
-                                     .Size = New Size(900, 700), .StartPosition = FormStartPosition.CenterScreen}
+                Using wc As New WebClient With {.Encoding = Text.Encoding.UTF8}
+                    html = wc.DownloadString(url)
+                End Using
+            Catch ex As Exception
+                AddLogEntry(1, $"A súgó oldal nem nyitható meg ({url}): {ex.Message}")
+                ShowWarrning(title, $"A súgó oldal nem érhető el:<br/>{url}<br/>{ex.Message}", Nothing)
+                Return
+            End Try
+            Dim frm As New Form With {.Text = If(String.IsNullOrEmpty(subtitle), title, $"{title} - {subtitle}"),
+                                      .Size = New Size(900, 700), .StartPosition = FormStartPosition.CenterScreen}
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                html = Regex.Replace(html, "<head.*?</head>|<script.*?</script>", "", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                html = Regex.Replace(Regex.Replace(html, "\s+", " "), "</\s*(h\d|ul|ol|tr)\s*>", "$0<br/>", RegexOptions.IgnoreCase)
+                frm.Controls.Add(New RichTextBox With {.Name = "HelpText", .Dock = DockStyle.Fill, .ReadOnly = True, .Text = HtmlToText(html)})
+            Else
                 Dim browser As New WebBrowser With {.Dock = DockStyle.Fill}
                 frm.Controls.Add(browser)
                 If toolbar Then
@@ -175,20 +188,13 @@ Namespace telroZo.Nucleus
                     frm.Controls.Add(bar)
                 End If
                 browser.Navigate(url)
-                If modal Then
-                    frm.ShowDialog()
-                    frm.Dispose()
-                Else
-                    frm.Show()
-                End If
-            Catch ex As Exception
-                frm?.Dispose()
-                Try
-                    Process.Start(url)
-                Catch ex2 As Exception
-                    AddLogEntry(1, $"A súgó oldal nem nyitható meg ({url}): {ex2.Message}")
-                End Try
-            End Try
+            End If
+            If modal Then
+                frm.ShowDialog()
+                frm.Dispose()
+            Else
+                frm.Show()
+            End If
         End Sub
 
 #End Region

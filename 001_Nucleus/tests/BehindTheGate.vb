@@ -1,7 +1,9 @@
 Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Nucleus
+Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common
+Imports telroZo.Nucleus.Common.DataModel
 Imports Xunit
 
 ''' <summary>
@@ -77,5 +79,46 @@ Friend Module BehindTheGate
         App.AppForms.BetegKereso = New Betegkereso
         Return ugy
     End Function
+
+    ''' <summary>The card (nedForm) open with that title.</summary>
+    Friend Function OpenCard(title As String) As nedForm
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.Text = title)
+    End Function
+
+    ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
+    Friend Sub Press(f As Form, name As String)
+        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
+        Dim page = b.Parent
+        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
+    ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
+    ''' </summary>
+    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String) As nedForm
+        Click(gp.MainMenu, "Btn0401")
+        Dim f = OpenCard("Új saját beteg")
+        FillPatient(f, family, given, birth, sex, taj)
+        Press(f, "BtnSave")
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) TypeOf c.Content Is Kartonok.Torzskarton AndAlso c.GetControlValue("SZEMADAT", "TAJSZAM") = taj)
+    End Function
+
+    ''' <summary>Fills the personal data and the address of a new-patient form.</summary>
+    Friend Sub FillPatient(f As nedForm, family As String, given As String, birth As String, sex As String, taj As String)
+        With f.FindPanel("SZEMADAT")
+            .SetControlValue("CSALADI_NEV", family)
+            .SetControlValue("KERESZTNEV", given)
+            .SetControlValue("SZUL_IDO", birth)
+            .SetComboValue("NEM", sex.Substring(0, 1))
+            .SetControlValue("TAJSZAM", taj)
+        End With
+        f.SetControlValue("ALL_CIM", "IR_SZAM", "1011")
+        f.SetControlValue("ALL_CIM", "HELYSEG", "Budapest")
+    End Sub
 
 End Module

@@ -7,14 +7,16 @@ Namespace telroZo.Common.nedForms
     ''' &lt;nedPanel Text="caption" RecordType="SzemAdatok" RecordKey="{CSALADI_NEV} {KERESZTNEV}"
     '''           Width="600" BackColor="#F0F0F0" BackColor.&lt;scheme&gt;="#..."&gt;
     '''   &lt;Control Name="CSALADI_NEV" Type="TextBox" Label="Családi név" X="4" Y="20" Width="200" Height="20"
-    '''            Items="a|b" List="dictionary" Event="message" Verify="message" /&gt;
+    '''            Items="a|b" List="dictionary" Event="message" Verify="message" Value="" Mandatory="True" /&gt;
     ''' &lt;/nedPanel&gt;
     ''' </code>
-    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label or Button; X/Y are optional (the
+    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b")
+    ''' or TableView (a nedTableView, filled by the program); X/Y are optional (the
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes
-    ''' (for a button: when clicked), Verify the message raised when the value has been entered.
+    ''' (for a button: when clicked), Verify the message raised when the value has been entered,
+    ''' Value the value a new panel starts with, Mandatory an input that must be filled.
     ''' RecordType names the Data record the panel is saved as, RecordKey the record's key, with
     ''' {NAME} standing for a control's value.
     ''' </summary>

@@ -83,6 +83,7 @@ Namespace telroZo.Common.nedForms
                 If a("Height") <> "" Then ctl.Height = CInt(a("Height"))
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
                 ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
+                If a("Value") <> "" Then ctl.Text = a("Value")
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
@@ -114,6 +115,7 @@ Namespace telroZo.Common.nedForms
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
+                Case "TableView" : ctl = New Controls.nedTableView With {.Size = New Size(400, 120)}
                 Case "ListView"
                     Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
                     If columns <> "" Then
@@ -123,7 +125,7 @@ Namespace telroZo.Common.nedForms
                     End If
                     lv.EnableSortOnColumnClick()
                     ctl = lv
-                Case Else : ctl = New TextBox With {.Width = 200}
+                Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
             End Select
             ctl.Name = name
             Return ctl
@@ -134,7 +136,8 @@ Namespace telroZo.Common.nedForms
                 AddHandler ctl.Click, Sub() Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
                 Return
             End If
-            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView Then Return
+            If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
+            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
             Else
@@ -205,7 +208,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Sets the value of a control (a check box takes "True"/"1", a combo box filled with
-        ''' code/text entries takes a code); a missing control is left alone.
+        ''' code/text entries takes a code, a memo plain text or RTF); a missing control is left alone.
         ''' </summary>
         Public Sub SetControlValue(name As String, value As Object)
             Dim c = GetControl(name, True)
@@ -215,6 +218,8 @@ Namespace telroZo.Common.nedForms
                 CType(c, CheckBox).Checked = s.Equals("True", StringComparison.OrdinalIgnoreCase) OrElse s = "1"
             ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.OfType(Of ComboItem)().Any() Then
                 SetComboValue(name, s)
+            ElseIf TypeOf c Is RichTextBox AndAlso s.StartsWith("{\rtf") Then
+                CType(c, RichTextBox).Rtf = s
             Else
                 c.Text = s
             End If
@@ -233,7 +238,8 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;;
-        ''' a combo box filled with code/text entries gives its code, a list its rows as
+        ''' a combo box gives the text shown as NAME and its code as _NAME, a memo its RTF as NAME
+        ''' and its plain text as _NAME, a list its rows as
         ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
         ''' name starts with "_" only show data and are left out.
         ''' </summary>
@@ -252,8 +258,12 @@ Namespace telroZo.Common.nedForms
                         list.Add(li)
                     Next
                     rec.Add(list)
-                ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.OfType(Of ComboItem)().Any() Then
-                    rec.SetAttributeValue(c.Name, GetComboValue(c.Name))
+                ElseIf TypeOf c Is ComboBox Then
+                    rec.SetAttributeValue(c.Name, c.Text)
+                    rec.SetAttributeValue("_" & c.Name, GetComboValue(c.Name))
+                ElseIf TypeOf c Is RichTextBox Then
+                    rec.SetAttributeValue(c.Name, CType(c, RichTextBox).Rtf)
+                    rec.SetAttributeValue("_" & c.Name, c.Text)
                 Else
                     rec.SetAttributeValue(c.Name, GetControlValue(c.Name))
                 End If
@@ -263,7 +273,8 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Fills the inputs from a Data record's XML (attributes of its root element by control
-        ''' name, lists from its List elements) and keeps the XML as <see cref="DataXML"/>.
+        ''' name, a combo box by its code _NAME when given, lists from its List elements) and keeps
+        ''' the XML as <see cref="DataXML"/>.
         ''' </summary>
         Public Sub PopulatePanel(xml As String)
             If String.IsNullOrEmpty(xml) Then Return
@@ -276,7 +287,12 @@ Namespace telroZo.Common.nedForms
                     If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
                 Else
                     Dim a = rec.Attribute(c.Name)
-                    If a IsNot Nothing Then SetControlValue(c.Name, a.Value)
+                    Dim code = rec.Attribute("_" & c.Name)
+                    If TypeOf c Is ComboBox AndAlso code IsNot Nothing AndAlso code.Value <> "" Then
+                        SetComboValue(c.Name, code.Value)
+                    ElseIf a IsNot Nothing Then
+                        SetControlValue(c.Name, a.Value)
+                    End If
                 End If
             Next
             _loading = False

@@ -29,6 +29,15 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             End Get
         End Property
 
+        ''' <summary>
+        ''' The card's root panel changed (the card is being saved): the patient's data are read
+        ''' again, at once with <paramref name="reload"/>, else on next use.
+        ''' </summary>
+        Public Sub RootPanelChanged(reload As Boolean)
+            _PersonalData = Nothing
+            If reload Then _PersonalData = PersonalData
+        End Sub
+
     End Class
 
 End Namespace

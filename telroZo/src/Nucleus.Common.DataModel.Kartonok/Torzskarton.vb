@@ -31,6 +31,15 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         End Property
 
         ''' <summary>
+        ''' The card's root panel changed (the card is being saved): the patient's data are read
+        ''' again, at once with <paramref name="reload"/>, else on next use.
+        ''' </summary>
+        Public Sub RootPanelChanged(reload As Boolean)
+            _PersonalData = Nothing
+            If reload Then _PersonalData = PersonalData
+        End Sub
+
+        ''' <summary>
         ''' The number of patients on the practice's list: the roots with an open master card
         ''' (no DateClose) of practice <paramref name="praxis"/> (0 = every practice).
         ''' </summary>

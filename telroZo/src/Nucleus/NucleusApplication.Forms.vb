@@ -55,22 +55,24 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' Fills the panels of a saved card: the root panel from the record recID, every other panel
-        ''' that has a RecordType from the first record of that type under recID whose parent is its
-        ''' parent panel's record (the way <see cref="SavePanelToDB"/> stores them; parents come
-        ''' first in the definition).
+        ''' Fills the panels of a saved card: the root panel from the record recID (or, when recID is
+        ''' a record of another type, as a master card's Kartonok row names it, from the card's root
+        ''' record), every other panel that has a RecordType from the first record of that type
+        ''' under the root panel's record whose parent is its parent panel's record (the way
+        ''' <see cref="SavePanelToDB"/> stores them; parents come first in the definition).
         ''' </summary>
         Private Sub LoadFormRecords(form As nedForm, recID As Long)
             Dim rootPnl = form.FindPanel(form.RootPanel)
             If rootPnl Is Nothing Then Return
             Const cols = "SELECT ID, Root, Parent, Version, XML FROM Data WHERE "
-            ShowRecord(rootPnl, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID))
+            Dim row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID AND (@Type='' OR RecordType=@Type)", "@ID", recID, "@Type", rootPnl.RecordType)
+            ShowRecord(rootPnl, If(row, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID AND RecordType=@Type", "@ID", form.ExtraID, "@Type", rootPnl.RecordType)))
             For Each p As nedFormPanel In form.Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, form.FindPanel(p.ParentPanel))
                 If parent Is Nothing OrElse parent.RecordID <= 0 Then Continue For
                 ShowRecord(p, DBConn.DBClient.RunSqlToRow(cols & "Root=@Root AND Parent=@Parent AND RecordType=@Type ORDER BY ID",
-                                                          "@Root", recID, "@Parent", parent.RecordID, "@Type", p.RecordType))
+                                                          "@Root", rootPnl.RecordID, "@Parent", parent.RecordID, "@Type", p.RecordType))
             Next
         End Sub
 

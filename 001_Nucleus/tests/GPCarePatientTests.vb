@@ -1,0 +1,116 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus.Common
+Imports telroZo.Nucleus.Common.DataModel.Kartonok
+Imports Xunit
+
+''' <summary>
+''' GP jobs 1–3 behind the licence gate: registering a patient (own or outpatient, or one who left
+''' and comes back), finding and opening the patient's master card, and starting a visit sheet.
+''' </summary>
+Public Class GPCarePatientTests
+
+    <Fact>
+    Public Sub GP02_NewOwnPatient_SavesTheMasterCardAndOpensIt()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim root = CType(card.Content, Torzskarton).Root
+        Assert.Equal("Törzskarton_NO", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={root}"))
+        Assert.Equal("111 111 110", App.DBConn.RunScalarQry($"SELECT TAJ FROM TAJ WHERE Root={root}"))
+        Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
+        Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Assert.Equal("1011", card.GetControlValue("ALL_CIM", "IR_SZAM"))
+    End Sub
+
+    <Fact>
+    Public Sub GP02_NewPatient_WithoutBirthDate_IsRefused()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Click(gp.MainMenu, "Btn0401")
+        Dim f = OpenCard("Új saját beteg")
+        f.SetControlValue("SZEMADAT", "CSALADI_NEV", "Minta")
+        Press(f, "BtnSave")
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A születési dátum nem megfelelő"))
+        Assert.Equal(0L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Kartonok")))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP02_NewOutpatient_SavesTheOutpatientCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Click(gp.MainMenu, "Btn0402")
+        Dim f = OpenCard("Új ambuláns beteg")
+        FillPatient(f, "Vendég", "Viktor", "1980.05.05", "1 - Férfi", "222 222 220")
+        Press(f, "BtnSave")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.RootPanel = "AMB_BETEG_KARTON")
+        Assert.Equal("AmbulansBetegKarton", App.DBConn.RunScalarQry("SELECT Type FROM Kartonok"))
+        Assert.Equal("Ambuláns", App.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE RecordType='Regiszter'"))
+        Assert.Equal("Vendég", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP02_ReRegister_ALeftPatient_OpensANewMasterCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim root = CType(card.Content, Torzskarton).Root
+        card.Close()
+        ' The patient left (moved to another doctor) and NEAK was told (Status bits 1 and 4).
+        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET Status=5, DateClose='{Today:yyyyMMdd}' WHERE Root={root}")
+        App.DBConn.RunSqlCmd($"UPDATE Data SET XML=REPLACE(XML, '/>', ' _KIJELENT_JC=""1"" />') WHERE ID={root}")
+        Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' the patient search: the first patient
+        Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' what to take over: the ticked items
+        Click(gp.MainMenu, "Btn0403")
+        Dim newRoot = CLng(App.DBConn.RunScalarQry("SELECT MAX(Root) FROM Kartonok WHERE Type='Törzskarton_NO'"))
+        Assert.NotEqual(root, newRoot)
+        Assert.Equal(newRoot, CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'")))
+        Dim reopened = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.ExtraID = newRoot)
+        Assert.Equal("Minta", reopened.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        reopened.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP01_FindPatient_OpensTheMasterCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim listed As Integer
+        Dialogs.Answer(Sub(f)
+                           Dim q = f.Controls.OfType(Of TextBox)().First()
+                           Dim list = f.Controls.OfType(Of ListView)().First()
+                           listed = list.Items.Count
+                           q.Text = "teszt"
+                           f.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(gp.MainMenu, "Btn02")
+        Assert.Equal(2, listed)
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Assert.Equal("Teszt", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Assert.Equal("Törzskarton_FI", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={card.ExtraID}"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP03_NewVisitSheet_SavesTheSheetWithItsLogNumber()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
+        sheet.SetControlValue("PANASZOK", "PANASZOK", "Fejfájás")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap' AND Root={card.ExtraID}"))
+        Assert.Equal($"0{Today:MMdd}1001", App.DBConn.GetRecordKey(rec))
+        Assert.Equal("Fejfájás", XmlFunctions.GetXMLAttribute(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Panasz'"), "_PANASZOK"))
+        sheet.Close()
+        card.Close()
+    End Sub
+
+End Class

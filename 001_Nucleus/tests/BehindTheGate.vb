@@ -105,7 +105,8 @@ Friend Module BehindTheGate
         Dim f = OpenCard("Új saját beteg")
         FillPatient(f, family, given, birth, sex, taj)
         Press(f, "BtnSave")
-        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) TypeOf c.Content Is Kartonok.Torzskarton AndAlso c.GetControlValue("SZEMADAT", "TAJSZAM") = taj)
+        Dim root = CLng(App.DBConn.RunScalarQry("SELECT MAX(Root) FROM Kartonok"))
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) TypeOf c.Content Is Kartonok.Torzskarton AndAlso c.ExtraID = root)
     End Function
 
     ''' <summary>Fills the personal data and the address of a new-patient form.</summary>

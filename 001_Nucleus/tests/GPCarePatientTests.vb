@@ -21,6 +21,7 @@ Public Class GPCarePatientTests
         Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
         Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("1011", card.GetControlValue("ALL_CIM", "IR_SZAM"))
+        card.Close()
     End Sub
 
     <Fact>

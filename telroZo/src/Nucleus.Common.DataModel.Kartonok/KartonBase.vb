@@ -29,6 +29,15 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             End Get
         End Property
 
+        ''' <summary>The card got its record ID on its first saving.</summary>
+        Public Sub UpdateId(newID As Long)
+            ID = newID
+        End Sub
+
+        ''' <summary>Saves what the card holds besides its panels (nothing, unless the card keeps lists).</summary>
+        Public Overridable Sub SaveAll()
+        End Sub
+
         ''' <summary>
         ''' The card's root panel changed (the card is being saved): the patient's data are read
         ''' again, at once with <paramref name="reload"/>, else on next use.

@@ -26,11 +26,6 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             If ID <= 0 AndAlso frm IsNot Nothing AndAlso frm.RecID > 0 Then ID = frm.RecID
         End Sub
 
-        ''' <summary>The sheet got its record ID on its first saving.</summary>
-        Public Sub UpdateId(newID As Long)
-            ID = newID
-        End Sub
-
         ''' <summary>
         ''' The patient's permanent medication (Receptek type 'A', Status 0) into
         ''' <paramref name="table"/> (Nothing: the table shown before): with <paramref name="refID"/>
@@ -100,7 +95,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' Saves what the sheet's lists hold besides its panels: the vaccinations (new and changed
         ''' ones written, those marked for deletion removed) and the basic status panel.
         ''' </summary>
-        Public Sub SaveAll()
+        Public Overrides Sub SaveAll()
             If ID <= 0 Then Return
             For Each rec In BeadottOltasok.Records.OfType(Of OltasRec)().ToList()
                 If rec.MarkedForDelete Then

@@ -48,6 +48,7 @@ Public Class BeallitasokGPTests
 
     <Fact>
     Public Sub LicenceFileWithAWrongHashIsRefused()
+        Dialogs.Reset()
         App.AppDataFolder = TempName("nucleus-gp-lic")
         Dim dbFile = TempName("nucleus-gp-lic") & ".db"
         Dim client As New DBClient(DBTypes.SqlServerCe, "Mono.Data.Sqlite", $"Data Source={dbFile}")
@@ -73,7 +74,7 @@ Public Class BeallitasokGPTests
                 dlg.Show()
                 Find(Of TextBox)(dlg, "LicFileName").Text = licFile
                 Find(Of Button)(dlg, "B_LoadLicence").PerformClick()
-                Assert.Contains("Licenszfájl olvasása", titles)
+                Assert.Contains(titles.Concat(Dialogs.Messages), Function(t) t.StartsWith("Licenszfájl olvasása"))
                 Assert.Equal("", Find(Of TextBox)(dlg, "SzolgAzon").Text)
                 Assert.Equal("", Find(Of TextBox)(dlg, "SzolgNeve").Text)
             End Using

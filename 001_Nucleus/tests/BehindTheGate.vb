@@ -122,4 +122,15 @@ Friend Module BehindTheGate
         f.SetControlValue("ALL_CIM", "HELYSEG", "Budapest")
     End Sub
 
+    ''' <summary>
+    ''' A nurse (a 'Nover' user, as the settings store one) logs in to GP instead of the doctor, and
+    ''' the start's steps for a level-3 user run: the cooperating-doctor item and the nurse's line.
+    ''' </summary>
+    Friend Sub LoginNurse(gp As Global.Nucleus.NucleusGP, name As String)
+        App.DBConn.RunSqlAddRecord("Nover", 1, name, 0, 0, "<Record />")
+        App.LoggedInUser = New UserInfo(name)
+        CType(Field(gp, "DCTRSEL"), DevComponents.DotNetBar.ButtonItem).Enabled = App.LoggedInUser.UserLevel = 3
+        gp.MainMenu.SetNoverInfo(App.LoggedInUser.Nev, "-")
+    End Sub
+
 End Module

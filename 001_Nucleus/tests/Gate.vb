@@ -25,7 +25,8 @@ Friend Module Gate
         App.AppDataFolder = Path.Combine(Path.GetTempPath(), $"nucleus-{name}-{Guid.NewGuid():N}")
         Directory.CreateDirectory(App.AppDataFolder)
         App.ConnectionOK = False
-        Assert.True(App.DBConnect("4.0", Path.Combine(App.AppDataFolder, "praxis.sdf"), ""), App.DBConnectError)
+        App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf") : App.AppConfig.DBCEVer = "4.0" : App.AppConfig.DBInst = ""
+        Assert.True(App.DBConnect(App.AppConfig.DBCEVer, App.AppConfig.DBFile, ""), App.DBConnectError)
         App.ConnectionOK = True
         Assert.True(App.ValidateDB(frontEnd))
         With App.SzolgaltatoAdatok

@@ -83,6 +83,7 @@ Namespace telroZo.Common.nedForms
                 If a("Height") <> "" Then ctl.Height = CInt(a("Height"))
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
                 ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
+                If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = callback
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
@@ -106,7 +107,7 @@ Namespace telroZo.Common.nedForms
         Private Shared Function MakeControl(type As String, name As String, items As String, columns As String) As Control
             Dim ctl As Control
             Select Case type
-                Case "Memo" : ctl = New RichTextBox With {.Size = New Size(400, 60)}
+                Case "Memo" : ctl = New Controls.nedFormattedTextBox With {.Size = New Size(400, 60)}
                 Case "ComboBox"
                     Dim cb As New ComboBox With {.Width = 200}
                     If items <> "" Then cb.Items.AddRange(items.Split("|"c))
@@ -123,7 +124,13 @@ Namespace telroZo.Common.nedForms
                     End If
                     lv.EnableSortOnColumnClick()
                     ctl = lv
-                Case Else : ctl = New TextBox With {.Width = 200}
+                Case "TableView"
+                    Dim tv As New Controls.nedTableView With {.Size = New Size(400, 120)}
+                    For Each col In columns.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                        tv.TableControl.Columns.Add(col, col, 100)
+                    Next
+                    ctl = tv
+                Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
             End Select
             ctl.Name = name
             Return ctl
@@ -134,7 +141,7 @@ Namespace telroZo.Common.nedForms
                 AddHandler ctl.Click, Sub() Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
                 Return
             End If
-            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView Then Return
+            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
             Else

@@ -47,6 +47,8 @@ Namespace telroZo.Nucleus
                     p.Descriptor = ResMgr.AddPanel(p.PanelXMLName, p.PanelXMLVersion, ResourceXml("nedPanel", p.PanelXMLName, p.PanelXMLVersion), GUI.Colors)
                 End If
                 p.Initialize(ExtCallBackHandler)
+                ' MD's front-end prepares each built panel (its tables' tool bars, controls of its own).
+                If FrontEnd = FE.MD Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.CreatingDocument))
             Next
             If recID > 0 Then LoadFormRecords(form, recID)
             FormMgr.Add(form)
@@ -55,22 +57,26 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' Fills the panels of a saved card: the root panel from the record recID, every other panel
-        ''' that has a RecordType from the first record of that type under recID whose parent is its
+        ''' Fills the panels of a saved card: the root panel from the record recID (from the form's
+        ''' root record when recID is of another type), every other panel that has a RecordType from
+        ''' the first record of that type under the root panel's record whose parent is its
         ''' parent panel's record (the way <see cref="SavePanelToDB"/> stores them; parents come
         ''' first in the definition).
         ''' </summary>
         Private Sub LoadFormRecords(form As nedForm, recID As Long)
             Dim rootPnl = form.FindPanel(form.RootPanel)
             If rootPnl Is Nothing Then Return
-            Const cols = "SELECT ID, Root, Parent, Version, XML FROM Data WHERE "
-            ShowRecord(rootPnl, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID))
+            Const cols = "SELECT ID, Root, Parent, Version, XML, RecordType FROM Data WHERE "
+            Dim row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID)
+            ' A master card's record hangs under the patient's root record, which its root panel shows.
+            If row IsNot Nothing AndAlso rootPnl.RecordType <> "" AndAlso CStr(row(5)) <> rootPnl.RecordType Then row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", form.ExtraID)
+            ShowRecord(rootPnl, row)
             For Each p As nedFormPanel In form.Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, form.FindPanel(p.ParentPanel))
                 If parent Is Nothing OrElse parent.RecordID <= 0 Then Continue For
                 ShowRecord(p, DBConn.DBClient.RunSqlToRow(cols & "Root=@Root AND Parent=@Parent AND RecordType=@Type ORDER BY ID",
-                                                          "@Root", recID, "@Parent", parent.RecordID, "@Type", p.RecordType))
+                                                          "@Root", rootPnl.RecordID, "@Parent", parent.RecordID, "@Type", p.RecordType))
             Next
         End Sub
 

@@ -1,0 +1,94 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports Xunit
+
+''' <summary>
+''' MD's card jobs behind the licence gate: the master card, the new patient, the exam sheet and
+''' the other cards of a visit, each opened from the main menu for a patient chosen in the search.
+''' </summary>
+Public Class MDCareCardTests
+
+    <Fact>
+    Public Sub MD01_OpenMasterCard_ShowsThePatientsData()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim card = MDCarePatients.Card("Torzskarton")
+            Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+            Assert.Equal("111 111 110", card.GetControlValue("SZEMADAT", "TAJSZAM"))
+            Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD09_RegisterNewPatient_StoresThePatientAndOpensTheMasterCard()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Click(md.MainMenu, "Btn04")
+            Dim card = MDCarePatients.Card("UjSajatBeteg")
+            For Each v In {("CSALADI_NEV", "Kovács"), ("KERESZTNEV", "Anna"), ("SZUL_IDO", "1980.05.06"), ("NEM", "2 - Nő"), ("TAJSZAM", "111 111 110")}
+                card.FindPanel("SZEMADAT").SetControlValue(v.Item1, v.Item2)
+            Next
+            card.FindPanel("LAKCIM").SetControlValue("HELYSEG", "Szeged")
+            Press(card, "BtnSave")
+
+            Dim root = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'"))
+            Assert.Equal("00001", App.DBConn.GetRecordKey(root))
+            Assert.Equal("Kovács Anna (1980.05.06)", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='SzemAdatok'"))
+            Assert.Equal("Törzskarton_NO", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={root}"))
+            Dim master = MDCarePatients.Card("Torzskarton")
+            Assert.Equal("Kovács", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+            Assert.Equal("Szeged", master.GetControlValue("LAKCIM", "HELYSEG"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD09_RegisterNewPatient_RefusesATAJAlreadyRegistered()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Click(md.MainMenu, "Btn04")
+            Dim card = MDCarePatients.Card("UjSajatBeteg")
+            card.FindPanel("SZEMADAT").SetControlValue("CSALADI_NEV", "Kovács")
+            card.FindPanel("SZEMADAT").SetControlValue("TAJSZAM", "111 111 110")
+            Press(card, "BtnSave")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A megadott TAJ szám aktívan szerepel az adatbázisban!"))
+            Assert.Equal(1L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Data WHERE RecordType='SzemAdatok'")))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD02_NewExamSheet_SavesTheVisitForThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0301")
+            Dim sheet = MDCarePatients.Card("VizsgalatiLap")
+            Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
+            sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "Első vizsgálat")
+            Press(sheet, "BtnSave")
+
+            Dim id = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
+            Assert.Equal(id, sheet.RecID)
+            Assert.Contains("PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.NotEqual("", sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+End Class

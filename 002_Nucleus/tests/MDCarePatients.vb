@@ -1,0 +1,56 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports Xunit
+
+''' <summary>
+''' What the MD job tests share: a patient stored as MD's new-patient card stores one, the answer
+''' to the patient search, the cards a job opens and the buttons on them.
+''' </summary>
+Friend Module MDCarePatients
+
+    ''' <summary>
+    ''' A patient of the practice as the new-patient card saves one: the registration (the root),
+    ''' the master card under it (Kartonok 'Törzskarton_…'), the personal data and the TAJ row.
+    ''' Returns the root.
+    ''' </summary>
+    Friend Function Patient(familyName As String, givenName As String, birth As String, sex As String, taj As String) As Long
+        Dim db = App.DBConn
+        Dim reg = db.GetNewSerieNum("REGISZTERSZAM").ToString("00000")
+        Dim root = db.RunSqlAddRecord("Regiszter", 1, reg, 0, 0, $"<Record REGISZTERSZAM=""{reg}"" BEJELENT_IDO=""{Today:yyyy.MM.dd}"" />")
+        Dim card = db.RunSqlAddRecord("Torzskart", 1, "", root, root, $"<Record TORZSKART_KITOLT=""{Today:yyyy.MM.dd}"" />")
+        db.RunSqlAddRecord("SzemAdatok", 1, $"{familyName} {givenName} ({birth})", root, card,
+                           $"<Record CSALADI_NEV=""{familyName}"" KERESZTNEV=""{givenName}"" SZUL_IDO=""{birth}"" NEM=""{sex}"" TAJSZAM=""{taj}"" />")
+        db.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({card}, {root}, 'Törzskarton_{If(sex.StartsWith("1"), "FI", "NO")}', '{Today:yyyyMMdd}', 0)")
+        db.RunSqlCmd($"INSERT INTO TAJ (Root, TAJ) VALUES ({root}, '{taj}')")
+        CType(App.AppForms.BetegKereso, telroZo.Nucleus.Common.Betegkereso).ResetLists()
+        Return root
+    End Function
+
+    ''' <summary>Answers the next patient search by typing the name and choosing the patient found.</summary>
+    Friend Sub Choose(name As String)
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of TextBox)().Single().Text = name
+                           CType(f.AcceptButton, Button).PerformClick()
+                       End Sub)
+    End Sub
+
+    ''' <summary>The open card whose definition is <paramref name="resource"/>.</summary>
+    Friend Function Card(resource As String) As nedForm
+        Dialogs.WaitFor(Function() Application.OpenForms.OfType(Of nedForm)().Any(Function(f) f.ResourceName = resource))
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.ResourceName = resource)
+    End Function
+
+    ''' <summary>Clicks a button of the card's button row (Mentés: BtnSave, Nyomtatás: BtnPrint).</summary>
+    Friend Sub Press(card As Form, button As String)
+        CType(card.Controls.Find(button, True).Single(), Button).PerformClick()
+    End Sub
+
+    ''' <summary>Closes the windows a test opened and hides the main menu (closing it ends the program).</summary>
+    Friend Sub CloseAll(menu As Form)
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot menu AndAlso x.Visible).ToList()
+            f.Close()
+        Next
+        menu.Hide()
+    End Sub
+
+End Module

@@ -91,4 +91,119 @@ Public Class MDCareCardTests
         End Try
     End Sub
 
+    ''' <summary>Opens the card of a menu item for a new patient (chosen in the search), as a user does.</summary>
+    Private Shared Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
+        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Choose("Minta")
+        Click(md.MainMenu, item)
+        Return MDCarePatients.Card(resource)
+    End Function
+
+    <Fact>
+    Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0302", "CTMR", root)
+            Assert.Equal("00001", card.GetControlValue("ELLATASNAPLO", "REGISZTERSZAM"))
+            card.FindPanel("VIZSGADATOK").SetControlValue("VIZSGALAT", "Koponya CT")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='CTMR'")))
+            Assert.Equal("001000001", card.GetControlValue("ELLATASNAPLO", "NAPLOSORSZAM"))
+            Assert.Contains("VIZSGALAT=""Koponya CT""", App.DBConn.GetDataXML(card.RecID, "CTMRVizsg"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD04_OneDayCare_SavesTheCareLog()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0303", "ELLATAS1", root)
+            card.FindPanel("ELLATASNAPLO").SetControlValue("ELLATAS", "Infúziós kezelés")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='ELLATAS1'")))
+            Assert.Contains("ELLATAS=""Infúziós kezelés""", App.DBConn.GetDataXML($"ID={card.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD05_ComplexScreening_SavesTheScreeningWithItsSummary()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0304", "SZURES1", root)
+            card.FindPanel("SUMMARY").SetControlValue("VELEMENY", "Eltérés nem látható")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
+            Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
+            Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD06_CytologyCase_SavesTheCaseAndItsFinding()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5402"
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0320", "PATO1", root)
+            card.FindPanel("VIZSGADATOK").SetControlValue("KENETSZ", "K-17")
+            CType(card.FindPanel("CYTLELET").GetControl("LELET"), telroZo.Nucleus.Common.TXControl).Controls(0).Text = "Negativ kenet"
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='PATO1'")))
+            Assert.Contains("KENETSZ=""K-17""", App.DBConn.GetDataXML(card.RecID, "CytVizsg"))
+            Assert.Contains("Negativ kenet", App.DBConn.GetDataXML(card.RecID, "cytores.tx"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD07_PhysiotherapyCase_SavesTheTreatments()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5700"
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0321", "FIZIO1", root)
+            card.FindPanel("KEZELESEK").SetControlValue("KEZELESSZAM", "10")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='FIZIO1'")))
+            Assert.Contains("KEZELESSZAM=""10""", App.DBConn.GetDataXML(card.RecID, "Kezelesek"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD08_NurseLogEntry_FromTheMasterCardIsSaved()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim master = NewCard(md, "Btn02", "Torzskarton", root)
+            PressOn(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
+            Dim card = MDCarePatients.Card("Novernaplo")
+            Assert.Equal("Minta Mária (1950.01.01)", card.Text)
+            card.FindPanel("NOVERNAPLO").SetControlValue("BEJEGYZES", "Vérnyomásmérés")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Nővérnapló'")))
+            Assert.Equal(Today.ToString("yyMMdd") & "N01", card.GetControlValue("NOVERNAPLO", "NAPLOSORSZAM"))
+            Assert.Contains("Vérnyomásmérés", App.DBConn.GetDataXML($"ID={card.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

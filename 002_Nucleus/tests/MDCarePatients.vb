@@ -45,6 +45,16 @@ Friend Module MDCarePatients
         CType(card.Controls.Find(button, True).Single(), Button).PerformClick()
     End Sub
 
+    ''' <summary>Clicks a button of a card's panel, on the panel's page of the card, as a user does.</summary>
+    Friend Sub PressOn(panel As nedFormPanel, button As String)
+        Dim page = panel.Parent
+        While Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+        CType(panel.GetControl(button), Button).PerformClick()
+    End Sub
+
     ''' <summary>Closes the windows a test opened and hides the main menu (closing it ends the program).</summary>
     Friend Sub CloseAll(menu As Form)
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot menu AndAlso x.Visible).ToList()

@@ -12,6 +12,15 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             MyBase.New(id, root)
         End Sub
 
+        ''' <summary>The sheet got its record ID on its first saving.</summary>
+        Public Sub UpdateId(newID As Long)
+            ID = newID
+        End Sub
+
+        ''' <summary>Saves what the card holds besides its panels: a nursing sheet holds nothing else.</summary>
+        Public Sub SaveAll()
+        End Sub
+
         ''' <summary>
         ''' The patients (distinct roots) with a nursing sheet opened between
         ''' <paramref name="firstDay"/> and <paramref name="lastDay"/> (yyyyMMdd) in practice

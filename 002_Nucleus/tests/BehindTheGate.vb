@@ -30,16 +30,28 @@ Friend Module BehindTheGate
         Run(md, "DataConv")
         App.LoggedInUser = New UserInfo(md.OrvosAdatok, True)
         App.VizsgLapVersion = App.DBConn.RunScalarQry("SELECT Version FROM Config WHERE Configpar='VizsgalatiLap'")
+        If App.IsFemina AndAlso App.VizsgLapVersion <> 51 AndAlso App.VizsgLapVersion <> 52 Then App.ProgramOptions = "u"
         If App.ProgramOptions.Length = 0 Then App.ProgramOptions = App.DBConn.GetConfig("ProgramOptions")
         If App.ProgramOptions.Length > 1 Then md.MainMenu.EnableMDExtraOptions(App.ProgramOptions)
+        If App.ProgramOptions.Length > 2 Then SetField(md, "WLIdx", App.ProgramOptions.Chars(2).ToString())
+        If App.DBConn.IsTableExists($"Lists{App.LoggedInUser.Azonosito.Replace("O", "")}") Then App.SzotarTable = $"Lists{App.LoggedInUser.Azonosito.Replace("O", "")}"
         md.MainMenu.ApplyCustomization(App.ProgramOptions)
         Run(md, "RendelesValtas", New Object() {Nothing})
+        If Not Integer.TryParse(App.DBConn.GetConfig("Recept formátum"), md.ReceptFormat) Then md.ReceptFormat = 2009
         App.AppConfig.Workplacecode = App.DBConn.GetConfig("WorkPlaceCode")(0)
         App.ResMgr.AddPanel("VLapHDR", 1, Global.Nucleus.My.Resources.Resources.VKartHDR, App.GUI.Colors)
         App.UserOptions = App.DBConn.GetConfig(md.OrvosAdatok.PecsetSzam)
         App.IDPrinter = New NucleusApplication.ConfigPar("IDPrinter")
         App.HL7 = New NucleusApplication.ConfigPar("HL7Lab")
-        Run(md, "StartMDTajell")
+        SetField(md, "DoTAJCheck", App.DBConn.GetConfigTrue("TAJEll"))
+        If CBool(Field(md, "DoTAJCheck")) Then
+            App.InitTAJCheck(0, "", "", CType(Field(md, "TAJELL_OFF"), DevComponents.DotNetBar.ButtonItem).Checked, AddressOf TAJCheckConsole.TAJCheckCallBack, Handler(md, "EletutCallBack"))
+            App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
+        Else
+            CType(Field(md, "TAJELL_PWD"), DevComponents.DotNetBar.ButtonItem).Checked = TAJCheckConsole.SetOJOTEPwd(False)
+            Run(md, "StartMDTajell")
+        End If
+        SetField(md, "OffLineArchive", App.DBConn.GetConfig("OffLineArchive"))
         App.NetServerURL = App.DBConn.GetConfig("NucleusNetURL")
         App.SetArchiveFile()
         PraxisCalendar.ProcessCalendarStatus()
@@ -53,9 +65,18 @@ Friend Module BehindTheGate
         AddHandler DirectCast(App.AppForms.BetegKereso, Betegkereso).NewPatient, Handler(md, "NewPatient")
         App.EGYSEEnabled = True
         App.EDOCEnabled = True
+        If App.UseACLs Then
+            App.GlobalOptions.PrintKKList = App.DBConn.GetConfigTrue("PrintKKodList")
+            SetField(md, "Behivo", App.DBConn.GetConfig("BHivoURL"))
+            If CStr(Field(md, "Behivo")).Length > 0 Then md.MainMenu.EnableBehivo(CStr(Field(md, "Behivo")))
+        End If
         App.AppConfig.KeepEESZTFiles = App.DBConn.GetConfigTrue("KeepEESZTFiles")
         If String.IsNullOrEmpty(App.AppConfig.TemplateFolder) Then App.AppConfig.TemplateFolder = App.DBConn.GetConfig("Templates")
+        App.CustomFooter = File.Exists($"{App.AppDataFolder}\footer.rtf")
         App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
+        If App.IsFemina AndAlso App.DBConn.GetConfig("UseBNOLat").ToLower <> "false" Then DataModel.Lists.UpdtBNOLat()
+        Dim medio As New NucleusApplication.ConfigPar("Medio")
+        If medio.Version <> -1 Then App.InitializeMedio(medio.Resource, medio.ConfigString, App.LoggedInUser.Azonosito)
         App.Idopontfoglalo = New NucleusApplication.ConfigPar("Idopontfoglalo")
         Return md
     End Function

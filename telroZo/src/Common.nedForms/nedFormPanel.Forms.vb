@@ -107,7 +107,7 @@ Namespace telroZo.Common.nedForms
         Private Shared Function MakeControl(type As String, name As String, items As String, columns As String) As Control
             Dim ctl As Control
             Select Case type
-                Case "Memo" : ctl = New RichTextBox With {.Size = New Size(400, 60)}
+                Case "Memo" : ctl = New Controls.nedFormattedTextBox With {.Size = New Size(400, 60)}
                 Case "ComboBox"
                     Dim cb As New ComboBox With {.Width = 200}
                     If items <> "" Then cb.Items.AddRange(items.Split("|"c))
@@ -115,7 +115,6 @@ Namespace telroZo.Common.nedForms
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
-                Case "TableView" : ctl = New Controls.nedTableView With {.Size = New Size(400, 120)}
                 Case "ListView"
                     Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
                     If columns <> "" Then
@@ -125,6 +124,12 @@ Namespace telroZo.Common.nedForms
                     End If
                     lv.EnableSortOnColumnClick()
                     ctl = lv
+                Case "TableView"
+                    Dim tv As New Controls.nedTableView With {.Size = New Size(400, 120)}
+                    For Each col In columns.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                        tv.TableControl.Columns.Add(col, col, 100)
+                    Next
+                    ctl = tv
                 Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
             End Select
             ctl.Name = name

@@ -47,6 +47,8 @@ Namespace telroZo.Nucleus
                     p.Descriptor = ResMgr.AddPanel(p.PanelXMLName, p.PanelXMLVersion, ResourceXml("nedPanel", p.PanelXMLName, p.PanelXMLVersion), GUI.Colors)
                 End If
                 p.Initialize(ExtCallBackHandler)
+                ' MD's front-end prepares each built panel (its tables' tool bars, controls of its own).
+                If FrontEnd = FE.MD Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.CreatingDocument))
             Next
             If recID > 0 Then LoadFormRecords(form, recID)
             FormMgr.Add(form)

@@ -21,14 +21,6 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Me.Root = root
         End Sub
 
-        ''' <summary>Whether the card's root panel holds changes not stored yet (<see cref="RootPanelChanged"/>).</summary>
-        Public Property IsRootPanelChanged As Boolean
-
-        ''' <summary>The window tells the card whether its root panel holds changes not stored yet (False: they are being stored).</summary>
-        Public Sub RootPanelChanged(changed As Boolean)
-            IsRootPanelChanged = changed
-        End Sub
-
         ''' <summary>The patient of the card, read on first use; an empty person when the patient has no personal data.</summary>
         Public ReadOnly Property PersonalData As Person Implements IKarton.PersonalData
             Get

@@ -123,6 +123,15 @@ Namespace telroZo.Common.nedForms
                     End If
                     lv.EnableSortOnColumnClick()
                     ctl = lv
+                Case "TextInput" : ctl = New Controls.nedTextInput With {.Width = 200}
+                Case "TableView"
+                    Dim tv As New Controls.nedTableView With {.Size = New Size(600, 150)}
+                    If columns <> "" Then
+                        For Each col In columns.Split("|"c)
+                            tv.TableControl.Columns.Add(col, col, 120)
+                        Next
+                    End If
+                    ctl = tv
                 Case Else : ctl = New TextBox With {.Width = 200}
             End Select
             ctl.Name = name
@@ -134,7 +143,8 @@ Namespace telroZo.Common.nedForms
                 AddHandler ctl.Click, Sub() Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
                 Return
             End If
-            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView Then Return
+            If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
+            If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
             Else

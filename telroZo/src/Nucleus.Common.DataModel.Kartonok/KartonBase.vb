@@ -29,6 +29,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             End Get
         End Property
 
+        ''' <summary>True while the card's root panel holds changes not yet saved (<see cref="RootPanelChanged"/>).</summary>
+        Public ReadOnly Property RootChanged As Boolean
+
+        ''' <summary>Tells the card whether its root panel holds unsaved changes; the front-ends clear it as they save the card.</summary>
+        Public Sub RootPanelChanged(changed As Boolean)
+            _RootChanged = changed
+        End Sub
+
     End Class
 
 End Namespace

@@ -1,0 +1,69 @@
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Common
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' The on-call examination sheet and the work done on it (UGY jobs 1-9), behind the licence gate.
+''' </summary>
+Public Class UGYSheetTests
+
+    ''' <summary>Closes the windows earlier tests left open (not the main windows) and begins the on-call front-end.</summary>
+    Friend Shared Function Begin() As NucleusUGY
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(w) Not TypeOf w Is NucleusMenubar AndAlso Not TypeOf w Is SplashScreen).ToList()
+            f.Close()
+        Next
+        Dialogs.Reset()
+        Return BeginUGY()
+    End Function
+
+    ''' <summary>A new examination sheet (Btn03) with the patient's data typed in.</summary>
+    Friend Shared Function NewSheet(ugy As NucleusUGY, taj As String, family As String, given As String, born As String) As nedForm
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim p = f.FindPanel("SZEMADATOK")
+        p.SetControlValue("TAJSZAM", taj)
+        p.SetControlValue("CSALADI_NEV", family)
+        p.SetControlValue("KERESZTNEV", given)
+        p.SetControlValue("SZUL_IDO", born)
+        Return f
+    End Function
+
+    ''' <summary>Clicks a button of a card (its bar or a panel).</summary>
+    Friend Shared Sub Press(f As Form, name As String)
+        CType(f.Controls.Find(name, True).Single(), Button).PerformClick()
+    End Sub
+
+    ''' <summary>A saved examination sheet of a patient.</summary>
+    Friend Shared Function SavedSheet(ugy As NucleusUGY, Optional taj As String = "111 111 110") As nedForm
+        Dim f = NewSheet(ugy, taj, "Minta", "Mária", "1950.01.01")
+        Press(f, "BtnSave")
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub UGY01_ExamSheet_NewSheetIsSavedAndOpensAgain()
+        Dim ugy = Begin()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        Press(f, "BtnSave")
+
+        Dim sheet = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap'"))
+        Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'"))
+        Assert.Equal("Minta Mária (1950.01.01)", App.DBConn.GetRecordKey(patient))
+        Assert.Equal(patient, CLng(App.DBConn.RunScalarQry($"SELECT ExtraID FROM Kartonok WHERE RecordID={sheet}")))
+        Assert.StartsWith("Minta Mária (1950.01.01) : ", f.Text)
+        f.Close()
+
+        ' The day's list (or a search) opens the saved sheet again with what was written on it.
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, sheet))
+        Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
+        Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK"))
+        Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
+        Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
+    End Sub
+
+End Class

@@ -11,10 +11,10 @@ Imports Xunit
 ''' </summary>
 Public Class UGYSheetTests
 
-    ''' <summary>Closes the windows earlier tests left open (not the main windows) and begins the on-call front-end.</summary>
+    ''' <summary>Drops the windows earlier tests left open (not the main windows; closing would check their fields again) and begins the on-call front-end.</summary>
     Friend Shared Function Begin() As NucleusUGY
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(w) Not TypeOf w Is NucleusMenubar AndAlso Not TypeOf w Is SplashScreen).ToList()
-            f.Close()
+            f.Dispose()
         Next
         Dialogs.Reset()
         Return BeginUGY()
@@ -64,6 +64,49 @@ Public Class UGYSheetTests
         Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK"))
         Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY02_IdentifyPatient_SearchFillsTheNewSheetWithTheEarlierData()
+        Dim ugy = Begin()
+        Dim first = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        first.FindPanel("CIM").SetControlValue("HELYSEG", "Szeged")
+        Press(first, "BtnSave")
+        Press(NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
+
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim listed = 0
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta 1950"
+                           listed = w.Controls.OfType(Of ListView)().Single().Items.Count
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Press(f, "_BETEGKERESO")
+        Assert.Equal(1, listed)
+        Assert.Equal("111 111 110", f.GetControlValue("SZEMADATOK", "TAJSZAM"))
+        Assert.Equal("Mária", f.GetControlValue("SZEMADATOK", "KERESZTNEV"))
+        Assert.Equal("Szeged", f.GetControlValue("CIM", "HELYSEG"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY02_IdentifyPatient_KnownTajBringsThePatientAndBadTajIsRefused()
+        Dim ugy = Begin()
+        SavedSheet(ugy)
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim p = f.FindPanel("SZEMADATOK")
+        ' Leaving the TAJ field checks it: a wrong check digit is refused.
+        p.SetControlValue("TAJSZAM", "111 111 111")
+        ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
+        Assert.Equal({"TAJ ellenőrzés: A megadott TAJ szám (111 111 111) hibás!"}, Dialogs.Messages)
+        Assert.Equal("", p.GetControlValue("CSALADI_NEV"))
+        ' A number the service has seen brings the patient's data.
+        p.SetControlValue("TAJSZAM", "111 111 110")
+        ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
+        Assert.Contains("TAJ szám találat: A megadott TAJ szám már létezik az adatbázisban!", Dialogs.Messages(1))
+        Assert.Equal("Minta", p.GetControlValue("CSALADI_NEV"))
+        Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
     End Sub
 
 End Class

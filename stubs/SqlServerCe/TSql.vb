@@ -48,7 +48,11 @@ Namespace SqlServerCe
         Private ReadOnly ReCmpBefore As New Regex("([\w\]]+)\]?\s*(=|<>|!=|<=|>=|<|>|\bBETWEEN|\bBETWEEN\s+" & Mark & "\d+" & Mark & "\s+AND)\s*$", Opt)
         Private ReadOnly ReCmpAfter As New Regex("^\s*(=|<>|!=|<=|>=|<|>)\s*(\w+\.)?\[?(\w+)", Opt)
 
-        ''' <summary>Rewrites (pattern, replacement) in order; applied to the SQL outside string literals.</summary>
+        ''' <summary>
+        ''' Rewrites (pattern, replacement) in order; applied to the SQL outside string literals. A column
+        ''' before LIKE gets a unary + so that SQLite (3.40) does not answer a LIKE in a LEFT JOIN's ON
+        ''' from an index range, which loses the joined rows.
+        ''' </summary>
         Private ReadOnly Rules As (Regex, String)() = {
             (New Regex("\bWITH\s*\(\s*NOLOCK\s*\)", Opt), ""),
             (New Regex("\bdbo\.", Opt), ""),
@@ -71,7 +75,8 @@ Namespace SqlServerCe
             (New Regex("^\s*ALTER\s+TABLE\s+\[?(\w+)\]?\s+ADD\s+(CONSTRAINT\s+\S+\s+)?PRIMARY\s+KEY\s*\((.*)\)\s*$", Opt), "CREATE UNIQUE INDEX IF NOT EXISTS [PK_$1] ON [$1] ($3)"),
             (New Regex("^\s*ALTER\s+TABLE\s+(\S+)\s+DROP\s+CONSTRAINT\b.*$", Opt), "SELECT 0 WHERE 0"),
             (New Regex("^(\s*CREATE\s.*\))\s*ON\s+\[?\w+\]?\s*$", Opt), "$1"),
-            (New Regex("^(\s*INSERT\s+INTO\s+[^(]+\([^)]*\))\s*\((\s*SELECT\b.*)\)\s*$", Opt), "$1 $2")
+            (New Regex("^(\s*INSERT\s+INTO\s+[^(]+\([^)]*\))\s*\((\s*SELECT\b.*)\)\s*$", Opt), "$1 $2"),
+            (New Regex("(?<![\w\].+])((\w+\.)?\[?\w+\]?)(\s+NOT)?\s+LIKE\b", Opt), "+$1$3 LIKE")
         }
 
         ''' <summary>The SQLite form of one T-SQL statement.</summary>

@@ -5,7 +5,8 @@ Namespace telroZo.Nucleus.Common
     ''' <summary>
     ''' The patient search window, kept in NucleusApp.AppForms.BetegKereso and shown again for each
     ''' search. It lists the patients (personal-data records with their TAJ and record card) once,
-    ''' filters them as the user types, and returns the Root ID of the chosen one.
+    ''' filters them as the user types, and returns the Root ID of the chosen one (on-call: the ID of
+    ''' the personal-data record).
     ''' </summary>
     Public Class Betegkereso
         Inherits Form
@@ -91,9 +92,14 @@ Namespace telroZo.Nucleus.Common
             _betegek = New List(Of Beteg)
             Dim db = NucleusApplication.NucleusApp.DBConn
             If db Is Nothing Then Return
+            ' The on-call service keeps a patient as a personal-data record of a visit (TAJ.Root and the
+            ' sheets' ExtraID point at it), so it lists and returns those records.
+            Dim ugy = NucleusApplication.NucleusApp.FrontEnd = NucleusApplication.FE.UGY
+            Dim key = If(ugy, "D.ID", "D.Root")
             Dim dt As DataTable = db.RunSqlToTable(
-                "SELECT D.Root, D.RecordKey, T.TAJ, K.ExtraID, K.DateClose FROM Data D LEFT JOIN TAJ T ON T.Root=D.Root " &
-                "LEFT JOIN Kartonok K ON K.Root=D.Root AND K.Type LIKE 'Törzskarton%' WHERE D.RecordType='SzemAdatok' ORDER BY D.RecordKey")
+                $"SELECT {key}, D.RecordKey, T.TAJ, K.ExtraID, K.DateClose FROM Data D LEFT JOIN TAJ T ON T.Root={key} " &
+                "LEFT JOIN Kartonok K ON K.Root=D.Root AND K.Type LIKE 'Törzskarton%' WHERE D.RecordType='SzemAdatok'" &
+                If(ugy, " AND D.ID IN (SELECT ABS(ExtraID) FROM Kartonok)", "") & " ORDER BY D.RecordKey")
             If dt Is Nothing Then Return
             ' One entry per patient; closed only when every record card of the patient is closed
             ' (a patient without a card counts as open).

@@ -109,4 +109,55 @@ Public Class UGYSheetTests
         Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
     End Sub
 
+    ''' <summary>The list popup open now (the one F1/F2 open under a field).</summary>
+    Friend Shared Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
+
+    <Fact>
+    Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAndF1ListsTheReasonsOfCare()
+        Dim ugy = Begin()
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim v = f.FindPanel("VIZSGALATOK")
+        v.SetControlValue("MAGASSAG", "180")
+        v.SetControlValue("TESTSULY", "81")
+        Assert.Equal((25.0).ToString("0.0"), v.GetControlValue("BMI"))
+        v.SetControlValue("VERNYOMAS", "150/085")
+        Assert.Equal(Drawing.Color.Yellow, v.GetControl("VERNYOMAS").BackColor)
+        v.SetControlValue("PULZUS", "072")
+        Assert.Equal(Drawing.Color.White, v.GetControl("PULZUS").BackColor)
+
+        ' F1 on the reason of care lists the reasons; the pick is the field's value.
+        Dim p = f.FindPanel("BETEGFORGNAPLO")
+        ugy.CallBack(p, New oEventArgs("F1Pressed", p.GetControl("ELL_OK"), "ELL_OK"))
+        Dim popup = OpenPopup()
+        Dim list = popup.Controls.OfType(Of ListView)().Single()
+        Assert.Equal({"1 - Betegség", "2 - Baleset"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        list.Items(1).Selected = True
+        Run(popup, "Pick")
+        Assert.Equal("2", p.GetComboValue("ELL_OK"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY04_PatientHistory_EarlierVisitsAreListed()
+        Dim ugy = Begin()
+        Dim first = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        first.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "2")
+        Press(first, "BtnSave")
+        SavedSheet(ugy)
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        Dim visits As String()() = Nothing
+        Dialogs.Answer(Sub(w)
+                           visits = w.Controls.Find("_MEGJELENESEK", True).OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().
+                               Select(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text).ToArray()).ToArray()
+                           w.Close()
+                       End Sub)
+        Press(f, "_KORMEGJ")
+        Assert.Equal(2, visits.Length)
+        Assert.Equal(App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok ORDER BY RecordID DESC"), visits.Select(Function(v) v(0)))
+        Assert.Equal("2", visits(1)(3))
+    End Sub
+
 End Class

@@ -160,4 +160,22 @@ Public Class UGYSheetTests
         Assert.Equal("2", visits(1)(3))
     End Sub
 
+    <Fact>
+    Public Sub UGY05_AmbulanceSheet_PrintFormFillsTheSheetFromTheVisit()
+        Dim ugy = Begin()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        f.FindPanel("VIZSGALATOK").SetControlValue("VERNYOMAS", "150/085")
+        f.FindPanel("TERAPIAK").SetControlValue("TERAPIAK", "Paracetamol, folyadékpótlás")
+        Press(f, "BtnSave")
+        Press(f, "BtnPrint")
+        Dim sheet = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Dim text = sheet.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        For Each expected In {"Ambuláns lap", "Minta Mária", "111 111 110", "E12345", "12345", f.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"),
+                              "Magas láz két napja", "Vérnyomás: 150/085", "Paracetamol, folyadékpótlás", "Budapest, " & Today.ToString("yyyy.MM.dd"), "Dr. Teszt Elek (12345)"}
+            Assert.Contains(expected, text)
+        Next
+        Assert.Equal(f.RecID, sheet.ParentID)
+    End Sub
+
 End Class

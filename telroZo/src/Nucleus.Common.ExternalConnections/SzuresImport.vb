@@ -6,8 +6,9 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
     ''' MD "Szűrések importálása": takes over the complex screenings (cards of Kartonok Type
     ''' 'SZURES1') recorded in another Nucleus database file, e.g. at an outside screening site.
     ''' The screened patient is found here (TKAtvetel.FindPatient) or copied through the master
-    ''' card import; the screening's Data rows (the card record and the records under it, Root =
-    ''' the card: SUMMARY …) get new IDs, their Root/Parent links follow (the patient's root becomes
+    ''' card import, which brings the patient's screenings along; otherwise the screening's Data
+    ''' rows (the card record and the records under it, Root = the card: SUMMARY …) get new IDs,
+    ''' their Root/Parent links follow (the patient's root becomes
     ''' the local one, a link outside the screening 0), and the Kartonok row is added for the new
     ''' IDs, each screening in one transaction. A screening of the patient on the same day
     ''' (DateOpen) already here is skipped.
@@ -37,13 +38,19 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
                 Cursor = Cursors.WaitCursor
                 Dim employers = EmployerMap(src)
                 Dim n = 0
+                Dim fresh As New HashSet(Of Long)
                 For Each c As DataRow In cards.Rows
                     Dim p = DataModel.Person.GetPerson(src, Convert.ToInt64(c("Root")))
                     Dim nev = If(p Is Nothing, $"#{c("Root")}", $"{p.CsaladiNev} {p.KeresztNev} ({p.TAJ})") & $", {c("DateOpen")}"
                     Dim isNew As Boolean
                     Dim root = TakeOver(src, Convert.ToInt64(c("Root")), employers, isNew)
+                    If isNew Then fresh.Add(root)
                     If root <= 0 Then
                         AddLog(_Log, nev & ": a páciens nem vehető át, kihagyva.")
+                    ElseIf fresh.Contains(root) Then
+                        ' A patient copied in this run brought the screening along with its cards.
+                        n += 1
+                        AddLog(_Log, nev & ": átvéve (új páciens).")
                     ElseIf NucleusApplication.NucleusApp.DBConn.DBClient.RunParametricScalar("SELECT 1 FROM Kartonok WHERE Type='SZURES1' AND Root=@R AND DateOpen=@D", "@R", root, "@D", c("DateOpen")) IsNot Nothing Then
                         AddLog(_Log, nev & ": már szerepel, kihagyva.")
                     ElseIf CopyCard(src, c, root) Then

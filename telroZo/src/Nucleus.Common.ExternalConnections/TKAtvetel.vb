@@ -110,10 +110,13 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
             Return If(v Is Nothing OrElse IsDBNull(v), 0L, Convert.ToInt64(v))
         End Function
 
-        ''' <summary>Reads the root's rows from <paramref name="src"/> in the master card export's form.</summary>
+        ''' <summary>
+        ''' Reads the root's rows from <paramref name="src"/> in the master card export's form, with the
+        ''' records under the root's cards (Root = the card), so that the copy takes its cards whole.
+        ''' </summary>
         Friend Function ExportFrom(src As DBClient, root As Long) As XElement
             Dim doc As New XElement("TKExport", New XAttribute("Version", 1), New XAttribute("PID", root))
-            For Each t In {("Data", "ID=@PID OR Root=@PID", "ID"), ("Kartonok", "Root=@PID", "RecordID"), ("TAJ", "Root=@PID", "ID")}
+            For Each t In {("Data", "ID=@PID OR Root=@PID OR Root IN (SELECT RecordID FROM Kartonok WHERE Root=@PID)", "ID"), ("Kartonok", "Root=@PID", "RecordID"), ("TAJ", "Root=@PID", "ID")}
                 Dim rows = src.RunSqlToTable($"SELECT * FROM {t.Item1} WHERE {t.Item2} ORDER BY {t.Item3}", "@PID", root)
                 If rows Is Nothing Then Continue For
                 For Each r As DataRow In rows.Rows

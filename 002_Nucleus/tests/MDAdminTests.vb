@@ -84,6 +84,90 @@ Public Class MDAdminTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub MD40_EHRSearch_ListsThePatientsDocuments()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Using s = SignedIn(md, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
+            Click(md.MainMenu, "EHRDLR")
+            Dim w = Application.OpenForms.OfType(Of EESZT.eHRComm)().Single()
+            Try
+                Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of EESZT.QueryPanel)().Single()
+                p.Term = "111 111 110"
+                All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                Assert.Equal({"K1", "K2"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@EID))
+            Finally
+                w.Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MD41_EBeutaloSearch_ListsThePatientsReferrals()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Using s = SignedIn(md, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
+            Click(md.MainMenu, "EBEUT")
+            Dim w = Application.OpenForms.OfType(Of EESZT.eBeutSearch)().Single()
+            Try
+                Dim p = All(w).OfType(Of EESZT.QueryPanel)().Single()
+                p.Term = "111 111 110"
+                All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                Assert.Equal({"Dr. Küldő", "Dr. Más"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Bekuldo))
+            Finally
+                w.Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MD42_AssistingDoctor_TheNurseChoosesTheDoctorSheWorksFor()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, Code, Value) VALUES ('Ellenjegyzők', '12345', 'Dr. Teszt Elek'), ('Ellenjegyzők', '54321', 'Dr. Másik Orvos')")
+        ' The nurse logs in (a 'Nover' record) and the start gives her the Nővér menu's entry.
+        App.DBConn.RunSqlAddRecord("Nover", 1, "Nővér Nóra", 0, 0, "<Record />")
+        App.LoggedInUser = New UserInfo("Nővér Nóra")
+        md.MainMenu.AddNoverItems({CType(Field(md, "DCTRSEL"), DevComponents.DotNetBar.BaseItem)})
+        Dim offered As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           offered = All(f).OfType(Of Button)().Select(Function(b) b.Text).ToArray()
+                           CType(f.Controls.Find("OPT2", True)(0), Button).PerformClick()
+                       End Sub)
+        Click(md.MainMenu, "DOCSL")
+        Assert.Equal({"12345 - Dr. Teszt Elek", "54321 - Dr. Másik Orvos"}, offered)
+        Assert.Equal("54321", App.LoggedInUser.RepresentedOrvos)
+    End Sub
+
+    <Fact>
+    Public Sub MD43_DORStatement_OpensTheStatementSignedByTheDoctor()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Click(md.MainMenu, "TDBtn2")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Try
+            Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+            Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
+            Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
+        Finally
+            doc.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
+    ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.
+    ''' </summary>
+    Private Shared Function SignedIn(md As Global.Nucleus.NucleusMD, ParamArray entries As String()) As EESZTStandIn.EESZTServer
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Click(md.MainMenu, "Btn12")
+        Dim login = Application.OpenForms.OfType(Of EESZT.AuthenticationForm)().Single()
+        All(login).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
+        login.Close()
+        Return s
+    End Function
+
 
     ''' <summary>A patient as the master card stores one: the root, the personal data, the TAJ link.</summary>
     Private Shared Function NewPatient(family As String, given As String, taj As String, born As String) As Long

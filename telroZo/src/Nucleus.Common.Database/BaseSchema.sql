@@ -161,3 +161,7 @@ GO
 CREATE TABLE PERCENTIL (NEM NCHAR(1) NOT NULL, TIPUS NCHAR(1) NOT NULL, HONAP INT NOT NULL, P3 FLOAT NOT NULL, P10 FLOAT NOT NULL, P25 FLOAT NOT NULL,
     P50 FLOAT NOT NULL, P75 FLOAT NOT NULL, P90 FLOAT NOT NULL, P97 FLOAT NOT NULL)
 GO
+
+-- The DÖR override statement (menu TDBtn2 of every front-end): the doctor's name and stamp number are filled in.
+INSERT INTO Resources (ResourceType, ResourceName, Version, XML) VALUES ('nedReport', 'rtf_dornyil', 1, N'{\rtf1\ansi\ansicpg1250\deff0{\fonttbl{\f0 Arial;}}\fs22 Nyilatkozat a D\u214?R rendelkez\u233?sek fel\u252?lb\u237?r\u225?l\u225?s\u225?r\u243?l\par\par Alul\u237?rott orvos kijelentem, hogy a p\u225?ciens \u246?nrendelkez\u233?si nyilatkozat\u225?ban (D\u214?R) elz\u225?rt adataihoz a p\u225?ciens ell\u225?t\u225?sa \u233?rdek\u233?ben, s\u252?rg\u337?s sz\u252?ks\u233?g miatt f\u233?rtem hozz\u225?.\par\par P\u225?ciens neve: \par TAJ sz\u225?ma: \par Indokl\u225?s: \par\par Kelt: \par\par Orvos: <#ORVOS_NEV>, pecs\u233?tsz\u225?m: <#PECSETSZAM>\par}')
+GO

@@ -154,6 +154,23 @@ Public Class MDAdminTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD71_EESZTTaskQueue_SendsTheQueuedCatalogueEntryAndClosesIt()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
+        Dim lap = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "1", root, root, "<Record ELL_TIP=""Első vizsgálat"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({lap}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}')")
+        ' The sheet's catalogue entry waits in the queue (saved while not signed in to EESZT).
+        Assert.True(EESZT.EESZTService.QueueTask("KS", lap, 0))
+        Using s = SignedIn(md)
+            ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
+            Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
+            Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
+            Assert.Equal("111 111 110", s.Submissions(0).Element("Record").@TAJ)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
     ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.

@@ -84,6 +84,7 @@ Namespace telroZo.Nucleus.EESZT
             SigningCert = If(cert, "")
             Me.UseSigningCert = useSigningCert
             AddHandler _Worker.DoWork, AddressOf DoProcessTasks
+            AddHandler _Worker.RunWorkerCompleted, AddressOf Worker_Completed
             AddHandler _Worker.ProgressChanged, Sub(s, e) RaiseEvent ProgressChanged(Me, DirectCast(e.UserState, EESZTTaskEventArgs))
         End Sub
 
@@ -213,12 +214,25 @@ Namespace telroZo.Nucleus.EESZT
         End Function
 
         ''' <summary>
-        ''' Sends the queued tasks in the background when the ticket is valid and no run is going;
-        ''' <see cref="ProgressChanged"/> reports each one. Tasks stay queued otherwise.
+        ''' Sends the queued tasks in the background when the ticket is valid;
+        ''' <see cref="ProgressChanged"/> reports each one. A call during a run (a task queued by a
+        ''' report) runs the queue again when the run ends. Tasks stay queued otherwise.
         ''' </summary>
         Public Sub ProcessTasks()
-            If _Worker.IsBusy OrElse Not HasValidSAML Then Return
-            _Worker.RunWorkerAsync()
+            If Not HasValidSAML Then Return
+            If _Worker.IsBusy Then
+                _Again = True
+            Else
+                _Worker.RunWorkerAsync()
+            End If
+        End Sub
+
+        Private _Again As Boolean
+
+        Private Sub Worker_Completed(sender As Object, e As RunWorkerCompletedEventArgs)
+            If Not _Again Then Return
+            _Again = False
+            ProcessTasks()
         End Sub
 
         Private Sub DoProcessTasks(sender As Object, e As DoWorkEventArgs)

@@ -175,7 +175,7 @@ Public Class MDAdminTests
     ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
     ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.
     ''' </summary>
-    Private Shared Function SignedIn(md As Global.Nucleus.NucleusMD, ParamArray entries As String()) As EESZTStandIn.EESZTServer
+    Friend Shared Function SignedIn(md As Global.Nucleus.NucleusMD, ParamArray entries As String()) As EESZTStandIn.EESZTServer
         Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
         App.DBConn.SetConfig("EESZTURL", s.URL)
         Click(md.MainMenu, "Btn12")

@@ -1,0 +1,144 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus.Common
+Imports telroZo.Nucleus.EESZT
+Imports Xunit
+
+''' <summary>
+''' MD jobs on the cards (MD 45–70), begun behind the licence gate: the patient's card or sheet is
+''' opened from the menu as a user opens it and the job is run by the card's button.
+''' </summary>
+Public Class MDAdminCardTests
+
+    ''' <summary>A new exam sheet of Minta Mária, opened from the menu.</summary>
+    Private Shared Function NewSheet(md As Global.Nucleus.NucleusMD, ByRef root As Long) As nedForm
+        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Choose("Minta")
+        Click(md.MainMenu, "Btn0301")
+        Return Card("VizsgalatiLap")
+    End Function
+
+    ''' <summary>Turns the card to the page that shows the panel, as the user clicks its tab.</summary>
+    Private Shared Sub Turn(card As nedForm, panel As String)
+        Dim page = card.FindPanel(panel).Parent
+        While TypeOf page IsNot TabPage
+            page = page.Parent
+        End While
+        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+    End Sub
+
+    ''' <summary>Fills the next panel dialog with the values and presses its OK.</summary>
+    Private Shared Sub FillDialog(ParamArray values As (Name As String, Value As String)())
+        Dialogs.Answer(Sub(f)
+                           Dim p = CType(f, PanelDialog).GetDialogPanel()
+                           For Each v In values
+                               p.SetControlValue(v.Name, v.Value)
+                           Next
+                           CType(f.AcceptButton, Button).PerformClick()
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MD45_SaveChart_StoresTheVisitAndSendsItsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+                Press(sheet, "BtnSave")
+                Assert.Equal("VizsgalatiLap", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE RecordID={sheet.RecID} AND Root={root}"))
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", sheet.RecID, True)))
+                Assert.Equal(sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"), s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD46_BackDatedEntry_SavesTheVisitOnTheDayGiven()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            FillDialog(("DATUM", "2024.03.05"), ("TIME", "10:30"))
+            Press(sheet, "_BT2")
+            Assert.Equal("20240305", App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE RecordID={sheet.RecID} AND Root={root}"))
+            Assert.Equal(New Date(2024, 3, 5, 10, 30, 0), CDate(App.DBConn.RunScalarQry($"SELECT Created FROM Data WHERE ID={sheet.RecID}")))
+            Assert.EndsWith("2024.03.05 10:30", sheet.Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD57_Vaccinations_AddsTheVaccinationToTheMasterCard()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            App.DBConn.RunSqlAddRecord("Oltasok", 1, "Oltások", root, 0, "<Record><List Name=""OLTASOK""><ListItem DATUM=""2020.10.01"" Oltóanyag=""Influvac"" OLT_A_SZ=""A1"" Megjegyzés="""" /></List></Record>")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            FillDialog(("DATUM", "2024.03.05"), ("Oltóanyag", "Tetanus"), ("OLT_A_SZ", "T42"))
+            Turn(master, "VEDOOLTASOK")
+            Press(master, "_UJOLTAS")
+            Assert.Contains("Oltóanyag=""Tetanus""", App.DBConn.GetDataXML(root, "Oltasok"))
+            Dim list = CType(master.FindPanel("VEDOOLTASOK").GetControl("_OLTASOK"), ListView)
+            Assert.Equal(2, list.Items.Count)
+            Assert.Contains(list.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(x) x.Text = "Tetanus"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD58_ChronicDiseases_TheSheetsDiagnosisJoinsThePatientsChronicDiseases()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim diag = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)
+            diag.Items.Add(New ListViewItem({"", "Magasvérnyomás", "I10"})).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            Press(sheet, "_KRONFELV")
+            Assert.Contains("BNO=""I10""", App.DBConn.GetDataXML(root, "KronBetegs"))
+            ' The same diagnosis again is refused.
+            Dialogs.Answer(DialogResult.Yes)
+            Press(sheet, "_KRONFELV")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("már szerepel a krónikus diagnózisok között"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD69_PatientCalendar_ListsAndAddsThePatientsEvents()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Call New PraxisCalendar(Nothing).AddEvent(Today.AddDays(7).AddHours(9), 0, "Kontroll", root)
+            Dim shown As String() = Nothing
+            Dialogs.Answer(Sub(f)
+                               Dim bar = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                               bar.Controls.OfType(Of TextBox)().Single().Text = "Laborvizsgálat"
+                               bar.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Új esemény").PerformClick()
+                               shown = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                               f.Close()
+                           End Sub)
+            Press(sheet, "_NAPTAR")
+            Assert.Equal({"Kontroll", "Laborvizsgálat"}, shown.OrderBy(Function(x) x))
+            Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Naptar WHERE Root={root}")))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+End Class

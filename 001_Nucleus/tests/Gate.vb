@@ -25,9 +25,8 @@ Friend Module Gate
         App.AppDataFolder = Path.Combine(Path.GetTempPath(), $"nucleus-{name}-{Guid.NewGuid():N}")
         Directory.CreateDirectory(App.AppDataFolder)
         App.ConnectionOK = False
-        ' The machine's configuration names the database, as the start reads it.
-        App.AppConfig.DBInst = "" : App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf") : App.AppConfig.DBCEVer = "4.0"
-        Assert.True(App.DBConnect("4.0", App.AppConfig.DBFile, ""), App.DBConnectError)
+        App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf") : App.AppConfig.DBCEVer = "4.0" : App.AppConfig.DBInst = ""
+        Assert.True(App.DBConnect(App.AppConfig.DBCEVer, App.AppConfig.DBFile, ""), App.DBConnectError)
         App.ConnectionOK = True
         Assert.True(App.ValidateDB(frontEnd))
         With App.SzolgaltatoAdatok

@@ -1,0 +1,209 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports Xunit
+
+''' <summary>
+''' MD's card jobs behind the licence gate: the master card, the new patient, the exam sheet and
+''' the other cards of a visit, each opened from the main menu for a patient chosen in the search.
+''' </summary>
+Public Class MDCareCardTests
+
+    <Fact>
+    Public Sub MD01_OpenMasterCard_ShowsThePatientsData()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim card = MDCarePatients.Card("Torzskarton")
+            Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+            Assert.Equal("111 111 110", card.GetControlValue("SZEMADAT", "TAJSZAM"))
+            Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD09_RegisterNewPatient_StoresThePatientAndOpensTheMasterCard()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Click(md.MainMenu, "Btn04")
+            Dim card = MDCarePatients.Card("UjSajatBeteg")
+            For Each v In {("CSALADI_NEV", "Kovács"), ("KERESZTNEV", "Anna"), ("SZUL_IDO", "1980.05.06"), ("NEM", "2 - Nő"), ("TAJSZAM", "111 111 110")}
+                card.FindPanel("SZEMADAT").SetControlValue(v.Item1, v.Item2)
+            Next
+            card.FindPanel("LAKCIM").SetControlValue("HELYSEG", "Szeged")
+            Press(card, "BtnSave")
+
+            Dim root = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'"))
+            Assert.Equal("00001", App.DBConn.GetRecordKey(root))
+            Assert.Equal("Kovács Anna (1980.05.06)", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='SzemAdatok'"))
+            Assert.Equal("Törzskarton_NO", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={root}"))
+            Dim master = MDCarePatients.Card("Torzskarton")
+            Assert.Equal("Kovács", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+            Assert.Equal("Szeged", master.GetControlValue("LAKCIM", "HELYSEG"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD09_RegisterNewPatient_RefusesATAJAlreadyRegistered()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Click(md.MainMenu, "Btn04")
+            Dim card = MDCarePatients.Card("UjSajatBeteg")
+            card.FindPanel("SZEMADAT").SetControlValue("CSALADI_NEV", "Kovács")
+            card.FindPanel("SZEMADAT").SetControlValue("TAJSZAM", "111 111 110")
+            Press(card, "BtnSave")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A megadott TAJ szám aktívan szerepel az adatbázisban!"))
+            Assert.Equal(1L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Data WHERE RecordType='SzemAdatok'")))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD02_NewExamSheet_SavesTheVisitForThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0301")
+            Dim sheet = MDCarePatients.Card("VizsgalatiLap")
+            Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
+            sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "Első vizsgálat")
+            Press(sheet, "BtnSave")
+
+            Dim id = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
+            Assert.Equal(id, sheet.RecID)
+            Assert.Contains("PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.NotEqual("", sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    ''' <summary>Opens the card of a menu item for a new patient (chosen in the search), as a user does.</summary>
+    Private Shared Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
+        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Choose("Minta")
+        Click(md.MainMenu, item)
+        Return MDCarePatients.Card(resource)
+    End Function
+
+    <Fact>
+    Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0302", "CTMR", root)
+            Assert.Equal("00001", card.GetControlValue("ELLATASNAPLO", "REGISZTERSZAM"))
+            card.FindPanel("VIZSGADATOK").SetControlValue("VIZSGALAT", "Koponya CT")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='CTMR'")))
+            Assert.Equal("001000001", card.GetControlValue("ELLATASNAPLO", "NAPLOSORSZAM"))
+            Assert.Contains("VIZSGALAT=""Koponya CT""", App.DBConn.GetDataXML(card.RecID, "CTMRVizsg"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD04_OneDayCare_SavesTheCareLog()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0303", "ELLATAS1", root)
+            card.FindPanel("ELLATASNAPLO").SetControlValue("ELLATAS", "Infúziós kezelés")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='ELLATAS1'")))
+            Assert.Contains("ELLATAS=""Infúziós kezelés""", App.DBConn.GetDataXML($"ID={card.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD05_ComplexScreening_SavesTheScreeningWithItsSummary()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0304", "SZURES1", root)
+            card.FindPanel("SUMMARY").SetControlValue("VELEMENY", "Eltérés nem látható")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
+            Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
+            Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD06_CytologyCase_SavesTheCaseAndItsFinding()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5402"
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0320", "PATO1", root)
+            card.FindPanel("VIZSGADATOK").SetControlValue("KENETSZ", "K-17")
+            CType(card.FindPanel("CYTLELET").GetControl("LELET"), telroZo.Nucleus.Common.TXControl).Controls(0).Text = "Negativ kenet"
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='PATO1'")))
+            Assert.Contains("KENETSZ=""K-17""", App.DBConn.GetDataXML(card.RecID, "CytVizsg"))
+            Assert.Contains("Negativ kenet", App.DBConn.GetDataXML(card.RecID, "cytores.tx"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD07_PhysiotherapyCase_SavesTheTreatments()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5700"
+        Try
+            Dim root As Long
+            Dim card = NewCard(md, "Btn0321", "FIZIO1", root)
+            card.FindPanel("KEZELESEK").SetControlValue("KEZELESSZAM", "10")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='FIZIO1'")))
+            Assert.Contains("KEZELESSZAM=""10""", App.DBConn.GetDataXML(card.RecID, "Kezelesek"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD08_NurseLogEntry_FromTheMasterCardIsSaved()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim master = NewCard(md, "Btn02", "Torzskarton", root)
+            PressOn(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
+            Dim card = MDCarePatients.Card("Novernaplo")
+            Assert.Equal("Minta Mária (1950.01.01)", card.Text)
+            card.FindPanel("NOVERNAPLO").SetControlValue("BEJEGYZES", "Vérnyomásmérés")
+            Press(card, "BtnSave")
+            Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Nővérnapló'")))
+            Assert.Equal(Today.ToString("yyMMdd") & "N01", card.GetControlValue("NOVERNAPLO", "NAPLOSORSZAM"))
+            Assert.Contains("Vérnyomásmérés", App.DBConn.GetDataXML($"ID={card.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+End Class

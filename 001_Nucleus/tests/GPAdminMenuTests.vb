@@ -15,7 +15,7 @@ Public Class GPAdminMenuTests
     End Function
 
     ''' <summary>Clicks the button of that caption anywhere in the window.</summary>
-    Friend Shared Sub Press(f As Control, caption As String)
+    Friend Shared Sub PressCaption(f As Control, caption As String)
         Descendants(f).OfType(Of Button)().First(Function(x) x.Text = caption).PerformClick()
     End Sub
 
@@ -61,18 +61,22 @@ Public Class GPAdminMenuTests
     End Sub
 
     <Fact>
-    Public Sub GP35_HelpAndReleaseNotes_OpenTheirPages()
+    Public Sub GP35_HelpAndReleaseNotes_ShowTheirPages()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Dim titles As New List(Of String)
-        For Each item In {"Help", "VerInfo"}
-            Dialogs.Answer(Sub(f)
-                               titles.Add(f.Text)
-                               f.Close()
-                           End Sub)
-            Click(gp.MainMenu, item)
-        Next
-        Assert.Equal({"Nucleus felhasználói segédlet - On-line segítség", $"Változások a Nucleus GP programban - {My.Application.Info.Version}"}, titles)
+        Dim pages As New List(Of String)
+        Using site As New WebSite.WebSite(18080, Path.Combine(AppContext.BaseDirectory, "site"))
+            For Each item In {"Help", "VerInfo"}
+                Dialogs.Answer(Sub(f)
+                                   pages.Add(f.Text & ": " & Find(Of RichTextBox)(f, "HelpText").Text)
+                                   f.Close()
+                               End Sub)
+                Click(gp.MainMenu, item)
+            Next
+        End Using
+        Assert.Matches("(?s)^Nucleus felhasználói segédlet - On-line segítség: .*A programok kézikönyvei", pages(0))
+        Assert.Matches("(?s)^Változások a Nucleus GP programban - 1.0.0.0: .*Az első kiadás.", pages(1))
+        Assert.Empty(Dialogs.Messages)
     End Sub
 
     <Fact>
@@ -83,7 +87,7 @@ Public Class GPAdminMenuTests
         Dim reminder = ""
         Dialogs.Answer(Sub(f)
                            reminder = f.Text
-                           Press(f, "Biztonsági mentés most")
+                           PressCaption(f, "Biztonsági mentés most")
                        End Sub)
         Dialogs.Answer(DialogResult.Yes)        ' make the full backup?
         Click(gp.MainMenu, "Exit")

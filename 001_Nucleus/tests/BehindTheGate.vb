@@ -18,11 +18,18 @@ Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        NewPractice(NucleusApplication.FE.GP, "GP")
         ' The practice's Config rows ("name=value") as the settings store them before the start.
-        For Each s In settings
-            App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        Return BeginGP(Sub()
+                           For Each s In settings
+                               App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+                           Next
+                       End Sub)
+    End Function
+
+    ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>
+    Friend Function BeginGP(settings As Action) As Global.Nucleus.NucleusGP
+        NewPractice(NucleusApplication.FE.GP, "GP")
+        settings()
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
         ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))
@@ -42,6 +49,11 @@ Friend Module BehindTheGate
         App.InitTAJCheck(App.LoggedInUser.Praxis, gp.OJOTEUser, gp.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Handler(gp, "EletutCallBack"))
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()
+        Dim net = New NucleusApplication.ConfigPar("NucleusNETEnabled")
+        If net.ConfigString = "true" AndAlso net.Version > 0 AndAlso SystemInformation.ComputerName = net.Resource Then
+            App.InitNucleusNet(net.Version, App.DBConn.GetConfigTrue("NucleusNETUseSSL"), Handler(gp, "NucleusNetCallBack"))
+            CType(Field(gp, "NUCNET"), DevComponents.DotNetBar.ButtonItem).Enabled = True
+        End If
         For Each item In {("SYNC", "MainSystem"), ("NUCWEB", "WebRendeloNev")}
             CType(Field(gp, item.Item1), DevComponents.DotNetBar.ButtonItem).Enabled = App.DBConn.GetConfig(item.Item2) <> ""
         Next

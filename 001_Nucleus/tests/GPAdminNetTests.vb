@@ -1,0 +1,59 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' GP job 32 behind the licence gate: the Nucleus NET server's status window and the web consulting
+''' room's logins.
+''' </summary>
+Public Class GPAdminNetTests
+
+    <Fact>
+    Public Sub GP32_NetServerStatus_ListsTheRequestsServed()
+        Dialogs.Reset()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim gp = BeginGP(Sub() App.DBConn.RunParametricSql("INSERT INTO Config (ConfigPar, ConfigString, ResourceName, Version) VALUES ('NucleusNETEnabled', 'true', @PC, @Port)",
+                                                           "@PC", SystemInformation.ComputerName, "@Port", port))
+        Try
+            Using wc As New WebClient
+                Assert.Contains("Nucleus NET szerver fut", wc.DownloadString($"http://127.0.0.1:{port}/status"))
+            End Using
+            Click(gp.MainMenu, "NUCNET")
+            Dim konzol = App.AppForms.NetKonzol
+            Assert.True(konzol.Visible)
+            Assert.Equal($"A szerver fut, port: {port}", konzol.Controls("NetState").Text)
+            Dim log = CType(konzol.Controls("NetLog"), ListView)
+            Assert.True(Dialogs.WaitFor(Function() log.Items.Count > 0))
+            Assert.Equal({"GET /status (127.0.0.1)", "200 OK"}, {log.Items(0).SubItems(1).Text, log.Items(0).SubItems(2).Text})
+            konzol.Hide()
+        Finally
+            App.NetServer.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GP32_WebConsultingRoom_NewLoginLetsThePatientIn()
+        Dialogs.Reset()
+        Dim gp = BeginGP("WebRendeloNev=Teszt Web Rendelő")
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Dim users As String() = Nothing
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                GPAdminMenuTests.PressCaption(f, "Új felhasználó")
+                                                users = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & ";" & i.SubItems(1).Text).ToArray()
+                                                f.Close()
+                                            End Sub))
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "NUCWEB")
+        Assert.Equal({"Minta Mária (1950.01.01);111111110"}, users)
+        Using room As New WebRendelo.WebRendeloServer(0, App.AppConfig.DBFile), wc As New WebClient
+            wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234")
+            Dim refused = Assert.Throws(Of WebException)(Sub() wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=rossz"))
+            Assert.Equal(HttpStatusCode.Unauthorized, CType(refused.Response, HttpWebResponse).StatusCode)
+        End Using
+    End Sub
+
+End Class

@@ -160,6 +160,7 @@ Public Class BeallitasokGP
         Side(TabPage4, 10, "Licensz fájl betöltése", AddressOf B_LoadLicence_Click, 200, 200).Name = "B_LoadLicence"
 
         TabControl1.TabPages.AddRange({TabPage1, TabPage2, TabPage3, TabPage4})
+        AddCorrections()
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
         buttons.Controls.AddRange(New Control() {Cancel_Button, OK_Button, B_Exit})
         Controls.AddRange(New Control() {TabControl1, buttons})
@@ -175,6 +176,10 @@ Public Class BeallitasokGP
         For Each c As Control In New Control() {VX, VY, IX, IY, VPage, IPage}
             AddHandler c.TextChanged, AddressOf PrinterPar_Changed
         Next
+    End Sub
+
+    ''' <summary>The front-end's corrections page, where the exe holds one (GP and on-call).</summary>
+    Partial Private Sub AddCorrections()
     End Sub
 
     ''' <summary>Puts a labelled control on the page in the given row (30 pixels a row).</summary>

@@ -14,9 +14,12 @@ Public Class GPAdminMenuTests
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
 
-    ''' <summary>Clicks the button of that caption anywhere in the window.</summary>
+    ''' <summary>Clicks the button of that caption anywhere in the window, its page brought forward.</summary>
     Friend Shared Sub PressCaption(f As Control, caption As String)
-        Descendants(f).OfType(Of Button)().First(Function(x) x.Text = caption).PerformClick()
+        Dim b = Descendants(f).OfType(Of Button)().First(Function(x) x.Text = caption)
+        Dim page = TryCast(b.Parent, TabPage)
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+        b.PerformClick()
     End Sub
 
     Friend Shared Iterator Function Descendants(c As Control) As IEnumerable(Of Control)

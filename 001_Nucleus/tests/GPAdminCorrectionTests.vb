@@ -1,0 +1,64 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports Xunit
+
+''' <summary>
+''' GP job 37 behind the licence gate: the corrections of the settings dialog's maintenance page, a
+''' user's (a wrong deregistration taken back) and, after the administrator's password, the data
+''' corrections (the patients' TAJ rows joined again).
+''' </summary>
+Public Class GPAdminCorrectionTests
+
+    ''' <summary>Answers the settings dialog: <paramref name="work"/> on it (the modal windows it opens answered by the next answers), then closes it.</summary>
+    Private Shared Sub InSettings(work As Action(Of Form))
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                work(f)
+                                                f.Close()
+                                            End Sub))
+    End Sub
+
+    <Fact>
+    Public Sub GP37_UserCorrection_TakesBackAWrongDeregistration()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim root = card.ExtraID
+        card.Close()
+        ' Deregistered (moved to another practice) and not yet reported.
+        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET Status=10, DateClose='{Today:yyyyMMdd}' WHERE Root={root}")
+        InSettings(Sub(f) GPAdminMenuTests.PressCaption(f, "Korrekciók"))
+        Dialogs.Answer(Sub(f) GPAdminMenuTests.PressCaption(f, "Téves kijelentés visszavonása (még nem lejelentett)"))
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Dialogs.Answer(DialogResult.Yes)      ' take it back?
+        Click(gp.MainMenu, "Setup")
+        Assert.Equal({"0", ""}, App.DBConn.RunSqlToRow($"SELECT Status, ISNULL(DateClose,'') FROM Kartonok WHERE Root={root}").Select(Function(v) CStr(v)))
+        Dim reopened = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.ExtraID = root)
+        reopened.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP37_AdminCorrection_JoinsTheTAJRowsAgain()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        App.DBConn.SetConfig("AdminPWD", NucleusApplication.Security.GenerateHash("rendszergazda", New Text.UnicodeEncoding))
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        ' A reported card whose TAJ row was lost in a conversion.
+        App.DBConn.RunSqlCmd("UPDATE Kartonok SET Status=1")
+        App.DBConn.RunSqlCmd("DELETE FROM TAJ")
+        Dim locked = True
+        InSettings(Sub(f)
+                       f.Controls.Find("AdminPWD", True).Single().Text = "rendszergazda"
+                       GPAdminMenuTests.PressCaption(f, "Belépés")
+                       locked = Not f.Controls.Find("B_KorrAdmin", True).Single().Enabled
+                       GPAdminMenuTests.PressCaption(f, "Adatkorrekciók")
+                   End Sub)
+        Dialogs.Answer(Sub(f) GPAdminMenuTests.PressCaption(f, "TAJ szám bekötések javítása"))
+        Dialogs.Answer(DialogResult.Yes)      ' run it?
+        Click(gp.MainMenu, "Setup")
+        Assert.False(locked)
+        Assert.Equal(CLng(App.DBConn.RunScalarQry("SELECT Root FROM Kartonok")), CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'")))
+        Assert.Contains("Korrekció: A TAJ összerendelések javítása befejeződött.", Dialogs.Messages)
+    End Sub
+
+End Class

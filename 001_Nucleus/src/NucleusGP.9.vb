@@ -439,8 +439,9 @@ Partial Public Class NucleusGP
                 CType(nReport.GetReportElement("ALL_SEGESZK"), RichTextBox).Rtf = nedRecept.GyszerLists.CreateAllSegEszkListRTF(Nothing, SzegedeszkozList)
             Else
                 ' Aids are appended as drug-table rows so that HaziorvIg2 prints a single combined
-                ' list. The positions written must match the drug table's column layout.
-                For Each r As DataRow In SzegedeszkozList.Rows
+                ' list (none when the patient has no aids). The positions written must match the
+                ' drug table's column layout.
+                For Each r As DataRow In If(SzegedeszkozList, New DataTable).Rows
                     GyogyszerList.Rows.Add({r(0), "", "", r(2), "", "", "", r(3), "", r(4), ""})
                 Next
                 nReport = NucleusApp.LaunchReport("HaziorvIg2", 1, RootID, 0, "Háziorvosi igazolás", NucleusApp.GlobalOptions.AutoSave)

@@ -104,9 +104,19 @@ Friend Module BehindTheGate
         Click(gp.MainMenu, "Btn0401")
         Dim f = OpenCard("Új saját beteg")
         FillPatient(f, family, given, birth, sex, taj)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Press(f, "BtnSave")
-        Dim root = CLng(App.DBConn.RunScalarQry("SELECT MAX(Root) FROM Kartonok"))
-        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) TypeOf c.Content Is Kartonok.Torzskarton AndAlso c.ExtraID = root)
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)
+    End Function
+
+    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
+    Friend Function ButtonOf(f As Control, text As String) As Button
+        For Each c As Control In f.Controls
+            If TypeOf c Is Button AndAlso c.Text = text Then Return CType(c, Button)
+            Dim b = ButtonOf(c, text)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>Fills the personal data and the address of a new-patient form.</summary>
@@ -132,5 +142,12 @@ Friend Module BehindTheGate
         CType(Field(gp, "DCTRSEL"), DevComponents.DotNetBar.ButtonItem).Enabled = App.LoggedInUser.UserLevel = 3
         gp.MainMenu.SetNoverInfo(App.LoggedInUser.Nev, "-")
     End Sub
+
+    ''' <summary>The plain text of an RTF body.</summary>
+    Friend Function PlainText(rtf As String) As String
+        Using rtb As New RichTextBox With {.Rtf = rtf}
+            Return rtb.Text
+        End Using
+    End Function
 
 End Module

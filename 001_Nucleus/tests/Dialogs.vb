@@ -3,7 +3,10 @@ Imports System.Windows.Forms
 ''' <summary>
 ''' Answers the modal windows that a job opens, as a user would: the test queues an answer for each
 ''' window it expects (<see cref="Answer"/>); a message box that no answer waits for is closed with
-''' its first button. The text of every message box is kept in <see cref="Messages"/>.
+''' its first button (a warning of ShowWarrning with its OK). The text of every message box is kept
+''' in <see cref="Messages"/>. While an answer runs the timer does not tick: a window that the answer
+''' itself opens (a button that opens a dialog) is answered only when the answer clicks it through
+''' BeginInvoke.
 ''' </summary>
 Friend Module Dialogs
 
@@ -31,14 +34,16 @@ Friend Module Dialogs
         Answer(Sub(f) f.DialogResult = result)
     End Sub
 
+    ''' <summary>A message box, or the program's warning window (ShowWarrning), which is answered like one with its OK.</summary>
     Friend Function IsMessageBox(f As Form) As Boolean
-        Return f.GetType().Name = "MessageBoxForm"
+        Return f.GetType().Name = "MessageBoxForm" OrElse f.GetType().Name = "CommandDialog"
     End Function
 
     ''' <summary>The text of a message box.</summary>
     Friend Function TextOf(f As Form) As String
         Dim t = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Return f.Text & ": " & If(t Is Nothing, "", CStr(t.GetValue(f)))
+        If t Is Nothing Then Return f.Text & ": " & String.Join(" ", Labels(f))
+        Return f.Text & ": " & CStr(t.GetValue(f))
     End Function
 
     Private Sub Watch_Tick(sender As Object, e As EventArgs) Handles Watch.Tick
@@ -48,6 +53,8 @@ Friend Module Dialogs
             If IsMessageBox(f) Then Messages.Add(TextOf(f))
             If Answers.Count > 0 Then
                 Answers.Dequeue()(f)
+            ElseIf f.GetType().Name = "CommandDialog" Then
+                f.AcceptButton.PerformClick()
             ElseIf IsMessageBox(f) Then
                 f.Controls.OfType(Of Button)().OrderBy(Function(b) b.Left).First().PerformClick()
             End If
@@ -62,6 +69,15 @@ Friend Module Dialogs
             Threading.Thread.Sleep(20)
         End While
         Return condition()
+    End Function
+
+    Private Iterator Function Labels(c As Control) As IEnumerable(Of String)
+        For Each x As Control In c.Controls
+            If TypeOf x Is Label Then Yield x.Text
+            For Each t In Labels(x)
+                Yield t
+            Next
+        Next
     End Function
 
 End Module

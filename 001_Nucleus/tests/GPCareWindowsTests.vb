@@ -12,13 +12,6 @@ Imports Xunit
 ''' </summary>
 Public Class GPCareWindowsTests
 
-    ''' <summary>The plain text of an RTF body.</summary>
-    Private Shared Function PlainText(rtf As String) As String
-        Using rtb As New RichTextBox With {.Rtf = rtf}
-            Return rtb.Text
-        End Using
-    End Function
-
     <Fact>
     Public Sub GP08_CooperatingDoctor_IsTheOneTheNurseWorksFor()
         Dialogs.Reset()

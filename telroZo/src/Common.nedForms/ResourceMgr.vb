@@ -10,7 +10,7 @@ Namespace telroZo.Common.nedForms
     '''            Items="a|b" List="dictionary" Event="message" Verify="message" Value="" Mandatory="True" /&gt;
     ''' &lt;/nedPanel&gt;
     ''' </code>
-    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b")
+    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b", CheckBoxes="True")
     ''' or TableView (a nedTableView, filled by the program); X/Y are optional (the
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that

@@ -58,9 +58,12 @@ Namespace telroZo.Common.nedReports
             _layout.SetColumnSpan(_panel, 2)
         End Sub
 
-        ''' <summary>The fields ([#KEY] → "KEY") of a text, in their order.</summary>
+        ''' <summary>
+        ''' The fields ([#KEY] → "KEY") of a text, in their order; fields "Form.…" are left out:
+        ''' the program fills them from its own dialog, page by page (<see cref="PopulateFormFields(Integer, List(Of String), String())"/>).
+        ''' </summary>
         Public Shared Function GetFormFields(text As String) As List(Of String)
-            Return FieldPattern.Matches(If(text, "")).Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+            Return FieldPattern.Matches(If(text, "")).Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Where(Function(k) Not k.StartsWith("Form.")).ToList()
         End Function
 
         ''' <summary>

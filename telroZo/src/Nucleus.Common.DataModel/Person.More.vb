@@ -111,23 +111,25 @@ Namespace telroZo.Nucleus.Common.DataModel
 
         ''' <summary>
         ''' The permanent prescriptions (Receptek type 'A', Status 0, no ToID) whose record key
-        ''' (the drug's TTT code) starts with <paramref name="prefix"/>: record key and XML.
+        ''' (the drug's TTT code) starts with <paramref name="prefix"/>: record key, XML and ID.
         ''' </summary>
         Private Shared Function AllandoReceptek(root As Long, prefix As String) As DataTable
-            Return Client?.RunSqlToTable("SELECT D.RecordKey, D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL AND D.RecordKey LIKE @Prefix ORDER BY R.ID",
+            Return Client?.RunSqlToTable("SELECT D.RecordKey, D.XML, D.ID FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL AND D.RecordKey LIKE @Prefix ORDER BY R.ID",
                                          "@Root", root, "@Prefix", prefix & "%")
         End Function
 
         ''' <summary>
         ''' The permanent drugs of the person (keys starting with "2") for certificates. Columns:
         ''' GYNEV (name), GYFORMA (pack, from GYOGYSZ), ATCNEV (active substance, from ATC),
-        ''' ADAG (dosage, DOZIS), DDD (dose quantity, GYOGYSZ.ADAG_MENNY). Nothing when there is none.
+        ''' ADAG (dosage, DOZIS), DDD (dose quantity, GYOGYSZ.ADAG_MENNY), then TTT, JOGCIM,
+        ''' MENNYISEG (quantity), KISZERELES, MEGJEGYZES and ID (the prescription's record), the
+        ''' columns the combined GP certificate puts the aids' rows into. Nothing when there is none.
         ''' </summary>
         Public Shared Function AllGyogyszerList(root As Long) As DataTable
             Dim recs = AllandoReceptek(root, "2")
             If recs Is Nothing OrElse recs.Rows.Count = 0 Then Return Nothing
             Dim dt As New DataTable("GYOGYSZEREK")
-            For Each c In {"GYNEV", "GYFORMA", "ATCNEV", "ADAG", "DDD"}
+            For Each c In {"GYNEV", "GYFORMA", "ATCNEV", "ADAG", "DDD", "TTT", "JOGCIM", "MENNYISEG", "KISZERELES", "MEGJEGYZES", "ID"}
                 dt.Columns.Add(c, GetType(String))
             Next
             For Each r As DataRow In recs.Rows
@@ -136,14 +138,15 @@ Namespace telroZo.Nucleus.Common.DataModel
                 Dim nev = GetXMLAttribute(x, "GYOGYSZER_NEV")
                 If nev = "" Then nev = GetXMLAttribute(x, "MAGISZT_NEV")
                 Dim col = Function(i As Integer) If(gy Is Nothing, "", If(Text(gy(i)), ""))
-                dt.Rows.Add(nev, col(0), col(1), GetXMLAttribute(x, "DOZIS"), col(2))
+                dt.Rows.Add(nev, col(0), col(1), GetXMLAttribute(x, "DOZIS"), col(2), ttt, GetXMLAttribute(x, "JOGCIM"), GetXMLAttribute(x, "MENNYISEG"),
+                            GetXMLAttribute(x, "KISZERELES"), GetXMLAttribute(x, "MEGJEGYZES"), Text(r(2)))
             Next
             Return dt
         End Function
 
         ''' <summary>
         ''' The permanent medical aids of the person (keys starting with "4"). Columns: SNEV (name),
-        ''' ISO (the aid's ISO code, from PUPHAX_TERMEK when that table exists), ADAG (usage, DOZIS).
+        ''' ISO (the aid's ISO code, from PUPHAX_TERMEK when that table exists), ADAG (usage, DOZIS), MENNYISEG, MEGJEGYZES.
         ''' Nothing when there is none.
         ''' </summary>
         Public Shared Function AllSegedeszkList(root As Long) As DataTable
@@ -151,13 +154,13 @@ Namespace telroZo.Nucleus.Common.DataModel
             If recs Is Nothing OrElse recs.Rows.Count = 0 Then Return Nothing
             Dim puphax = NucleusApplication.NucleusApp.DBConn.IsTableExists("PUPHAX_TERMEK")
             Dim dt As New DataTable("SEGEDESZKOZOK")
-            For Each c In {"SNEV", "ISO", "ADAG"}
+            For Each c In {"SNEV", "ISO", "ADAG", "MENNYISEG", "MEGJEGYZES"}
                 dt.Columns.Add(c, GetType(String))
             Next
             For Each r As DataRow In recs.Rows
                 Dim x = Text(r(1))
                 Dim iso = If(puphax, Text(Client.RunParametricScalar("SELECT TOP(1) ISO FROM PUPHAX_TERMEK WHERE TTT=@TTT ORDER BY ERV_KEZD DESC", "@TTT", Text(r(0)))), Nothing)
-                dt.Rows.Add(GetXMLAttribute(x, "GYOGYSZER_NEV"), If(iso, ""), GetXMLAttribute(x, "DOZIS"))
+                dt.Rows.Add(GetXMLAttribute(x, "GYOGYSZER_NEV"), If(iso, ""), GetXMLAttribute(x, "DOZIS"), GetXMLAttribute(x, "MENNYISEG"), GetXMLAttribute(x, "MEGJEGYZES"))
             Next
             Return dt
         End Function

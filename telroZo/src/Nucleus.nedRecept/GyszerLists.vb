@@ -31,9 +31,13 @@ Namespace telroZo.Nucleus.nedRecept
             Return sb.ToString()
         End Function
 
-        ''' <summary>The line of one list row: the filled cells after the ID, " - " between them.</summary>
-        Private Shared Function RowLine(r As DataRow) As String
-            Return String.Join(" - ", r.ItemArray.Skip(1).Select(Function(v) If(v Is Nothing OrElse IsDBNull(v), "", CStr(v).Trim())).Where(Function(t) t <> ""))
+        ''' <summary>
+        ''' The line of one list row: the filled cells after the ID (from column <paramref name="first"/>;
+        ''' 0 for the patient's own lists, Person.AllGyogyszerList and AllSegedeszkList, which have no
+        ''' ID column), " - " between them.
+        ''' </summary>
+        Private Shared Function RowLine(r As DataRow, Optional first As Integer = 1, Optional count As Integer = Integer.MaxValue) As String
+            Return String.Join(" - ", r.ItemArray.Skip(first).Take(count).Select(Function(v) If(v Is Nothing OrElse IsDBNull(v), "", CStr(v).Trim())).Where(Function(t) t <> ""))
         End Function
 
         ''' <summary>
@@ -64,19 +68,20 @@ Namespace telroZo.Nucleus.nedRecept
         ''' <summary>The medical aids (Person.AllSegedeszkList) into <paramref name="doc"/>, or as RTF when it is Nothing.</summary>
         Public Shared Function CreateAllSegEszkListRTF(doc As RtfDocument, list As DataTable) As String
             If list Is Nothing OrElse list.Rows.Count = 0 Then Return Write(doc, {"Nincs segédeszköz."})
-            Return Write(doc, list.Rows.Cast(Of DataRow).Select(Function(r) RowLine(r)))
+            Return Write(doc, list.Rows.Cast(Of DataRow).Select(Function(r) RowLine(r, 0)))
         End Function
 
         ''' <summary>
         ''' Rows <paramref name="fromRow"/> to <paramref name="toRow"/> of the drug list for the GP
-        ''' certificate, numbered; with <paramref name="fejlec"/> a heading line first.
+        ''' certificate (name, pack, substance, dosage, DDD), numbered; with <paramref name="fejlec"/>
+        ''' a heading line first.
         ''' </summary>
         Public Shared Function CreateAllGyIgazolRTF(list As DataTable, fromRow As Integer, toRow As Integer, fejlec As Boolean) As String
             Dim lines As New List(Of String)
             If fejlec Then lines.Add("Állandóan szedett gyógyszerek:")
             If list IsNot Nothing Then
                 For i = Math.Max(0, fromRow) To Math.Min(toRow, list.Rows.Count - 1)
-                    lines.Add($"{i + 1}. {RowLine(list.Rows(i))}")
+                    lines.Add($"{i + 1}. {RowLine(list.Rows(i), 0, 5)}")
                 Next
             End If
             Return Write(Nothing, lines)
@@ -84,19 +89,19 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' The drug list of the combined certificate (drugs and aids in one table): rows
-        ''' <paramref name="fromRow"/> to <paramref name="toRow"/> as an RTF table, one cell per column after the ID.
+        ''' <paramref name="fromRow"/> to <paramref name="toRow"/> as an RTF table, one cell per column.
         ''' </summary>
         Public Shared Function CreateAllGyIgazolRTF2(list As DataTable, fromRow As Integer, toRow As Integer, fejlec As Boolean) As String
             Dim sb As New StringBuilder(RtfHead)
             If fejlec Then sb.Append(RtfText("Állandóan szedett gyógyszerek és segédeszközök:")).Append("\par ")
-            If list IsNot Nothing AndAlso list.Columns.Count > 1 Then
-                Dim cols = list.Columns.Count - 1, w = 9600 \ cols
+            If list IsNot Nothing AndAlso list.Columns.Count > 0 Then
+                Dim cols = list.Columns.Count, w = 9600 \ cols
                 For i = Math.Max(0, fromRow) To Math.Min(toRow, list.Rows.Count - 1)
                     sb.Append("\trowd\trgaph60")
                     For c = 1 To cols
                         sb.Append("\cellx").Append(c * w)
                     Next
-                    For c = 1 To cols
+                    For c = 0 To cols - 1
                         Dim v = list.Rows(i)(c)
                         sb.Append("\intbl ").Append(RtfText(If(IsDBNull(v), "", CStr(v)))).Append("\cell ")
                     Next

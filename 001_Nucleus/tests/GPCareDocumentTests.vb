@@ -1,0 +1,173 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Common.nedReports
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' GP job 9 behind the licence gate: documents from the templates (Btn05 and the cards' buttons),
+''' the envelope, the drug-export certificate, the GP certificates (HaziorvIg, HaziorvIg2), the
+''' referral from a visit sheet and the DÖR override statement (TDBtn2).
+''' </summary>
+Public Class GPCareDocumentTests
+
+    ''' <summary>Answers the template tree: the template of that title; the titles offered are kept in <paramref name="offered"/>.</summary>
+    Private Shared Sub PickTemplate(title As String, offered As List(Of String))
+        Dialogs.Answer(Sub(f)
+                           Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                           Dim nodes = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).ToList()
+                           offered.AddRange(nodes.Select(Function(n) n.Text))
+                           tree.SelectedNode = nodes.First(Function(n) n.Text = title)
+                           ButtonOf(f, "Kiválaszt").PerformClick()
+                       End Sub)
+    End Sub
+
+    ''' <summary>A permanent prescription of the patient as the prescribing stores it (drugs' TTT start with 2, aids' with 4).</summary>
+    Private Shared Sub Permanent(root As Long, ttt As String, name As String, dose As String)
+        Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, ttt, root, 0, $"<Record GYOGYSZER_NEV=""{name}"" DOZIS=""{dose}"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({id}, {root}, 0, 'A', 0)")
+    End Sub
+
+    Private Shared Function Text(report As nedReportForm, element As String) As String
+        Return CType(report.GetReportElement(element), RichTextBox).Text
+    End Function
+
+    ''' <summary>Begins GP with one patient (with two permanent drugs and one aid) whose card is closed; returns the patient's root.</summary>
+    Private Shared Function Begin(ByRef gp As Global.Nucleus.NucleusGP) As Long
+        Dialogs.Reset()
+        gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Permanent(card.ExtraID, "200000011", "ALGOPYRIN 500 MG TABLETTA", "3x1")
+        Permanent(card.ExtraID, "200000022", "BERODUAL INHALÁCIÓS OLDAT", "2x2 puff")
+        Permanent(card.ExtraID, "400000033", "VÉRCUKORMÉRŐ TESZTCSÍK", "naponta 2")
+        card.Close()
+        Return card.ExtraID
+    End Function
+
+    <Fact>
+    Public Sub GP09_NewDocument_FromTheTemplates_FillsThePatientsData()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        Dim offered As New List(Of String)
+        PickTemplate("Orvosi igazolás", offered)
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Click(gp.MainMenu, "Btn05")
+        Assert.Contains("Boríték", offered)
+        Assert.DoesNotContain("Beut", offered)                        ' referrals are written on a visit sheet
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        Assert.Contains("Név: Minta Mária", Text(report, "TEXT1"))
+        Assert.Contains("TAJ szám: 111 111 110", Text(report, "TEXT1"))
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_Envelope_HasThePracticeAsSenderAndWantsAnAddressee()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        PickTemplate("Boríték", New List(Of String))
+        ' The sender is the practice; an envelope without an addressee is refused (no printer is at hand here).
+        Dim sender As String = ""
+        Dialogs.Answer(Sub(f)
+                           sender = f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of TextBox)().ToList()(1).Text
+                           f.BeginInvoke(Sub()
+                                             ButtonOf(f, "Nyomtatás").PerformClick()
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Click(gp.MainMenu, "Btn05")
+        Assert.Equal("Teszt Háziorvosi Praxis" & vbCrLf & "Fő utca 1." & vbCrLf & "1011 Budapest", sender)
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Adja meg a címzettet!"))
+    End Sub
+
+    <Fact>
+    Public Sub GP09_DrugExportCertificate_ShowsTheTickedDrug()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        PickTemplate("Gyógyszer kiviteli igazolás", New List(Of String))
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Dialogs.Answer(Sub(f)
+                           Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
+                           CType(p.GetControl("GYLIST"), ListView).Items(1).Checked = True
+                           p.SetControlValue("IGSZAM", "AB123456")
+                           ButtonOf(f, "OK").PerformClick()
+                       End Sub)
+        Click(gp.MainMenu, "Btn05")
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        Assert.Contains("Gyógyszer: BERODUAL INHALÁCIÓS OLDAT", Text(report, "TEXT"))
+        Assert.Contains("Útlevél / igazolvány: AB123456", Text(report, "TEXT"))
+        Assert.Contains("Név: Minta Mária", Text(report, "TEXT"))
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_GPCertificate_FromTheCard_ListsThePermanentDrugs()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Dim root = Begin(gp)
+        gp.OpenTorzsKartonByRoot(root)
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim listed As Integer
+        Dialogs.Answer(Sub(f)
+                           listed = CType(f.Controls.OfType(Of nedFormPanel)().Single().GetControl("GYLIST"), ListView).Items.Count
+                           ButtonOf(f, "OK").PerformClick()
+                       End Sub)
+        Press(card, "PrintHaziorvIg")
+        Assert.Equal(2, listed)
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        Assert.Equal({"1. ALGOPYRIN 500 MG TABLETTA - 3x1", "2. BERODUAL INHALÁCIÓS OLDAT - 2x2 puff"}, Text(report, "ALL_GYOGYSZ").Trim().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Contains("VÉRCUKORMÉRŐ TESZTCSÍK", Text(report, "ALL_SEGESZK"))
+        Assert.Contains("Név: Minta Mária", Text(report, "TEXT1"))
+        report.Close()
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_GPCertificate2_ListsDrugsAndAidsTogether()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        PickTemplate("Háziorvosi igazolás (gyógyszerek és segédeszközök)", New List(Of String))
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Dialogs.Answer(Sub(f)
+                           Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
+                           CType(p.GetControl("GYLIST"), ListView).Items(0).Checked = False
+                           ButtonOf(f, "OK").PerformClick()
+                       End Sub)
+        Click(gp.MainMenu, "Btn05")
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        Dim list = Text(report, "ALL_GYOGYSZ")
+        Assert.DoesNotContain("ALGOPYRIN", list)
+        Assert.Contains("BERODUAL INHALÁCIÓS OLDAT", list)
+        Assert.Contains("VÉRCUKORMÉRŐ TESZTCSÍK", list)
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_Referral_FromTheSavedVisitSheet_NamesThePatient()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single()
+        Press(sheet, "BtnSave")
+        Dim offered As New List(Of String)
+        PickTemplate("Beut", offered)
+        Press(sheet, "BeutaloIras")
+        Assert.DoesNotContain("Orvosi igazolás", offered)
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
+        Assert.Contains("Területi ellátásra kötelezett", PlainText(doc.Rtf))
+        doc.Close()
+        sheet.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_DorStatement_NamesTheDoctor()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Click(gp.MainMenu, "TDBtn2")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Assert.Contains("Dr. Teszt Elek", doc.Rtf)
+        Assert.Contains("12345", doc.Rtf)
+        doc.Close()
+    End Sub
+
+End Class

@@ -34,7 +34,14 @@ Public Class UGYSheetTests
 
     ''' <summary>Clicks a button of a card (its bar or a panel).</summary>
     Friend Shared Sub Press(f As Form, name As String)
-        CType(f.Controls.Find(name, True).Single(), Button).PerformClick()
+        Dim b = CType(f.Controls.Find(name, True).Single(), Button)
+        ' A button on another page is clicked after turning to its page.
+        Dim page = b.Parent
+        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+        b.PerformClick()
     End Sub
 
     ''' <summary>A saved examination sheet of a patient.</summary>
@@ -176,6 +183,42 @@ Public Class UGYSheetTests
             Assert.Contains(expected, text)
         Next
         Assert.Equal(f.RecID, sheet.ParentID)
+    End Sub
+
+    ''' <summary>A drug of the drug database (test input).</summary>
+    Friend Shared Sub Drug(ttt As String, name As String)
+        App.DBConn.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_KSZ, ADAG_MENNY) VALUES (@T, @N, '20x', '20')", "@T", ttt, "@N", name)
+    End Sub
+
+    ''' <summary>Prescribes a drug on the sheet through its "new drug" button and the prescription window.</summary>
+    Friend Shared Sub Prescribe(f As nedForm, ttt As String)
+        Dialogs.Answer(Sub(w)
+                           Dim fld = Function(n As String) w.Controls.Find(n, True).OfType(Of TextBox)().Single()
+                           fld("TTT").Text = ttt
+                           Run(w, "TTTChanged", w, EventArgs.Empty)
+                           fld("MENNYISEG").Text = "1"
+                           fld("DOZIS").Text = "1-0-1"
+                           ' Clicked after the answer returns, so that the message it brings is answered too.
+                           Dim save = w.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Mentés")
+                           w.BeginInvoke(New Action(AddressOf save.PerformClick))
+                       End Sub)
+        Press(f, "_UJGYSZ")
+    End Sub
+
+    <Fact>
+    Public Sub UGY06_Prescribing_TheDrugIsSavedOnTheSheet()
+        Dim ugy = Begin()
+        Drug("123456789", "Algopyrin 500 mg tabletta")
+        Dim f = SavedSheet(ugy)
+        Prescribe(f, "123456789")
+        Dim rcp = App.DBConn.RunSqlToRow($"SELECT RecordID, Type FROM Receptek WHERE Parent={f.RecID}")
+        Assert.Equal("T", CStr(rcp(1)))
+        Dim xml = App.DBConn.GetDataXML("ID=" & CLng(rcp(0)))
+        Assert.Contains("Algopyrin 500 mg tabletta", xml)
+        Assert.Contains("1-0-1", xml)
+        Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
+        Dim table = f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
+        Assert.Equal(1, CType(table, telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Count)
     End Sub
 
 End Class

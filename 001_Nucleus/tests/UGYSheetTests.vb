@@ -11,10 +11,11 @@ Imports Xunit
 ''' </summary>
 Public Class UGYSheetTests
 
-    ''' <summary>Drops the windows earlier tests left open (not the main windows; closing would check their fields again) and begins the on-call front-end.</summary>
+    ''' <summary>Closes the windows earlier tests left open (not the main windows) and begins the on-call front-end.</summary>
     Friend Shared Function Begin() As NucleusUGY
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(w) Not TypeOf w Is NucleusMenubar AndAlso Not TypeOf w Is SplashScreen).ToList()
-            f.Dispose()
+            ' Cards are dropped: closing would check their fields again. Other windows close, freeing their slots.
+            If TypeOf f Is nedForm Then f.Dispose() Else f.Close()
         Next
         Dialogs.Reset()
         Return BeginUGY()
@@ -219,6 +220,9 @@ Public Class UGYSheetTests
         Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
         Dim table = f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
         Assert.Equal(1, CType(table, telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Count)
+        ' Printing issues it: it is printed today (no printer here: the pages are drawn without a device).
+        Press(f, "_PRINTRCP")
+        Assert.Equal(Today, CDate(App.DBConn.RunScalarQry($"SELECT Printed FROM Receptek WHERE Parent={f.RecID}")).Date)
     End Sub
 
 End Class

@@ -8,7 +8,8 @@ Namespace telroZo.Nucleus.EESZT
 
         ''' <summary>
         ''' Issues the prescriptions written on the sheet of <paramref name="form"/> that are not
-        ''' printed or sent yet (Receptek rows with the sheet as Parent, other than therapy rows):
+        ''' printed or sent yet (Receptek rows with the sheet as Parent, other than therapy rows, not
+        ''' marked spoilt: Status -1; the on-call service writes its acute ones with Status 1):
         ''' each gets the patient header and the prescriber (<paramref name="pecset"/>, else the
         ''' logged-in doctor's stamp), with <paramref name="print"/> is put into
         ''' <paramref name="queue"/> (the caller starts the printing), with <paramref name="send"/>
@@ -27,7 +28,7 @@ Namespace telroZo.Nucleus.EESZT
                 Return False
             End If
             Dim rows = db.DBClient.RunSqlToTable("SELECT R.ID, R.RecordID, D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID " &
-                                                 "WHERE R.Parent=@P AND R.Type<>'A' AND R.Printed IS NULL AND R.Status=0 ORDER BY R.ID", "@P", sheet)
+                                                 "WHERE R.Parent=@P AND R.Type<>'A' AND R.Printed IS NULL AND R.Status>=0 ORDER BY R.ID", "@P", sheet)
             If rows Is Nothing OrElse rows.Rows.Count = 0 Then
                 NucleusApplication.ShowInfo(Title, "Ezen a lapon nincs kiadásra váró recept.", form)
                 Return False

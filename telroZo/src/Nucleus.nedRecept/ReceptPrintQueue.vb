@@ -22,6 +22,7 @@ Namespace telroZo.Nucleus.nedRecept
         Private _KeepPageSize As Boolean
         Private _Copies As Integer = 1
         Private _Header As Boolean
+        Private _NoDevice As Boolean
 
         ''' <summary>The prescriptions waiting for <see cref="StartPrinting"/>.</summary>
         Public ReadOnly Property Count As Integer
@@ -39,7 +40,9 @@ Namespace telroZo.Nucleus.nedRecept
             _Queue.Clear()
             Dim ps As New PrinterSettings
             If Not String.IsNullOrEmpty(printer) Then ps.PrinterName = printer
-            If Not ps.IsValid Then
+            ' A machine without any printer (a server, a test run) draws the pages without a device.
+            _NoDevice = PrinterSettings.InstalledPrinters.Count = 0
+            If Not ps.IsValid AndAlso Not _NoDevice Then
                 NucleusApplication.ShowWarrning("Recept nyomtatás", $"A recept nyomtató ({printer}) nem érhető el!", Nothing)
                 Return False
             End If
@@ -103,6 +106,7 @@ Namespace telroZo.Nucleus.nedRecept
             Try
                 Using pd As New PrintDocument
                     pd.PrinterSettings.PrinterName = _Printer
+                    If _NoDevice Then pd.PrintController = New PreviewPrintController
                     pd.DocumentName = "Recept"
                     If Not _KeepPageSize Then pd.DefaultPageSettings.Landscape = _Landscape
                     AddHandler pd.PrintPage, Sub(s, e)

@@ -141,4 +141,86 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    ''' <summary>A prescription of the drug on the saved sheet, as the prescription window stores one (Data 'Recept', Receptek 'T').</summary>
+    Private Shared Function Prescription(sheet As nedForm, drug As String) As Long
+        Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", sheet.ExtraID, sheet.RecID, $"<Recept TTT=""123456789"" GYOGYSZER_NEV=""{drug}"" MENNYISEG=""1"" DOZIS=""3x1"" RCPT_TYPE=""T"" />")
+        Return App.DBConn.DBClient.RunSqlCmdID("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status, FromID, Nap) VALUES (@ID, @Root, @P, 'T', 0, @P, 0)", "@ID", id, "@Root", sheet.ExtraID, "@P", sheet.RecID)
+    End Function
+
+    <Fact>
+    Public Sub MD52_Prescribing_StoresTheDrugOnTheSheet()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Turn(sheet, "GYOGYSZERELES")
+            Dialogs.Answer(Sub(f)
+                               For Each v In {("TTT", "123456789"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1"), ("DOZIS", "3x1")}
+                                   f.Controls(v.Item1).Text = v.Item2
+                               Next
+                               f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJAKUT")
+            Dim id = CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Data WHERE RecordType='Recept' AND Root={root} AND Parent={sheet.RecID}"))
+            Assert.Contains("GYOGYSZER_NEV=""Algopyrin 500 mg tabletta""", App.DBConn.GetDataXML($"ID={id}"))
+            Assert.Equal("T", App.DBConn.RunScalarQry($"SELECT Type FROM Receptek WHERE RecordID={id} AND Parent={sheet.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD53_SendPrescriptions_TheSheetsPrescriptionsReachEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dim rids = {Prescription(sheet, "Algopyrin 500 mg tabletta"), Prescription(sheet, "Rubophen 500 mg tabletta")}
+                Turn(sheet, "GYOGYSZERELES")
+                Press(sheet, "_RCPTSEND")
+                Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
+                Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
+                Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE Parent={sheet.RecID} AND Printed IS NOT NULL")))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD54_RevokeERecept_EESZTMarksThePrescriptionRevoked()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dim rid = Prescription(sheet, "Algopyrin 500 mg tabletta")
+                Turn(sheet, "GYOGYSZERELES")
+                Press(sheet, "_RCPTSEND")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RS", rid, True)))
+                Dialogs.Answer(Sub(f)
+                                   f.Controls.OfType(Of ListView)().Single().Items(0).Checked = True
+                                   Dialogs.Answer(DialogResult.Yes)
+                                   f.BeginInvoke(Sub()
+                                                     MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Visszavonás").PerformClick()
+                                                     f.Close()
+                                                 End Sub)
+                               End Sub)
+                Press(sheet, "_RCPTREVK")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RR", rid, True)))
+                Assert.Equal(EESZTService.EESZTGetEID("RS", rid), EESZTService.EESZTGetEID("RR", rid))
+                Assert.Equal(rid.ToString(), s.Submissions.Single(Function(q) q.@Type = "RR").@ID)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -202,7 +202,7 @@ Public Class MDAdminTests
         All(dialog).OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
     End Sub
 
-    Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
+    Friend Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
         For Each x As Control In c.Controls
             Yield x
             For Each y In All(x)

@@ -30,13 +30,13 @@ Namespace telroZo.Nucleus.EESZT
 
         ''' <summary>
         ''' The connection has a valid login (with <paramref name="orvos"/> one of a doctor, as
-        ''' the logged-in user must be); with <paramref name="showMessage"/> the user is told why not.
+        ''' the logged-in user must be: the practice's doctor or another); with <paramref name="showMessage"/> the user is told why not.
         ''' </summary>
         Public Shared Function IsEESZTOK(eeszt As EESZTService, orvos As Boolean, owner As Object, showMessage As Boolean) As Boolean
             Dim msg As String = Nothing
             If eeszt Is Nothing OrElse Not eeszt.HasValidSAML Then
                 msg = "Ehhez a művelethez be kell jelentkezni az EESZT rendszerbe."
-            ElseIf orvos AndAlso NucleusApplication.NucleusApp.LoggedInUser?.UserLevel <> Common.UserLevels.Orvos Then
+            ElseIf orvos AndAlso Not {Common.UserLevels.Admin, Common.UserLevels.Orvos}.Contains(CType(If(NucleusApplication.NucleusApp.LoggedInUser?.UserLevel, 0), Common.UserLevels)) Then
                 msg = "Ezt a műveletet csak orvos végezheti."
             ElseIf eeszt.BCPMode Then
                 msg = "Az EESZT üzletmenet-folytonossági (BCP) módban működik; a művelet később hajtható végre."

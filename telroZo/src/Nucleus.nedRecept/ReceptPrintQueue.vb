@@ -32,14 +32,16 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' Sets the printer and layout for the next prints and empties the queue; False (with a
-        ''' message) when the printer is not installed.
+        ''' message) when the printer is not installed. A computer without any printer renders
+        ''' the pages without printing them.
         ''' </summary>
         Public Function PreparePrinter(printer As String, format As Integer, landscape As Boolean, bold As Boolean, offsetX As Integer, offsetY As Integer,
                                        doNotOverridePageSize As Boolean, kabszCopy As Boolean, header As Boolean, copies As Integer) As Boolean
             _Queue.Clear()
             Dim ps As New PrinterSettings
             If Not String.IsNullOrEmpty(printer) Then ps.PrinterName = printer
-            If Not ps.IsValid Then
+            ' Without any installed printer the pages are only rendered (see Print).
+            If Not ps.IsValid AndAlso PrinterSettings.InstalledPrinters.Count > 0 Then
                 NucleusApplication.ShowWarrning("Recept nyomtatás", $"A recept nyomtató ({printer}) nem érhető el!", Nothing)
                 Return False
             End If
@@ -104,6 +106,7 @@ Namespace telroZo.Nucleus.nedRecept
                 Using pd As New PrintDocument
                     pd.PrinterSettings.PrinterName = _Printer
                     pd.DocumentName = "Recept"
+                    If PrinterSettings.InstalledPrinters.Count = 0 Then pd.PrintController = New PreviewPrintController
                     If Not _KeepPageSize Then pd.DefaultPageSettings.Landscape = _Landscape
                     AddHandler pd.PrintPage, Sub(s, e)
                                                  e.Graphics.TranslateTransform(_OffX, _OffY)

@@ -14,16 +14,20 @@ Public Class MDAdminTests
     Public Sub MD37_SwitchPractice_MakesTheChosenPracticeTheUsers()
         Dialogs.Reset()
         Dim md = BeginMD()
-        App.DBConn.RunSqlAddRecord("Szolgltato", 2, "E98765432", 0, 0, "<Record Azonosito=""E98765432"" Rendeles=""Ortopédia"" Telepules=""Szeged"" Cimsor=""Kő utca 2."" OTHAzon=""654321"" />")
-        Dim offered As String = Nothing
-        Dialogs.Answer(Sub(f)
-                           offered = String.Join("|", f.Controls.Find("OPT2", True).Select(Function(c) c.Text))
-                           CType(f.Controls.Find("OPT2", True)(0), Button).PerformClick()
-                       End Sub)
-        Click(md.MainMenu, "CHGREND")
-        Assert.Equal("E98765432 - Ortopédia (Szeged, Kő utca 2.)", offered)
-        Assert.Equal(2, App.LoggedInUser.Praxis)
-        Assert.Equal("E98765432", App.SzolgaltatoAdatok.Azonosito)
+        Try
+            App.DBConn.RunSqlAddRecord("Szolgltato", 2, "E98765432", 0, 0, "<Record Azonosito=""E98765432"" Rendeles=""Ortopédia"" Telepules=""Szeged"" Cimsor=""Kő utca 2."" OTHAzon=""654321"" />")
+            Dim offered As String = Nothing
+            Dialogs.Answer(Sub(f)
+                               offered = String.Join("|", f.Controls.Find("OPT2", True).Select(Function(c) c.Text))
+                               CType(f.Controls.Find("OPT2", True)(0), Button).PerformClick()
+                           End Sub)
+            Click(md.MainMenu, "CHGREND")
+            Assert.Equal("E98765432 - Ortopédia (Szeged, Kő utca 2.)", offered)
+            Assert.Equal(2, App.LoggedInUser.Praxis)
+            Assert.Equal("E98765432", App.SzolgaltatoAdatok.Azonosito)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     <Fact>
@@ -34,23 +38,27 @@ Public Class MDAdminTests
         Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
         App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", root, root, "2|x|2|1x1|1|I10|60")
         Dim md = BeginMD()
-        Dim log As String = Nothing
-        Dialogs.Answer(Sub(f)
-                           Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                           f.BeginInvoke(Sub()
-                                             f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                             log = f.Controls.OfType(Of TextBox).First().Text
-                                             f.Close()
-                                         End Sub)
-                       End Sub)
-        Click(md.MainMenu, "DATAIMP")
-        Assert.Contains("Minta Mária (111111110): átvéve.", log)
-        Dim newRoot = DataModel.Person.GetID("111111110")
-        Assert.Equal("Minta Mária", DataModel.Person.GetPerson(newRoot, True).Nev)
-        Dim recept = CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE RecordType='Recept' AND Root={newRoot}"))
-        Assert.Contains("DOZIS=""1x1""", recept)
-        Assert.Contains("JOGCIM=""ALT""", recept)
-        Assert.Contains("BETEG_NEV=""Minta Mária""", recept)
+        Try
+            Dim log As String = Nothing
+            Dialogs.Answer(Sub(f)
+                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
+                               f.BeginInvoke(Sub()
+                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
+                                                 log = f.Controls.OfType(Of TextBox).First().Text
+                                                 f.Close()
+                                             End Sub)
+                           End Sub)
+            Click(md.MainMenu, "DATAIMP")
+            Assert.Contains("Minta Mária (111111110): átvéve.", log)
+            Dim newRoot = DataModel.Person.GetID("111111110")
+            Assert.Equal("Minta Mária", DataModel.Person.GetPerson(newRoot, True).Nev)
+            Dim recept = CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE RecordType='Recept' AND Root={newRoot}"))
+            Assert.Contains("DOZIS=""1x1""", recept)
+            Assert.Contains("JOGCIM=""ALT""", recept)
+            Assert.Contains("BETEG_NEV=""Minta Mária""", recept)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
     <Fact>
     Public Sub MD39_ScreeningImport_TakesOverTheScreeningsWithTheirPatients()
@@ -64,93 +72,113 @@ Public Class MDAdminTests
             App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({card}, {r}, 'SZURES1', '20240305')")
         Next
         Dim md = BeginMD()
-        Dim known = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-        Dim log As String = Nothing
-        Dialogs.Answer(Sub(f)
-                           Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                           f.BeginInvoke(Sub()
-                                             f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                             log = f.Controls.OfType(Of TextBox).First().Text
-                                             f.Close()
-                                         End Sub)
-                       End Sub)
-        Click(md.MainMenu, "SZURIMP")
-        Assert.Contains("Minta Mária (111111110), 20240305: átvéve.", log)
-        Assert.Contains("Teszt Tamás (222222220), 20240305: átvéve (új páciens).", log)
-        Assert.Contains("Kész. Átvett szűrések: 2 / 2.", log)
-        For Each p In {(known, "Mária ép"), (DataModel.Person.GetID("222222220"), "Tamás ép")}
-            Dim card = App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Type='SZURES1' AND Root={p.Item1}")
-            Assert.Contains(p.Item2, CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE RecordType='SUMMARY' AND Root={card}")))
-        Next
+        Try
+            Dim known = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
+            Dim log As String = Nothing
+            Dialogs.Answer(Sub(f)
+                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
+                               f.BeginInvoke(Sub()
+                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
+                                                 log = f.Controls.OfType(Of TextBox).First().Text
+                                                 f.Close()
+                                             End Sub)
+                           End Sub)
+            Click(md.MainMenu, "SZURIMP")
+            Assert.Contains("Minta Mária (111111110), 20240305: átvéve.", log)
+            Assert.Contains("Teszt Tamás (222222220), 20240305: átvéve (új páciens).", log)
+            Assert.Contains("Kész. Átvett szűrések: 2 / 2.", log)
+            For Each p In {(known, "Mária ép"), (DataModel.Person.GetID("222222220"), "Tamás ép")}
+                Dim card = App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Type='SZURES1' AND Root={p.Item1}")
+                Assert.Contains(p.Item2, CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE RecordType='SUMMARY' AND Root={card}")))
+            Next
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     <Fact>
     Public Sub MD40_EHRSearch_ListsThePatientsDocuments()
         Dialogs.Reset()
         Dim md = BeginMD()
-        Using s = SignedIn(md, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
-            Click(md.MainMenu, "EHRDLR")
-            Dim w = Application.OpenForms.OfType(Of EESZT.eHRComm)().Single()
-            Try
-                Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of EESZT.QueryPanel)().Single()
-                p.Term = "111 111 110"
-                All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
-                Assert.Equal({"K1", "K2"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@EID))
-            Finally
-                w.Close()
-            End Try
-        End Using
+        Try
+            Using s = SignedIn(md, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
+                Click(md.MainMenu, "EHRDLR")
+                Dim w = Application.OpenForms.OfType(Of EESZT.eHRComm)().Single()
+                Try
+                    Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of EESZT.QueryPanel)().Single()
+                    p.Term = "111 111 110"
+                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    Assert.Equal({"K1", "K2"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@EID))
+                Finally
+                    w.Close()
+                End Try
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     <Fact>
     Public Sub MD41_EBeutaloSearch_ListsThePatientsReferrals()
         Dialogs.Reset()
         Dim md = BeginMD()
-        Using s = SignedIn(md, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
-            Click(md.MainMenu, "EBEUT")
-            Dim w = Application.OpenForms.OfType(Of EESZT.eBeutSearch)().Single()
-            Try
-                Dim p = All(w).OfType(Of EESZT.QueryPanel)().Single()
-                p.Term = "111 111 110"
-                All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
-                Assert.Equal({"Dr. Küldő", "Dr. Más"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Bekuldo))
-            Finally
-                w.Close()
-            End Try
-        End Using
+        Try
+            Using s = SignedIn(md, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
+                Click(md.MainMenu, "EBEUT")
+                Dim w = Application.OpenForms.OfType(Of EESZT.eBeutSearch)().Single()
+                Try
+                    Dim p = All(w).OfType(Of EESZT.QueryPanel)().Single()
+                    p.Term = "111 111 110"
+                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    Assert.Equal({"Dr. Küldő", "Dr. Más"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Bekuldo))
+                Finally
+                    w.Close()
+                End Try
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     <Fact>
     Public Sub MD42_AssistingDoctor_TheNurseChoosesTheDoctorSheWorksFor()
         Dialogs.Reset()
         Dim md = BeginMD()
-        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, Code, Value) VALUES ('Ellenjegyzők', '12345', 'Dr. Teszt Elek'), ('Ellenjegyzők', '54321', 'Dr. Másik Orvos')")
-        ' The nurse logs in (a 'Nover' record) and the start gives her the Nővér menu's entry.
-        App.DBConn.RunSqlAddRecord("Nover", 1, "Nővér Nóra", 0, 0, "<Record />")
-        App.LoggedInUser = New UserInfo("Nővér Nóra")
-        md.MainMenu.AddNoverItems({CType(Field(md, "DCTRSEL"), DevComponents.DotNetBar.BaseItem)})
-        Dim offered As String() = Nothing
-        Dialogs.Answer(Sub(f)
-                           offered = All(f).OfType(Of Button)().Select(Function(b) b.Text).ToArray()
-                           CType(f.Controls.Find("OPT2", True)(0), Button).PerformClick()
-                       End Sub)
-        Click(md.MainMenu, "DOCSL")
-        Assert.Equal({"12345 - Dr. Teszt Elek", "54321 - Dr. Másik Orvos"}, offered)
-        Assert.Equal("54321", App.LoggedInUser.RepresentedOrvos)
+        Try
+            App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, Code, Value) VALUES ('Ellenjegyzők', '12345', 'Dr. Teszt Elek'), ('Ellenjegyzők', '54321', 'Dr. Másik Orvos')")
+            ' The nurse logs in (a 'Nover' record) and the start gives her the Nővér menu's entry.
+            App.DBConn.RunSqlAddRecord("Nover", 1, "Nővér Nóra", 0, 0, "<Record />")
+            App.LoggedInUser = New UserInfo("Nővér Nóra")
+            md.MainMenu.AddNoverItems({CType(Field(md, "DCTRSEL"), DevComponents.DotNetBar.BaseItem)})
+            Dim offered As String() = Nothing
+            Dialogs.Answer(Sub(f)
+                               offered = All(f).OfType(Of Button)().Select(Function(b) b.Text).ToArray()
+                               CType(f.Controls.Find("OPT2", True)(0), Button).PerformClick()
+                           End Sub)
+            Click(md.MainMenu, "DOCSL")
+            Assert.Equal({"12345 - Dr. Teszt Elek", "54321 - Dr. Másik Orvos"}, offered)
+            Assert.Equal("54321", App.LoggedInUser.RepresentedOrvos)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     <Fact>
     Public Sub MD43_DORStatement_OpensTheStatementSignedByTheDoctor()
         Dialogs.Reset()
         Dim md = BeginMD()
-        Click(md.MainMenu, "TDBtn2")
-        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
         Try
-            Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
-            Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
-            Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
+            Click(md.MainMenu, "TDBtn2")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Try
+                Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+                Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
+                Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
+            Finally
+                doc.Close()
+            End Try
         Finally
-            doc.Close()
+            CloseAll(md.MainMenu)
         End Try
     End Sub
 
@@ -158,17 +186,21 @@ Public Class MDAdminTests
     Public Sub MD71_EESZTTaskQueue_SendsTheQueuedCatalogueEntryAndClosesIt()
         Dialogs.Reset()
         Dim md = BeginMD()
-        Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-        Dim lap = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "1", root, root, "<Record ELL_TIP=""Első vizsgálat"" />")
-        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({lap}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}')")
-        ' The sheet's catalogue entry waits in the queue (saved while not signed in to EESZT).
-        Assert.True(EESZT.EESZTService.QueueTask("KS", lap, 0))
-        Using s = SignedIn(md)
-            ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
-            Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
-            Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
-            Assert.Equal("111 111 110", s.Submissions(0).Element("Record").@TAJ)
-        End Using
+        Try
+            Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
+            Dim lap = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "1", root, root, "<Record ELL_TIP=""Első vizsgálat"" />")
+            App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({lap}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}')")
+            ' The sheet's catalogue entry waits in the queue (saved while not signed in to EESZT).
+            Assert.True(EESZT.EESZTService.QueueTask("KS", lap, 0))
+            Using s = SignedIn(md)
+                ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
+                Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
+                Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
+                Assert.Equal("111 111 110", s.Submissions(0).Element("Record").@TAJ)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
     End Sub
 
     ''' <summary>

@@ -223,4 +223,46 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD47_PrintVisitDocuments_TheOutpatientSheetShowsTheVisit()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            Press(sheet, "BtnSave")
+            Press(sheet, "BtnPrint")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+            Assert.Contains("Név: Minta Mária", text)
+            Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
+            Assert.Contains("Fejfájás", text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD48_SendDocumentsToEHR_TheSavedOutpatientSheetReachesEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Press(sheet, "BtnPrint")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("ES", sheet.RecID, True)))
+                Dim sent = s.Submissions.Single(Function(t) t.@Type = "ES").Element("Record")
+                Assert.Equal("111 111 110", sent.@TAJ)
+                Assert.EndsWith(".pdf", sent.Element("Document").@ArchiveFile)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

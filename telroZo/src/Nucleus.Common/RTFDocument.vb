@@ -1046,7 +1046,7 @@ Namespace telroZo.Nucleus.Common
             ''' <summary>
             ''' Writes the document's text as a PDF (A4 or A5) into the temporary folder and returns
             ''' its path ("" on failure). With <paramref name="archive"/> the PDF goes into the
-            ''' patient's archive instead and the program is told (SaveRTFDocument, Id = the new
+            ''' patient's archive instead and the program is told (its front-end's event, Id = the new
             ''' document) so that it can send it to EESZT.
             ''' </summary>
             Public Function CreatePDF(archive As Boolean) As String
@@ -1062,8 +1062,18 @@ Namespace telroZo.Nucleus.Common
                 Dim id = NucleusApplication.NucleusApp.AddFileToArchive(RootID, ParentID, file, If(DocumentType = "", "Egyéb dokumentum", DocumentType), If(DocumentTitle = "", Title, DocumentTitle), Today.ToString("yyyy.MM.dd"), 0)
                 IO.File.Delete(file)
                 If id <= 0 Then Return ""
-                _callBack?.Invoke(Me, New nedEventArgs(EventTypes.SaveRTFDocument, id, Me))
+                _callBack?.Invoke(Me, New nedEventArgs(ArchivedEvent(), id, Me))
                 Return id.ToString()
+            End Function
+
+            ''' <summary>The event each front-end reads an archived document under: GP SaveRTFDocument, on-call PrintQuery, MD CompleteDocument, CO onEESZTSend.</summary>
+            Private Shared Function ArchivedEvent() As EventTypes
+                Select Case NucleusApplication.NucleusApp.FrontEnd
+                    Case NucleusApplication.FE.MD : Return EventTypes.CompleteDocument
+                    Case NucleusApplication.FE.CO : Return EventTypes.onEESZTSend
+                    Case NucleusApplication.FE.UGY : Return EventTypes.PrintQuery
+                    Case Else : Return EventTypes.SaveRTFDocument
+                End Select
             End Function
 
             Private Function BuildPdf() As Byte()

@@ -451,13 +451,13 @@ Namespace telroZo.Nucleus
         ''' EESZT switches do not change the printed sheet.
         ''' </summary>
         Public Function PrintAmbLap(form As Form, extraID As Object, template As StreamReader, eesztOK As Boolean, eesztForced As Boolean, callBack As EventHandler) As RTFDocument
-            Return ShowSheet(form, extraID, template, "VLAP1", "Ambuláns lap", Nothing, callBack)
+            Return ShowSheet(form, extraID, template, "AmbLap", "Ambuláns lap", Nothing, callBack)
         End Function
 
         ''' <summary>The GP's outpatient sheet: as <see cref="PrintAmbLap"/>, with the doctor (ORVOS_NEVE, PECSETSZAM) and the provider's place in KELTEZES.</summary>
         Public Function PrintAmbLapGP(form As Form, template As StreamReader, szolg As Szolgaltato, orvos As Orvos, callBack As EventHandler) As RTFDocument
             Dim extra As New Dictionary(Of String, String) From {{"ORVOS_NEVE", orvos?.Nev}, {"PECSETSZAM", orvos?.PecsetSzam}, {"KELTEZES", $"{szolg?.Telepules}, {Today:yyyy.MM.dd}"}}
-            Return ShowSheet(form, CallByName(form, "ExtraID", CallType.Get), template, "VLAP1", "Ambuláns lap", extra, callBack)
+            Return ShowSheet(form, CallByName(form, "ExtraID", CallType.Get), template, "AmbLap", "Ambuláns lap", extra, callBack)
         End Function
 
         ''' <summary>The chart (kórlap) of a saved care sheet, from the outpatient template.</summary>
@@ -467,7 +467,7 @@ Namespace telroZo.Nucleus
 
         ''' <summary>The one-day discharge report (zárójelentés) of a saved care sheet.</summary>
         Public Function PrintZaroEgynapos(form As Form, extraID As Object, template As StreamReader, eesztOK As Boolean, eesztForced As Boolean, callBack As EventHandler) As RTFDocument
-            Return ShowSheet(form, extraID, template, "VLAP1", "Zárójelentés", Nothing, callBack)
+            Return ShowSheet(form, extraID, template, "Zaro", "Zárójelentés", Nothing, callBack)
         End Function
 
         ''' <summary>The physiotherapy finding of a saved case sheet.</summary>
@@ -517,9 +517,10 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' A sheet as an RTF document from the template read from <paramref name="template"/>: its
         ''' text fields take the attributes of the window's records (the RecID's Data record and its
-        ''' panels' records, those of the kinds in <paramref name="kinds"/> when given), the
-        ''' patient's data (BETEG_NEVE, SZUL_IDO, SZUL_HELY, ANYJA_NEVE, TAJ_SZAM, LAKCIM), MAI_DATUM,
-        ''' KELTEZES and the <paramref name="extra"/> values. The document is shown and returned
+        ''' panels' records, those of the kinds in <paramref name="kinds"/> when given), the window's
+        ''' patient's data (its ExtraID: BETEG_NEVE, SZUL_IDO, SZUL_HELY, ANYJA_NEVE, TAJ_SZAM, LAKCIM),
+        ''' MAI_DATUM, KELTEZES and the <paramref name="extra"/> values. <paramref name="extraID"/> is
+        ''' the card's Kartonok.ExtraID (an MD sheet's practice). The document is shown and returned
         ''' (Nothing without a database or template).
         ''' </summary>
         Private Function ShowSheet(form As Form, extraID As Object, template As StreamReader, docName As String, title As String, extra As Dictionary(Of String, String), callBack As EventHandler, Optional kinds As List(Of String) = Nothing) As RTFDocument
@@ -527,7 +528,7 @@ Namespace telroZo.Nucleus
             Dim rtf = template.ReadToEnd()
             template.Dispose()
             Dim recID = Lng(CallByName(form, "RecID", CallType.Get))
-            Dim root = If(IsNumeric(extraID), CLng(extraID), 0L)
+            Dim root = Lng(CallByName(form, "ExtraID", CallType.Get))
             Dim values = SheetValues(recID, kinds)
             Dim p = Person.GetPerson(root, True)
             If p IsNot Nothing Then

@@ -21,14 +21,6 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Me.Root = root
         End Sub
 
-        ''' <summary>Whether the card's root panel holds changes not stored yet (<see cref="RootPanelChanged"/>).</summary>
-        Public Property IsRootPanelChanged As Boolean
-
-        ''' <summary>The window tells the card whether its root panel holds changes not stored yet (False: they are being stored).</summary>
-        Public Sub RootPanelChanged(changed As Boolean)
-            IsRootPanelChanged = changed
-        End Sub
-
         ''' <summary>The patient of the card, read on first use; an empty person when the patient has no personal data.</summary>
         Public ReadOnly Property PersonalData As Person Implements IKarton.PersonalData
             Get
@@ -36,6 +28,24 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Return _PersonalData
             End Get
         End Property
+
+        ''' <summary>The card got its record ID on its first saving.</summary>
+        Public Sub UpdateId(newID As Long)
+            ID = newID
+        End Sub
+
+        ''' <summary>Saves what the card holds besides its panels (nothing, unless the card keeps lists).</summary>
+        Public Overridable Sub SaveAll()
+        End Sub
+
+        ''' <summary>
+        ''' The card's root panel changed (the card is being saved): the patient's data are read
+        ''' again, at once with <paramref name="reload"/>, else on next use.
+        ''' </summary>
+        Public Sub RootPanelChanged(reload As Boolean)
+            _PersonalData = Nothing
+            If reload Then _PersonalData = PersonalData
+        End Sub
 
     End Class
 

@@ -57,20 +57,18 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' Fills the panels of a saved card: the root panel from the record recID (from the form's
-        ''' root record when recID is of another type), every other panel that has a RecordType from
-        ''' the first record of that type under the root panel's record whose parent is its
-        ''' parent panel's record (the way <see cref="SavePanelToDB"/> stores them; parents come
-        ''' first in the definition).
+        ''' Fills the panels of a saved card: the root panel from the record recID (or, when recID is
+        ''' a record of another type, as a master card's Kartonok row names it, from the card's root
+        ''' record), every other panel that has a RecordType from the first record of that type
+        ''' under the root panel's record whose parent is its parent panel's record (the way
+        ''' <see cref="SavePanelToDB"/> stores them; parents come first in the definition).
         ''' </summary>
         Private Sub LoadFormRecords(form As nedForm, recID As Long)
             Dim rootPnl = form.FindPanel(form.RootPanel)
             If rootPnl Is Nothing Then Return
-            Const cols = "SELECT ID, Root, Parent, Version, XML, RecordType FROM Data WHERE "
-            Dim row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID)
-            ' A master card's record hangs under the patient's root record, which its root panel shows.
-            If row IsNot Nothing AndAlso rootPnl.RecordType <> "" AndAlso CStr(row(5)) <> rootPnl.RecordType Then row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", form.ExtraID)
-            ShowRecord(rootPnl, row)
+            Const cols = "SELECT ID, Root, Parent, Version, XML FROM Data WHERE "
+            Dim row = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID AND (@Type='' OR RecordType=@Type)", "@ID", recID, "@Type", rootPnl.RecordType)
+            ShowRecord(rootPnl, If(row, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID AND RecordType=@Type", "@ID", form.ExtraID, "@Type", rootPnl.RecordType)))
             For Each p As nedFormPanel In form.Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, form.FindPanel(p.ParentPanel))

@@ -1,0 +1,181 @@
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Common
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' The on-call examination sheet and the work done on it (UGY jobs 1-9), behind the licence gate.
+''' </summary>
+Public Class UGYSheetTests
+
+    ''' <summary>Drops the windows earlier tests left open (not the main windows; closing would check their fields again) and begins the on-call front-end.</summary>
+    Friend Shared Function Begin() As NucleusUGY
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(w) Not TypeOf w Is NucleusMenubar AndAlso Not TypeOf w Is SplashScreen).ToList()
+            f.Dispose()
+        Next
+        Dialogs.Reset()
+        Return BeginUGY()
+    End Function
+
+    ''' <summary>A new examination sheet (Btn03) with the patient's data typed in.</summary>
+    Friend Shared Function NewSheet(ugy As NucleusUGY, taj As String, family As String, given As String, born As String) As nedForm
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim p = f.FindPanel("SZEMADATOK")
+        p.SetControlValue("TAJSZAM", taj)
+        p.SetControlValue("CSALADI_NEV", family)
+        p.SetControlValue("KERESZTNEV", given)
+        p.SetControlValue("SZUL_IDO", born)
+        Return f
+    End Function
+
+    ''' <summary>Clicks a button of a card (its bar or a panel).</summary>
+    Friend Shared Sub Press(f As Form, name As String)
+        CType(f.Controls.Find(name, True).Single(), Button).PerformClick()
+    End Sub
+
+    ''' <summary>A saved examination sheet of a patient.</summary>
+    Friend Shared Function SavedSheet(ugy As NucleusUGY, Optional taj As String = "111 111 110") As nedForm
+        Dim f = NewSheet(ugy, taj, "Minta", "Mária", "1950.01.01")
+        Press(f, "BtnSave")
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub UGY01_ExamSheet_NewSheetIsSavedAndOpensAgain()
+        Dim ugy = Begin()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        Press(f, "BtnSave")
+
+        Dim sheet = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap'"))
+        Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'"))
+        Assert.Equal("Minta Mária (1950.01.01)", App.DBConn.GetRecordKey(patient))
+        Assert.Equal(patient, CLng(App.DBConn.RunScalarQry($"SELECT ExtraID FROM Kartonok WHERE RecordID={sheet}")))
+        Assert.StartsWith("Minta Mária (1950.01.01) : ", f.Text)
+        f.Close()
+
+        ' The day's list (or a search) opens the saved sheet again with what was written on it.
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, sheet))
+        Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
+        Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK"))
+        Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
+        Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY02_IdentifyPatient_SearchFillsTheNewSheetWithTheEarlierData()
+        Dim ugy = Begin()
+        Dim first = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        first.FindPanel("CIM").SetControlValue("HELYSEG", "Szeged")
+        Press(first, "BtnSave")
+        Press(NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
+
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim listed = 0
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta 1950"
+                           listed = w.Controls.OfType(Of ListView)().Single().Items.Count
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Press(f, "_BETEGKERESO")
+        Assert.Equal(1, listed)
+        Assert.Equal("111 111 110", f.GetControlValue("SZEMADATOK", "TAJSZAM"))
+        Assert.Equal("Mária", f.GetControlValue("SZEMADATOK", "KERESZTNEV"))
+        Assert.Equal("Szeged", f.GetControlValue("CIM", "HELYSEG"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY02_IdentifyPatient_KnownTajBringsThePatientAndBadTajIsRefused()
+        Dim ugy = Begin()
+        SavedSheet(ugy)
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Dim p = f.FindPanel("SZEMADATOK")
+        ' Leaving the TAJ field checks it: a wrong check digit is refused.
+        p.SetControlValue("TAJSZAM", "111 111 111")
+        ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
+        Assert.Equal({"TAJ ellenőrzés: A megadott TAJ szám (111 111 111) hibás!"}, Dialogs.Messages)
+        Assert.Equal("", p.GetControlValue("CSALADI_NEV"))
+        ' A number the service has seen brings the patient's data.
+        p.SetControlValue("TAJSZAM", "111 111 110")
+        ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
+        Assert.Contains("TAJ szám találat: A megadott TAJ szám már létezik az adatbázisban!", Dialogs.Messages(1))
+        Assert.Equal("Minta", p.GetControlValue("CSALADI_NEV"))
+        Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
+    End Sub
+
+    ''' <summary>The list popup open now (the one F1/F2 open under a field).</summary>
+    Friend Shared Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
+
+    <Fact>
+    Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAndF1ListsTheReasonsOfCare()
+        Dim ugy = Begin()
+        Click(ugy.MainMenu, "Btn03")
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim v = f.FindPanel("VIZSGALATOK")
+        v.SetControlValue("MAGASSAG", "180")
+        v.SetControlValue("TESTSULY", "81")
+        Assert.Equal((25.0).ToString("0.0"), v.GetControlValue("BMI"))
+        v.SetControlValue("VERNYOMAS", "150/085")
+        Assert.Equal(Drawing.Color.Yellow, v.GetControl("VERNYOMAS").BackColor)
+        v.SetControlValue("PULZUS", "072")
+        Assert.Equal(Drawing.Color.White, v.GetControl("PULZUS").BackColor)
+
+        ' F1 on the reason of care lists the reasons; the pick is the field's value.
+        Dim p = f.FindPanel("BETEGFORGNAPLO")
+        ugy.CallBack(p, New oEventArgs("F1Pressed", p.GetControl("ELL_OK"), "ELL_OK"))
+        Dim popup = OpenPopup()
+        Dim list = popup.Controls.OfType(Of ListView)().Single()
+        Assert.Equal({"1 - Betegség", "2 - Baleset"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        list.Items(1).Selected = True
+        Run(popup, "Pick")
+        Assert.Equal("2", p.GetComboValue("ELL_OK"))
+    End Sub
+
+    <Fact>
+    Public Sub UGY04_PatientHistory_EarlierVisitsAreListed()
+        Dim ugy = Begin()
+        Dim first = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        first.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "2")
+        Press(first, "BtnSave")
+        SavedSheet(ugy)
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        Dim visits As String()() = Nothing
+        Dialogs.Answer(Sub(w)
+                           visits = w.Controls.Find("_MEGJELENESEK", True).OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().
+                               Select(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text).ToArray()).ToArray()
+                           w.Close()
+                       End Sub)
+        Press(f, "_KORMEGJ")
+        Assert.Equal(2, visits.Length)
+        Assert.Equal(App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok ORDER BY RecordID DESC"), visits.Select(Function(v) v(0)))
+        Assert.Equal("2", visits(1)(3))
+    End Sub
+
+    <Fact>
+    Public Sub UGY05_AmbulanceSheet_PrintFormFillsTheSheetFromTheVisit()
+        Dim ugy = Begin()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        f.FindPanel("VIZSGALATOK").SetControlValue("VERNYOMAS", "150/085")
+        f.FindPanel("TERAPIAK").SetControlValue("TERAPIAK", "Paracetamol, folyadékpótlás")
+        Press(f, "BtnSave")
+        Press(f, "BtnPrint")
+        Dim sheet = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Dim text = sheet.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        For Each expected In {"Ambuláns lap", "Minta Mária", "111 111 110", "E12345", "12345", f.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"),
+                              "Magas láz két napja", "Vérnyomás: 150/085", "Paracetamol, folyadékpótlás", "Budapest, " & Today.ToString("yyyy.MM.dd"), "Dr. Teszt Elek (12345)"}
+            Assert.Contains(expected, text)
+        Next
+        Assert.Equal(f.RecID, sheet.ParentID)
+    End Sub
+
+End Class

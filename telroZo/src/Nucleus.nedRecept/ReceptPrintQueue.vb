@@ -33,7 +33,8 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' Sets the printer and layout for the next prints and empties the queue; False (with a
-        ''' message) when the printer is not installed.
+        ''' message) when the printer is not installed. A computer without any printer renders
+        ''' the pages without printing them.
         ''' </summary>
         Public Function PreparePrinter(printer As String, format As Integer, landscape As Boolean, bold As Boolean, offsetX As Integer, offsetY As Integer,
                                        doNotOverridePageSize As Boolean, kabszCopy As Boolean, header As Boolean, copies As Integer) As Boolean

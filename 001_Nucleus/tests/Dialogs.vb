@@ -45,6 +45,8 @@ Friend Module Dialogs
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Modal OrElse Not f.Visible OrElse Seen.Contains(f) Then Continue For
             Seen.Add(f)
+            ' A window shown again (a finder kept hidden for the next search) is answered again.
+            AddHandler f.VisibleChanged, Sub() Seen.Remove(f)
             If IsMessageBox(f) Then Messages.Add(TextOf(f))
             If Answers.Count > 0 Then
                 Answers.Dequeue()(f)

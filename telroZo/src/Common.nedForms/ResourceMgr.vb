@@ -10,7 +10,8 @@ Namespace telroZo.Common.nedForms
     '''            Items="a|b" List="dictionary" Event="message" Verify="message" /&gt;
     ''' &lt;/nedPanel&gt;
     ''' </code>
-    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label or Button; X/Y are optional (the
+    ''' Type is TextBox (default), Memo, ComboBox, CheckBox, Label, Button, ListView or TableView (a
+    ''' <see cref="Controls.nedTableView"/> sending its events to the panel's callback); X/Y are optional (the
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes

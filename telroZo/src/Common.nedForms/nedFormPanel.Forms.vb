@@ -84,6 +84,7 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
                 ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
                 Controls.Add(ctl)
+                If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = callback
                 Wire(ctl, a("Event"), a("Verify"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
@@ -123,6 +124,7 @@ Namespace telroZo.Common.nedForms
                     End If
                     lv.EnableSortOnColumnClick()
                     ctl = lv
+                Case "TableView" : ctl = New Controls.nedTableView With {.Size = New Size(400, 120)}
                 Case Else : ctl = New TextBox With {.Width = 200}
             End Select
             ctl.Name = name

@@ -29,6 +29,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             End Get
         End Property
 
+        ''' <summary>Whether the root panel changed since the card was last saved (set by the program before saving).</summary>
+        Public ReadOnly Property RootChanged As Boolean
+
+        ''' <summary>Notes whether the card's root panel changed (False: its values are being saved).</summary>
+        Public Sub RootPanelChanged(changed As Boolean)
+            _RootChanged = changed
+        End Sub
+
     End Class
 
 End Namespace

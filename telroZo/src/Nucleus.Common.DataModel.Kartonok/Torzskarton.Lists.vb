@@ -31,6 +31,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             ID = newID
         End Sub
 
+        ''' <summary>Notes whether the card's root panel changed (False: its values are being saved).</summary>
+        Public Sub RootPanelChanged(changed As Boolean)
+            RootChanged = changed
+        End Sub
+
+        ''' <summary>Whether the root panel changed since the card was last saved.</summary>
+        Public Property RootChanged As Boolean
+
         ''' <summary>
         ''' The patient's allergies into the two tables (Nothing: the ones shown before): drug
         ''' allergies (KEY "G") and general ones, from the XMLSD rows 'AL' (&lt;Record ALLERGEN

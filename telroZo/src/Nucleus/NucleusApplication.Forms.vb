@@ -63,14 +63,21 @@ Namespace telroZo.Nucleus
         Private Sub LoadFormRecords(form As nedForm, recID As Long)
             Dim rootPnl = form.FindPanel(form.RootPanel)
             If rootPnl Is Nothing Then Return
-            Const cols = "SELECT ID, Root, Parent, Version, XML FROM Data WHERE "
-            ShowRecord(rootPnl, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID))
+            Const cols = "SELECT ID, Root, Parent, Version, XML, RecordType FROM Data WHERE "
+            Dim card = DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", recID)
+            ' A card record of another type than the root panel's (an employee's master card, kept
+            ' under the root record form.ExtraID) fills the panel of its type; the root panel and
+            ' the others are read under that root.
+            Dim rootID = recID
+            If card IsNot Nothing AndAlso form.ExtraID > 0 AndAlso rootPnl.RecordType <> "" AndAlso CStr(card(5)) <> rootPnl.RecordType Then rootID = form.ExtraID
+            ShowRecord(rootPnl, If(rootID = recID, card, DBConn.DBClient.RunSqlToRow(cols & "ID=@ID", "@ID", rootID)))
             For Each p As nedFormPanel In form.Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
+                If rootID <> recID AndAlso p.RecordType = CStr(card(5)) Then ShowRecord(p, card) : Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, form.FindPanel(p.ParentPanel))
                 If parent Is Nothing OrElse parent.RecordID <= 0 Then Continue For
                 ShowRecord(p, DBConn.DBClient.RunSqlToRow(cols & "Root=@Root AND Parent=@Parent AND RecordType=@Type ORDER BY ID",
-                                                          "@Root", recID, "@Parent", parent.RecordID, "@Type", p.RecordType))
+                                                          "@Root", rootID, "@Parent", parent.RecordID, "@Type", p.RecordType))
             Next
         End Sub
 

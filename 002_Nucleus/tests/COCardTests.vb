@@ -1,0 +1,127 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports Xunit
+
+''' <summary>
+''' The CO cards behind the licence gate: employers, employees and their master cards, fitness
+''' exams and exam sheets (CO jobs 1–5, 30, 31, 37), driven from the menu and the cards' buttons.
+''' </summary>
+Public Class COCardTests
+
+    <Fact>
+    Public Sub CO05_Employers_ANewEmployerIsSavedAndListed()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dialogs.Answer(Sub(f) Press(f, "B_UjMunkaltato"))
+        Click(co.MainMenu, "Btn05")
+        Dim card = OpenCard("Munkáltató")
+        card.SetControlValue("MUNKALTATO", "NEV", "Gyár Kft.")
+        card.SetControlValue("MUNKALTATO", "ROV_NEV", "Gyár")
+        card.SetControlValue("SZEKHELY", "HELYSEG", "Budapest")
+        Press(card, "BtnSave")
+        card.Close()
+        Assert.Equal("Munkáltató", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE RecordID={card.RecID}"))
+
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           listed = f.Controls.Find("MunkaltatokList", True).OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) $"{i.SubItems(1).Text}|{i.SubItems(2).Text}|{i.SubItems(3).Text}").ToArray()
+                           Press(f, "B_OK")
+                       End Sub)
+        Click(co.MainMenu, "Btn05")
+        Assert.Equal({"Gyár|Gyár Kft.|Budapest"}, listed)
+    End Sub
+
+    <Fact>
+    Public Sub CO04_NewEmployee_IsRegisteredAtTheActiveEmployerAndTheMasterCardOpens()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dialogs.Answer(Sub(f) Press(f, "OPT1"))
+        Click(co.MainMenu, "Btn04")
+        Dim card = OpenCard("Új dolgozó")
+        Assert.Equal("Gyár Kft.", card.GetControlValue("DOLGMUNKAHELY", "MUNKALTATO"))
+        card.SetControlValue("SZEMADAT", "CSALADI_NEV", "Kovács")
+        card.SetControlValue("SZEMADAT", "KERESZTNEV", "János")
+        card.SetControlValue("SZEMADAT", "SZUL_IDO", "1970.01.01")
+        card.SetControlValue("SZEMADAT", "NEM", "1 - Férfi")
+        card.SetControlValue("SZEMADAT", "TAJSZAM", "111 111 110")
+        card.SetControlValue("BEOSZTAS", "BEOSZTAS", "Lakatos")
+        Press(card, "BtnSave")
+
+        Dim root = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'"))
+        Assert.Equal("Törzskarton_FI", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={root} AND ExtraID={employer}"))
+        Assert.Equal("00001", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE ID={root} AND RecordType='Regiszter'"))
+        Dim master = OpenCard("Törzskarton")
+        Assert.Equal("Kovács", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Assert.Equal("Lakatos", master.GetControlValue("BEOSZTAS", "BEOSZTAS"))
+        master.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CO01_FindEmployee_OpensTheMasterCardOfTheChosenEmployee()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim root = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Nagy Ilona"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = OpenCard("Törzskarton")
+        Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Assert.Equal("333 333 330", master.GetControlValue("SZEMADAT", "TAJSZAM"))
+        Assert.Equal(root, master.ExtraID)
+        master.Close()
+    End Sub
+
+    ''' <summary>The card window whose title starts with the text, once it is open.</summary>
+    Friend Shared Function OpenCard(title As String) As nedForm
+        Dim card As nedForm = Nothing
+        Assert.True(Dialogs.WaitFor(Function()
+                                        card = Application.OpenForms.OfType(Of nedForm).LastOrDefault(Function(f) f.Text.StartsWith(title) AndAlso Not f.IsDisposed)
+                                        Return card IsNot Nothing
+                                    End Function), $"no card {title}")
+        Return card
+    End Function
+
+    ''' <summary>Clicks the window's button of that name.</summary>
+    Friend Shared Sub Press(f As Control, name As String)
+        f.Controls.Find(name, True).OfType(Of Button).First().PerformClick()
+    End Sub
+
+End Class
+
+''' <summary>
+''' Employers and employees as the CO cards store them (the test's input), and the choice of an
+''' employee in the finder.
+''' </summary>
+Friend Module COData
+
+    ''' <summary>An employer's card; it becomes the active employer as the start makes the first one.</summary>
+    Friend Function Employer(co As Global.Nucleus.NucleusCO, name As String) As Long
+        Dim id = App.DBConn.RunSqlAddRecord("Munkaltato", 1, name, 0, 0, $"<Record NEV=""{name}"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({id},{id},'Munkáltató','20200101',0,0)")
+        co.SetActiveMunkaltato(id, name)
+        Return id
+    End Function
+
+    ''' <summary>An employee of the employer with a master card (the way the new-employee card saves one); returns the root.</summary>
+    Friend Function Employee(employer As Long, family As String, given As String, born As String, taj As String) As Long
+        Dim db = App.DBConn
+        Dim root = db.RunSqlAddRecord("Regiszter", 1, "00099", 0, 0, "<Record STATUSZ=""Aktív"" />")
+        db.RunSqlAddRecord("SzemAdatok", 1, $"{family} {given} ({born})", root, root, $"<Record CSALADI_NEV=""{family}"" KERESZTNEV=""{given}"" SZUL_IDO=""{born}"" NEM=""2 - Nő"" TAJSZAM=""{taj}"" />")
+        Dim tk = db.RunSqlAddRecord("Torzskart", 1, "", root, root, "<Record />")
+        db.RunSqlAddRecord("DolgMunkh", 1, "", root, root, "<Record />")
+        db.RunSqlAddRecord("Beosztas", 1, "Lakatos", root, root, "<Record BEOSZTAS=""Lakatos"" />")
+        db.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({tk},{root},'Törzskarton_NO','20200101',{employer},0)")
+        db.RunSqlCmd($"INSERT INTO TAJ (TAJ, Root) VALUES ('{taj}', {root})")
+        Return root
+    End Function
+
+    ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>
+    Friend Sub Choose(finder As Form, name As String)
+        finder.Controls.OfType(Of TextBox).First().Text = name
+        finder.AcceptButton.PerformClick()
+    End Sub
+
+End Module

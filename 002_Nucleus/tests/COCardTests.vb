@@ -74,6 +74,44 @@ Public Class COCardTests
         master.Close()
     End Sub
 
+    <Fact>
+    Public Sub CO02_NewFitnessExam_SavesTheOpinionAndRenewsTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Click(co.MainMenu, "Btn0305")
+        Dim card = OpenCard("Kiss Éva")
+        Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
+        card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "2 - Időszakos alkalmassági vizsgálat")
+        card.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
+        card.SetControlValue("ALK_VELEMENY", "NEXTDATE", "2030.06.30")
+        Press(card, "BtnSave")
+        card.Close()
+
+        Dim sheet = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Alkalmassagi'"))
+        Assert.Contains("ALK_VEL=""ALKALMAS""", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Alkvel'"))
+        Assert.Equal("2030.06.30", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='Torzskart'"))
+    End Sub
+
+    <Fact>
+    Public Sub CO03_NewExamSheet_IsLoggedWithItsNumberAndComplaints()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Click(co.MainMenu, "Btn0306")
+        Dim card = OpenCard("Kiss Éva")
+        card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
+        card.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
+        Press(card, "BtnSave")
+        card.Close()
+
+        Dim sheet = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
+        Assert.Equal($"0{Today:MMdd}1001", App.DBConn.GetRecordKey(sheet))
+        Assert.Contains("Hátfájás", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Panasz'"))
+    End Sub
+
     ''' <summary>The card window whose title starts with the text, once it is open.</summary>
     Friend Shared Function OpenCard(title As String) As nedForm
         Dim card As nedForm = Nothing

@@ -125,7 +125,7 @@ Namespace telroZo.Common.nedForms
                     lv.EnableSortOnColumnClick()
                     ctl = lv
                 Case "TableView" : ctl = New Controls.nedTableView With {.Size = New Size(400, 120)}
-                Case Else : ctl = New TextBox With {.Width = 200}
+                Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
             End Select
             ctl.Name = name
             Return ctl

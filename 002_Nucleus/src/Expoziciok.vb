@@ -31,7 +31,7 @@ Public Class Expoziciok
 
         L_NEV.Text = CStr(NucleusApp.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={Root} AND RecordType='SzemAdatok'"))
         L_BEOSZT.Text = CStr(NucleusApp.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={Root} AND RecordType='Beosztas'"))
-        Dim xml As String = CStr(NucleusApp.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={Root} AND RecordType='DolgMunkh'"))
+        Dim xml As String = CStr(NucleusApp.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE Root={Root} AND RecordType='DolgMunkh'"))
         L_MHELY.Text = XmlFunctions.GetXMLAttribute(xml, "MUNKAHELY")
 
         ' With a panel, its current XML is used instead of the stored record.

@@ -112,6 +112,41 @@ Public Class COCardTests
         Assert.Contains("Hátfájás", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Panasz'"))
     End Sub
 
+    <Fact>
+    Public Sub CO31_PrintSheets_TheExamSheetTheOpinionAndTheMasterCardShowTheirData()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Click(co.MainMenu, "Btn0306")
+        Dim sheet = OpenCard("Kiss Éva")
+        sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
+        Press(sheet, "BtnSave")
+        Press(sheet, "BtnPrint")
+        Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
+        sheet.Close()
+
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Click(co.MainMenu, "Btn0305")
+        Dim alk = OpenCard("Kiss Éva")
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
+        alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
+        Press(alk, "BtnSave")
+        Press(alk, "BtnPrint")
+        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg")
+        Assert.Contains("NEM ALKALMAS", opinion)
+        Assert.Contains("Szédülés", opinion)
+        Assert.Contains("Gyár Kft.", opinion)
+        alk.Close()
+
+        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = OpenCard("Törzskarton")
+        Press(master, "BtnPrint")
+        Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1"))
+        master.Close()
+    End Sub
+
     ''' <summary>The card window whose title starts with the text, once it is open.</summary>
     Friend Shared Function OpenCard(title As String) As nedForm
         Dim card As nedForm = Nothing
@@ -154,6 +189,14 @@ Friend Module COData
         db.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({tk},{root},'Törzskarton_NO','20200101',{employer},0)")
         db.RunSqlCmd($"INSERT INTO TAJ (TAJ, Root) VALUES ('{taj}', {root})")
         Return root
+    End Function
+
+    ''' <summary>The text of an element of the report window whose title holds the text; the window is closed.</summary>
+    Friend Function Printed(title As String, element As String) As String
+        Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last(Function(f) f.Text.Contains(title))
+        Dim text = rep.GetReportElement(element).Text
+        rep.Close()
+        Return text
     End Function
 
     ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>

@@ -76,8 +76,9 @@ Namespace telroZo.Nucleus
                 If rootID <> recID AndAlso p.RecordType = CStr(card(5)) Then ShowRecord(p, card) : Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, form.FindPanel(p.ParentPanel))
                 If parent Is Nothing OrElse parent.RecordID <= 0 Then Continue For
-                ShowRecord(p, DBConn.DBClient.RunSqlToRow(cols & "Root=@Root AND Parent=@Parent AND RecordType=@Type ORDER BY ID",
-                                                          "@Root", rootID, "@Parent", parent.RecordID, "@Type", p.RecordType))
+                ' A panel's Param names the RecordKey of its record where several of one type hang there.
+                ShowRecord(p, DBConn.DBClient.RunSqlToRow(cols & "Root=@Root AND Parent=@Parent AND RecordType=@Type AND (@Key='' OR RecordKey=@Key) ORDER BY ID",
+                                                          "@Root", rootID, "@Parent", parent.RecordID, "@Type", p.RecordType, "@Key", p.Param))
             Next
         End Sub
 

@@ -60,6 +60,11 @@ Friend Module Gate
 
     ''' <summary>Shows the main window without its start (the licence check) and logs the doctor in.</summary>
     Friend Sub ShowMenu(menu As NucleusMenubar, callBack As EventHandler)
+        ' An earlier test's main window goes without ending this run (its closing ends its program).
+        For Each old In Application.OpenForms.OfType(Of NucleusMenubar)().Where(Function(m) m IsNot menu).ToList()
+            GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
+            old.Dispose()
+        Next
         GetType(NucleusMenubar).GetField("FormLoadedEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(menu, Nothing)
         menu.Show()
         App.ExtCallBackHandler = callBack

@@ -59,6 +59,12 @@ Friend Module BehindTheGate
         Next
         SetField(gp, "CommEnabled", App.DBConn.GetConfigTrue("NucleusCOMMEnabled"))
         CType(Field(gp, "NUCKOMM"), DevComponents.DotNetBar.ButtonItem).Enabled = CBool(Field(gp, "CommEnabled"))
+        SetField(gp, "eMedWorkSEnabled", App.DBConn.GetConfigTrue("eMedWorkSEnabled"))
+        If CBool(Field(gp, "eMedWorkSEnabled")) Then
+            Dim emedw = CType(Field(gp, "EMEDW"), DevComponents.DotNetBar.ButtonItem)
+            emedw.Enabled = True
+            AddHandler emedw.Click, CType([Delegate].CreateDelegate(GetType(EventHandler), gp, "OpenEmedWorksDialog"), EventHandler)
+        End If
         gp.UpdateBackupInfo()
         App.LoadUserPars(App.LoggedInUser.OrvosInfo.Nev, "GP")
         Run(gp, "EESZTInit")

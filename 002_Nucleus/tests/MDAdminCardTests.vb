@@ -265,4 +265,31 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD49_CloseCase_ClosesThePhysiotherapyCaseAndItsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5700"
+        ' The practice sends every visit to the eKatalógus (the start reads the setting).
+        App.DBConn.SetConfig("ForceEESZT", "true")
+        Run(md, "EESZTInit")
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0321")
+                Dim fizio = Card("FIZIO1")
+                Press(fizio, "BtnSave")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", fizio.RecID, True)))
+                Dialogs.Answer(DialogResult.Yes)
+                Press(fizio, "_LEZAR")
+                Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT Status FROM Kartonok WHERE RecordID={fizio.RecID}")))
+                Assert.Contains($"TAVDAT=""{Today:yyyy.MM.dd}""", App.DBConn.GetDataXML($"ID={fizio.RecID}"))
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KE", fizio.RecID, True)))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -292,4 +292,39 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    ''' <summary>An earlier exam sheet of the patient, as a saved sheet is stored (its record and card row).</summary>
+    Private Shared Function EarlierSheet(root As Long) As Long
+        Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "261201001", root, 0, "<Record NAPLOSORSZAM=""261201001"" ELL_TIP=""Első vizsgálat"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({id}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 1)")
+        Return id
+    End Function
+
+    ''' <summary>Chooses the item of the table's tool-bar menu, as the user picks it.</summary>
+    Private Shared Sub PickMenu(table As Controls.nedTableView, item As String)
+        table.Controls.OfType(Of ToolStrip)().Single().Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(d) d.DropDownItems.OfType(Of ToolStripItem)()).Single(Function(i) i.Text = item).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub MD50_EKatalogusUpkeep_ResendsTheVisitsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Dim lap = EarlierSheet(root)
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                Dim master = Card("Torzskarton")
+                Turn(master, "MEGJELENESEK")
+                Dim table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
+                table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
+                PickMenu(table, "eKatalógus bejegyzés (újra)küldése")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", lap, True)))
+                Assert.Equal("261201001", s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -327,4 +327,29 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD51_EProfil_TheNewEntryReachesThePatientsEProfile()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                Dim master = Card("Torzskarton")
+                Turn(master, "EPROFIL")
+                Dialogs.Answer(Sub(f)
+                                   Dim body = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                                   body.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Penicillin"
+                                   f.Controls.OfType(Of Button)().Single().PerformClick()
+                               End Sub)
+                Press(master, "_UJEPROFIL")
+                Dim sent = s.Submissions.Single(Function(q) q.@Type = "PW")
+                Assert.Equal({"Allergia", "Penicillin", "111 111 110"}, {sent.@Kategoria, sent.@Nev, sent.@TAJ})
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

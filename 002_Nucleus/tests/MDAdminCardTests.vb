@@ -352,4 +352,23 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD55_EESZTDrugQueries_ListThePatientsPrescriptionsInEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md, "RECEPT;111 111 110;GYNEV=Algopyrin;EID=R1", "RECEPT;111 111 110;GYNEV=Rubophen;EID=R2")
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Turn(sheet, "GYOGYSZERELES")
+                PickMenu(CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_ALL_GYOGYSZEREK"), Controls.nedTableView), "Gyógyszerfelírások lekérdezése (saját és egyéb szolgáltatók receptjei)")
+                Dim w = Application.OpenForms.OfType(Of eHRComm)().Single()
+                Dim p = MDAdminTests.All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of QueryPanel)().Single()
+                Assert.Equal({"Algopyrin", "Rubophen"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@GYNEV))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -371,4 +371,31 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD56_Referrals_TheSavedReferralReachesEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dialogs.Answer(Sub(f)
+                                   Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                                   tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
+                                   MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                               End Sub)
+                Press(sheet, "_UJIRAT")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
+                Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
+                Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

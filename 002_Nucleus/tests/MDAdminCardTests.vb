@@ -398,4 +398,22 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD59_MasterCardUpkeep_MarksTheDeceasedPatientPassive()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            Dialogs.Answer(Sub(f) CType(f.Controls.Find("OPT1", True).Single(), Button).PerformClick())
+            Press(master, "_STATUSZ")
+            Press(master, "BtnSave")
+            Assert.Contains("PASSZIV=""Elhunyt""", App.DBConn.GetDataXML($"ID={root}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

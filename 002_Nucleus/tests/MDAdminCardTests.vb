@@ -416,4 +416,33 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD60_PatientDocuments_ScansADocumentInAndDeletesOne()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim earlier = IO.Path.Combine(App.AppDataFolder, "zarojelentes.pdf")
+            IO.File.WriteAllText(earlier, "%PDF-1.4")
+            App.AddFileToArchive(root, 0, earlier, "Zárójelentés", "Kórházi zárójelentés", "2024.03.05", 0)
+            Dim scanned = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
+            IO.File.WriteAllText(scanned, "%PDF-1.4")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            Turn(master, "DOKUMENTUMOK")
+            Dialogs.Answer(Sub(f) MDAdminTests.PickFile(f, scanned))
+            Dialogs.Answer(Sub(f) CType(f.AcceptButton, Button).PerformClick())
+            Press(master, "_DOKSCAN")
+            Dim table = CType(master.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), Controls.nedTableView)
+            Assert.Equal(2, table.TableControl.Items.Count)
+            Assert.NotNull(App.DBConn.RunScalarQry($"SELECT ArchiveFile FROM Dokumentumok WHERE Root={root} AND Description='lelet'"))
+            table.TableControl.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(x) x.Text = "Kórházi zárójelentés")).Selected = True
+            Press(master, "_DOKDEL")
+            Assert.Equal({"lelet"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -229,7 +229,7 @@ Public Class MDAdminTests
     End Function
 
     ''' <summary>Picks the file in the open-file dialog as a user does: types its path and clicks Open.</summary>
-    Private Shared Sub PickFile(dialog As Form, file As String)
+    Friend Shared Sub PickFile(dialog As Form, file As String)
         All(dialog).OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = file
         All(dialog).OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
     End Sub

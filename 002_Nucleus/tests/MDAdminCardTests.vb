@@ -445,4 +445,30 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD61_EmailFindings_TheVisitsFindingGoesToThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using server As New MailServer.MailServer(IO.Path.Combine(App.AppDataFolder, "mail"), 0, 0)
+                App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|{server.SmtpPort}|rendelo@example.hu|titok|-")
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                App.DBConn.RunSqlAddRecord("Elerhet", 1, "Elérhetőség", root, root, "<Record EMAIL=""minta.maria@example.hu"" />")
+                Dim finding = IO.Path.Combine(App.AppDataFolder, "ultrahang.pdf")
+                IO.File.WriteAllText(finding, "%PDF-1.4 ultrahang")
+                App.AddFileToArchive(root, sheet.RecID, finding, "Lelet", "Ultrahang lelet", Today.ToString("yyyy.MM.dd"), 0)
+                Press(sheet, "_LELETKULD")
+                Dim mail = IO.File.ReadAllText(server.Messages().Single())
+                Assert.Contains("minta.maria@example.hu", mail)
+                Assert.Contains("application/pdf", mail)
+                Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("%PDF-1.4 ultrahang")), mail)
+                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A leleteket elküldtük."))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -471,4 +471,24 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD70_DataEntryAids_TheBMIIsComputedAndAHighBloodPressureMarked()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim p = sheet.FindPanel("VIZSGALATOK")
+            p.GetControl("MAGASSAG").Text = "170"
+            p.GetControl("TESTSULY").Text = "85"
+            Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
+            p.GetControl("VERNYOMAS").Text = "165/095"
+            Assert.Equal(Drawing.Color.Yellow, p.GetControl("VERNYOMAS").BackColor)
+            p.GetControl("VERNYOMAS").Text = "120/080"
+            Assert.Equal(Drawing.Color.White, p.GetControl("VERNYOMAS").BackColor)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -491,4 +491,28 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD68_Questionnaires_TheFindriscQuestionnaireTakesTheSheetsMeasuresAndIsStored()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim p = sheet.FindPanel("VIZSGALATOK")
+            p.GetControl("MAGASSAG").Text = "170"
+            p.GetControl("TESTSULY").Text = "90"
+            p.GetControl("DEREKKORF").Text = "100"
+            Press(sheet, "BtnSave")
+            Press(sheet, "_FINDRISC")
+            Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+            ' 76 years: 4 points, BMI 31.1: 3 points, a woman's waist of 100 cm: 4 points.
+            Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) report.GetReportElement(n).Text))
+            report.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripItem)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+            Dim rep = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND Parent={sheet.RecID} AND ReportName='FINDRISC2'")
+            Assert.Contains("PT2=""3""", App.DBConn.GetDataXML($"ID={rep}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

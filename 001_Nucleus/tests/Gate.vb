@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports telroZo.Nucleus
+Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common
 Imports Xunit
 
@@ -18,6 +19,16 @@ Friend Module Gate
 
     ''' <summary>A new database with the practice: provider and doctor (the user).</summary>
     Friend Sub NewPractice(frontEnd As NucleusApplication.FE, name As String)
+        ' Each test is a new start of the program: the earlier test's windows go (its main window
+        ' without ending this run) and so do the panel definitions read from its database.
+        For Each old In Application.OpenForms.Cast(Of Form)().ToList()
+            If TypeOf old Is NucleusMenubar Then GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
+            old.Dispose()
+        Next
+        For Each cache In {GetType(ResourceMgr).GetField("_panels", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.ResMgr),
+                           GetType(FormManager).GetField("_forms", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.FormMgr)}
+            cache.Clear()
+        Next
         App.FrontEnd = frontEnd
         App.Ver = "1.0"
         App.SWInfo = $"Nucleus {name} {App.Ver}"
@@ -60,11 +71,6 @@ Friend Module Gate
 
     ''' <summary>Shows the main window without its start (the licence check) and logs the doctor in.</summary>
     Friend Sub ShowMenu(menu As NucleusMenubar, callBack As EventHandler)
-        ' An earlier test's main window goes without ending this run (its closing ends its program).
-        For Each old In Application.OpenForms.OfType(Of NucleusMenubar)().Where(Function(m) m IsNot menu).ToList()
-            GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
-            old.Dispose()
-        Next
         GetType(NucleusMenubar).GetField("FormLoadedEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(menu, Nothing)
         menu.Show()
         App.ExtCallBackHandler = callBack

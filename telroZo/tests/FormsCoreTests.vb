@@ -22,7 +22,7 @@ Public Class FormsCoreTests
         Assert.Equal("Ismételt eset", pnl.GetControlValue("ELL_TIP"))
 
         Dim xml = pnl.CreateXML()
-        Assert.Equal("3", XElement.Parse(xml).Attribute("ELL_TIP").Value)
+        Assert.Equal("3", XElement.Parse(xml).Attribute("_ELL_TIP").Value)
         Assert.DoesNotContain("_INFO", xml)
 
         Dim back As New nedFormPanel With {.Descriptor = pnl.Descriptor}

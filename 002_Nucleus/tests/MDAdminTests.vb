@@ -203,6 +203,29 @@ Public Class MDAdminTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD72_WatchdogAndCloudLog_TheConnectionIsWatchedAndTheFunctionsUseReported()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using site As New WebSite.WebSite(0, App.AppDataFolder)
+                App.DBConn.SetConfig("CloudLogURL", site.CloudLogUrl)
+                Dialogs.Answer(Sub(f) f.Close())
+                Click(md.MainMenu, "DATAIMP")
+                Assert.True(Dialogs.WaitFor(Function() site.CloudLog().Any(Function(r) r("Text") = "DATAIMP funkció meghívása")))
+                Assert.Equal("MD", site.CloudLog().Single()("FrontEnd"))
+            End Using
+            ' The watchdog's minutely check shows the database connection on its light.
+            Dim watch = CType(GetType(NucleusMenubar).GetField("_watchDog", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(md.MainMenu), Timer)
+            Assert.True(watch.Enabled)
+            GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(watch, {EventArgs.Empty})
+            Dim light = md.MainMenu.Controls.OfType(Of StatusStrip)().Single().Items("DBCN")
+            Assert.Equal(Drawing.Color.LimeGreen, light.BackColor)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
     ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.

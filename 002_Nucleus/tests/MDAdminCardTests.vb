@@ -515,4 +515,33 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD44_PatientCaller_RegistersCallsAndServesThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using caller As New PatientCaller.PatientCaller(0)
+                ' The practice works with the caller (its address as the start reads it).
+                App.DBConn.SetConfig("BHivoURL", caller.Url)
+                SetField(md, "Behivo", caller.Url)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                FillDialog(("ORVOS", "12345 - Dr. Teszt Elek"), ("IDOPONT", "10:30"))
+                Press(Card("Torzskarton"), "_CALLREG")
+                Assert.True(Dialogs.WaitFor(Function() caller.Queue("12345").SequenceEqual({"00001"})))
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0301")
+                Dim sheet = Card("VizsgalatiLap")
+                Dialogs.Answer(DialogResult.Yes)
+                Press(sheet, "_PACCALL")
+                Assert.True(Dialogs.WaitFor(Function() caller.Called("12345") = "00001"))
+                Press(sheet, "BtnSave")
+                Assert.True(Dialogs.WaitFor(Function() caller.Serving("12345") = "00001"))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

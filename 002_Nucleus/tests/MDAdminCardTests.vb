@@ -544,4 +544,30 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD66_ERadReportImport_TheRadiologistsReportFillsTheExam()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim studies = IO.Path.Combine(App.AppDataFolder, "vizsgalatok.xml")
+            Using erad As New ERadService.ERadService(0, studies, "erad", "erad")
+                App.DBConn.SetConfig("eRad IFACE", erad.Url)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0302")
+                Dim ctmr = Card("CTMR")
+                Press(ctmr, "BtnSave")
+                Dim accn = ctmr.GetControlValue("VIZSGADATOK", "VIZSGID")
+                Call New XElement("Studies", New XElement("Study", New XAttribute("Accn", accn), New XAttribute("Date", "2026-03-05 10:30"), New XAttribute("UID", "1.2.3"),
+                                                          New XAttribute("Status", "F"), New XAttribute("Doctor", "777 Dr. Radiológus"),
+                                                          New XElement("ObservationResult", "Koponya CT: eltérés nem látható."), New XElement("Impression", "Negatív"))).Save(studies)
+                Press(ctmr, "_ERAD")
+                Assert.Equal("Koponya CT: eltérés nem látható.", ctmr.GetControlValue("VIZSGADATOK", "LELET"))
+                Assert.Equal({"2026.03.05", "10:30"}, {ctmr.GetControlValue("VIZSGADATOK", "VIZSGDAT"), ctmr.GetControlValue("VIZSGADATOK", "VIZSGTIME")})
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -570,4 +570,25 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD67_Invoicing_TheVisitIsInvoicedToThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            ' The practice's price of a visit.
+            App.DBConn.RunSqlCmd("UPDATE SzlaCikkAr SET DefAr=12000 WHERE Megnevezes='Vizsgálat'")
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Press(sheet, "_SZAMLA")
+            Dim szla = App.DBConn.RunSqlToRow("SELECT ID, VevoNev, BruttoTotal, Teljesites FROM SzlaSzamlak")
+            Assert.Equal("Minta Mária", szla(1))
+            Assert.Equal(12000.0, CDbl(szla(2)))
+            Assert.Equal(Today, CDate(szla(3)).Date)
+            Assert.Equal("Vizsgálat", App.DBConn.RunScalarQry($"SELECT Megnevezes FROM SzlaTetelsor WHERE SzamlaId={szla(0)}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -591,4 +591,23 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD65_Laboratory_ThePatientsResultsShowByDay()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            For Each r In {("2026.03.01", "5.4"), ("2026.06.01", "6.1")}
+                App.DBConn.RunSqlAddRecord("Labor", 1, r.Item1, root, root, $"<Record><List Name=""LABORLIST""><ListItem VIZSGALAT=""Glükóz"" ERTEK=""{r.Item2}"" MEGYS=""mmol/l"" /></List></Record>")
+            Next
+            Press(sheet, "_LABOR")
+            Dim lab = Application.OpenForms.OfType(Of LaborForm)().Single()
+            Dim row = CType(lab.Grid.DataSource, DataTable).Rows.Cast(Of DataRow)().Single()
+            Assert.Equal({"Glükóz", "6.1 mmol/l", "5.4 mmol/l"}, row.ItemArray.Select(Function(v) CStr(v)))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -610,4 +610,59 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    ''' <summary>The practice becomes a gynaecology practice (specialty 04, exam sheet version 51), as its settings and the start make it.</summary>
+    Private Shared Sub Femina()
+        App.SzolgaltatoAdatok.Szakmakod = "0400"
+        App.IsFemina = True
+        App.DBConn.RunSqlCmd("UPDATE Config SET Version=51 WHERE ConfigPar='VizsgalatiLap'")
+        App.VizsgLapVersion = 51
+    End Sub
+
+    <Fact>
+    Public Sub MD62_CytologyOnSheets_TheRequestGetsItsSampleNumberAndDocument()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Femina()
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Turn(sheet, "ONKOCYT")
+            Press(sheet, "_BT1")
+            Dim p = sheet.FindPanel("ONKOCYT")
+            Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
+            Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
+            Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD63_FeminaGynaecology_TheLastMenstruationReachesThePregnancyCare()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1990.01.01", "2 - Nő", "111 111 110")
+            ' The status recorded at an earlier visit.
+            App.DBConn.RunSqlAddRecord("NgyStat", 1, "2026.01.01", root, root, "<Record ANTCP=""Pirula"" CIKLSZ=""28"" />")
+            Femina()
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0301")
+            Dim sheet = Card("VizsgalatiLap")
+            Turn(sheet, "NGYINFO")
+            Dim info = sheet.FindPanel("NGYINFO")
+            Assert.Equal({"2026.01.01", "Pirula"}, {info.GetControlValue("UTMENS"), info.GetControlValue("ANTCP")})
+            Dim lmp = Today.AddDays(-40).ToString("yyyy.MM.dd")
+            info.GetControl("UTMENS").Text = lmp
+            Assert.Equal(lmp, sheet.GetControlValue("TERHGOND", "UTMENS"))
+            Assert.Equal(lmp, sheet.GetControlValue("ONKOCYT", "UTMENS"))
+            Assert.Equal(lmp, App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='NgyStat'"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -665,4 +665,26 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD64_Labels_TheImagingExamsLabelsArePrinted()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0302")
+            Dim ctmr = Card("CTMR")
+            Press(ctmr, "BtnSave")
+            Dialogs.Answer(Sub(f)
+                               CType(f, telroZo.Common.nedReports.PrintQty).Quantity.Value = 2
+                               CType(f.AcceptButton, Button).PerformClick()
+                           End Sub)
+            Press(ctmr, "_ETIKETT")
+            ' No printer here: the label printer's pages are pictures.
+            Assert.Equal(2, IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Cimkek"), "*.png").Length)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

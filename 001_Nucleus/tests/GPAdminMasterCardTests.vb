@@ -1,0 +1,55 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports Xunit
+
+''' <summary>
+''' GP jobs 38, 39 and 46 behind the licence gate: the master card's own work (the patient
+''' deregistered from it), saving a changed card, and printing it.
+''' </summary>
+Public Class GPAdminMasterCardTests
+
+    <Fact>
+    Public Sub GP38_Deregistration_ClosesTheMasterCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(DialogResult.Yes)      ' deregister?
+        Press(card, "TKKijelentkezes")
+        card.SetControlValue("REGISZTER", "KIJELENT_IDO", Today.ToString("yyyy.MM.dd"))
+        card.FindPanel("REGISZTER").SetComboValue("KIJELENT_JC", "2")
+        Press(card, "BtnSave")
+        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={card.ExtraID}")))
+        Assert.Contains("KIJELENT_IDO", App.DBConn.GetDataXML($"ID={card.ExtraID}"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP39_SaveCard_KeepsTheChangedData()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        card.SetControlValue("SZEMADAT", "ANYJA_NEVE", "Anya Anna")
+        card.SetControlValue("ELERHETOSEG", "TELEFON", "06-30-123-4567")
+        Press(card, "BtnSave")
+        Assert.Contains("Anya Anna", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='SzemAdatok'"))
+        Assert.Contains("06-30-123-4567", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='Elerhet'"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP46_PrintCard_WritesThePatientsCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim before = Directory.GetFiles(Path.GetTempPath(), "*.rtf")
+        Dialogs.Answer(DialogResult.OK)       ' what to print: the ticked parts
+        Press(card, "BtnPrint")
+        Dim printed = Directory.GetFiles(Path.GetTempPath(), "*.rtf").Except(before).Single()
+        Dim text = PlainText(File.ReadAllText(printed))
+        Assert.Contains("Minta Mária", text)
+        Assert.Contains("111 111 110", text)
+        card.Close()
+    End Sub
+
+End Class

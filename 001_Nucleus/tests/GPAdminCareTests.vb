@@ -1,0 +1,39 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Common.nedForms.Controls
+Imports Xunit
+
+''' <summary>
+''' GP jobs 40, 42 and 44 behind the licence gate: the visit sheet's clinical work, vaccinations on
+''' the master card, sick leave.
+''' </summary>
+Public Class GPAdminCareTests
+
+    <Fact>
+    Public Sub GP42_Vaccination_RecordedAndDeletedOnTheMasterCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(Sub(f)
+                           With f.Controls.OfType(Of nedFormPanel)().Single()
+                               .SetControlValue("DATUM", "2024.10.01")
+                               .SetControlValue("Oltóanyag", "Influvac Tetra")
+                               .SetControlValue("OLT_A_SZ", "X1234")
+                           End With
+                           GPAdminMenuTests.PressCaption(f, "OK")
+                       End Sub)
+        Press(card, "UjOltas")
+        Assert.Contains("Influvac Tetra", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
+        Dim list = CType(card.FindPanel("VEDOOLTASOK").GetControl("_OLTASOK"), nedTableView)
+        Assert.Equal(1, list.TableControl.Items.Count)
+        Assert.Contains(list.TableControl.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)(), Function(s) s.Text = "Influvac Tetra")
+
+        list.TableControl.Items(0).Selected = True
+        Dialogs.Answer(DialogResult.Yes)      ' delete it?
+        Press(card, "TorlOltas")
+        Assert.Equal(0L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
+        Assert.Equal(0, list.TableControl.Items.Count)
+        card.Close()
+    End Sub
+
+End Class

@@ -36,4 +36,29 @@ Public Class GPAdminCareTests
         card.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP40_VisitSheet_VitalSignsGiveTheBMIAndAreSaved()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Dim bmi = (72 / (1.7 * 1.7)).ToString("0.0")
+        With sheet.FindPanel("VIZSGALATOK")
+            .SetControlValue("MAGASSAG", "170")
+            .SetControlValue("TESTSULY", "72")
+            .SetControlValue("VERNYOMAS", "130/85")
+            Assert.Equal(bmi, .GetControlValue("BMI"))
+        End With
+        Press(sheet, "BtnSave")
+        Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap' AND Root={card.ExtraID}"))
+        Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
+        Assert.Contains("VERNYOMAS=""130/85""", vitals)
+        Assert.Contains($"BMI=""{bmi}""", vitals)
+        sheet.Close()
+        card.Close()
+    End Sub
+
 End Class

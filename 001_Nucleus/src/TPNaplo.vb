@@ -181,7 +181,7 @@ Public Class TPNaplo
             TPNaploView.DataSource = DS.Tables("TPNaplo")
             ' Column 0 holds the RecordID. It stays in the table because every handler reads
             ' Cells(0) as the entry ID, but it is hidden from view.
-            TPNaploView.Columns(0).Width = 0
+            TPNaploView.Columns(0).Width = TPNaploView.Columns(0).MinimumWidth
             TPNaploView.Columns(0).Visible = False
             ' Widths are fractions of the grid width, for example 770 * 0.24 = 184.8, which
             ' becomes 185. The fractions add up to 1.225 of the grid width.
@@ -198,9 +198,9 @@ Public Class TPNaplo
     End Sub
 
     Private Sub TPNaploView_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles TPNaploView.ColumnWidthChanged
-        ' This keeps the hidden ID column at zero width whenever a column width changes.
+        ' This keeps the hidden ID column at its narrowest whenever a column width changes.
         If e.Column.Index = 0 Then
-            e.Column.Width = 0
+            e.Column.Width = e.Column.MinimumWidth
         End If
     End Sub
 

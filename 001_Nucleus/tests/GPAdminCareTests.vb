@@ -61,4 +61,50 @@ Public Class GPAdminCareTests
         card.Close()
     End Sub
 
+    ''' <summary>Puts the visit sheet's patient on sick leave: the new sheet with its reason, saved.</summary>
+    Private Shared Function SickLeave(sheet As nedForm, bno As String) As nedForm
+        Dim before = Application.OpenForms.OfType(Of nedForm)().ToList()
+        Press(sheet, "TappenzreVetel")
+        Dim tp = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) Not before.Contains(f))
+        With tp.FindPanel("TAPPENZNAPLO")
+            .SetControlValue("BNO", bno)
+            .SetComboValue("FELV_MOD", "E")
+            .SetComboValue("TP_JELL", "0")
+        End With
+        Press(tp, "BtnSave")
+        Return tp
+    End Function
+
+    <Fact>
+    Public Sub GP44_SickLeave_OpenedClosedAndListedInTheLog()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim tp = SickLeave(sheet, "J0690")
+        Assert.Equal({"0001", "Minta Mária"}, {tp.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"), tp.GetControlValue("TAPPENZNAPLO", "NEV")})
+        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE Type='TáppénzesLap' AND Root={card.ExtraID}")))
+
+        ' Closed: fit for work from tomorrow.
+        Press(tp, "_TPLEZARAS")
+        tp.SetControlValue("TP_LEZARAS", "LezarDatum", Today.ToString("yyyy.MM.dd"))
+        tp.FindPanel("TP_LEZARAS").SetComboValue("MEGSZ_MOD", "K")
+        Press(tp, "BtnSave")
+        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE RecordID={tp.RecID}")))
+        tp.Close()
+        Dim second = SickLeave(sheet, "M5450")
+        Assert.Equal("0002", second.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"))
+
+        Press(second, "BetegTPNaplok")
+        Dim naplo = CType(App.AppForms.TPNaplo, Global.Nucleus.TPNaplo)
+        Dim rows = naplo.TPNaploView.Rows.Cast(Of DataGridViewRow)()
+        Assert.Equal({"0001 J0690", "0002 M5450"}, rows.Select(Function(r) $"{r.Cells(2).Value} {r.Cells(7).Value}".Trim(" "c, "-"c)).OrderBy(Function(s) s))
+        naplo.Close()
+        second.Close()
+        sheet.Close()
+        card.Close()
+    End Sub
+
 End Class

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports telroZo.Common.nedForms
+Imports telroZo.Common.nedForms.Controls
 Imports Xunit
 
 ''' <summary>
@@ -34,6 +35,31 @@ Public Class GPAdminMasterCardTests
         Press(card, "BtnSave")
         Assert.Contains("Anya Anna", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='SzemAdatok'"))
         Assert.Contains("06-30-123-4567", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='Elerhet'"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP43_Documents_ListedOnTheCardAndOneDeleted()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
+        Application.OpenForms.OfType(Of nedForm)().Single().Close()
+        Dim scan = Path.Combine(App.AppDataFolder, "lelet.pdf")
+        File.WriteAllText(scan, "%PDF-1.4")
+        App.AddFileToArchive(root, 0, scan, "Lelet", "Röntgen lelet", "2024.03.01", 0)
+        App.AddFileToArchive(root, 0, scan, "Zárójelentés", "Belgyógyászat", "2024.05.01", 0)
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "Btn02")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim docs = CType(card.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), nedTableView).TableControl
+        Assert.Equal({"Belgyógyászat", "Röntgen lelet"}, docs.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
+        Dim archived = Path.Combine(App.ArchiveFolder, CStr(App.DBConn.RunScalarQry("SELECT ArchiveFile FROM Dokumentumok WHERE Description='Röntgen lelet'")).Replace("\"c, Path.DirectorySeparatorChar))
+        Assert.True(File.Exists(archived))
+        docs.Items(1).Selected = True
+        Press(card, "DokDelete")
+        Assert.Equal({"Belgyógyászat"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
+        Assert.False(File.Exists(archived))
+        Assert.Equal(1, docs.Items.Count)
         card.Close()
     End Sub
 

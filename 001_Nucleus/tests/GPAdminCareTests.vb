@@ -61,6 +61,32 @@ Public Class GPAdminCareTests
         card.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP41_Prescribing_TheDrugIsSavedOnTheSheet()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        Dialogs.Answer(Sub(f)
+                           For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                               f.Controls(fld.Item1).Text = fld.Item2
+                           Next
+                           GPAdminMenuTests.PressCaption(f, "Mentés")
+                       End Sub)
+        Press(sheet, "UjAkutGyszer")
+        Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
+        Assert.Contains("Algopyrin", App.DBConn.GetDataXML($"ID={rec}"))
+        Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
+        Assert.Equal(1, list.Items.Count)
+        sheet.Close()
+        card.Close()
+    End Sub
+
     ''' <summary>Puts the visit sheet's patient on sick leave: the new sheet with its reason, saved.</summary>
     Private Shared Function SickLeave(sheet As nedForm, bno As String) As nedForm
         Dim before = Application.OpenForms.OfType(Of nedForm)().ToList()

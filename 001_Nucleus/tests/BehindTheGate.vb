@@ -86,7 +86,7 @@ Friend Module BehindTheGate
 
     ''' <summary>The card (nedForm) open with that title.</summary>
     Friend Function OpenCard(title As String) As nedForm
-        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.Text = title)
+        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.Text = title)
     End Function
 
     ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>

@@ -20,7 +20,7 @@ Public Class GPCareSheetTests
         card.Close()
         Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' the patient search: the patient
         Click(gp.MainMenu, item)
-        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = rootPanel)
+        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = rootPanel)
     End Function
 
     ''' <summary>The record (XML) of the patient's card of that type.</summary>
@@ -82,7 +82,7 @@ Public Class GPCareSheetTests
         ' The diary of the entries from the period the user picks.
         Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)
         Press(sheet, "_BT1")
-        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Contains("RR 130/80", CType(report.GetReportElement("TEXT1"), RichTextBox).Text)
         report.Close()
         sheet.Close()

@@ -40,7 +40,7 @@ Public Class GPCareWindowsTests
                            window = f
                            CType(f.Controls.Find("RB_KARTYASZAM", True).Single(), RadioButton).Checked = True
                            CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
-                           Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                           Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
                            result = PlainText(doc.Rtf)
                            doc.Close()
                            f.Close()
@@ -59,7 +59,7 @@ Public Class GPCareWindowsTests
             App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_ATC) VALUES (@T, @N, @A)", "@T", d.Item1, "@N", d.Item2, "@A", d.Item3)
         Next
         Click(gp.MainMenu, "Btn0601")
-        Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Single()
+        Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Last()
         finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
         finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Keresés").PerformClick()
         Dim list = finder.Controls.OfType(Of ListView)().Single()

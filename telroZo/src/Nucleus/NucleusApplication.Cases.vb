@@ -323,7 +323,7 @@ Namespace telroZo.Nucleus
 #Region "Practice community"
 
         ''' <summary>
-        ''' Records a saved exam sheet as an activity of the practice community (EVNT group 'PK',
+        ''' Records a saved exam sheet (no other card) as an activity of the practice community (EVNT group 'PK',
         ''' type 'V', REF the sheet, KEY the community's identifier, the sheet's day). True when it
         ''' was recorded now, so the sheet must be sent to the EESZT again with the community.
         ''' </summary>
@@ -334,8 +334,9 @@ Namespace telroZo.Nucleus
             If rec <= 0 Then Return False
             If DBConn.DBClient.RunParametricScalar("SELECT TOP(1) 1 FROM EVNT WHERE EVG='PK' AND EVT='V' AND REF=@R", "@R", rec) IsNot Nothing Then Return False
             Dim day = Today
-            Dim open = DBConn.DBClient.RunParametricScalar("SELECT DateOpen FROM Kartonok WHERE RecordID=@R", "@R", rec)
-            If open IsNot Nothing AndAlso Not IsDBNull(open) Then Date.TryParseExact(CStr(open).Trim(), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, day)
+            Dim open = DBConn.DBClient.RunParametricScalar("SELECT DateOpen FROM Kartonok WHERE RecordID=@R AND Type='VizsgalatiLap'", "@R", rec)
+            If open Is Nothing Then Return False
+            If Not IsDBNull(open) Then Date.TryParseExact(CStr(open).Trim(), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, day)
             Return EllEvent.SaveNewEvent(DBConn.DBClient, root, "PK", "V", day, rec, SzolgaltatoAdatok.PKAzon, "", LoggedInUser.Praxis) > 0
         End Function
 

@@ -1,0 +1,114 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' GP jobs behind the licence gate that keep a journal or list of the practice: indicators,
+''' infectious-disease reports, the practice community's activities and the calendars.
+''' </summary>
+Public Class GPCareJournalTests
+
+    Private Shared Iterator Function AllControls(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y In AllControls(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    <Fact>
+    Public Sub GP12_Indicators_ShowEachPatientsIndicators()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        ' NEAK's indicator bits of the patients (two bits each: 3 done, 1 or 2 due).
+        App.DBConn.RunSqlCmd("UPDATE TAJ SET Indikacio=3 WHERE TAJ='111 111 110'")
+        App.DBConn.RunSqlCmd("UPDATE TAJ SET Indikacio=4 WHERE TAJ='333 333 330'")
+        Dim rows As New List(Of String)
+        Dialogs.Answer(Sub(f)
+                           GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                           For Each it As ListViewItem In CType(f.Controls.Find("IndikatorList", True).Single(), ListView).Items
+                               rows.Add(String.Join("|", it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(4).Select(Function(s) s.Text)))
+                           Next
+                           f.Close()
+                       End Sub)
+        Click(gp.MainMenu, "Btn0106")
+        Assert.Equal({"Minta Mária (1950.01.01)|111 111 110|+|", "Teszt Tamás (1960.02.02)|333 333 330||!"}, rows)
+    End Sub
+
+    <Fact>
+    Public Sub GP14_InfectiousDiseaseReport_BuildsTheReportsDocument()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
+        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavirus enteritis')")
+        Dim listed As String = ""
+        Dialogs.Answer(Sub(f)
+                           Dim bno = f.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
+                           bno.Text = "A0800"
+                           f.BeginInvoke(Sub()
+                                             ButtonOf(f, "Új bejelentés").PerformClick()
+                                             ButtonOf(f, "Beküldés").PerformClick()
+                                             listed = String.Join("|", f.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Click(gp.MainMenu, "Btn0105")
+        Assert.Equal($"{Today:yyyy.MM.dd}|Minta Mária|111 111 110|A0800|12345|Beküldetlen", listed)
+        Dim doc = App.DBConn.GetDataXML("RecordType='EESZTDoc' AND RecordKey='FertozoJelentes'")
+        Assert.Equal("111 111 110", XElement.Parse(doc).Element("Beteg").@TAJ)
+        Assert.Equal(root, CLng(App.DBConn.RunScalarQry("SELECT Root FROM Data WHERE RecordType='EESZTDoc'")))
+    End Sub
+
+    <Fact>
+    Public Sub GP15_PracticeCommunity_ListsThePatientsSeen()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        App.SzolgaltatoAdatok.PKAzon = "PK0001"
+        For Each p In {("Minta", "Mária", "111 111 110"), ("Teszt", "Tamás", "333 333 330")}
+            Dim card = NewPatient(gp, p.Item1, p.Item2, "1950.01.01", "2 - Nő", p.Item3)
+            Press(card, "UjVizsgalat")
+            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last()
+            Press(sheet, "BtnSave")
+            sheet.Close()
+            card.Close()
+        Next
+        Click(gp.MainMenu, "Btn0109")
+        Dim journal = CType(App.AppForms.Praxiskoz, Naplo)
+        Assert.Equal({"Minta Mária", "Teszt Tamás"}, journal.GridData.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Név"))))
+        Assert.All(journal.GridData.Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal("12345", CStr(r("Orvos"))))
+        journal.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP20_Calendar_KeepsTheDaysEventAndThePatientsOwn()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        ' The practice calendar: a new event of the day, and the day's traffic log.
+        Click(gp.MainMenu, "Btn07")
+        Dim cal = Application.OpenForms.OfType(Of NaptarForm)().Last()
+        ButtonOf(cal, "Új esemény").Parent.Controls.OfType(Of TextBox)().Single().Text = "Team meeting"
+        ButtonOf(cal, "Új esemény").PerformClick()
+        Dim views = AllControls(cal).OfType(Of ListView)().ToList()
+        Assert.Equal("Team meeting", views(0).Items(0).SubItems(2).Text)
+        Assert.Equal("Minta Mária (1950.01.01)", views(1).Items(0).Text)
+        cal.Close()
+        ' The patient's own calendar from the master card.
+        Dim patientEvents As New List(Of String)
+        Dialogs.Answer(Sub(f)
+                           ButtonOf(f, "Új esemény").Parent.Controls.OfType(Of TextBox)().Single().Text = "Kontroll"
+                           ButtonOf(f, "Új esemény").PerformClick()
+                           patientEvents.AddRange(f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+                           ButtonOf(f, "Bezár").PerformClick()
+                       End Sub)
+        Press(card, "BetegNaptar")
+        Assert.Equal({"Kontroll"}, patientEvents)
+        card.Close()
+    End Sub
+
+End Class

@@ -22,13 +22,11 @@ Public Class UGYEESZTTests
     Private Shared Function SignIn(ugy As NucleusUGY) As String
         Click(ugy.MainMenu, "Btn12")
         Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Single()
-        AllButtons(login).First(Function(b) b.Text = "Bejelentkezés").PerformClick()
+        Sheets.AllButtons(login).First(Function(b) b.Text = "Bejelentkezés").PerformClick()
         Return String.Join(" ", AllLabels(login))
     End Function
 
-    Private Shared Function AllButtons(c As Control) As IEnumerable(Of Button)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Button, {CType(x, Button)}, AllButtons(x)))
-    End Function
+
 
     Private Shared Function AllLabels(c As Control) As IEnumerable(Of String)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Label, {x.Text}, AllLabels(x)))

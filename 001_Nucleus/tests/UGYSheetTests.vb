@@ -225,4 +225,62 @@ Public Class UGYSheetTests
         Assert.Equal(Today, CDate(App.DBConn.RunScalarQry($"SELECT Printed FROM Receptek WHERE Parent={f.RecID}")).Date)
     End Sub
 
+    ''' <summary>Chooses a template in the template list.</summary>
+    Friend Shared Sub ChooseTemplate(w As Form, name As String)
+        w.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) CStr(i.Tag) = name).Selected = True
+        AllButtons(w).Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+    End Sub
+
+    ''' <summary>Every button of a window, however deep.</summary>
+    Friend Shared Function AllButtons(c As Control) As IEnumerable(Of Button)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Button, {CType(x, Button)}, AllButtons(x)))
+    End Function
+
+    ''' <summary>Clicks the save button of a document window's tool bar.</summary>
+    Friend Shared Sub SaveDocument(w As Form)
+        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub UGY08_Documents_ReferralWrittenOnTheSheetIsStoredAndListed()
+        Dim ugy = Begin()
+        Dim f = SavedSheet(ugy)
+        Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))
+        Press(f, "_UJIRAT")
+        Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        Assert.Contains("Beteg: Minta Mária (TAJ: 111 111 110, szül.: 1950.01.01)", rep.GetReportElement("SZOVEG").Text)
+        Dim p = rep.GetReportPanel()
+        p.SetControlValue("TOV_OK", "Kórházi felvétel")
+        p.SetControlValue("KGY_NEV", "Szent János Kórház")
+        SaveDocument(rep)
+        Dim doc = App.DBConn.RunSqlToRow($"SELECT ID, Description, FormDataRecID FROM Dokumentumok WHERE Parent={f.RecID}")
+        Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
+        Assert.Contains("Szent János Kórház", App.DBConn.GetDataXML("ID=" & CLng(doc(2))))
+
+        ' The sheet opened again lists the referral.
+        rep.Close()
+        f.Close()
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
+        Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim list = CType(again.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
+        Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+    End Sub
+
+    <Fact>
+    Public Sub UGY08_Documents_CertificateFromTheMenuForAPatient()
+        Dim ugy = Begin()
+        SavedSheet(ugy).Close()
+        Dialogs.Answer(Sub(w) ChooseTemplate(w, "OrvosiIgazolas"))
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta"
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(ugy.MainMenu, "Btn05")
+        Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        Assert.StartsWith("Igazolom, hogy Minta Mária (szül.: 1950.01.01, TAJ: 111 111 110)", rep.GetReportElement("SZOVEG").Text)
+        SaveDocument(rep)
+        Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
+        Assert.Equal("Orvosi igazolás", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={patient}")))
+    End Sub
+
 End Class

@@ -42,10 +42,12 @@ Namespace telroZo.Nucleus.Common.DataModel
             Return New Record With {.ID = n(r(0)), .RecordType = s(r(1)), .Version = CInt(n(r(2))), .RecordKey = s(r(3)), .Root = n(r(4)), .Parent = n(r(5)), .Xml = s(r(6))}
         End Function
 
-        ''' <summary>The root of the record with that ID; 0 when none.</summary>
+        ''' <summary>The root of the record with that ID: the record itself when it has none (a card's root record, e.g. an on-call sheet); 0 when there is no such record.</summary>
         Public Shared Function GetRoot(id As Long) As Long
             Dim v = Client.RunParametricScalar("SELECT Root FROM Data WHERE ID=@ID", "@ID", id)
-            Return If(v Is Nothing OrElse IsDBNull(v), 0L, Convert.ToInt64(v))
+            If v Is Nothing Then Return 0L
+            Dim root = If(IsDBNull(v), 0L, Convert.ToInt64(v))
+            Return If(root = 0, id, root)
         End Function
 
         ''' <summary>Replaces the XML of the record with that ID; True when a row changed.</summary>

@@ -143,10 +143,11 @@ Namespace telroZo.Nucleus
         ''' counts as unchanged and RecordID holds the row. False after a message on failure.
         ''' </summary>
         ''' <param name="docDate">The document's date, yyyy.MM.dd (LastUpdated; today when empty).</param>
-        ''' <param name="formDataXml">Values of the report's panel, stored as a 'FormData' record (none when empty).</param>
+        ''' <param name="formDataXml">Values of the report's panel, stored as a 'FormData' record keyed by the panel's name (Nothing: the values of the report's own panel, if it has one).</param>
         Public Function SaveReportToDB(report As nedReportForm, Optional docDate As String = Nothing, Optional formDataXml As String = Nothing) As Boolean
             If report Is Nothing Then Return False
-            Dim id = SaveDocument(report.RecordID, report.ReportName, report.ReportVersion, report.RootID, report.ParentID, report.DocumentType, report.DocumentTitle, report.CreateXML(), formDataXml, docDate)
+            Dim pnl = report.GetReportPanel()
+            Dim id = SaveDocument(report.RecordID, report.ReportName, report.ReportVersion, report.RootID, report.ParentID, report.DocumentType, report.DocumentTitle, report.CreateXML(), If(formDataXml, pnl?.CreateXML()), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False
             report.RecordID = id
             report.Changed = False
@@ -160,14 +161,15 @@ Namespace telroZo.Nucleus
         Public Function SaveRTFDocToDB(doc As RTFDocument, Optional docDate As String = Nothing) As Boolean
             If doc Is Nothing Then Return False
             Dim rec As New XElement("Record", New XAttribute("text", doc.Rtf))
-            Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), Nothing, docDate)
+            Dim pnl = doc.GetReportPanel()
+            Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), pnl?.CreateXML(), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False
             doc.RecordID = id
             Return True
         End Function
 
-        ''' <summary>Writes or rewrites a stored document; its Dokumentumok ID, -1 after a message.</summary>
-        Private Function SaveDocument(docID As Long, name As String, version As Integer, root As Long, parent As Long, docType As String, title As String, xml As String, formXml As String, docDate As String) As Long
+        ''' <summary>Writes or rewrites a stored document; its Dokumentumok ID, -1 after a message. The panel values are keyed by formKey (else the template's name).</summary>
+        Private Function SaveDocument(docID As Long, name As String, version As Integer, root As Long, parent As Long, docType As String, title As String, xml As String, formXml As String, docDate As String, Optional formKey As String = Nothing) As Long
             If DBConn Is Nothing Then Return -1
             Dim dt As Date
             If Not Date.TryParseExact(If(docDate, "").Trim(), "yyyy.MM.dd", CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then dt = Now
@@ -183,9 +185,9 @@ Namespace telroZo.Nucleus
             End If
             If ok AndAlso Not String.IsNullOrEmpty(formXml) Then
                 If formID > 0 Then
-                    ok = DBConn.RunSqlUpdtRecord(formID, "FormData", version, name, root, parent, formXml) > 0
+                    ok = DBConn.RunSqlUpdtRecord(formID, "FormData", version, If(formKey, name), root, parent, formXml) > 0
                 Else
-                    formID = DBConn.RunSqlAddRecord("FormData", version, name, root, parent, formXml)
+                    formID = DBConn.RunSqlAddRecord("FormData", version, If(formKey, name), root, parent, formXml)
                     ok = formID > 0
                 End If
             End If

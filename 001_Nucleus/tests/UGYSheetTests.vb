@@ -283,4 +283,35 @@ Public Class UGYSheetTests
         Assert.Equal("Orvosi igazolás", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={patient}")))
     End Sub
 
+    <Fact>
+    Public Sub UGY09_Archive_FileIsArchivedAndSheetDocumentsOpenAndDelete()
+        Dim ugy = Begin()
+        Dim f = SavedSheet(ugy)
+        ' A file dropped on the documents table goes into the patient's archive.
+        Dim table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
+        Dim file = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
+        IO.File.WriteAllText(file, "%PDF-1.4 lelet")
+        ugy.CallBack(table, New nedEventArgs(EventTypes.AddArchiveFile, 0) With {.Refer = file})
+        Dim archived = App.DBConn.RunSqlToRow($"SELECT Description, ArchiveFile FROM Dokumentumok WHERE Root={f.RecID}")
+        Assert.Equal("lelet", CStr(archived(0)))
+        Assert.True(IO.File.Exists(IO.Path.Combine(App.ArchiveFolder, CStr(archived(1)))))
+
+        ' A certificate written on the sheet is listed with it, opens and is deleted.
+        Dialogs.Answer(Sub(w) ChooseTemplate(w, "OrvosiIgazolas"))
+        Press(f, "_UJIRAT")
+        Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        SaveDocument(rep)
+        rep.Close()
+        f.Close()
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
+        f = Application.OpenForms.OfType(Of nedForm)().Single()
+        table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
+        Assert.Equal(1, table.TableControl.Items.Count)
+        table.TableControl.Items(0).Selected = True
+        Press(f, "_DOKOPEN")
+        Assert.Contains("Igazolom, hogy Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
+        Press(f, "_DOKDELETE")
+        Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Parent={f.RecID}")))
+    End Sub
+
 End Class

@@ -438,7 +438,7 @@ Partial Public Class NucleusUGY
         ' The Kartonok row and the EESZT case send happen only once, the first time this record ID
         ' is saved.
         If NucleusApp.DBConn.RunScalarQry("SELECT 1 FROM Kartonok WHERE RecordID=" & VizsgID) Is Nothing Then
-            NucleusApp.DBConn.RunSqlCmd("INSERT INTO Kartonok (RecordID, ROOT, Type, DateOpen, ExtraID) " & "VALUES(" & VizsgID & "," & JdRecID & ",'" & DType & "', '" & LastMod & "'," & PersonID & ")")
+            NucleusApp.DBConn.RunSqlCmd("INSERT INTO Kartonok (RecordID, ROOT, Type, DateOpen, ExtraID, Prx) " & "VALUES(" & VizsgID & "," & JdRecID & ",'" & DType & "', '" & LastMod & "'," & PersonID & "," & NucleusApp.LoggedInUser.Praxis & ")")
             DirectCast(NucleusApp.AppForms.Naptar, NaptarForm)?.RefreshForgNaplo()
 
             If EESZTFunctions.EESZTEnabled(False) Then

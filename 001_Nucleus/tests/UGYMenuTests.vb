@@ -41,4 +41,36 @@ Public Class UGYMenuTests
         Assert.Equal("DÖR rendelkezések felülbírálása nyilatkozat", doc.Title)
     End Sub
 
+    ''' <summary>The text of the document window with that title, shown now.</summary>
+    Friend Shared Function DocumentText(titleStart As String) As String
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single(Function(d) d.Title.StartsWith(titleStart))
+        Return doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+    End Function
+
+    <Fact>
+    Public Sub UGY13_Statistics_VisitsPerTownFromTheMenu()
+        Dim ugy = Sheets.Begin()
+        For Each p In {("111 111 110", "Minta", "Szeged"), ("123 456 788", "Kovács", "Pécs"), ("888 888 880", "Nagy", "Pécs")}
+            Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
+            f.FindPanel("CIM").SetControlValue("HELYSEG", p.Item3)
+            Sheets.Press(f, "BtnSave")
+        Next
+        Dim text As String = Nothing
+        Dialogs.Answer(Sub(w)
+                           Ctl(Of RadioButton)(w, "RB_FORG2").Checked = True
+                           Ctl(Of DateTimePicker)(w, "TO_FORG2").Value = Today
+                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                           text = DocumentText("Esetszámok")
+                           w.Close()
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0104")
+        Assert.Matches("Pécs\s+0\s+2\s+2", text)
+        Assert.Matches("Szeged\s+0\s+1\s+1", text)
+    End Sub
+
+    ''' <summary>The control of a window with that name, however deep.</summary>
+    Friend Shared Function Ctl(Of T As Control)(w As Control, name As String) As T
+        Return w.Controls.Find(name, True).OfType(Of T)().Single()
+    End Function
+
 End Class

@@ -58,6 +58,8 @@ Friend Module BehindTheGate
         Program.UGY = New Global.Nucleus.NucleusUGY
         Dim ugy = Program.UGY
         ShowMenu(ugy.MainMenu, Handler(ugy, "CallBack"))
+        ' A licensed practice runs outside demo mode (the licence step's LoadAndSetLicence clears it for a real provider).
+        App.DemoMode = False
         ugy.Ugyeletvezeto = New Orvos(App.DBConn.GetDataXML("RecordType='Orvos' And Version=1"))
         If App.LoggedInUser.UserLevel < 3 Then ugy.OrvosAdatok = App.LoggedInUser.OrvosInfo
         Run(ugy, "CheckDBVer")
@@ -66,6 +68,8 @@ Friend Module BehindTheGate
         Next
         App.PuphaDBDate = CStr(App.DBConn.RunScalarQry("SELECT ConfigString From Config WHERE ConfigPar='PUPHA_Dátum'"))
         App.SetArchiveFile()
+        ugy.MainMenu.SetLayout(App.GUI.MBarX, App.GUI.MBarY, App.GUI.MBarLayout = 1)
+        ugy.MainMenu.BarStyle = App.GUI.MenuStyle
         App.InitTAJCheck(0, ugy.OJOTEUser, ugy.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Nothing)
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()

@@ -73,4 +73,34 @@ Public Class UGYMenuTests
         Return w.Controls.Find(name, True).OfType(Of T)().Single()
     End Function
 
+    <Fact>
+    Public Sub UGY14_Reports_MonthlyOnCallReportIsWritten()
+        Dim ugy = Sheets.Begin()
+        ' The NEAK files are named from the provider's nine-character identifier.
+        App.SzolgaltatoAdatok.Azonosito = "112233445"
+        For Each p In {("111 111 110", "Minta"), ("123 456 788", "Kovács")}
+            Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
+            f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_OK", "2")
+            f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_HELY", "2 - A beteg lakásán")
+            Sheets.Press(f, "BtnSave")
+        Next
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "jelentes")
+        IO.Directory.CreateDirectory(folder)
+        Dialogs.Answer(Sub(w)
+                           Ctl(Of CheckBox)(w, "B300JEL").Checked = True
+                           Ctl(Of MaskedTextBox)(w, "B300TOLEV").Text = Today.ToString("yyyy")
+                           Ctl(Of MaskedTextBox)(w, "B300TOLHO").Text = Today.ToString("MM")
+                           Ctl(Of TextBox)(w, "KimenetiFolder").Text = folder
+                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0108")
+        Dim file = IO.Path.Combine(folder, "U0113445." & Today.ToString("yyyy").Substring(3) & Today.ToString("MM"))
+        Assert.True(IO.File.Exists(file), String.Join("|", Dialogs.Messages))
+        Dim lines = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding(852))
+        ' A visit line: the log number, the doctor, the TAJ, … the place and the reason of care.
+        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("U_100 ")))
+        Assert.Contains(lines, Function(l) l.Contains("12345111111110") AndAlso l.Contains("Minta Anna") AndAlso l.Contains(Today.ToString("yyyyMMdd") & "22"))
+        Assert.Contains("Jelentések: A havi ügyeleti jelentés elkészült.", Dialogs.Messages)
+    End Sub
+
 End Class

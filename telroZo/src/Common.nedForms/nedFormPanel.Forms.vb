@@ -245,7 +245,8 @@ Namespace telroZo.Common.nedForms
         ''' The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;;
         ''' a combo box filled with code/text entries gives its code, a list its rows as
         ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
-        ''' name starts with "_" only show data and are left out.
+        ''' name starts with "_" only show data and are left out; a combo box's code and a memo's plain
+        ''' text are also written as "_NAME", the form the reports read.
         ''' </summary>
         Public Function CreateXML() As String
             Dim rec As New XElement("Record")
@@ -267,6 +268,9 @@ Namespace telroZo.Common.nedForms
                 Else
                     rec.SetAttributeValue(c.Name, GetControlValue(c.Name))
                 End If
+                ' The twin "_NAME" the reports read: a choice's code, a memo's plain text.
+                If TypeOf c Is ComboBox Then rec.SetAttributeValue("_" & c.Name, GetComboValue(c.Name))
+                If TypeOf c Is RichTextBox Then rec.SetAttributeValue("_" & c.Name, c.Text)
             Next
             Return rec.ToString(SaveOptions.DisableFormatting)
         End Function

@@ -155,8 +155,10 @@ Namespace telroZo.Nucleus.Common.DBConnection
             Return If(v Is Nothing OrElse IsDBNull(v), Nothing, Convert.ToString(v))
         End Function
 
-        ''' <summary>Data.XML of the first row matching the WHERE condition, Nothing when none.</summary>
+        ''' <summary>Data.XML of the first row matching the WHERE condition (a bare number: the row with that ID), Nothing when none.</summary>
         Public Function GetDataXML(where As String) As String
+            Dim id As Long
+            If Long.TryParse(where, id) Then Return GetDataXML(id)
             Return AsText(DBClient.RunScalarQry("SELECT XML FROM Data WHERE " & where))
         End Function
 

@@ -29,12 +29,22 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             End Get
         End Property
 
-        ''' <summary>True while the card's root panel holds changes not yet saved (<see cref="RootPanelChanged"/>).</summary>
-        Public ReadOnly Property RootChanged As Boolean
+        ''' <summary>The card got its record ID on its first saving.</summary>
+        Public Sub UpdateId(newID As Long)
+            ID = newID
+        End Sub
 
-        ''' <summary>Tells the card whether its root panel holds unsaved changes; the front-ends clear it as they save the card.</summary>
-        Public Sub RootPanelChanged(changed As Boolean)
-            _RootChanged = changed
+        ''' <summary>Saves what the card holds besides its panels (nothing, unless the card keeps lists).</summary>
+        Public Overridable Sub SaveAll()
+        End Sub
+
+        ''' <summary>
+        ''' The card's root panel changed (the card is being saved): the patient's data are read
+        ''' again, at once with <paramref name="reload"/>, else on next use.
+        ''' </summary>
+        Public Sub RootPanelChanged(reload As Boolean)
+            _PersonalData = Nothing
+            If reload Then _PersonalData = PersonalData
         End Sub
 
     End Class

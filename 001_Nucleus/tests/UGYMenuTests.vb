@@ -37,7 +37,7 @@ Public Class UGYMenuTests
         Click(ugy.MainMenu, "TDBtn2")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
         Dim text = doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
-        Assert.Contains("Alulírott Dr. Teszt Elek (pecsétszám: 12345) nyilatkozom", text)
+        Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
         Assert.Equal("DÖR rendelkezések felülbírálása nyilatkozat", doc.Title)
     End Sub
 

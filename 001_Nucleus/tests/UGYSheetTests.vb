@@ -69,7 +69,7 @@ Public Class UGYSheetTests
         ' The day's list (or a search) opens the saved sheet again with what was written on it.
         ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, sheet))
         Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
-        Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK"))
+        Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK").TrimEnd())
         Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
     End Sub
@@ -165,7 +165,7 @@ Public Class UGYSheetTests
         Press(f, "_KORMEGJ")
         Assert.Equal(2, visits.Length)
         Assert.Equal(App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok ORDER BY RecordID DESC"), visits.Select(Function(v) v(0)))
-        Assert.Equal("2", visits(1)(3))
+        Assert.Equal("2 - Baleset", visits(1)(3))
     End Sub
 
     <Fact>

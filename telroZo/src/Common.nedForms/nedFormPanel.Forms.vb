@@ -247,8 +247,7 @@ Namespace telroZo.Common.nedForms
         ''' a combo box gives the text shown as NAME and its code as _NAME, a memo its RTF as NAME
         ''' and its plain text as _NAME, a list its rows as
         ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
-        ''' name starts with "_" only show data and are left out; a combo box's code and a memo's plain
-        ''' text are also written as "_NAME", the form the reports read.
+        ''' name starts with "_" only show data and are left out.
         ''' </summary>
         Public Function CreateXML() As String
             Dim rec As New XElement("Record")
@@ -274,9 +273,6 @@ Namespace telroZo.Common.nedForms
                 Else
                     rec.SetAttributeValue(c.Name, GetControlValue(c.Name))
                 End If
-                ' The twin "_NAME" the reports read: a choice's code, a memo's plain text.
-                If TypeOf c Is ComboBox Then rec.SetAttributeValue("_" & c.Name, GetComboValue(c.Name))
-                If TypeOf c Is RichTextBox Then rec.SetAttributeValue("_" & c.Name, c.Text)
             Next
             Return rec.ToString(SaveOptions.DisableFormatting)
         End Function

@@ -56,4 +56,58 @@ Public Class UGYEESZTTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UGY11_CovidTests_RapidTestIsRecordedAndSentToEESZT()
+        Dim ugy = Sheets.Begin()
+        Using s = Server()
+            SignIn(ugy)
+            Sheets.SavedSheet(ugy).Close()
+            Dialogs.Answer(Sub(w)
+                               w.Controls.OfType(Of QueryPanel)().Single().Term = "111 111 110"
+                               Dim result = w.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of ComboBox)().Single()
+                               result.SelectedItem = "Pozitív"
+                               Dim save = Sheets.AllButtons(w).Single(Function(b) b.Text = "Gyorsteszt rögzítése")
+                               w.BeginInvoke(New Action(Sub()
+                                                            save.PerformClick()
+                                                            w.Close()
+                                                        End Sub))
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0311")
+            Assert.Contains("A gyorsteszt eredménye rögzítve, beküldése elindult.", String.Join("|", Dialogs.Messages))
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RT")))
+            Dim sent = s.Submissions.Single(Function(x) x.@Type = "RT").ToString()
+            Assert.Contains("Pozitív", sent)
+            Assert.Contains("111 111 110", sent)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UGY12_InfectiousDiseaseReport_IsQueuedForEESZT()
+        Dim ugy = Sheets.Begin()
+        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavírus okozta bélhurut')")
+        Sheets.SavedSheet(ugy).Close()
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(w)
+                           Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
+                           bno.Text = "A0800"
+                           Dim press = Sub(t As String) Sheets.AllButtons(w).Single(Function(b) b.Text = t).PerformClick()
+                           w.BeginInvoke(New Action(Sub()
+                                                        press("Új bejelentés")
+                                                        press("Beküldés")
+                                                        listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
+                                                        w.Close()
+                                                    End Sub))
+                           End Sub)
+        ' The patient finder opened by "Új bejelentés".
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta"
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0105")
+        ' The report waits in the EESZT queue with its structured document.
+        Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
+        Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
+        Assert.Contains("A0800", App.DBConn.GetDataXML(CLng(doc)))
+    End Sub
+
 End Class

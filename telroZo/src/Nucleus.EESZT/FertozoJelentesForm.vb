@@ -110,7 +110,8 @@ Namespace telroZo.Nucleus.EESZT
             Dim kereso = NucleusApplication.NucleusApp.AppForms.BetegKereso
             Dim root = If(kereso Is Nothing, 0L, CLng(kereso.ShowDlg(False)))
             If root <= 0 Then Return
-            Dim p = DB.GetDataXML(root, "SzemAdatok")
+            ' The personal data hang under the patient's root (the on-call search gives the record itself).
+            Dim p = DB.GetDataXML(DataModel.Data.GetRoot(root), "SzemAdatok")
             Dim a = Function(n As String) XmlFunctions.GetXMLAttribute(p, n)
             Dim x As New XElement("Record", New XAttribute("CSOPORT", ""), New XAttribute("DATUM", _datum.Value.ToString("yyyy.MM.dd")),
                 New XAttribute("TAJSZAM", a("TAJSZAM")), New XAttribute("NEV", $"{a("CSALADI_NEV")} {a("KERESZTNEV")}".Trim()),

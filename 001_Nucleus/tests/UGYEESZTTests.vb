@@ -12,8 +12,8 @@ Imports Sheets = NucleusGP.Tests.UGYSheetTests
 Public Class UGYEESZTTests
 
     ''' <summary>The EESZT stand-in knowing the on-call doctor ("O" + stamp number) and the patient.</summary>
-    Private Shared Function Server() As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;O12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"})
+    Private Shared Function Server(ParamArray entries As String()) As EESZTStandIn.EESZTServer
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;O12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
         App.DBConn.SetConfig("EESZTURL", s.URL)
         Return s
     End Function
@@ -108,6 +108,25 @@ Public Class UGYEESZTTests
         Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
         Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
         Assert.Contains("A0800", App.DBConn.GetDataXML(CLng(doc)))
+    End Sub
+
+    <Fact>
+    Public Sub UGY17_NeakSearch_ContractsAreListed()
+        Dim ugy = Sheets.Begin()
+        Using s = Server("SZERZODES;E12345;Nev=Teszt Háziorvosi Praxis;Tipus=Ügyelet", "SZERZODES;E12346;Nev=Szomszéd Praxis;Tipus=Háziorvos")
+            SignIn(ugy)
+            Dim found As String() = Nothing
+            Dialogs.Answer(Sub(w)
+                               Dim p = w.Controls.OfType(Of QueryPanel)().Single()
+                               p.Term = "1234"
+                               p.Search()
+                               found = p.List.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text))).ToArray()
+                               w.Close()
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0606")
+            Assert.Equal(2, found.Length)
+            Assert.Contains(found, Function(f) f.Contains("Teszt Háziorvosi Praxis"))
+        End Using
     End Sub
 
 End Class

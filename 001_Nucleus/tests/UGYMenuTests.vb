@@ -103,4 +103,28 @@ Public Class UGYMenuTests
         Assert.Contains("Jelentések: A havi ügyeleti jelentés elkészült.", Dialogs.Messages)
     End Sub
 
+    <Fact>
+    Public Sub UGY20_TajChecks_SavedSheetIsCheckedAndTheChecksCanBeSuspended()
+        Dim ugy = Sheets.Begin()
+        Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"111 111 110;Z;1"})
+            App.DBConn.SetConfig("OjoteURL", neak.Url)
+            App.DBConn.SetConfig("OjoteUSR", neak.User)
+            App.DBConn.SetConfig("OjotePWD", neak.Password)
+            ' Saving the sheet checks the patient's entitlement; the answer shows on the sheet.
+            Dim f = Sheets.SavedSheet(ugy)
+            Dim label = f.FindPanel("BETEGFORGNAPLO").GetControl("_TAJELL")
+            Assert.True(Dialogs.WaitFor(Function() label.Text = "Biztosítási jogviszony rendben"), label.Text)
+            Assert.Equal(1, CInt(App.DBConn.RunScalarQry("SELECT Valid FROM TAJ WHERE TAJ='111 111 110'")))
+            ' Suspended, the checks wait; the console shows them.
+            Click(ugy.MainMenu, "TAJELL_OFF")
+            Assert.True(App.AppForms.TAJKonzol.Suspended)
+            Click(ugy.MainMenu, "TAJELL_STATUS")
+            Dim console = CType(App.AppForms.TAJKonzol, Form)
+            Assert.True(console.Visible)
+            Dim lines = console.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text))).ToList()
+            Assert.Contains(lines, Function(l) l.Contains("A TAJ ellenőrzés felfüggesztve."))
+            console.Hide()
+        End Using
+    End Sub
+
 End Class

@@ -127,4 +127,40 @@ Public Class UGYMenuTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UGY16_DrugSearch_FindsTheDrugsByName()
+        Dim ugy = Sheets.Begin()
+        Sheets.Drug("123456789", "Algopyrin 500 mg tabletta")
+        Sheets.Drug("123456780", "Algoflex 400 mg tabletta")
+        Sheets.Drug("223456789", "Panadol 500 mg tabletta")
+        Click(ugy.MainMenu, "Btn0601")
+        Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Single()
+        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
+        Sheets.AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+        Dim names = finder.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
+        Assert.Equal({"Algoflex 400 mg tabletta", "Algopyrin 500 mg tabletta"}, names)
+        finder.Close()
+    End Sub
+
+    <Fact>
+    Public Sub UGY18_Calendar_ShowsTheDaysVisitsAndTakesAnEvent()
+        Dim ugy = Sheets.Begin()
+        Sheets.SavedSheet(ugy).Close()
+        Sheets.Press(Sheets.NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
+        Click(ugy.MainMenu, "Btn07")
+        Dim cal = CType(App.AppForms.Naptar, Form)
+        Dim views = AllOf(Of ListView)(cal).ToList()
+        Assert.Equal({"Minta Mária (1950.01.01)", "Kovács Béla (1960.02.02)"}, views(1).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        AllOf(Of FlowLayoutPanel)(cal).Single().Controls.OfType(Of TextBox)().Single().Text = "Ügyeleti megbeszélés"
+        Sheets.AllButtons(cal).Single(Function(b) b.Text = "Új esemény").PerformClick()
+        Assert.Equal("Ügyeleti megbeszélés", views(0).Items.Cast(Of ListViewItem)().Single().SubItems(2).Text)
+        cal.Close()
+        Assert.Null(App.AppForms.Naptar)
+    End Sub
+
+    ''' <summary>Every control of that type in a window, in the order of its controls.</summary>
+    Private Shared Function AllOf(Of T As Control)(c As Control) As IEnumerable(Of T)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is T, {CType(x, T)}, AllOf(Of T)(x)))
+    End Function
+
 End Class

@@ -12,8 +12,8 @@ Imports Sheets = NucleusGP.Tests.UGYSheetTests
 Public Class UGYEESZTTests
 
     ''' <summary>The EESZT stand-in knowing the on-call doctor ("O" + stamp number) and the patient.</summary>
-    Private Shared Function Server() As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;O12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"})
+    Private Shared Function Server(ParamArray entries As String()) As EESZTStandIn.EESZTServer
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;O12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
         App.DBConn.SetConfig("EESZTURL", s.URL)
         Return s
     End Function
@@ -22,13 +22,11 @@ Public Class UGYEESZTTests
     Private Shared Function SignIn(ugy As NucleusUGY) As String
         Click(ugy.MainMenu, "Btn12")
         Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Single()
-        AllButtons(login).First(Function(b) b.Text = "Bejelentkezés").PerformClick()
+        Sheets.AllButtons(login).First(Function(b) b.Text = "Bejelentkezés").PerformClick()
         Return String.Join(" ", AllLabels(login))
     End Function
 
-    Private Shared Function AllButtons(c As Control) As IEnumerable(Of Button)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Button, {CType(x, Button)}, AllButtons(x)))
-    End Function
+
 
     Private Shared Function AllLabels(c As Control) As IEnumerable(Of String)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Label, {x.Text}, AllLabels(x)))
@@ -55,6 +53,79 @@ Public Class UGYEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RS")
             Assert.Contains("Algopyrin 500 mg tabletta", sent.ToString())
             Assert.Contains("111 111 110", sent.ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UGY11_CovidTests_RapidTestIsRecordedAndSentToEESZT()
+        Dim ugy = Sheets.Begin()
+        Using s = Server()
+            SignIn(ugy)
+            Sheets.SavedSheet(ugy).Close()
+            Dialogs.Answer(Sub(w)
+                               w.Controls.OfType(Of QueryPanel)().Single().Term = "111 111 110"
+                               Dim result = w.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of ComboBox)().Single()
+                               result.SelectedItem = "Pozitív"
+                               Dim save = Sheets.AllButtons(w).Single(Function(b) b.Text = "Gyorsteszt rögzítése")
+                               w.BeginInvoke(New Action(Sub()
+                                                            save.PerformClick()
+                                                            w.Close()
+                                                        End Sub))
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0311")
+            Assert.Contains("A gyorsteszt eredménye rögzítve, beküldése elindult.", String.Join("|", Dialogs.Messages))
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RT")))
+            Dim sent = s.Submissions.Single(Function(x) x.@Type = "RT").ToString()
+            Assert.Contains("Pozitív", sent)
+            Assert.Contains("111 111 110", sent)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UGY12_InfectiousDiseaseReport_IsQueuedForEESZT()
+        Dim ugy = Sheets.Begin()
+        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavírus okozta bélhurut')")
+        Sheets.SavedSheet(ugy).Close()
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(w)
+                           Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
+                           bno.Text = "A0800"
+                           Dim press = Sub(t As String) Sheets.AllButtons(w).Single(Function(b) b.Text = t).PerformClick()
+                           w.BeginInvoke(New Action(Sub()
+                                                        press("Új bejelentés")
+                                                        press("Beküldés")
+                                                        listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
+                                                        w.Close()
+                                                    End Sub))
+                           End Sub)
+        ' The patient finder opened by "Új bejelentés".
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta"
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0105")
+        ' The report waits in the EESZT queue with its structured document.
+        Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
+        Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
+        Assert.Contains("A0800", App.DBConn.GetDataXML(CLng(doc)))
+    End Sub
+
+    <Fact>
+    Public Sub UGY17_NeakSearch_ContractsAreListed()
+        Dim ugy = Sheets.Begin()
+        Using s = Server("SZERZODES;E12345;Nev=Teszt Háziorvosi Praxis;Tipus=Ügyelet", "SZERZODES;E12346;Nev=Szomszéd Praxis;Tipus=Háziorvos")
+            SignIn(ugy)
+            Dim found As String() = Nothing
+            Dialogs.Answer(Sub(w)
+                               Dim p = w.Controls.OfType(Of QueryPanel)().Single()
+                               p.Term = "1234"
+                               p.Search()
+                               found = p.List.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text))).ToArray()
+                               w.Close()
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0606")
+            Assert.Equal(2, found.Length)
+            Assert.Contains(found, Function(f) f.Contains("Teszt Háziorvosi Praxis"))
         End Using
     End Sub
 

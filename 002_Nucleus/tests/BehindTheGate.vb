@@ -14,9 +14,13 @@ Imports Xunit
 ''' </summary>
 Friend Module BehindTheGate
 
-    ''' <summary>The MD front-end behind the gate.</summary>
-    Friend Function BeginMD() As Global.Nucleus.NucleusMD
+    ''' <summary>The MD front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
+    Friend Function BeginMD(ParamArray settings() As String) As Global.Nucleus.NucleusMD
         NewPractice(NucleusApplication.FE.MD, "MD")
+        App.ProgramOptions = ""
+        For Each s In settings
+            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
+        Next
         Program.MD = New Global.Nucleus.NucleusMD
         Dim md = Program.MD
         ShowMenu(md.MainMenu, Handler(md, "CallBack"))

@@ -71,7 +71,7 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD02_NewExamSheet_SavesTheVisitForThePatient()
         Dialogs.Reset()
-        Dim md = BeginMD()
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Choose("Minta")
@@ -102,7 +102,7 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
         Dialogs.Reset()
-        Dim md = BeginMD()
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0302", "CTMR", root)
@@ -153,8 +153,8 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD06_CytologyCase_SavesTheCaseAndItsFinding()
         Dialogs.Reset()
-        Dim md = BeginMD()
         App.SzolgaltatoAdatok.Szakmakod = "5402"
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0320", "PATO1", root)
@@ -172,8 +172,8 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD07_PhysiotherapyCase_SavesTheTreatments()
         Dialogs.Reset()
-        Dim md = BeginMD()
         App.SzolgaltatoAdatok.Szakmakod = "5700"
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0321", "FIZIO1", root)

@@ -61,6 +61,7 @@ Friend Module MDCarePatients
             f.Close()
         Next
         menu.Hide()
+        App.SzolgaltatoAdatok.Szakmakod = ""
     End Sub
 
 End Module

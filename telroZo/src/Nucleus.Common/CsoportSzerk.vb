@@ -90,6 +90,8 @@ Namespace telroZo.Nucleus.Common
             For Each r As DataRow In _Sorok.Rows
                 Select Case r.RowState
                     Case DataRowState.Added
+                        ' The grid's empty new-row line (Mono's grid commits it as a row) is no row of the group.
+                        If IsDBNull(r("Code")) AndAlso IsDBNull(r("Value")) Then Continue For
                         ok = ok AndAlso db.RunParametricSql($"INSERT INTO {t} (Name, ListType, Code, Value) VALUES (@N, @T, @C, @V)", "@N", _Nev, "@T", listType, "@C", r("Code"), "@V", r("Value"))
                     Case DataRowState.Modified
                         ok = ok AndAlso db.RunParametricSql($"UPDATE {t} SET Code=@C, Value=@V WHERE ID=@ID", "@C", r("Code"), "@V", r("Value"), "@ID", r("ID"))

@@ -1,0 +1,188 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' MD's menu jobs behind the licence gate: the windows of the Kimutatások, Eszközök and Program
+''' menus, each opened from the main menu and worked as a user does.
+''' </summary>
+Public Class MDCareMenuTests
+
+    Private Shared Function Find(Of T As Control)(form As Control, name As String) As T
+        Return CType(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>Two exam sheets of March 2024 with their care types, as the exam sheet stores them.</summary>
+    Private Shared Sub TwoVisits()
+        Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        For Each v In {("Első vizsgálat", "20240305"), ("Kontroll", "20240310")}
+            Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, v.Item2, root, 0, $"<Record ELL_TIP=""{v.Item1}"" />")
+            App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({id}, {root}, 'VizsgalatiLap', '{v.Item2}', 0)")
+        Next
+    End Sub
+
+    ''' <summary>Chooses the visits-by-care-type statistic of March 2024 in the statistics window.</summary>
+    Private Shared Sub VisitsOfMarch(stat As Form)
+        Find(Of RadioButton)(stat, "RB_ELLATAS").Checked = True
+        Find(Of DateTimePicker)(stat, "FROM_ELL").Value = New Date(2024, 3, 1)
+        Find(Of DateTimePicker)(stat, "TO_ELL").Value = New Date(2024, 3, 31)
+    End Sub
+
+    <Fact>
+    Public Sub MD15_Statistics_CountsTheVisitsByCareType()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            TwoVisits()
+            Dialogs.Answer(Sub(f)
+                               VisitsOfMarch(f)
+                               Find(Of Button)(f, "OK_Button").PerformClick()
+                               f.Close()
+                           End Sub)
+            Click(md.MainMenu, "Btn0104")
+            Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
+            Assert.StartsWith("Ellátások száma ellátási okok szerint", doc.Text)
+            Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+            Assert.Contains("Első vizsgálat 1", lines)
+            Assert.Contains("Kontroll 1", lines)
+            Assert.Contains("Összesen: 2", lines)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD16_StatisticToExcel_WritesTheWorkbook()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Dim file = Path.Combine(App.AppDataFolder, "ellatasok.xlsx")
+        Try
+            TwoVisits()
+            Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                    VisitsOfMarch(f)
+                                                    ' The save dialog is answered with the file's name.
+                                                    Dialogs.Answer(Sub(d)
+                                                                       d.Controls.OfType(Of ComboBox)().First(Function(c) c.Text.EndsWith(".xlsx")).Text = file
+                                                                       AllButtons(d).First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+                                                                   End Sub)
+                                                    Find(Of Button)(f, "EXP_Button").PerformClick()
+                                                    f.Close()
+                                                End Sub))
+            Click(md.MainMenu, "Btn0104")
+            Assert.True(IO.File.Exists(file))
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Az excel fájl létrehozva."))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD17_GroupEditor_SavesTheGroupsRows()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            ' The editor is worked outside the watcher's tick, so that its own questions get answered.
+            Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                    Dim buttons = f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)()
+                                                    CType(Field(f, "_Csoport"), ComboBox).Text = "Ellenjegyzők"
+                                                    buttons.Single(Function(b) b.Text = "Megnyitás").PerformClick()
+                                                    Dim rows = CType(CType(Field(f, "_Grid"), DataGridView).DataSource, DataTable)
+                                                    rows.Rows.Add(DBNull.Value, "12345", "Dr. Teszt Elek")
+                                                    rows.Rows.Add(DBNull.Value, "23456", "Dr. Minta Béla")
+                                                    buttons.Single(Function(b) b.Text = "Mentés").PerformClick()
+                                                    f.Close()
+                                                End Sub))
+            Click(md.MainMenu, "Btn0105")
+            Assert.Equal({"12345 - Dr. Teszt Elek", "23456 - Dr. Minta Béla"}, App.DBConn.RunSqlToList("SELECT Code+' - '+Value FROM Lists WHERE Name='Ellenjegyzők' ORDER BY Code"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD18_OncocytologyLog_ListsTheCytologyDocuments()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            For Each d In {"2024.03.05", "2024.03.06"}
+                App.DBConn.RunSqlCmd($"INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES ({root}, 0, 'rtf_cyto14', 'Hozott cytológiai lelet', 'Lelet', 0, '{Date.Now:yyyy-MM-dd HH:mm:ss}', '{Date.Now:yyyy-MM-dd HH:mm:ss}')")
+            Next
+            Click(md.MainMenu, "Btn0106")
+            Dim naplo = CType(App.AppForms.OnkocytNaplo, Naplo)
+            Dim grid = naplo.Grid
+            Assert.True(Dialogs.WaitFor(Function() grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow) = 2))
+            Assert.Equal("Minta Mária", grid.Rows(0).Cells("Név").Value)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD26_Calendar_AddsTheDaysEvents()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Click(md.MainMenu, "Btn07")
+            Dim cal = CType(App.AppForms.Naptar, Form)
+            Dim subject = CType(Field(cal, "_subject"), TextBox)
+            Dim add = AllButtons(cal).First(Function(b) b.Text = "Új esemény")
+            For Each s In {"Konzílium", "Megbeszélés"}
+                subject.Text = s
+                add.PerformClick()
+            Next
+            Dim events = CType(Field(cal, "_events"), ListView)
+            Assert.Equal({"Konzílium", "Megbeszélés"}, events.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).OrderBy(Function(x) x))
+            Assert.Equal(2, New PraxisCalendar(Nothing).GetEvents(Today, Today.AddDays(1)).Rows.Count)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    Private Shared Iterator Function AllButtons(c As Control) As IEnumerable(Of Button)
+        For Each x As Control In c.Controls
+            If TypeOf x Is Button Then Yield CType(x, Button)
+            For Each b In AllButtons(x)
+                Yield b
+            Next
+        Next
+    End Function
+
+    <Fact>
+    Public Sub MD28_Backup_CopiesTheDatabase()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf")
+            Dialogs.Answer(DialogResult.Yes)
+            Click(md.MainMenu, "Btn13")
+            Assert.Single(Directory.GetFiles(Path.Combine(App.AppDataFolder, "Backup"), "praxis.sdf.*.backup"))
+            Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
+        Finally
+            App.AppConfig.DBFile = ""
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD29_About_ShowsTheModulesVersions()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim shown = ""
+            Dialogs.Answer(Sub(f)
+                               shown = f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+                               f.Close()
+                           End Sub)
+            Click(md.MainMenu, "Btn14")
+            Assert.StartsWith("Névjegy", shown)
+            Assert.Contains("EESZT modul:", shown)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+End Class

@@ -65,6 +65,7 @@ Friend Module BehindTheGate
         App.LoadUserPars(md.OrvosAdatok.Nev, "MD")
         App.MainUnitID = App.DBConn.GetConfig("SzuroUnitID")
         Run(md, "EESZTInit")
+        md.MainMenu.SetPraxisTitle($"{App.SzolgaltatoAdatok.Nev}  |  {App.SzolgaltatoAdatok.Azonosito}", Drawing.Color.Empty)
         App.AppForms.BetegKereso = New Betegkereso
         AddHandler DirectCast(App.AppForms.BetegKereso, Betegkereso).NewPatient, Handler(md, "NewPatient")
         App.EGYSEEnabled = True
@@ -79,6 +80,11 @@ Friend Module BehindTheGate
         App.CustomFooter = File.Exists($"{App.AppDataFolder}\footer.rtf")
         App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
         If App.IsFemina AndAlso App.DBConn.GetConfig("UseBNOLat").ToLower <> "false" Then DataModel.Lists.UpdtBNOLat()
+        If Not String.IsNullOrEmpty(App.SzolgaltatoAdatok.OTHAzon) Then CloudLog.SendLogin(App.SzolgaltatoAdatok.OTHAzon, "MD", App.Ver, App.GUID)
+        md.MainMenu.StartWatchDog()
+        NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)
+        App.InitializeCognitiveFunctions()
+        CloudLog.SendLicInfo(App.GUID, "??")
         Dim medio As New NucleusApplication.ConfigPar("Medio")
         If medio.Version <> -1 Then App.InitializeMedio(medio.Resource, medio.ConfigString, App.LoggedInUser.Azonosito)
         App.Idopontfoglalo = New NucleusApplication.ConfigPar("Idopontfoglalo")

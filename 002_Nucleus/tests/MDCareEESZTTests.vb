@@ -120,4 +120,29 @@ Public Class MDCareEESZTTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD23_EDocumentManager_ListsTheCertificatesAndSendsOne()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using server = StandIn()
+                Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                For Each d In {"Iskolai igazolás (torna)", "Iskolai igazolás (tábor)"}
+                    App.DBConn.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, 'rtf_Iga', 'Igazolás', @D, 0, @T, @T)", "@R", root, "@D", d, "@T", Date.Now)
+                Next
+                LogIn(md)
+                Click(md.MainMenu, "Btn0501")
+                Dim docs = CType(App.AppForms.EDocuments, telroZo.Nucleus.Common.TreeNaplo)
+                Assert.True(Dialogs.WaitFor(Function() docs.Tree.Items.Count = 2))
+                Assert.All(docs.Tree.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal("Minta Mária (1950.01.01)", i.SubItems(0).Text))
+                docs.Tree.Items(0).Selected = True
+                Dialogs.Answer(DialogResult.Yes)
+                Controls(docs).OfType(Of Button)().Single(Function(b) b.Name = "BtnAdd").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

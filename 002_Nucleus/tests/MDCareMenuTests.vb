@@ -185,4 +185,89 @@ Public Class MDCareMenuTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD24_DrugFinder_ListsTheDrugsOfTheName()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            For Each d In {("111111111", "ASPIRIN 100 MG TABLETTA", "B01AC06"), ("222222222", "ASPIRIN 500 MG TABLETTA", "N02BA01"), ("333333333", "NO-SPA 40 MG TABLETTA", "A03AD02")}
+                App.DBConn.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_ATC) VALUES (@T, @N, @A)", "@T", d.Item1, "@N", d.Item2, "@A", d.Item3)
+            Next
+            Click(md.MainMenu, "Btn0601")
+            Dim finder = CType(App.AppForms.GyogyszerKereso, Form)
+            CType(Field(finder, "_Search"), TextBox).Text = "ASPIRIN"
+            AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+            Dim list = CType(Field(finder, "_List"), ListView)
+            Assert.True(Dialogs.WaitFor(Function() list.Items.Count = 2))
+            Assert.Equal({"111111111", "222222222"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(x) x))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD30_Settings_StoresTheConfigurationAndTakesItOn()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Dim arch = Path.Combine(App.AppDataFolder, "Archivum")
+        Try
+            App.AppConfigFile = "Nucleus.config"
+            App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf") : App.AppConfig.DBCEVer = "4.0"
+            Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                    Find(Of TextBox)(f, "ArchiveFolder").Text = arch
+                                                    Find(Of Button)(f, "OK_Button").PerformClick()
+                                                End Sub))
+            Click(md.MainMenu, "Setup")
+            Assert.Equal(arch, XDocument.Load(Path.Combine(App.AppDataFolder, "Nucleus.config")).Root.Element("ArchFolder").Value)
+            Assert.Equal(arch, App.AppConfig.ArchFolder)
+        Finally
+            App.AppConfig.DBFile = "" : App.AppConfig.ArchFolder = ""
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD33_Exit_WithAChangedCardAsksBeforeLeaving()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn03")
+            MDCarePatients.Card("VizsgalatiLap").FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            ' Leaving ends the program (and the test run): the question is answered No.
+            Dialogs.Answer(DialogResult.No)
+            Click(md.MainMenu, "Exit")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Biztos, hogy mentés nélkül bezár minden ablakot, és kilép a programból?"))
+            Assert.True(md.MainMenu.Visible)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD34_TAJCheck_StoresTheLoginSuspendsAndShowsTheConsole()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            For Each v In {"OBVN-12345USER", "titok"}
+                Dim value = v
+                Dialogs.Answer(Sub(f)
+                                   f.Controls.Find("Value", True).Single().Text = value
+                                   f.DialogResult = DialogResult.OK
+                               End Sub)
+            Next
+            Click(md.MainMenu, "TAJELL_PWD")
+            Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
+            Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
+            Assert.NotNull(console)
+            Click(md.MainMenu, "TAJELL_OFF")
+            Assert.True(console.Suspended)
+            Click(md.MainMenu, "TAJELL_STATUS")
+            Assert.True(console.Visible)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

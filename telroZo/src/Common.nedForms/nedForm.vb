@@ -177,6 +177,13 @@ Namespace telroZo.Common.nedForms
             Next
         End Sub
 
+        ''' <summary>True when a panel holds changes not saved yet (the window manager's AnyFormChanged asks it).</summary>
+        Public ReadOnly Property Changed As Boolean
+            Get
+                Return Panels.Cast(Of nedFormPanel)().Any(Function(p) p.HasChanged)
+            End Get
+        End Property
+
         ''' <summary>The program has filled the card: from now on its value events count as the user's.</summary>
         Public Sub Initialized()
             _IsInitialized = True

@@ -9,7 +9,7 @@ Imports UglyToad.PdfPig.Writer
 Imports Xunit
 
 ''' <summary>
-''' The communicator (MD job 36 / CO job 42): a lab's result mail is received from the mail server,
+''' The communicator (MD job 36), opened from MD's menu: a lab's result mail is received from the mail server,
 ''' listed, and its PDF stored in the archive of the patient whose TAJ it names, as a user does it.
 ''' </summary>
 Public Class NucleusCommTests
@@ -28,13 +28,14 @@ Public Class NucleusCommTests
     End Sub
 
     <Fact>
-    Public Sub LabResultMailIsListedAndArchivedToThePatient()
+    Public Sub MD36_LabResultsByEMail_AreListedAndArchivedToThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD("NucleusCOMMEnabled=true")
         Dim app = NucleusApplication.NucleusApp
-        Dim temp = Path.Combine(Path.GetTempPath(), $"nucleus-comm-{Guid.NewGuid():N}")
-        Assert.True(app.DBConnect("4.0", temp & ".sdf", ""), app.DBConnectError)
+        Dim temp = Path.Combine(app.AppDataFolder, "comm")
         app.AppConfig.ArchFolder = temp & "-arch"
         app.SetArchiveFile()
-        app.DBConn.RunSqlCmd("INSERT INTO TAJ (Root,TAJ) VALUES (500,'123 456 788')")
+        Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "123 456 788")
 
         ' The lab's one-page result sheet naming the patient's TAJ.
         Dim builder As New PdfDocumentBuilder
@@ -52,8 +53,8 @@ Public Class NucleusCommTests
                 smtp.Send(msg)
             End Using
 
-            Using comm As New NucleusComm
-                comm.Show()
+            Click(md.MainMenu, "NUCKOMM")
+            Using comm = CType(app.AppForms.NucleusKomm, NucleusComm)
                 ' Xvfb has no window manager to activate the window, so the test activates it.
                 Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
                 activate()
@@ -86,7 +87,9 @@ Public Class NucleusCommTests
             End Using
         End Using
 
-        Dim doc = app.DBConn.RunSqlToRow("SELECT DocType, Description, Status, ArchiveFile, ReportRecordID FROM Dokumentumok WHERE Root=500")
+        CloseAll(md.MainMenu)
+        app.AppConfig.ArchFolder = ""
+        Dim doc = app.DBConn.RunSqlToRow($"SELECT DocType, Description, Status, ArchiveFile, ReportRecordID FROM Dokumentumok WHERE Root={root}")
         Assert.Equal({"Laborlelet", "laboreredmény", "128"}, {CStr(doc(0)), CStr(doc(1)), CStr(doc(2))})
         Assert.True(IsDBNull(doc(4)))
         Assert.Equal(pdf, File.ReadAllBytes(Path.Combine(app.ArchiveFolder, CStr(doc(3)).Replace("\"c, Path.DirectorySeparatorChar))))

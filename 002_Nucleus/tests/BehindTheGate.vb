@@ -80,6 +80,8 @@ Friend Module BehindTheGate
         App.CustomFooter = File.Exists($"{App.AppDataFolder}\footer.rtf")
         App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
         If App.IsFemina AndAlso App.DBConn.GetConfig("UseBNOLat").ToLower <> "false" Then DataModel.Lists.UpdtBNOLat()
+        Dim splash = Global.Nucleus.My.MyProject.Forms.SplashScreen
+        If Not splash.IsDisposed Then splash.Close() : splash.Dispose()
         If Not String.IsNullOrEmpty(App.SzolgaltatoAdatok.OTHAzon) Then CloudLog.SendLogin(App.SzolgaltatoAdatok.OTHAzon, "MD", App.Ver, App.GUID)
         md.MainMenu.StartWatchDog()
         NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)

@@ -79,12 +79,14 @@ Public Class MDCareCardTests
             Dim sheet = MDCarePatients.Card("VizsgalatiLap")
             Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
             sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
-            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "Első vizsgálat")
+            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "1")
             Press(sheet, "BtnSave")
 
             Dim id = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
             Assert.Equal(id, sheet.RecID)
             Assert.Contains("PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.Contains("ELL_TIP=""1""", App.DBConn.GetDataXML($"ID={id}"))
+            Assert.Equal("Első vizsgálat", sheet.GetControlValue("BETEGFORGNAPLO", "ELL_TIP"))
             Assert.NotEqual("", sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Finally
             CloseAll(md.MainMenu)

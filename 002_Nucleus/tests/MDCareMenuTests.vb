@@ -15,10 +15,10 @@ Public Class MDCareMenuTests
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
 
-    ''' <summary>Two exam sheets of March 2024 with their care types, as the exam sheet stores them.</summary>
+    ''' <summary>Two exam sheets of March 2024 with their care types (ELL_TIP codes), as the exam sheet stores them.</summary>
     Private Shared Sub TwoVisits()
         Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        For Each v In {("Első vizsgálat", "20240305"), ("Kontroll", "20240310")}
+        For Each v In {("1", "20240305"), ("2", "20240310")}
             Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, v.Item2, root, 0, $"<Record ELL_TIP=""{v.Item1}"" />")
             App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({id}, {root}, 'VizsgalatiLap', '{v.Item2}', 0)")
         Next
@@ -46,8 +46,8 @@ Public Class MDCareMenuTests
             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
             Assert.StartsWith("Ellátások száma ellátási okok szerint", doc.Text)
             Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
-            Assert.Contains("Első vizsgálat 1", lines)
-            Assert.Contains("Kontroll 1", lines)
+            Assert.Contains("1 1", lines)
+            Assert.Contains("2 1", lines)
             Assert.Contains("Összesen: 2", lines)
         Finally
             CloseAll(md.MainMenu)

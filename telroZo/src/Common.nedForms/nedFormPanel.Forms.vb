@@ -84,6 +84,7 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
                 ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
                 If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = callback
+                If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)

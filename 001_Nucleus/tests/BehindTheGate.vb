@@ -1,7 +1,9 @@
 Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Nucleus
+Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common
+Imports telroZo.Nucleus.Common.DataModel
 Imports Xunit
 
 ''' <summary>
@@ -15,8 +17,12 @@ Imports Xunit
 Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
-    Friend Function BeginGP() As Global.Nucleus.NucleusGP
+    Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
         NewPractice(NucleusApplication.FE.GP, "GP")
+        ' The practice's Config rows ("name=value") as the settings store them before the start.
+        For Each s In settings
+            App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+        Next
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
         ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))
@@ -76,6 +82,76 @@ Friend Module BehindTheGate
         App.EGYSEEnabled = True
         App.AppForms.BetegKereso = New Betegkereso
         Return ugy
+    End Function
+
+    ''' <summary>The card (nedForm) open with that title.</summary>
+    Friend Function OpenCard(title As String) As nedForm
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.Text = title)
+    End Function
+
+    ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
+    Friend Sub Press(f As Form, name As String)
+        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
+        Dim page = b.Parent
+        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
+    ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
+    ''' </summary>
+    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String) As nedForm
+        Click(gp.MainMenu, "Btn0401")
+        Dim f = OpenCard("Új saját beteg")
+        FillPatient(f, family, given, birth, sex, taj)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Press(f, "BtnSave")
+        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)
+    End Function
+
+    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
+    Friend Function ButtonOf(f As Control, text As String) As Button
+        For Each c As Control In f.Controls
+            If TypeOf c Is Button AndAlso c.Text = text Then Return CType(c, Button)
+            Dim b = ButtonOf(c, text)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Fills the personal data and the address of a new-patient form.</summary>
+    Friend Sub FillPatient(f As nedForm, family As String, given As String, birth As String, sex As String, taj As String)
+        With f.FindPanel("SZEMADAT")
+            .SetControlValue("CSALADI_NEV", family)
+            .SetControlValue("KERESZTNEV", given)
+            .SetControlValue("SZUL_IDO", birth)
+            .SetComboValue("NEM", sex.Substring(0, 1))
+            .SetControlValue("TAJSZAM", taj)
+        End With
+        f.SetControlValue("ALL_CIM", "IR_SZAM", "1011")
+        f.SetControlValue("ALL_CIM", "HELYSEG", "Budapest")
+    End Sub
+
+    ''' <summary>
+    ''' A nurse (a 'Nover' user, as the settings store one) logs in to GP instead of the doctor, and
+    ''' the start's steps for a level-3 user run: the cooperating-doctor item and the nurse's line.
+    ''' </summary>
+    Friend Sub LoginNurse(gp As Global.Nucleus.NucleusGP, name As String)
+        App.DBConn.RunSqlAddRecord("Nover", 1, name, 0, 0, "<Record />")
+        App.LoggedInUser = New UserInfo(name)
+        CType(Field(gp, "DCTRSEL"), DevComponents.DotNetBar.ButtonItem).Enabled = App.LoggedInUser.UserLevel = 3
+        gp.MainMenu.SetNoverInfo(App.LoggedInUser.Nev, "-")
+    End Sub
+
+    ''' <summary>The plain text of an RTF body.</summary>
+    Friend Function PlainText(rtf As String) As String
+        Using rtb As New RichTextBox With {.Rtf = rtf}
+            Return rtb.Text
+        End Using
     End Function
 
 End Module

@@ -84,8 +84,8 @@ Public Class MDCareCardTests
 
             Dim id = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
             Assert.Equal(id, sheet.RecID)
-            Assert.Contains("PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
-            Assert.Contains("ELL_TIP=""1""", App.DBConn.GetDataXML($"ID={id}"))
+            Assert.Contains("_PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.Contains("_ELL_TIP=""1""", App.DBConn.GetDataXML($"ID={id}"))
             Assert.Equal("Első vizsgálat", sheet.GetControlValue("BETEGFORGNAPLO", "ELL_TIP"))
             Assert.NotEqual("", sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Finally

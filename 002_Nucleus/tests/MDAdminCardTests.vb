@@ -1,0 +1,690 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus.Common
+Imports telroZo.Nucleus.EESZT
+Imports Xunit
+
+''' <summary>
+''' MD jobs on the cards (MD 45–70), begun behind the licence gate: the patient's card or sheet is
+''' opened from the menu as a user opens it and the job is run by the card's button.
+''' </summary>
+Public Class MDAdminCardTests
+
+    ''' <summary>A new exam sheet of Minta Mária, opened from the menu.</summary>
+    Private Shared Function NewSheet(md As Global.Nucleus.NucleusMD, ByRef root As Long) As nedForm
+        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Choose("Minta")
+        Click(md.MainMenu, "Btn0301")
+        Return Card("VizsgalatiLap")
+    End Function
+
+    ''' <summary>Turns the card to the page that shows the panel, as the user clicks its tab.</summary>
+    Private Shared Sub Turn(card As nedForm, panel As String)
+        Dim page = card.FindPanel(panel).Parent
+        While TypeOf page IsNot TabPage
+            page = page.Parent
+        End While
+        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+    End Sub
+
+    ''' <summary>Fills the next panel dialog with the values and presses its OK.</summary>
+    Private Shared Sub FillDialog(ParamArray values As (Name As String, Value As String)())
+        Dialogs.Answer(Sub(f)
+                           Dim p = CType(f, PanelDialog).GetDialogPanel()
+                           For Each v In values
+                               p.SetControlValue(v.Name, v.Value)
+                           Next
+                           CType(f.AcceptButton, Button).PerformClick()
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MD45_SaveChart_StoresTheVisitAndSendsItsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+                Press(sheet, "BtnSave")
+                Assert.Equal("VizsgalatiLap", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE RecordID={sheet.RecID} AND Root={root}"))
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", sheet.RecID, True)))
+                Assert.Equal(sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"), s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD46_BackDatedEntry_SavesTheVisitOnTheDayGiven()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            FillDialog(("DATUM", "2024.03.05"), ("TIME", "10:30"))
+            Press(sheet, "_BT2")
+            Assert.Equal("20240305", App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE RecordID={sheet.RecID} AND Root={root}"))
+            Assert.Equal(New Date(2024, 3, 5, 10, 30, 0), CDate(App.DBConn.RunScalarQry($"SELECT Created FROM Data WHERE ID={sheet.RecID}")))
+            Assert.EndsWith("2024.03.05 10:30", sheet.Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD57_Vaccinations_AddsTheVaccinationToTheMasterCard()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            App.DBConn.RunSqlAddRecord("Oltasok", 1, "Oltások", root, 0, "<Record><List Name=""OLTASOK""><ListItem DATUM=""2020.10.01"" Oltóanyag=""Influvac"" OLT_A_SZ=""A1"" Megjegyzés="""" /></List></Record>")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            FillDialog(("DATUM", "2024.03.05"), ("Oltóanyag", "Tetanus"), ("OLT_A_SZ", "T42"))
+            Turn(master, "VEDOOLTASOK")
+            Press(master, "_UJOLTAS")
+            Assert.Contains("Oltóanyag=""Tetanus""", App.DBConn.GetDataXML(root, "Oltasok"))
+            Dim list = CType(master.FindPanel("VEDOOLTASOK").GetControl("_OLTASOK"), ListView)
+            Assert.Equal(2, list.Items.Count)
+            Assert.Contains(list.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(x) x.Text = "Tetanus"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD58_ChronicDiseases_TheSheetsDiagnosisJoinsThePatientsChronicDiseases()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim diag = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)
+            diag.Items.Add(New ListViewItem({"", "Magasvérnyomás", "I10"})).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            Press(sheet, "_KRONFELV")
+            Assert.Contains("BNO=""I10""", App.DBConn.GetDataXML(root, "KronBetegs"))
+            ' The same diagnosis again is refused.
+            Dialogs.Answer(DialogResult.Yes)
+            Press(sheet, "_KRONFELV")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("már szerepel a krónikus diagnózisok között"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD69_PatientCalendar_ListsAndAddsThePatientsEvents()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Call New PraxisCalendar(Nothing).AddEvent(Today.AddDays(7).AddHours(9), 0, "Kontroll", root)
+            Dim shown As String() = Nothing
+            Dialogs.Answer(Sub(f)
+                               Dim bar = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                               bar.Controls.OfType(Of TextBox)().Single().Text = "Laborvizsgálat"
+                               bar.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Új esemény").PerformClick()
+                               shown = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                               f.Close()
+                           End Sub)
+            Press(sheet, "_NAPTAR")
+            Assert.Equal({"Kontroll", "Laborvizsgálat"}, shown.OrderBy(Function(x) x))
+            Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Naptar WHERE Root={root}")))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    ''' <summary>A prescription of the drug on the saved sheet, as the prescription window stores one (Data 'Recept', Receptek 'T').</summary>
+    Private Shared Function Prescription(sheet As nedForm, drug As String) As Long
+        Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", sheet.ExtraID, sheet.RecID, $"<Recept TTT=""123456789"" GYOGYSZER_NEV=""{drug}"" MENNYISEG=""1"" DOZIS=""3x1"" RCPT_TYPE=""T"" />")
+        Return App.DBConn.DBClient.RunSqlCmdID("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status, FromID, Nap) VALUES (@ID, @Root, @P, 'T', 0, @P, 0)", "@ID", id, "@Root", sheet.ExtraID, "@P", sheet.RecID)
+    End Function
+
+    <Fact>
+    Public Sub MD52_Prescribing_StoresTheDrugOnTheSheet()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Turn(sheet, "GYOGYSZERELES")
+            Dialogs.Answer(Sub(f)
+                               For Each v In {("TTT", "123456789"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1"), ("DOZIS", "3x1")}
+                                   f.Controls(v.Item1).Text = v.Item2
+                               Next
+                               f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJAKUT")
+            Dim id = CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Data WHERE RecordType='Recept' AND Root={root} AND Parent={sheet.RecID}"))
+            Assert.Contains("GYOGYSZER_NEV=""Algopyrin 500 mg tabletta""", App.DBConn.GetDataXML($"ID={id}"))
+            Assert.Equal("T", App.DBConn.RunScalarQry($"SELECT Type FROM Receptek WHERE RecordID={id} AND Parent={sheet.RecID}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD53_SendPrescriptions_TheSheetsPrescriptionsReachEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dim rids = {Prescription(sheet, "Algopyrin 500 mg tabletta"), Prescription(sheet, "Rubophen 500 mg tabletta")}
+                Turn(sheet, "GYOGYSZERELES")
+                Press(sheet, "_RCPTSEND")
+                Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
+                Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
+                Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE Parent={sheet.RecID} AND Printed IS NOT NULL")))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD54_RevokeERecept_EESZTMarksThePrescriptionRevoked()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dim rid = Prescription(sheet, "Algopyrin 500 mg tabletta")
+                Turn(sheet, "GYOGYSZERELES")
+                Press(sheet, "_RCPTSEND")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RS", rid, True)))
+                Dialogs.Answer(Sub(f)
+                                   f.Controls.OfType(Of ListView)().Single().Items(0).Checked = True
+                                   Dialogs.Answer(DialogResult.Yes)
+                                   f.BeginInvoke(Sub()
+                                                     MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Visszavonás").PerformClick()
+                                                     f.Close()
+                                                 End Sub)
+                               End Sub)
+                Press(sheet, "_RCPTREVK")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RR", rid, True)))
+                Assert.Equal(EESZTService.EESZTGetEID("RS", rid), EESZTService.EESZTGetEID("RR", rid))
+                Assert.Equal(rid.ToString(), s.Submissions.Single(Function(q) q.@Type = "RR").@ID)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD47_PrintVisitDocuments_TheOutpatientSheetShowsTheVisit()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            Press(sheet, "BtnSave")
+            Press(sheet, "BtnPrint")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+            Assert.Contains("Név: Minta Mária", text)
+            Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
+            Assert.Contains("Fejfájás", text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD48_SendDocumentsToEHR_TheSavedOutpatientSheetReachesEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Press(sheet, "BtnPrint")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("ES", sheet.RecID, True)))
+                Dim sent = s.Submissions.Single(Function(t) t.@Type = "ES").Element("Record")
+                Assert.Equal("111 111 110", sent.@TAJ)
+                Assert.EndsWith(".pdf", sent.Element("Document").@ArchiveFile)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD49_CloseCase_ClosesThePhysiotherapyCaseAndItsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        App.SzolgaltatoAdatok.Szakmakod = "5700"
+        ' The practice sends every visit to the eKatalógus (the start reads the setting).
+        App.DBConn.SetConfig("ForceEESZT", "true")
+        Run(md, "EESZTInit")
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0321")
+                Dim fizio = Card("FIZIO1")
+                Press(fizio, "BtnSave")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", fizio.RecID, True)))
+                Dialogs.Answer(DialogResult.Yes)
+                Press(fizio, "_LEZAR")
+                Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT Status FROM Kartonok WHERE RecordID={fizio.RecID}")))
+                Assert.Contains($"TAVDAT=""{Today:yyyy.MM.dd}""", App.DBConn.GetDataXML($"ID={fizio.RecID}"))
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KE", fizio.RecID, True)))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    ''' <summary>An earlier exam sheet of the patient, as a saved sheet is stored (its record and card row).</summary>
+    Private Shared Function EarlierSheet(root As Long) As Long
+        Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "261201001", root, 0, "<Record NAPLOSORSZAM=""261201001"" ELL_TIP=""Első vizsgálat"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({id}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 1)")
+        Return id
+    End Function
+
+    ''' <summary>Chooses the item of the table's tool-bar menu, as the user picks it.</summary>
+    Private Shared Sub PickMenu(table As Controls.nedTableView, item As String)
+        table.Controls.OfType(Of ToolStrip)().Single().Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(d) d.DropDownItems.OfType(Of ToolStripItem)()).Single(Function(i) i.Text = item).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub MD50_EKatalogusUpkeep_ResendsTheVisitsCatalogueEntry()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Dim lap = EarlierSheet(root)
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                Dim master = Card("Torzskarton")
+                Turn(master, "MEGJELENESEK")
+                Dim table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
+                table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
+                PickMenu(table, "eKatalógus bejegyzés (újra)küldése")
+                Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", lap, True)))
+                Assert.Equal("261201001", s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD51_EProfil_TheNewEntryReachesThePatientsEProfile()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                Dim master = Card("Torzskarton")
+                Turn(master, "EPROFIL")
+                Dialogs.Answer(Sub(f)
+                                   Dim body = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                                   body.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Penicillin"
+                                   f.Controls.OfType(Of Button)().Single().PerformClick()
+                               End Sub)
+                Press(master, "_UJEPROFIL")
+                Dim sent = s.Submissions.Single(Function(q) q.@Type = "PW")
+                Assert.Equal({"Allergia", "Penicillin", "111 111 110"}, {sent.@Kategoria, sent.@Nev, sent.@TAJ})
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD55_EESZTDrugQueries_ListThePatientsPrescriptionsInEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md, "RECEPT;111 111 110;GYNEV=Algopyrin;EID=R1", "RECEPT;111 111 110;GYNEV=Rubophen;EID=R2")
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Turn(sheet, "GYOGYSZERELES")
+                PickMenu(CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_ALL_GYOGYSZEREK"), Controls.nedTableView), "Gyógyszerfelírások lekérdezése (saját és egyéb szolgáltatók receptjei)")
+                Dim w = Application.OpenForms.OfType(Of eHRComm)().Single()
+                Dim p = MDAdminTests.All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of QueryPanel)().Single()
+                Assert.Equal({"Algopyrin", "Rubophen"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@GYNEV))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD56_Referrals_TheSavedReferralReachesEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using s = MDAdminTests.SignedIn(md)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                Dialogs.Answer(Sub(f)
+                                   Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                                   tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
+                                   MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                               End Sub)
+                Press(sheet, "_UJIRAT")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
+                Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
+                Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD59_MasterCardUpkeep_MarksTheDeceasedPatientPassive()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            Dialogs.Answer(Sub(f) CType(f.Controls.Find("OPT1", True).Single(), Button).PerformClick())
+            Press(master, "_STATUSZ")
+            Press(master, "BtnSave")
+            Assert.Contains("PASSZIV=""Elhunyt""", App.DBConn.GetDataXML($"ID={root}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD60_PatientDocuments_ScansADocumentInAndDeletesOne()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim earlier = IO.Path.Combine(App.AppDataFolder, "zarojelentes.pdf")
+            IO.File.WriteAllText(earlier, "%PDF-1.4")
+            App.AddFileToArchive(root, 0, earlier, "Zárójelentés", "Kórházi zárójelentés", "2024.03.05", 0)
+            Dim scanned = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
+            IO.File.WriteAllText(scanned, "%PDF-1.4")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn02")
+            Dim master = Card("Torzskarton")
+            Turn(master, "DOKUMENTUMOK")
+            Dialogs.Answer(Sub(f) MDAdminTests.PickFile(f, scanned))
+            Dialogs.Answer(Sub(f) CType(f.AcceptButton, Button).PerformClick())
+            Press(master, "_DOKSCAN")
+            Dim table = CType(master.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), Controls.nedTableView)
+            Assert.Equal(2, table.TableControl.Items.Count)
+            Assert.NotNull(App.DBConn.RunScalarQry($"SELECT ArchiveFile FROM Dokumentumok WHERE Root={root} AND Description='lelet'"))
+            table.TableControl.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(x) x.Text = "Kórházi zárójelentés")).Selected = True
+            Press(master, "_DOKDEL")
+            Assert.Equal({"lelet"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD61_EmailFindings_TheVisitsFindingGoesToThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using server As New MailServer.MailServer(IO.Path.Combine(App.AppDataFolder, "mail"), 0, 0)
+                App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|{server.SmtpPort}|rendelo@example.hu|titok|-")
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                App.DBConn.RunSqlAddRecord("Elerhet", 1, "Elérhetőség", root, root, "<Record EMAIL=""minta.maria@example.hu"" />")
+                Dim finding = IO.Path.Combine(App.AppDataFolder, "ultrahang.pdf")
+                IO.File.WriteAllText(finding, "%PDF-1.4 ultrahang")
+                App.AddFileToArchive(root, sheet.RecID, finding, "Lelet", "Ultrahang lelet", Today.ToString("yyyy.MM.dd"), 0)
+                Press(sheet, "_LELETKULD")
+                Dim mail = IO.File.ReadAllText(server.Messages().Single())
+                Assert.Contains("minta.maria@example.hu", mail)
+                Assert.Contains("application/pdf", mail)
+                Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("%PDF-1.4 ultrahang")), mail)
+                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A leleteket elküldtük."))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD70_DataEntryAids_TheBMIIsComputedAndAHighBloodPressureMarked()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim p = sheet.FindPanel("VIZSGALATOK")
+            p.GetControl("MAGASSAG").Text = "170"
+            p.GetControl("TESTSULY").Text = "85"
+            Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
+            p.GetControl("VERNYOMAS").Text = "165/095"
+            Assert.Equal(Drawing.Color.Yellow, p.GetControl("VERNYOMAS").BackColor)
+            p.GetControl("VERNYOMAS").Text = "120/080"
+            Assert.Equal(Drawing.Color.White, p.GetControl("VERNYOMAS").BackColor)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD68_Questionnaires_TheFindriscQuestionnaireTakesTheSheetsMeasuresAndIsStored()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim p = sheet.FindPanel("VIZSGALATOK")
+            p.GetControl("MAGASSAG").Text = "170"
+            p.GetControl("TESTSULY").Text = "90"
+            p.GetControl("DEREKKORF").Text = "100"
+            Press(sheet, "BtnSave")
+            Press(sheet, "_FINDRISC")
+            Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+            ' 76 years: 4 points, BMI 31.1: 3 points, a woman's waist of 100 cm: 4 points.
+            Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) report.GetReportElement(n).Text))
+            report.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripItem)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+            Dim rep = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND Parent={sheet.RecID} AND ReportName='FINDRISC2'")
+            Assert.Contains("PT2=""3""", App.DBConn.GetDataXML($"ID={rep}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD44_PatientCaller_RegistersCallsAndServesThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using caller As New PatientCaller.PatientCaller(0)
+                ' The practice works with the caller (its address as the start reads it).
+                App.DBConn.SetConfig("BHivoURL", caller.Url)
+                SetField(md, "Behivo", caller.Url)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn02")
+                FillDialog(("ORVOS", "12345 - Dr. Teszt Elek"), ("IDOPONT", "10:30"))
+                Press(Card("Torzskarton"), "_CALLREG")
+                Assert.True(Dialogs.WaitFor(Function() caller.Queue("12345").SequenceEqual({"00001"})))
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0301")
+                Dim sheet = Card("VizsgalatiLap")
+                Dialogs.Answer(DialogResult.Yes)
+                Press(sheet, "_PACCALL")
+                Assert.True(Dialogs.WaitFor(Function() caller.Called("12345") = "00001"))
+                Press(sheet, "BtnSave")
+                Assert.True(Dialogs.WaitFor(Function() caller.Serving("12345") = "00001"))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD66_ERadReportImport_TheRadiologistsReportFillsTheExam()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim studies = IO.Path.Combine(App.AppDataFolder, "vizsgalatok.xml")
+            Using erad As New ERadService.ERadService(0, studies, "erad", "erad")
+                App.DBConn.SetConfig("eRad IFACE", erad.Url)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                Choose("Minta")
+                Click(md.MainMenu, "Btn0302")
+                Dim ctmr = Card("CTMR")
+                Press(ctmr, "BtnSave")
+                Dim accn = ctmr.GetControlValue("VIZSGADATOK", "VIZSGID")
+                Call New XElement("Studies", New XElement("Study", New XAttribute("Accn", accn), New XAttribute("Date", "2026-03-05 10:30"), New XAttribute("UID", "1.2.3"),
+                                                          New XAttribute("Status", "F"), New XAttribute("Doctor", "777 Dr. Radiológus"),
+                                                          New XElement("ObservationResult", "Koponya CT: eltérés nem látható."), New XElement("Impression", "Negatív"))).Save(studies)
+                Press(ctmr, "_ERAD")
+                Assert.Equal("Koponya CT: eltérés nem látható.", ctmr.GetControlValue("VIZSGADATOK", "LELET"))
+                Assert.Equal({"2026.03.05", "10:30"}, {ctmr.GetControlValue("VIZSGADATOK", "VIZSGDAT"), ctmr.GetControlValue("VIZSGADATOK", "VIZSGTIME")})
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD67_Invoicing_TheVisitIsInvoicedToThePatient()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            ' The practice's price of a visit.
+            App.DBConn.RunSqlCmd("UPDATE SzlaCikkAr SET DefAr=12000 WHERE Megnevezes='Vizsgálat'")
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Press(sheet, "_SZAMLA")
+            Dim szla = App.DBConn.RunSqlToRow("SELECT ID, VevoNev, BruttoTotal, Teljesites FROM SzlaSzamlak")
+            Assert.Equal("Minta Mária", szla(1))
+            Assert.Equal(12000.0, CDbl(szla(2)))
+            Assert.Equal(Today, CDate(szla(3)).Date)
+            Assert.Equal("Vizsgálat", App.DBConn.RunScalarQry($"SELECT Megnevezes FROM SzlaTetelsor WHERE SzamlaId={szla(0)}"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD65_Laboratory_ThePatientsResultsShowByDay()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            For Each r In {("2026.03.01", "5.4"), ("2026.06.01", "6.1")}
+                App.DBConn.RunSqlAddRecord("Labor", 1, r.Item1, root, root, $"<Record><List Name=""LABORLIST""><ListItem VIZSGALAT=""Glükóz"" ERTEK=""{r.Item2}"" MEGYS=""mmol/l"" /></List></Record>")
+            Next
+            Press(sheet, "_LABOR")
+            Dim lab = Application.OpenForms.OfType(Of LaborForm)().Single()
+            Dim row = CType(lab.Grid.DataSource, DataTable).Rows.Cast(Of DataRow)().Single()
+            Assert.Equal({"Glükóz", "6.1 mmol/l", "5.4 mmol/l"}, row.ItemArray.Select(Function(v) CStr(v)))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    ''' <summary>The practice becomes a gynaecology practice (specialty 04, exam sheet version 51), as its settings and the start make it.</summary>
+    Private Shared Sub Femina()
+        App.SzolgaltatoAdatok.Szakmakod = "0400"
+        App.IsFemina = True
+        App.DBConn.RunSqlCmd("UPDATE Config SET Version=51 WHERE ConfigPar='VizsgalatiLap'")
+        App.VizsgLapVersion = 51
+    End Sub
+
+    <Fact>
+    Public Sub MD62_CytologyOnSheets_TheRequestGetsItsSampleNumberAndDocument()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Femina()
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Press(sheet, "BtnSave")
+            Turn(sheet, "ONKOCYT")
+            Press(sheet, "_BT1")
+            Dim p = sheet.FindPanel("ONKOCYT")
+            Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
+            Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
+            Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD63_FeminaGynaecology_TheLastMenstruationReachesThePregnancyCare()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1990.01.01", "2 - Nő", "111 111 110")
+            ' The status recorded at an earlier visit.
+            App.DBConn.RunSqlAddRecord("NgyStat", 1, "2026.01.01", root, root, "<Record ANTCP=""Pirula"" CIKLSZ=""28"" />")
+            Femina()
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0301")
+            Dim sheet = Card("VizsgalatiLap")
+            Turn(sheet, "NGYINFO")
+            Dim info = sheet.FindPanel("NGYINFO")
+            Assert.Equal({"2026.01.01", "Pirula"}, {info.GetControlValue("UTMENS"), info.GetControlValue("ANTCP")})
+            Dim lmp = Today.AddDays(-40).ToString("yyyy.MM.dd")
+            info.GetControl("UTMENS").Text = lmp
+            Assert.Equal(lmp, sheet.GetControlValue("TERHGOND", "UTMENS"))
+            Assert.Equal(lmp, sheet.GetControlValue("ONKOCYT", "UTMENS"))
+            Assert.Equal(lmp, App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='NgyStat'"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD64_Labels_TheImagingExamsLabelsArePrinted()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn0302")
+            Dim ctmr = Card("CTMR")
+            Press(ctmr, "BtnSave")
+            Dialogs.Answer(Sub(f)
+                               CType(f, telroZo.Common.nedReports.PrintQty).Quantity.Value = 2
+                               CType(f.AcceptButton, Button).PerformClick()
+                           End Sub)
+            Press(ctmr, "_ETIKETT")
+            ' No printer here: the label printer's pages are pictures.
+            Assert.Equal(2, IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Cimkek"), "*.png").Length)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+End Class

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
@@ -63,6 +64,8 @@ Friend Module BehindTheGate
     ''' <summary>The CO front-end behind the gate.</summary>
     Friend Function BeginCO() As Global.Nucleus.NucleusCO
         NewPractice(NucleusApplication.FE.CO, "CO")
+        RemoveHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
+        AddHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         Program.CO = New Global.Nucleus.NucleusCO
         Dim co = Program.CO
         ShowMenu(co.MainMenu, Handler(co, "CallBack"))

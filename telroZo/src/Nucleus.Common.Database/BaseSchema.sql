@@ -161,3 +161,8 @@ GO
 CREATE TABLE PERCENTIL (NEM NCHAR(1) NOT NULL, TIPUS NCHAR(1) NOT NULL, HONAP INT NOT NULL, P3 FLOAT NOT NULL, P10 FLOAT NOT NULL, P25 FLOAT NOT NULL,
     P50 FLOAT NOT NULL, P75 FLOAT NOT NULL, P90 FLOAT NOT NULL, P97 FLOAT NOT NULL)
 GO
+
+-- The statement overriding the patient's DÖR (digital self-determination) closures (menu TDBtn2 of every front-end): an
+-- RTF template whose fields <#ORVOS_NEV> and <#PECSETSZAM> the program fills.
+INSERT INTO Resources (ResourceType, ResourceName, Version, XML) VALUES ('nedReport', 'rtf_dornyil', 1, N'{\rtf1\ansi\deff0{\fonttbl{\f0 Times New Roman;}}\f0\fs24\b Nyilatkozat a D\u214?R rendelkez\u233?sek fel\u252?lb\u237?r\u225?l\u225?s\u225?r\u243?l\b0\par\par Alul\u237?rott kezel\u337?orvos nyilatkozom, hogy a beteg digit\u225?lis \u246?nrendelkez\u233?si nyilatkozat\u225?ban (D\u214?R) elz\u225?rt eg\u233?szs\u233?g\u252?gyi adatainak megismer\u233?se a beteg \u233?let\u233?nek, testi \u233?ps\u233?g\u233?nek vagy eg\u233?szs\u233?g\u233?nek v\u233?delme \u233?rdek\u233?ben sz\u252?ks\u233?ges.\par\par Indokl\u225?s: <#INDOK>\par\par <#ORVOS_NEV> (pecs\u233?tsz\u225?m: <#PECSETSZAM>)\par}')
+GO

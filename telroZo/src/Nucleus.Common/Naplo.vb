@@ -16,7 +16,7 @@ Namespace telroZo.Nucleus.Common
         Public Shared ReadOnly ButtonNames As String() = {"BtnAdd", "BtnDel", "BtnCheck", "BtnGrp", "BtnPrint", "BtnRep", "BtnMail", "BtnOpt", "BtnXls"}
 
         ''' <summary>The list of the window.</summary>
-        Public ReadOnly Property Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
+        Public ReadOnly Property Grid As New DevComponents.DotNetBar.Controls.DataGridViewX With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
             .AllowUserToDeleteRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersVisible = False,
             .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
 

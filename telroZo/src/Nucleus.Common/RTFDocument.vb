@@ -210,6 +210,18 @@ Namespace telroZo.Nucleus.Common
             ''' </summary>
             Private Shared Function ForDisplay(rtf As String) As String
                 If Type.GetType("Mono.Runtime") Is Nothing Then Return rtf
+                ' Its layout also fails on \uN escapes in bold text, so letters of the document's
+                ' Central European code page go in as \'xx.
+                If rtf.Contains("\ansicpg1250") Then
+                    Dim cp = System.Text.Encoding.GetEncoding(1250, System.Text.EncoderFallback.ExceptionFallback, System.Text.DecoderFallback.ExceptionFallback)
+                    rtf = Regex.Replace(rtf, "\\u(\d+)\?", Function(m)
+                                                                Try
+                                                                    Return $"\'{cp.GetBytes(ChrW(CInt(m.Groups(1).Value)))(0):x2}"
+                                                                Catch ex As System.Text.EncoderFallbackException
+                                                                    Return m.Value
+                                                                End Try
+                                                            End Function)
+                End If
                 rtf = Regex.Replace(rtf, "(\\cell(?![a-z])\s?)?\\row(?![a-z])\s?", "\par ")
                 Return Regex.Replace(rtf, "\\cell(?![a-z])\s?", "\tab ")
             End Function

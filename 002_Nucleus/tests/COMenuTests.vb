@@ -1,0 +1,105 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+
+''' <summary>
+''' The CO windows of the main menu behind the licence gate (statistics, export, group changes,
+''' care list, drug search, calendar, backup, DÖR statement …), driven as a user drives them.
+''' </summary>
+Public Class COMenuTests
+
+    Private Shared Function Find(Of T As Control)(f As Control, name As String) As T
+        Return f.Controls.Find(name, True).OfType(Of T).First()
+    End Function
+
+    ''' <summary>An exam sheet (the way CO saves one) of the employee with the care type.</summary>
+    Private Shared Sub Sheet(root As Long, type As String, ellTip As String, Optional day As String = Nothing)
+        Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "", root, 0, $"<Record ELL_TIP=""{ellTip}"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({id},{root},'{type}','{If(day, Today.ToString("yyyyMMdd"))}',0,0)")
+    End Sub
+
+    <Fact>
+    Public Sub CO06_Statistics_CountsTheYearsCareByType()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        ' The statistics offer the years 2019-2023.
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230301")
+        Sheet(root, "Alkalmassagi", "2 - Időszakos alkalmassági vizsgálat", "20230302")
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230303")
+        Dialogs.Answer(Sub(f)
+                           Find(Of RadioButton)(f, "RB_ELLATASOK").Checked = True
+                           Find(Of ComboBox)(f, "CB_ELLATASOK_EV").SelectedItem = "2023"
+                           Find(Of Button)(f, "OK_Button").PerformClick()
+                           f.Close()
+                       End Sub)
+        Click(co.MainMenu, "Btn0104")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith("Ellátások száma"))
+        Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+        doc.Close()
+        Assert.Contains(lines, Function(l) l.StartsWith("5 - Ambuláns ellátás") AndAlso l.EndsWith(" 2"))
+        Assert.Contains(lines, Function(l) l.StartsWith("2 - Időszakos alkalmassági vizsgálat") AndAlso l.EndsWith(" 1"))
+    End Sub
+
+    <Fact>
+    Public Sub CO11_CareList_ListsTheCaredEmployeesAndStartsAnExamSheet()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        For Each p In {(COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Magasvérnyomás"), (COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Cukorbetegség")}
+            App.DBConn.RunSqlCmd($"INSERT INTO DIAG (PID,DGT,REF,BNO,BNT,DTM,CMT,RCR,RCH) VALUES ({p.Item1},'G',0,'I10','','2024.01.01','{p.Item2}|2024.01.01|',{"'20240101'"},{"'20240101'"})")
+        Next
+        Click(co.MainMenu, "Btn0309")
+        Dim naplo = CType(App.AppForms.Gondozasok, Naplo)
+        Dim names = naplo.GridData.Rows.Cast(Of DataRow).Select(Function(r) $"{r("Név")}: {r("Gondozás")}").ToList()
+        Assert.Equal({"Kiss Éva: Magasvérnyomás", "Nagy Ilona: Cukorbetegség"}, names.OrderBy(Function(n) n))
+        naplo.Grid.Rows(0).Selected = True
+        Find(Of Button)(naplo, "BtnAdd").PerformClick()
+        Dim sheet = COCardTests.OpenCard(CStr(naplo.GridData.Rows(0)("Név")))
+        Assert.Equal("VizsgalatiLap", sheet.ResourceName)
+        sheet.Close()
+        naplo.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CO15_Calendar_ShowsTodaysTrafficAndAddsAnEvent()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás")
+        Click(co.MainMenu, "Btn07")
+        Dim naptar = CType(App.AppForms.Naptar, Form)
+        Dim log = naptar.Controls.OfType(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)).SelectMany(Function(c) c.Controls.OfType(Of ListView)).ToList()
+        Assert.Contains(log.SelectMany(Function(l) l.Items.Cast(Of ListViewItem)), Function(i) i.Text.StartsWith("Kiss Éva"))
+        Dim subject = naptar.Controls.OfType(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)).SelectMany(Function(c) c.Controls.Cast(Of Control)).SelectMany(Function(c) c.Controls.OfType(Of TextBox)).First()
+        subject.Text = "Üzemi bejárás"
+        naptar.Controls.OfType(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)).SelectMany(Function(c) c.Controls.Cast(Of Control)).SelectMany(Function(c) c.Controls.OfType(Of Button)).First(Function(b) b.Text = "Új esemény").PerformClick()
+        naptar.Close()
+        Assert.Equal("Üzemi bejárás", App.DBConn.RunScalarQry("SELECT Subject FROM Naptar"))
+    End Sub
+
+    <Fact>
+    Public Sub CO17_FullBackup_CopiesTheDatabaseAndNotesTheDay()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.AppConfig.DBFile = Path.Combine(App.AppDataFolder, "praxis.sdf")
+        Dialogs.Answer(DialogResult.Yes)
+        Click(co.MainMenu, "Btn13")
+        Assert.Single(Directory.GetFiles(Path.Combine(App.AppDataFolder, "Backup"), "praxis.sdf.*.backup"))
+        Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
+    End Sub
+
+    <Fact>
+    Public Sub CO19_DorStatement_OpensTheStatementWithTheDoctor()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Click(co.MainMenu, "TDBtn2")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Dim text = Find(Of RichTextBox)(doc, "RTB").Text
+        doc.Close()
+        Assert.Contains("Dr. Teszt Elek", text)
+    End Sub
+
+End Class

@@ -199,6 +199,27 @@ Friend Module COData
         Return text
     End Function
 
+    ''' <summary>
+    ''' Runs the steps one after the other in the window's message loop once the answer that calls
+    ''' this has returned, so that the windows they open are answered in turn.
+    ''' </summary>
+    Friend Sub Later(f As Form, ParamArray steps As Action())
+        If steps.Length = 0 Then Return
+        f.BeginInvoke(Sub()
+                          Try
+                              steps(0)()
+                          Finally
+                              Later(f, steps.Skip(1).ToArray())
+                          End Try
+                      End Sub)
+    End Sub
+
+    ''' <summary>Answers a save dialog with the file.</summary>
+    Friend Sub SaveAs(d As Form, file As String)
+        d.Controls.OfType(Of ComboBox).First(Function(c) c.Text.Contains(".")).Text = file
+        d.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+    End Sub
+
     ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>
     Friend Sub Choose(finder As Form, name As String)
         finder.Controls.OfType(Of TextBox).First().Text = name

@@ -102,4 +102,104 @@ Public Class COMenuTests
         Assert.Contains("Dr. Teszt Elek", text)
     End Sub
 
+    <Fact>
+    Public Sub CO08_EmployeeExport_WritesTheCheckedCurrentEmployeesActivity()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET DateClose='20240101' WHERE Root=(SELECT Root FROM TAJ WHERE TAJ='333 333 330')")
+        Dim file = Path.Combine(App.AppDataFolder, "Export.rtf")
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           Find(Of ComboBox)(f, "Munkaltatok").SelectedIndex = 0
+                           Find(Of CheckBox)(f, "CB_Aktualis").Checked = True
+                           Dim list = Find(Of ListView)(f, "DolgozokList")
+                           listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
+                           Find(Of Button)(f, "B_Mindenki").PerformClick()
+                           Dialogs.Answer(Sub(d) COData.SaveAs(d, file))
+                           COData.Later(f, Sub() Find(Of Button)(f, "B_CreateTevDoc").PerformClick(), Sub() f.Close())
+                       End Sub)
+        Click(co.MainMenu, "Btn0106")
+        Assert.Equal({"Kiss Éva (1980.02.02)"}, listed)
+        Dim text = New RichTextBox With {.Rtf = IO.File.ReadAllText(file)}.Text
+        Assert.Contains("Gyár Kft.", text)
+        Assert.Contains("Kiss", text)
+        Assert.DoesNotContain("Nagy", text)
+        Assert.Contains("NucleusMD: A dokumentum elkészült", Dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub CO10_GroupChanges_MovesTheCheckedEmployeesToAnotherJob()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dim kiss = COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim nagy = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           Dim list = Find(Of ListView)(f, "DolgozokList")
+                           listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
+                           list.Items(0).Checked = True
+                           Dialogs.Answer(DialogResult.Yes)
+                           Find(Of Control)(f, "UjBeoszt").Text = "Raktáros"
+                           COData.Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
+                       End Sub)
+        Click(co.MainMenu, "Btn0502")
+        Assert.Equal({"Kiss Éva (1980.02.02)", "Nagy Ilona (1985.03.03)"}, listed)
+        Assert.Equal("Raktáros", App.DBConn.GetRecordKey(kiss, "Beosztas"))
+        Assert.Equal("Lakatos", App.DBConn.GetRecordKey(nagy, "Beosztas"))
+    End Sub
+
+    <Fact>
+    Public Sub CO13_DrugSearch_FindsTheDrugsByName()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        For Each d In {("100000001", "ALGOPYRIN 500 MG TABLETTA"), ("100000002", "ALGOFLEX 400 MG TABLETTA"), ("100000003", "NORMAFLORE")}
+            App.DBConn.RunSqlCmd($"INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('{d.Item1}','{d.Item2}')")
+        Next
+        Click(co.MainMenu, "Btn0601")
+        Dim kereso = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso).Single()
+        kereso.Controls.OfType(Of Panel).SelectMany(Function(p) p.Controls.OfType(Of TextBox)).First().Text = "algo"
+        kereso.Controls.OfType(Of Panel).SelectMany(Function(p) p.Controls.OfType(Of Button)).First(Function(b) b.Text = "Keresés").PerformClick()
+        Dim found = kereso.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray()
+        kereso.Close()
+        Assert.Equal({"ALGOFLEX 400 MG TABLETTA", "ALGOPYRIN 500 MG TABLETTA"}, found)
+    End Sub
+
+    <Fact>
+    Public Sub CO21_About_ShowsTheModulesVersions()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim shown = ""
+        Dialogs.Answer(Sub(f)
+                           shown = String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text))
+                           f.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(co.MainMenu, "About")
+        Assert.Contains("Közös modulok: ", shown)
+        Assert.Contains("EESZT modul: ", shown)
+    End Sub
+
+    <Fact>
+    Public Sub CO25_SwitchPractice_TheChosenPracticeBecomesTheCurrentOne()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlAddRecord("Szolgltato", 2, "R54321001", 0, 0, "<Record Azonosito=""R54321001"" Nev=""Második Rendelő"" Rendeles=""Üzemorvosi"" Telepules=""Győr"" Cimsor=""Fő tér 2."" OTHAzon=""654321"" />")
+        Dim offered As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           offered = f.Controls.Find("OPT2", True).Select(Function(b) b.Text).ToArray()
+                           Press(f, "OPT2")
+                       End Sub)
+        Click(co.MainMenu, "CHGREND")
+        Assert.Equal({"R54321001 - Üzemorvosi (Győr, Fő tér 2.)"}, offered)
+        Assert.Equal(2, App.LoggedInUser.Praxis)
+        Assert.Equal("Második Rendelő", App.SzolgaltatoAdatok.Nev)
+    End Sub
+
+    Private Shared Sub Press(f As Control, name As String)
+        COCardTests.Press(f, name)
+    End Sub
+
 End Class

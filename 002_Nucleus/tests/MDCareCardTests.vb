@@ -71,7 +71,7 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD02_NewExamSheet_SavesTheVisitForThePatient()
         Dialogs.Reset()
-        Dim md = BeginMD()
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Choose("Minta")
@@ -79,12 +79,14 @@ Public Class MDCareCardTests
             Dim sheet = MDCarePatients.Card("VizsgalatiLap")
             Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
             sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
-            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "Első vizsgálat")
+            sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "1")
             Press(sheet, "BtnSave")
 
             Dim id = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
             Assert.Equal(id, sheet.RecID)
-            Assert.Contains("PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.Contains("_PANASZOK=""Fejfájás""", App.DBConn.GetDataXML(id, "Panasz"))
+            Assert.Contains("_ELL_TIP=""1""", App.DBConn.GetDataXML($"ID={id}"))
+            Assert.Equal("Első vizsgálat", sheet.GetControlValue("BETEGFORGNAPLO", "ELL_TIP"))
             Assert.NotEqual("", sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Finally
             CloseAll(md.MainMenu)
@@ -102,7 +104,7 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
         Dialogs.Reset()
-        Dim md = BeginMD()
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0302", "CTMR", root)
@@ -153,8 +155,8 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD06_CytologyCase_SavesTheCaseAndItsFinding()
         Dialogs.Reset()
-        Dim md = BeginMD()
         App.SzolgaltatoAdatok.Szakmakod = "5402"
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0320", "PATO1", root)
@@ -172,8 +174,8 @@ Public Class MDCareCardTests
     <Fact>
     Public Sub MD07_PhysiotherapyCase_SavesTheTreatments()
         Dialogs.Reset()
-        Dim md = BeginMD()
         App.SzolgaltatoAdatok.Szakmakod = "5700"
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0321", "FIZIO1", root)

@@ -76,7 +76,7 @@ Public Class GPAdminCareTests
                            For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                f.Controls(fld.Item1).Text = fld.Item2
                            Next
-                           GPAdminMenuTests.PressCaption(f, "Mentés")
+                           f.BeginInvoke(Sub() GPAdminMenuTests.PressCaption(f, "Mentés"))
                        End Sub)
         Press(sheet, "UjAkutGyszer")
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))

@@ -78,4 +78,34 @@ Public Class GPCareWindowsTests
         Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A biztonsági mentés elkészült."))
     End Sub
 
+    <Fact>
+    Public Sub GP13_NEAKReports_WriteTheMonthsRegistrationsFile()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        App.SzolgaltatoAdatok.Azonosito = "012345678"                 ' the provider's NEAK code
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+        IO.Directory.CreateDirectory(folder)
+        Dim window As Form = Nothing
+        Dialogs.Answer(Sub(f)
+                           window = f
+                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
+                           f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
+                           f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
+                           CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Btn0108")
+        Assert.IsType(Of Jelentesek)(window)
+        Dim lines = IO.File.ReadAllLines(IO.Directory.GetFiles(folder, "B00*").Single(), Text.Encoding.GetEncoding(852))
+        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("BK_1012")))
+        Assert.Contains(lines, Function(l) l.Contains("111111110"))
+        Assert.Contains(lines, Function(l) l.Contains("333333330"))
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A be- és kijelentkezettek jelentése elkészült."))
+        Dim summary = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains(IO.Path.GetFileName(IO.Directory.GetFiles(folder, "B00*").Single()), PlainText(summary.Rtf))
+        summary.Close()
+    End Sub
+
 End Class

@@ -19,9 +19,15 @@ Friend Module BehindTheGate
     ''' <summary>The GP front-end behind the gate.</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
         NewPractice(NucleusApplication.FE.GP, "GP")
-        ' The practice's Config rows ("name=value") as the settings store them before the start.
+        ' The practice's Config rows ("name=value") as the settings store them before the start;
+        ' "Password:name=user|password" is a login of an outside service (a 'Password' record).
         For Each s In settings
-            App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+            Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
+            If name.StartsWith("Password:") Then
+                App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
+            Else
+                App.DBConn.SetConfig(name, value)
+            End If
         Next
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
@@ -34,6 +40,10 @@ Friend Module BehindTheGate
         Run(gp, "CheckDBVer")
         Run(gp, "Maintenance1")
         Run(gp, "Maintenance2")
+        Dim creds = NucleusApplication.Security.GetCredentials("OJOTE", App.LoggedInUser.Praxis)
+        gp.OJOTEUser = creds.Item1 : gp.OJOTEPwd = creds.Item2
+        creds = NucleusApplication.Security.GetCredentials("eJelentes", App.LoggedInUser.Praxis)
+        gp.EJELUser = creds.Item1 : gp.EJELPwd = creds.Item2
         App.AppConfig.Workplacecode = CStr(App.DBConn.RunScalarQry("SELECT ConfigString FROM Config WHERE ConfigPar='WorkPlaceCode'"))(0)
         App.ResMgr.AddPanel("VLapHDR", 1, Global.Nucleus.My.Resources.Resources.VKartHDRFV, App.GUI.Colors)
         App.ResMgr.AddPanel("MLHDR", 1, Global.Nucleus.My.Resources.Resources.MLHDR, App.GUI.Colors)

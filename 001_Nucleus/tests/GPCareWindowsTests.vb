@@ -108,4 +108,32 @@ Public Class GPCareWindowsTests
         summary.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP13_EJelentes_UploadsTheReportFiles()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), $"ejelentes-{Guid.NewGuid():N}")
+        Using server As New EJelentes.EJelentes(0, folder, "ejel", "titok")
+            Dialogs.Reset()
+            Dim gp = BeginGP("Password:eJelentes=ejel|titok", $"EJelentesURL={server.Url}")
+            App.SzolgaltatoAdatok.Azonosito = "012345678"
+            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+            Dim output = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+            IO.Directory.CreateDirectory(output)
+            Dialogs.Answer(Sub(f)
+                               f.Controls.Find("KimenetiFolder", True).Single().Text = output
+                               f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
+                               f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
+                               CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
+                               f.BeginInvoke(Sub() CType(f.Controls.Find("B_EJEL", True).Single(), Button).PerformClick())
+                           End Sub)
+            Click(gp.MainMenu, "Btn0108")
+            Dim upload = CType(App.AppForms.EJelentes, Form)
+            ButtonOf(upload, "Feladás").PerformClick()
+            Dim row = upload.Controls.OfType(Of ListView)().Single().Items(0)
+            Assert.Equal("Elfogadva", row.SubItems(1).Text)
+            Assert.Equal(IO.Path.GetFileName(row.Text), IO.Path.GetFileName(server.Received().Single()))
+            upload.Close()
+            Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
+        End Using
+    End Sub
+
 End Class

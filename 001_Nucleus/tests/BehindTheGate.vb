@@ -114,10 +114,11 @@ Friend Module BehindTheGate
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
     ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
     ''' </summary>
-    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String) As nedForm
+    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String, Optional email As String = "") As nedForm
         Click(gp.MainMenu, "Btn0401")
         Dim f = OpenCard("Új saját beteg")
         FillPatient(f, family, given, birth, sex, taj)
+        f.SetControlValue("ELERHETOSEG", "EMAIL", email)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Press(f, "BtnSave")
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)

@@ -136,4 +136,30 @@ Public Class GPCareWindowsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub GP24_MassEMail_ReachesThePatientsWithAnAddress()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), $"mail-{Guid.NewGuid():N}")
+        Using server As New MailServer.MailServer(folder, 0, 0)
+            Dialogs.Reset()
+            Dim gp = BeginGP()
+            App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|{server.SmtpPort}|rendelo@praxis.hu|titok|-")
+            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110", "maria@example.hu").Close()
+            NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330", "tamas@example.hu").Close()
+            NewPatient(gp, "Cím", "Nélküli", "1970.03.03", "1 - Férfi", "444 444 440").Close()
+            Dim listed As New List(Of String)
+            Dialogs.Answer(Sub(f)
+                               Dim list = f.Controls.OfType(Of ListView)().Single()
+                               listed.AddRange(list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+                               f.Controls.OfType(Of TextBox)().First(Function(t) Not t.Multiline).Text = "Influenza oltás"
+                               f.Controls.OfType(Of TextBox)().First(Function(t) t.Multiline).Text = "Az oltóanyag megérkezett."
+                               f.BeginInvoke(Sub() ButtonOf(f, "Küldés").PerformClick())
+                           End Sub)
+            Click(gp.MainMenu, "EMAIL")
+            Assert.Equal({"maria@example.hu", "tamas@example.hu"}, listed)
+            Assert.True(Dialogs.WaitFor(Function() server.Messages().Length = 2))
+            Assert.All(server.Messages(), Sub(m) Assert.Contains("Influenza oltás", IO.File.ReadAllText(m)))
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("2 levél elküldve."))
+        End Using
+    End Sub
+
 End Class

@@ -4,7 +4,7 @@ Namespace telroZo.Nucleus.Common
 
     ''' <summary>
     ''' The circular e-mail window: lists the practice's registered patients with an e-mail
-    ''' address (attribute EMAIL of their Regiszter record, card open), and sends the subject and
+    ''' address (attribute EMAIL of their contacts record 'Elerhet', master card open), and sends the subject and
     ''' text to the ticked ones through the communicator's account, Config CommClient
     ''' "server|pop3 port|smtp port|address|password|box".
     ''' </summary>
@@ -28,7 +28,8 @@ Namespace telroZo.Nucleus.Common
             Controls.Add(_subject) : _subject.BringToFront()
             Controls.Add(_body) : Controls.Add(send)
             _list.BringToFront()
-            Dim sql = "SELECT D.RecordKey, D.XML FROM Data D JOIN Kartonok K ON K.Root=D.ID AND K.Type LIKE 'Törzs%' AND K.DateClose IS NULL WHERE D.RecordType='Regiszter' AND D.XML LIKE '%EMAIL=%'"
+            Dim sql = "SELECT S.RecordKey, D.XML FROM Data D JOIN Kartonok K ON K.Root=D.Root AND K.Type LIKE 'Törzs%' AND K.DateClose IS NULL " &
+                      "JOIN Data S ON S.Root=D.Root AND S.RecordType='SzemAdatok' WHERE D.RecordType='Elerhet' AND D.XML LIKE '%EMAIL=%'"
             If praxis > 0 Then sql &= " AND K.Prx=@Prx"
             Dim t = NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(sql & " ORDER BY D.RecordKey", "@Prx", praxis)
             If t Is Nothing Then Return

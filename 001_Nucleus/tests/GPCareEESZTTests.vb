@@ -24,7 +24,9 @@ Public Class GPCareEESZTTests
         Click(gp.MainMenu, "Btn12")
         Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Last()
         ButtonOf(login, "Bejelentkezés").PerformClick()
-        Return String.Join(" ", Texts(login))
+        Dim shown = String.Join(" ", Texts(login))
+        login.Close()
+        Return shown
     End Function
 
     Private Shared Iterator Function Texts(c As Control) As IEnumerable(Of String)
@@ -129,6 +131,51 @@ Public Class GPCareEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RS")
             Assert.Contains("BERODUAL INHALÁCIÓS OLDAT", sent.ToString())
             Assert.Contains("111 111 110", sent.ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP16_RapidTest_IsRecordedAndSentToEESZT()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Using s = Server()
+            SignIn(gp)
+            Dialogs.Answer(Sub(f)
+                               AllOf(Of QueryPanel)(f).Single().Term = "111 111 110"
+                               f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
+                               f.BeginInvoke(Sub()
+                                                 ButtonOf(f, "Gyorsteszt rögzítése").PerformClick()
+                                                 f.Close()
+                                             End Sub)
+                           End Sub)
+            Click(gp.MainMenu, "Btn0311")
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RT")))
+            Dim sent = s.Submissions.Single(Function(x) x.@Type = "RT").ToString()
+            Assert.Contains("Pozitív", sent)
+            Assert.Contains("111 111 110", sent)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP16_TestResultsSearch_ListsThePatientsResults()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Using s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01",
+                                                "COVID;111 111 110;EID=C-1;Tipus=PCR;Eredmeny=Negatív", "COVID;111 111 110;EID=C-2;Tipus=Antigén;Eredmeny=Pozitív"})
+            App.DBConn.SetConfig("EESZTURL", s.URL)
+            SignIn(gp)
+            Dim found As New List(Of String)
+            Dialogs.Answer(Sub(f)
+                               Dim panel = AllOf(Of QueryPanel)(f).Single()
+                               panel.Term = "111 111 110"
+                               ButtonOf(panel, "Keresés").PerformClick()
+                               found.AddRange(Rows(panel))
+                               f.Close()
+                           End Sub)
+            Click(gp.MainMenu, "Btn0399")
+            Assert.Equal(2, found.Count)
+            Assert.Contains(found, Function(r) r.Contains("Antigén") AndAlso r.Contains("Pozitív"))
         End Using
     End Sub
 

@@ -111,4 +111,27 @@ Public Class GPCareJournalTests
         card.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP16_CoVidFollowUp_ListsTheCasesAndWritesAStatusSheet()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        ' Two CoVid cases as the CoVid dialog records them (EVNT group CV, type B).
+        For Each p In {("Minta", "Mária", "111 111 110", "U0710"), ("Teszt", "Tamás", "333 333 330", "U0720")}
+            Dim root = NewPatient(gp, p.Item1, p.Item2, "1950.01.01", "2 - Nő", p.Item3).ExtraID
+            Application.OpenForms.OfType(Of nedForm)().Last().Close()
+            telroZo.Nucleus.Common.DataModel.EllEvent.SaveNewEvent(App.DBConn.DBClient, root, "CV", "B", Today, 0, "0", p.Item4, 1)
+        Next
+        Click(gp.MainMenu, "Btn0310")
+        Dim journal = CType(App.AppForms.CoVidGond, Naplo)
+        Assert.Equal({"Minta Mária", "Teszt Tamás"}, journal.GridData.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Név"))).OrderBy(Function(n) n))
+        Dim row = journal.Grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("Név").Value) = "Teszt Tamás")
+        journal.Grid.CurrentCell = row.Cells("Név")
+        ButtonOf(journal, "Új státuszlap").PerformClick()
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains("Név: Teszt Tamás", PlainText(doc.Rtf))
+        Assert.Equal(App.GetLastCoVidCase(row.Cells("_Root").Value), doc.ParentID)
+        doc.Close()
+        journal.Close()
+    End Sub
+
 End Class

@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.EESZT
 Imports Xunit
 
@@ -176,6 +177,33 @@ Public Class GPCareEESZTTests
             Click(gp.MainMenu, "Btn0399")
             Assert.Equal(2, found.Count)
             Assert.Contains(found, Function(r) r.Contains("Antigén") AndAlso r.Contains("Pozitív"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP17_EDocumentManager_ListsAndSendsTheSchoolCertificates()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
+        Application.OpenForms.OfType(Of telroZo.Common.nedForms.nedForm)().Last().Close()
+        ' Two school certificates as the document window stores them (a Report record and its Dokumentumok row).
+        For Each title In {"Iskolai igazolás (szeptember)", "Iskolai igazolás (október)"}
+            Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "rtf_Iga", root, 0, "<Record text=""Igazolom, hogy nevezett iskolába járhat."" />")
+            App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, Description, ReportRecordID, ReportName, ReportVersion, DocType, Created) VALUES (@R, 0, @D, @Rep, 'rtf_Iga', 1, 'Igazolás', @Now)",
+                                                 "@R", root, "@D", title, "@Rep", rep, "@Now", Date.Now)
+        Next
+        Using s = Server()
+            SignIn(gp)
+            Click(gp.MainMenu, "Btn0501")
+            Dim manager = CType(App.AppForms.EDocuments, TreeNaplo)
+            Assert.Equal(2, manager.Tree.Items.Count)
+            Assert.All(manager.Tree.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal("Nincs beküldve", i.SubItems(5).Text))
+            manager.Tree.Items(0).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            ButtonOf(manager, "Dokumentum beküldése").PerformClick()
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "DS")))
+            Assert.Contains("Iskolai igazolás", s.Submissions.Single(Function(x) x.@Type = "DS").ToString())
+            manager.Close()
         End Using
     End Sub
 

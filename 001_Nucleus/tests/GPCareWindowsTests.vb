@@ -162,4 +162,28 @@ Public Class GPCareWindowsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub GP23_SyncWithTheMainSystem_TakesOverThePracticesPatients()
+        Dialogs.Reset()
+        ' The main system: a Nucleus database where the practice's two patients were registered.
+        Dim main = BeginGP()
+        NewPatient(main, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(main, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim mainFile = App.AppConfig.DBFile
+        ' The practice's own (subordinate) database, pointed at the main system.
+        Dim gp = BeginGP($"MainSystem={mainFile}", "WorkPlaceCode=2")
+        Dim log As String = ""
+        Dialogs.Answer(Sub(f)
+                           f.BeginInvoke(Sub()
+                                             ButtonOf(f, "Szinkronizálás indítása").PerformClick()
+                                             log = f.Controls.OfType(Of TextBox)().Single().Text
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Click(gp.MainMenu, "SYNC")
+        Assert.Contains("Átvett páciensek: 2", log)
+        Assert.Equal({"Minta Mária (1950.01.01)", "Teszt Tamás (1960.02.02)"}, App.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE RecordType='SzemAdatok' ORDER BY RecordKey"))
+        Assert.Equal(2L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Kartonok WHERE Type LIKE 'Törzskarton%'")))
+    End Sub
+
 End Class

@@ -18,17 +18,24 @@ Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        NewPractice(NucleusApplication.FE.GP, "GP")
         ' The practice's Config rows ("name=value") as the settings store them before the start;
         ' "Password:name=user|password" is a login of an outside service (a 'Password' record).
-        For Each s In settings
-            Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
-            If name.StartsWith("Password:") Then
-                App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
-            Else
-                App.DBConn.SetConfig(name, value)
-            End If
-        Next
+        Return BeginGP(Sub()
+                           For Each s In settings
+                               Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
+                               If name.StartsWith("Password:") Then
+                                   App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
+                               Else
+                                   App.DBConn.SetConfig(name, value)
+                               End If
+                           Next
+                       End Sub)
+    End Function
+
+    ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>
+    Friend Function BeginGP(settings As Action) As Global.Nucleus.NucleusGP
+        NewPractice(NucleusApplication.FE.GP, "GP")
+        settings()
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
         ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))
@@ -52,11 +59,22 @@ Friend Module BehindTheGate
         App.InitTAJCheck(App.LoggedInUser.Praxis, gp.OJOTEUser, gp.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Handler(gp, "EletutCallBack"))
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()
+        Dim net = New NucleusApplication.ConfigPar("NucleusNETEnabled")
+        If net.ConfigString = "true" AndAlso net.Version > 0 AndAlso SystemInformation.ComputerName = net.Resource Then
+            App.InitNucleusNet(net.Version, App.DBConn.GetConfigTrue("NucleusNETUseSSL"), Handler(gp, "NucleusNetCallBack"))
+            CType(Field(gp, "NUCNET"), DevComponents.DotNetBar.ButtonItem).Enabled = True
+        End If
         For Each item In {("SYNC", "MainSystem"), ("NUCWEB", "WebRendeloNev")}
             CType(Field(gp, item.Item1), DevComponents.DotNetBar.ButtonItem).Enabled = App.DBConn.GetConfig(item.Item2) <> ""
         Next
         SetField(gp, "CommEnabled", App.DBConn.GetConfigTrue("NucleusCOMMEnabled"))
         CType(Field(gp, "NUCKOMM"), DevComponents.DotNetBar.ButtonItem).Enabled = CBool(Field(gp, "CommEnabled"))
+        SetField(gp, "eMedWorkSEnabled", App.DBConn.GetConfigTrue("eMedWorkSEnabled"))
+        If CBool(Field(gp, "eMedWorkSEnabled")) Then
+            Dim emedw = CType(Field(gp, "EMEDW"), DevComponents.DotNetBar.ButtonItem)
+            emedw.Enabled = True
+            AddHandler emedw.Click, CType([Delegate].CreateDelegate(GetType(EventHandler), gp, "OpenEmedWorksDialog"), EventHandler)
+        End If
         gp.UpdateBackupInfo()
         App.LoadUserPars(App.LoggedInUser.OrvosInfo.Nev, "GP")
         Run(gp, "EESZTInit")
@@ -74,6 +92,8 @@ Friend Module BehindTheGate
         Program.UGY = New Global.Nucleus.NucleusUGY
         Dim ugy = Program.UGY
         ShowMenu(ugy.MainMenu, Handler(ugy, "CallBack"))
+        ' A licensed practice runs outside demo mode (the licence step's LoadAndSetLicence clears it for a real provider).
+        App.DemoMode = False
         ugy.Ugyeletvezeto = New Orvos(App.DBConn.GetDataXML("RecordType='Orvos' And Version=1"))
         If App.LoggedInUser.UserLevel < 3 Then ugy.OrvosAdatok = App.LoggedInUser.OrvosInfo
         Run(ugy, "CheckDBVer")
@@ -82,6 +102,8 @@ Friend Module BehindTheGate
         Next
         App.PuphaDBDate = CStr(App.DBConn.RunScalarQry("SELECT ConfigString From Config WHERE ConfigPar='PUPHA_Dátum'"))
         App.SetArchiveFile()
+        ugy.MainMenu.SetLayout(App.GUI.MBarX, App.GUI.MBarY, App.GUI.MBarLayout = 1)
+        ugy.MainMenu.BarStyle = App.GUI.MenuStyle
         App.InitTAJCheck(0, ugy.OJOTEUser, ugy.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Nothing)
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()

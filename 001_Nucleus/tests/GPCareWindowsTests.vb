@@ -7,8 +7,9 @@ Imports Xunit
 
 ''' <summary>
 ''' GP jobs behind the licence gate that work in a window of their own, opened from the main
-''' menu: the cooperating doctor, statistics, indicators, the drug finder, the calendar and the
-''' full backup.
+''' menu: the cooperating doctor (8), statistics (10) and the OSAP 1021 counts (11), the NEAK
+''' reports and their eJelentés upload (13), the drug finder (18), the full backup (22), the sync
+''' with the main system (23) and the circular e-mail (24).
 ''' </summary>
 Public Class GPCareWindowsTests
 
@@ -184,6 +185,33 @@ Public Class GPCareWindowsTests
         Assert.Contains("Átvett páciensek: 2", log)
         Assert.Equal({"Minta Mária (1950.01.01)", "Teszt Tamás (1960.02.02)"}, App.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE RecordType='SzemAdatok' ORDER BY RecordKey"))
         Assert.Equal(2L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Kartonok WHERE Type LIKE 'Törzskarton%'")))
+    End Sub
+
+    <Fact>
+    Public Sub GP11_OSAP1021_CountsTheRegisteredPopulation()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        For Each p In {("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110"), ("Teszt", "Tamás", "1990.02.02", "1 - Férfi", "333 333 330")}
+            Click(gp.MainMenu, "Btn0401")
+            Dim f = OpenCard("Új saját beteg")
+            FillPatient(f, p.Item1, p.Item2, p.Item3, p.Item4, p.Item5)
+            f.SetControlValue("REGISZTER", "BEJELENT_IDO", "2020.01.02")      ' registered before the statistics' year
+            Press(f, "BtnSave")
+            Application.OpenForms.OfType(Of nedForm)().Last().Close()
+        Next
+        Dim total As String = ""
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                CType(f.Controls.Find("OSAPXML", True).Single(), Button).PerformClick()
+                                                f.Close()
+                                            End Sub))
+        Dialogs.Answer(Sub(f)
+                           Press(f, "BREFRESH")
+                           Dim row = CType(f.Controls.Find("BEJLAKOS", True).Single(), ListView).Items(13)
+                           total = String.Join(" ", row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Skip(2).Select(Function(s) s.Text))
+                           f.Close()
+                       End Sub)
+        Click(gp.MainMenu, "Btn0104")
+        Assert.Equal("1 1 2", total)                                    ' men, women, all
     End Sub
 
 End Class

@@ -18,10 +18,16 @@ Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        ' The practice's Config rows ("name=value") as the settings store them before the start.
+        ' The practice's Config rows ("name=value") as the settings store them before the start;
+        ' "Password:name=user|password" is a login of an outside service (a 'Password' record).
         Return BeginGP(Sub()
                            For Each s In settings
-                               App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+                               Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
+                               If name.StartsWith("Password:") Then
+                                   App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
+                               Else
+                                   App.DBConn.SetConfig(name, value)
+                               End If
                            Next
                        End Sub)
     End Function
@@ -41,6 +47,10 @@ Friend Module BehindTheGate
         Run(gp, "CheckDBVer")
         Run(gp, "Maintenance1")
         Run(gp, "Maintenance2")
+        Dim creds = NucleusApplication.Security.GetCredentials("OJOTE", App.LoggedInUser.Praxis)
+        gp.OJOTEUser = creds.Item1 : gp.OJOTEPwd = creds.Item2
+        creds = NucleusApplication.Security.GetCredentials("eJelentes", App.LoggedInUser.Praxis)
+        gp.EJELUser = creds.Item1 : gp.EJELPwd = creds.Item2
         App.AppConfig.Workplacecode = CStr(App.DBConn.RunScalarQry("SELECT ConfigString FROM Config WHERE ConfigPar='WorkPlaceCode'"))(0)
         App.ResMgr.AddPanel("VLapHDR", 1, Global.Nucleus.My.Resources.Resources.VKartHDRFV, App.GUI.Colors)
         App.ResMgr.AddPanel("MLHDR", 1, Global.Nucleus.My.Resources.Resources.MLHDR, App.GUI.Colors)
@@ -126,10 +136,11 @@ Friend Module BehindTheGate
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
     ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
     ''' </summary>
-    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String) As nedForm
+    Friend Function NewPatient(gp As Global.Nucleus.NucleusGP, family As String, given As String, birth As String, sex As String, taj As String, Optional email As String = "") As nedForm
         Click(gp.MainMenu, "Btn0401")
         Dim f = OpenCard("Új saját beteg")
         FillPatient(f, family, given, birth, sex, taj)
+        f.SetControlValue("ELERHETOSEG", "EMAIL", email)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Press(f, "BtnSave")
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)

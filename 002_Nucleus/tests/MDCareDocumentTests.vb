@@ -78,4 +78,94 @@ Public Class MDCareDocumentTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD12_DrugExportCertificate_IsWrittenForTheChosenDrug()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            ' A permanent prescription of the patient, as the sheet's prescribing stores it.
+            Dim rx = App.DBConn.RunSqlAddRecord("Recept", 1, "200012345", root, 0, "<Record GYOGYSZER_NEV=""Algopyrin 500 mg tabletta"" DOZIS=""2x1"" />")
+            App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({rx}, {root}, 0, 'A', 0)")
+            Template("Gyógyszer kiviteli igazolás")
+            Choose("Minta")
+            Dialogs.Answer(Sub(f)
+                               Dim p = CType(f, PanelDialog).GetDialogPanel()
+                               p.SetControlValue("IGSZAM", "IG-2024/7")
+                               CType(p.GetControl("GYLIST"), ListView).Items(0).Checked = True
+                               All(f).OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                           End Sub)
+            Click(md.MainMenu, "Btn05")
+            Dim report = App.FormMgr.Forms.OfType(Of nedReportForm)().Single(Function(r) r.ReportName = "GyKivIg")
+            Dim text = report.GetReportElement("TEXT").Text
+            Assert.Contains("Igazolás száma: IG-2024/7", text)
+            Assert.Contains("Gyógyszer: Algopyrin 500 mg tabletta", text)
+            Assert.Contains("Adagolás: 2x1", text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD13_BlankPrescription_IsPrintedWithThePatientsHeader()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Template("Bianko recept a beteg adataival")
+            Choose("Minta")
+            Dim asked = False
+            Dialogs.Answer(Sub(f)
+                               asked = TypeOf f Is PrintQty
+                               f.DialogResult = DialogResult.OK
+                           End Sub)
+            Click(md.MainMenu, "Btn05")
+            Assert.True(asked)
+            ' This computer has no printer: the printed page is a picture in the data folder.
+            Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Receptek"), "Recept_*.png"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD14_ComplexScreeningOpinion_SumsUpTheScreeningVisits()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            ' Two screening visits of the last days, as the exam sheet stores them.
+            For Each v In {("101", "Vérnyomás rendben", "Eltérés nem látható"), ("102", "EKG eltérés nélkül", "Kardiológiai kontroll nem szükséges")}
+                Dim sheet = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, Today.ToString("yyMMdd") & v.Item1, root, 0, "<Record ORVKOD=""12345"" ELL_TIP=""Szűrővizsgálat"" _ELL_TIP=""5"" />")
+                App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({sheet}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 0)")
+                Using rtb As New RichTextBox
+                    rtb.Text = v.Item2
+                    App.DBConn.RunSqlAddRecord("Vizsgalat", 1, "", sheet, sheet, New XElement("Record", New XAttribute("VIZSGALATOK", rtb.Rtf), New XAttribute("_VIZSGALATOK", v.Item2)).ToString())
+                    rtb.Text = v.Item3
+                    App.DBConn.RunSqlAddRecord("Diagnozis", 1, "", sheet, sheet, New XElement("Record", New XAttribute("ORVOSIVELEMENY", rtb.Rtf), New XAttribute("_ORVOSIVELEMENY", v.Item3)).ToString())
+                End Using
+            Next
+            Template("Komplex szűrés")
+            Choose("Minta")
+            Dim listed As String() = Nothing
+            Dialogs.Answer(Sub(f)
+                               Dim boxes = All(f).OfType(Of CheckBox)().ToList()
+                               listed = boxes.Select(Function(b) b.Text).ToArray()
+                               boxes.ForEach(Sub(b) b.Checked = True)
+                               f.DialogResult = DialogResult.OK
+                           End Sub)
+            Click(md.MainMenu, "Btn05")
+            Assert.Equal({Today.ToString("yyMMdd") & "101 - Dr. Teszt Elek", Today.ToString("yyMMdd") & "102 - Dr. Teszt Elek"}, listed)
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Dim text = CType(doc.Controls.Find("RTB", True).Single(), RichTextBox).Text
+            Assert.Contains("Szűrőprogrami összefoglaló szakvélemény", text)
+            Assert.Contains("Minta Mária", text)
+            For Each t In {"Vérnyomás rendben", "Eltérés nem látható", "EKG eltérés nélkül", "Kardiológiai kontroll nem szükséges"}
+                Assert.Contains(t, text)
+            Next
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

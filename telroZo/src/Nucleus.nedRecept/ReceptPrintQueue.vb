@@ -33,8 +33,8 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' Sets the printer and layout for the next prints and empties the queue; False (with a
-        ''' message) when the printer is not installed. A computer without any printer renders
-        ''' the pages without printing them.
+        ''' message) when the printer is not installed. A computer without any printer writes
+        ''' the pages as pictures (see ToFiles).
         ''' </summary>
         Public Function PreparePrinter(printer As String, format As Integer, landscape As Boolean, bold As Boolean, offsetX As Integer, offsetY As Integer,
                                        doNotOverridePageSize As Boolean, kabszCopy As Boolean, header As Boolean, copies As Integer) As Boolean
@@ -105,9 +105,9 @@ Namespace telroZo.Nucleus.nedRecept
         Private Function Print(pages As List(Of nedRecept), draw As Action(Of Graphics, nedRecept, Rectangle)) As Boolean
             Dim i = 0
             Try
+                If _NoDevice Then Return ToFiles(pages, draw)
                 Using pd As New PrintDocument
                     pd.PrinterSettings.PrinterName = _Printer
-                    If _NoDevice Then pd.PrintController = New PreviewPrintController
                     pd.DocumentName = "Recept"
                     If Not _KeepPageSize Then pd.DefaultPageSettings.Landscape = _Landscape
                     AddHandler pd.PrintPage, Sub(s, e)
@@ -123,6 +123,24 @@ Namespace telroZo.Nucleus.nedRecept
                 NucleusApplication.ShowError("Recept nyomtatás", "A recept nyomtatása nem sikerült: " & ex.Message, Nothing)
                 Return False
             End Try
+        End Function
+
+        ''' <summary>
+        ''' Without any installed printer (Mono's print preview needs one too) the pages go to
+        ''' picture files (A5 at 96 dpi) in the folder Receptek of the program's data folder, one a page.
+        ''' </summary>
+        Private Function ToFiles(pages As List(Of nedRecept), draw As Action(Of Graphics, nedRecept, Rectangle)) As Boolean
+            Dim folder = IO.Path.Combine(NucleusApplication.NucleusApp.AppDataFolder, "Receptek")
+            IO.Directory.CreateDirectory(folder)
+            For n = 0 To pages.Count - 1
+                Using bmp As New Bitmap(559, 794), g = Graphics.FromImage(bmp)
+                    g.Clear(Color.White)
+                    g.TranslateTransform(_OffX, _OffY)
+                    draw(g, pages(n), New Rectangle(38, 38, bmp.Width - 76, bmp.Height - 76))
+                    bmp.Save(IO.Path.Combine(folder, $"Recept_{Now:yyyyMMddHHmmssfff}_{n + 1}.png"), Imaging.ImageFormat.Png)
+                End Using
+            Next
+            Return True
         End Function
 
         Private Sub DrawLines(g As Graphics, b As Rectangle, lines As IEnumerable(Of String))

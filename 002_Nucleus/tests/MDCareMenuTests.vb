@@ -270,4 +270,29 @@ Public Class MDCareMenuTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD31_MD32_HelpAndReleaseNotes_ShowTheSitesPages()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Dim pages As New List(Of String)
+        Try
+            Using site As New WebSite.WebSite(18080, Path.Combine(AppContext.BaseDirectory, "site"))
+                ' The help opens beside the program, the release notes as a dialog.
+                Click(md.MainMenu, "Help")
+                Dim help = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text.StartsWith("Nucleus felhasználói segédlet"))
+                Dialogs.WaitFor(Function() Find(Of RichTextBox)(help, "HelpText").Text <> "")
+                pages.Add(help.Text & ": " & Find(Of RichTextBox)(help, "HelpText").Text)
+                Dialogs.Answer(Sub(f)
+                                   pages.Add(f.Text & ": " & Find(Of RichTextBox)(f, "HelpText").Text)
+                                   f.Close()
+                               End Sub)
+                Click(md.MainMenu, "VerInfo")
+            End Using
+            Assert.Matches("(?s)^Nucleus felhasználói segédlet - On-line segítség: .*Nucleus Kommunikátor", pages(0))
+            Assert.Matches("(?s)^Változások a Nucleus MD programban - 1.0.0.0: .*Az első kiadás.", pages(1))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -145,4 +145,36 @@ Public Class MDCareEESZTTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD19_CytologyEBeutalo_SendsTheChosenRequestToTheCytologist()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Using server = StandIn()
+                ' The cytology laboratory the requests go to, as the settings store it.
+                App.DBConn.RunSqlCmd("INSERT INTO Config (ConfigPar, ResourceName, Version) VALUES ('CYTOHIS', '654321001', 654321)")
+                Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                ' A cytology request written on an exam sheet, as the sheet stores it.
+                Dim sheet = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, Today.ToString("yyMMdd") & "101", root, 0, "<Record />")
+                App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({sheet}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 0)")
+                App.DBConn.RunSqlAddRecord("OnkoCyt", 1, "", sheet, sheet, $"<Record MINTA=""{Today:yyyy.MM.dd}"" AZON=""17"" ORVOS=""12345"" />")
+                Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Cytológiai kérőlap", root, sheet, "<Record text=""{\rtf1 Kérőlap}"" />")
+                Dim doc = App.DBConn.DBClient.RunSqlCmdID("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, @P, @Rep, 0, 'rtf_cyto14', 1, 'Cytológiai kérőlap', 'Kérőlap', 0, @T, @T)",
+                                                          "@R", root, "@P", sheet, "@Rep", rep, "@T", Date.Now)
+                LogIn(md)
+                Click(md.MainMenu, "Btn0106")
+                Dim naplo = CType(App.AppForms.OnkocytNaplo, telroZo.Nucleus.Common.Naplo)
+                Assert.True(Dialogs.WaitFor(Function() naplo.Grid.Rows.Count = 1))
+                naplo.Grid.Rows(0).Selected = True
+                Dialogs.Answer(DialogResult.Yes)
+                Controls(naplo).OfType(Of Button)().Single(Function(b) b.Text = "eBeutalók küldése").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "BS")))
+                Assert.Contains("BNO=""Z1240""", App.DBConn.GetDataXML($"ID={App.DBConn.RunScalarQry($"SELECT FormDataRecID FROM Dokumentumok WHERE ID={doc}")}"))
+                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A vizsgálatkérő lapok EESZT-be való beküldése elindult!"))
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -295,4 +295,26 @@ Public Class MDCareMenuTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD20_PregnancyCareLog_ListsTheCaredPregnancies()
+        Dialogs.Reset()
+        App.SzolgaltatoAdatok.Szakmakod = "0400"
+        Dim md = BeginMD()
+        Try
+            ' Two pregnant patients, each with a pregnancy care on today's sheet, as the gynaecology sheet stores it.
+            For Each p In {("Minta", "111 111 110", "2025.06.01"), ("Teszt", "222 222 220", "2025.07.15")}
+                Dim root = Patient(p.Item1, "Anna", "1990.01.01", "2 - Nő", p.Item2)
+                Dim sheet = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 51, Today.ToString("yyMMdd") & "101", root, 0, "<Record ELL_TIP=""Terhesgondozás"" _ELL_TIP=""F3"" />")
+                App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({sheet}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 0)")
+                App.DBConn.RunSqlAddRecord("TerhGond", 1, "", sheet, sheet, $"<Record VARHSZUL=""{p.Item3}"" SZTERHH=""20 hét"" />")
+            Next
+            Click(md.MainMenu, "Btn0309")
+            Dim grid = CType(App.AppForms.Gondozasok, Naplo).Grid
+            Assert.True(Dialogs.WaitFor(Function() grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow) = 2))
+            Assert.Equal({"Minta Anna", "Teszt Anna"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Név").Value)).OrderBy(Function(x) x))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -18,11 +18,18 @@ Friend Module BehindTheGate
 
     ''' <summary>The GP front-end behind the gate.</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        NewPractice(NucleusApplication.FE.GP, "GP")
         ' The practice's Config rows ("name=value") as the settings store them before the start.
-        For Each s In settings
-            App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        Return BeginGP(Sub()
+                           For Each s In settings
+                               App.DBConn.SetConfig(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
+                           Next
+                       End Sub)
+    End Function
+
+    ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>
+    Friend Function BeginGP(settings As Action) As Global.Nucleus.NucleusGP
+        NewPractice(NucleusApplication.FE.GP, "GP")
+        settings()
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP
         ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))
@@ -42,11 +49,22 @@ Friend Module BehindTheGate
         App.InitTAJCheck(App.LoggedInUser.Praxis, gp.OJOTEUser, gp.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Handler(gp, "EletutCallBack"))
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()
+        Dim net = New NucleusApplication.ConfigPar("NucleusNETEnabled")
+        If net.ConfigString = "true" AndAlso net.Version > 0 AndAlso SystemInformation.ComputerName = net.Resource Then
+            App.InitNucleusNet(net.Version, App.DBConn.GetConfigTrue("NucleusNETUseSSL"), Handler(gp, "NucleusNetCallBack"))
+            CType(Field(gp, "NUCNET"), DevComponents.DotNetBar.ButtonItem).Enabled = True
+        End If
         For Each item In {("SYNC", "MainSystem"), ("NUCWEB", "WebRendeloNev")}
             CType(Field(gp, item.Item1), DevComponents.DotNetBar.ButtonItem).Enabled = App.DBConn.GetConfig(item.Item2) <> ""
         Next
         SetField(gp, "CommEnabled", App.DBConn.GetConfigTrue("NucleusCOMMEnabled"))
         CType(Field(gp, "NUCKOMM"), DevComponents.DotNetBar.ButtonItem).Enabled = CBool(Field(gp, "CommEnabled"))
+        SetField(gp, "eMedWorkSEnabled", App.DBConn.GetConfigTrue("eMedWorkSEnabled"))
+        If CBool(Field(gp, "eMedWorkSEnabled")) Then
+            Dim emedw = CType(Field(gp, "EMEDW"), DevComponents.DotNetBar.ButtonItem)
+            emedw.Enabled = True
+            AddHandler emedw.Click, CType([Delegate].CreateDelegate(GetType(EventHandler), gp, "OpenEmedWorksDialog"), EventHandler)
+        End If
         gp.UpdateBackupInfo()
         App.LoadUserPars(App.LoggedInUser.OrvosInfo.Nev, "GP")
         Run(gp, "EESZTInit")
@@ -64,6 +82,8 @@ Friend Module BehindTheGate
         Program.UGY = New Global.Nucleus.NucleusUGY
         Dim ugy = Program.UGY
         ShowMenu(ugy.MainMenu, Handler(ugy, "CallBack"))
+        ' A licensed practice runs outside demo mode (the licence step's LoadAndSetLicence clears it for a real provider).
+        App.DemoMode = False
         ugy.Ugyeletvezeto = New Orvos(App.DBConn.GetDataXML("RecordType='Orvos' And Version=1"))
         If App.LoggedInUser.UserLevel < 3 Then ugy.OrvosAdatok = App.LoggedInUser.OrvosInfo
         Run(ugy, "CheckDBVer")
@@ -72,6 +92,8 @@ Friend Module BehindTheGate
         Next
         App.PuphaDBDate = CStr(App.DBConn.RunScalarQry("SELECT ConfigString From Config WHERE ConfigPar='PUPHA_Dátum'"))
         App.SetArchiveFile()
+        ugy.MainMenu.SetLayout(App.GUI.MBarX, App.GUI.MBarY, App.GUI.MBarLayout = 1)
+        ugy.MainMenu.BarStyle = App.GUI.MenuStyle
         App.InitTAJCheck(0, ugy.OJOTEUser, ugy.OJOTEPwd, False, AddressOf TAJCheckConsole.TAJCheckCallBack, Nothing)
         App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
         PraxisCalendar.ProcessCalendarStatus()
@@ -86,7 +108,7 @@ Friend Module BehindTheGate
 
     ''' <summary>The card (nedForm) open with that title.</summary>
     Friend Function OpenCard(title As String) As nedForm
-        Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.Text = title)
+        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.Text = title)
     End Function
 
     ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>

@@ -2,6 +2,9 @@ Imports System.Windows.Forms
 Imports telroZo.Common.nedForms
 Imports Xunit
 
+' The tests share the one application object and its windows: they run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' What the MD job tests share: a patient stored as MD's new-patient card stores one, the answer
 ''' to the patient search, the cards a job opens and the buttons on them.

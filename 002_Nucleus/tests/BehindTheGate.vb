@@ -15,9 +15,13 @@ Imports Xunit
 ''' </summary>
 Friend Module BehindTheGate
 
-    ''' <summary>The MD front-end behind the gate.</summary>
-    Friend Function BeginMD() As Global.Nucleus.NucleusMD
+    ''' <summary>The MD front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
+    Friend Function BeginMD(ParamArray settings() As String) As Global.Nucleus.NucleusMD
         NewPractice(NucleusApplication.FE.MD, "MD")
+        App.ProgramOptions = ""
+        For Each s In settings
+            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
+        Next
         Program.MD = New Global.Nucleus.NucleusMD
         Dim md = Program.MD
         ShowMenu(md.MainMenu, Handler(md, "CallBack"))
@@ -31,16 +35,28 @@ Friend Module BehindTheGate
         Run(md, "DataConv")
         App.LoggedInUser = New UserInfo(md.OrvosAdatok, True)
         App.VizsgLapVersion = App.DBConn.RunScalarQry("SELECT Version FROM Config WHERE Configpar='VizsgalatiLap'")
+        If App.IsFemina AndAlso App.VizsgLapVersion <> 51 AndAlso App.VizsgLapVersion <> 52 Then App.ProgramOptions = "u"
         If App.ProgramOptions.Length = 0 Then App.ProgramOptions = App.DBConn.GetConfig("ProgramOptions")
         If App.ProgramOptions.Length > 1 Then md.MainMenu.EnableMDExtraOptions(App.ProgramOptions)
+        If App.ProgramOptions.Length > 2 Then SetField(md, "WLIdx", App.ProgramOptions.Chars(2).ToString())
+        If App.DBConn.IsTableExists($"Lists{App.LoggedInUser.Azonosito.Replace("O", "")}") Then App.SzotarTable = $"Lists{App.LoggedInUser.Azonosito.Replace("O", "")}"
         md.MainMenu.ApplyCustomization(App.ProgramOptions)
         Run(md, "RendelesValtas", New Object() {Nothing})
+        If Not Integer.TryParse(App.DBConn.GetConfig("Recept formátum"), md.ReceptFormat) Then md.ReceptFormat = 2009
         App.AppConfig.Workplacecode = App.DBConn.GetConfig("WorkPlaceCode")(0)
         App.ResMgr.AddPanel("VLapHDR", 1, Global.Nucleus.My.Resources.Resources.VKartHDR, App.GUI.Colors)
         App.UserOptions = App.DBConn.GetConfig(md.OrvosAdatok.PecsetSzam)
         App.IDPrinter = New NucleusApplication.ConfigPar("IDPrinter")
         App.HL7 = New NucleusApplication.ConfigPar("HL7Lab")
-        Run(md, "StartMDTajell")
+        SetField(md, "DoTAJCheck", App.DBConn.GetConfigTrue("TAJEll"))
+        If CBool(Field(md, "DoTAJCheck")) Then
+            App.InitTAJCheck(0, "", "", CType(Field(md, "TAJELL_OFF"), DevComponents.DotNetBar.ButtonItem).Checked, AddressOf TAJCheckConsole.TAJCheckCallBack, Handler(md, "EletutCallBack"))
+            App.AppForms.TAJKonzol.ContinueNotFinishedTAJcheck()
+        Else
+            CType(Field(md, "TAJELL_PWD"), DevComponents.DotNetBar.ButtonItem).Checked = TAJCheckConsole.SetOJOTEPwd(False)
+            Run(md, "StartMDTajell")
+        End If
+        SetField(md, "OffLineArchive", App.DBConn.GetConfig("OffLineArchive"))
         App.NetServerURL = App.DBConn.GetConfig("NucleusNetURL")
         App.SetArchiveFile()
         PraxisCalendar.ProcessCalendarStatus()
@@ -50,13 +66,30 @@ Friend Module BehindTheGate
         App.LoadUserPars(md.OrvosAdatok.Nev, "MD")
         App.MainUnitID = App.DBConn.GetConfig("SzuroUnitID")
         Run(md, "EESZTInit")
+        md.MainMenu.SetPraxisTitle($"{App.SzolgaltatoAdatok.Nev}  |  {App.SzolgaltatoAdatok.Azonosito}", Drawing.Color.Empty)
         App.AppForms.BetegKereso = New Betegkereso
         AddHandler DirectCast(App.AppForms.BetegKereso, Betegkereso).NewPatient, Handler(md, "NewPatient")
         App.EGYSEEnabled = True
         App.EDOCEnabled = True
+        If App.UseACLs Then
+            App.GlobalOptions.PrintKKList = App.DBConn.GetConfigTrue("PrintKKodList")
+            SetField(md, "Behivo", App.DBConn.GetConfig("BHivoURL"))
+            If CStr(Field(md, "Behivo")).Length > 0 Then md.MainMenu.EnableBehivo(CStr(Field(md, "Behivo")))
+        End If
         App.AppConfig.KeepEESZTFiles = App.DBConn.GetConfigTrue("KeepEESZTFiles")
         If String.IsNullOrEmpty(App.AppConfig.TemplateFolder) Then App.AppConfig.TemplateFolder = App.DBConn.GetConfig("Templates")
+        App.CustomFooter = File.Exists($"{App.AppDataFolder}\footer.rtf")
         App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
+        If App.IsFemina AndAlso App.DBConn.GetConfig("UseBNOLat").ToLower <> "false" Then DataModel.Lists.UpdtBNOLat()
+        Dim splash = Global.Nucleus.My.MyProject.Forms.SplashScreen
+        If Not splash.IsDisposed Then splash.Close() : splash.Dispose()
+        If Not String.IsNullOrEmpty(App.SzolgaltatoAdatok.OTHAzon) Then CloudLog.SendLogin(App.SzolgaltatoAdatok.OTHAzon, "MD", App.Ver, App.GUID)
+        md.MainMenu.StartWatchDog()
+        NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)
+        App.InitializeCognitiveFunctions()
+        CloudLog.SendLicInfo(App.GUID, "??")
+        Dim medio As New NucleusApplication.ConfigPar("Medio")
+        If medio.Version <> -1 Then App.InitializeMedio(medio.Resource, medio.ConfigString, App.LoggedInUser.Azonosito)
         App.Idopontfoglalo = New NucleusApplication.ConfigPar("Idopontfoglalo")
         Return md
     End Function

@@ -65,7 +65,7 @@ Public Class COCardTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim root = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Nagy Ilona"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Nagy Ilona"))
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
@@ -79,7 +79,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn0305")
         Dim card = OpenCard("Kiss Éva")
         Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
@@ -99,7 +99,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn0306")
         Dim card = OpenCard("Kiss Éva")
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
@@ -117,7 +117,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn0306")
         Dim sheet = OpenCard("Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
@@ -126,7 +126,7 @@ Public Class COCardTests
         Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
         sheet.Close()
 
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn0305")
         Dim alk = OpenCard("Kiss Éva")
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
@@ -139,7 +139,7 @@ Public Class COCardTests
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 
-        Dialogs.Answer(Sub(f) COData.Choose(f, "Kiss"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Press(master, "BtnPrint")
@@ -221,7 +221,7 @@ Friend Module COData
     End Sub
 
     ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>
-    Friend Sub Choose(finder As Form, name As String)
+    Friend Sub ChooseInFinder(finder As Form, name As String)
         finder.Controls.OfType(Of TextBox).First().Text = name
         finder.AcceptButton.PerformClick()
     End Sub

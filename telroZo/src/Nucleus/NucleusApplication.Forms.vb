@@ -47,6 +47,8 @@ Namespace telroZo.Nucleus
                     p.Descriptor = ResMgr.AddPanel(p.PanelXMLName, p.PanelXMLVersion, ResourceXml("nedPanel", p.PanelXMLName, p.PanelXMLVersion), GUI.Colors)
                 End If
                 p.Initialize(ExtCallBackHandler)
+                ' MD's front-end prepares each built panel (its tables' tool bars, controls of its own).
+                If FrontEnd = FE.MD Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.CreatingDocument))
             Next
             If recID > 0 Then LoadFormRecords(form, recID)
             FormMgr.Add(form)
@@ -55,10 +57,11 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' Fills the panels of a saved card: the root panel from the record recID, every other panel
-        ''' that has a RecordType from the first record of that type under recID whose parent is its
-        ''' parent panel's record (the way <see cref="SavePanelToDB"/> stores them; parents come
-        ''' first in the definition).
+        ''' Fills the panels of a saved card: the root panel from the record recID (or, when recID is
+        ''' a record of another type, as a master card's Kartonok row names it, from the card's root
+        ''' record), every other panel that has a RecordType from the first record of that type
+        ''' under the root panel's record whose parent is its parent panel's record (the way
+        ''' <see cref="SavePanelToDB"/> stores them; parents come first in the definition).
         ''' </summary>
         Private Sub LoadFormRecords(form As nedForm, recID As Long)
             Dim rootPnl = form.FindPanel(form.RootPanel)

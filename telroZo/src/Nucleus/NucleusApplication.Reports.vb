@@ -143,10 +143,11 @@ Namespace telroZo.Nucleus
         ''' counts as unchanged and RecordID holds the row. False after a message on failure.
         ''' </summary>
         ''' <param name="docDate">The document's date, yyyy.MM.dd (LastUpdated; today when empty).</param>
-        ''' <param name="formDataXml">Values of the report's panel, stored as a 'FormData' record (none when empty).</param>
+        ''' <param name="formDataXml">Values of the report's panel, stored as a 'FormData' record keyed by the panel's name (Nothing: the values of the report's own panel, if it has one).</param>
         Public Function SaveReportToDB(report As nedReportForm, Optional docDate As String = Nothing, Optional formDataXml As String = Nothing) As Boolean
             If report Is Nothing Then Return False
-            Dim id = SaveDocument(report.RecordID, report.ReportName, report.ReportVersion, report.RootID, report.ParentID, report.DocumentType, report.DocumentTitle, report.CreateXML(), formDataXml, docDate)
+            Dim pnl = report.GetReportPanel()
+            Dim id = SaveDocument(report.RecordID, report.ReportName, report.ReportVersion, report.RootID, report.ParentID, report.DocumentType, report.DocumentTitle, report.CreateXML(), If(formDataXml, pnl?.CreateXML()), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False
             report.RecordID = id
             report.Changed = False
@@ -160,14 +161,15 @@ Namespace telroZo.Nucleus
         Public Function SaveRTFDocToDB(doc As RTFDocument, Optional docDate As String = Nothing) As Boolean
             If doc Is Nothing Then Return False
             Dim rec As New XElement("Record", New XAttribute("text", doc.Rtf))
-            Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), Nothing, docDate)
+            Dim pnl = doc.GetReportPanel()
+            Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), pnl?.CreateXML(), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False
             doc.RecordID = id
             Return True
         End Function
 
-        ''' <summary>Writes or rewrites a stored document; its Dokumentumok ID, -1 after a message.</summary>
-        Private Function SaveDocument(docID As Long, name As String, version As Integer, root As Long, parent As Long, docType As String, title As String, xml As String, formXml As String, docDate As String) As Long
+        ''' <summary>Writes or rewrites a stored document; its Dokumentumok ID, -1 after a message. The panel values are keyed by formKey (else the template's name).</summary>
+        Private Function SaveDocument(docID As Long, name As String, version As Integer, root As Long, parent As Long, docType As String, title As String, xml As String, formXml As String, docDate As String, Optional formKey As String = Nothing) As Long
             If DBConn Is Nothing Then Return -1
             Dim dt As Date
             If Not Date.TryParseExact(If(docDate, "").Trim(), "yyyy.MM.dd", CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then dt = Now
@@ -183,9 +185,9 @@ Namespace telroZo.Nucleus
             End If
             If ok AndAlso Not String.IsNullOrEmpty(formXml) Then
                 If formID > 0 Then
-                    ok = DBConn.RunSqlUpdtRecord(formID, "FormData", version, name, root, parent, formXml) > 0
+                    ok = DBConn.RunSqlUpdtRecord(formID, "FormData", version, If(formKey, name), root, parent, formXml) > 0
                 Else
-                    formID = DBConn.RunSqlAddRecord("FormData", version, name, root, parent, formXml)
+                    formID = DBConn.RunSqlAddRecord("FormData", version, If(formKey, name), root, parent, formXml)
                     ok = formID > 0
                 End If
             End If
@@ -451,13 +453,13 @@ Namespace telroZo.Nucleus
         ''' EESZT switches do not change the printed sheet.
         ''' </summary>
         Public Function PrintAmbLap(form As Form, extraID As Object, template As StreamReader, eesztOK As Boolean, eesztForced As Boolean, callBack As EventHandler) As RTFDocument
-            Return ShowSheet(form, extraID, template, "VLAP1", "Ambuláns lap", Nothing, callBack)
+            Return ShowSheet(form, extraID, template, "AmbLap", "Ambuláns lap", Nothing, callBack)
         End Function
 
         ''' <summary>The GP's outpatient sheet: as <see cref="PrintAmbLap"/>, with the doctor (ORVOS_NEVE, PECSETSZAM) and the provider's place in KELTEZES.</summary>
         Public Function PrintAmbLapGP(form As Form, template As StreamReader, szolg As Szolgaltato, orvos As Orvos, callBack As EventHandler) As RTFDocument
             Dim extra As New Dictionary(Of String, String) From {{"ORVOS_NEVE", orvos?.Nev}, {"PECSETSZAM", orvos?.PecsetSzam}, {"KELTEZES", $"{szolg?.Telepules}, {Today:yyyy.MM.dd}"}}
-            Return ShowSheet(form, CallByName(form, "ExtraID", CallType.Get), template, "VLAP1", "Ambuláns lap", extra, callBack)
+            Return ShowSheet(form, CallByName(form, "ExtraID", CallType.Get), template, "AmbLap", "Ambuláns lap", extra, callBack)
         End Function
 
         ''' <summary>The chart (kórlap) of a saved care sheet, from the outpatient template.</summary>
@@ -467,7 +469,7 @@ Namespace telroZo.Nucleus
 
         ''' <summary>The one-day discharge report (zárójelentés) of a saved care sheet.</summary>
         Public Function PrintZaroEgynapos(form As Form, extraID As Object, template As StreamReader, eesztOK As Boolean, eesztForced As Boolean, callBack As EventHandler) As RTFDocument
-            Return ShowSheet(form, extraID, template, "VLAP1", "Zárójelentés", Nothing, callBack)
+            Return ShowSheet(form, extraID, template, "Zaro", "Zárójelentés", Nothing, callBack)
         End Function
 
         ''' <summary>The physiotherapy finding of a saved case sheet.</summary>
@@ -517,9 +519,10 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' A sheet as an RTF document from the template read from <paramref name="template"/>: its
         ''' text fields take the attributes of the window's records (the RecID's Data record and its
-        ''' panels' records, those of the kinds in <paramref name="kinds"/> when given), the
-        ''' patient's data (BETEG_NEVE, SZUL_IDO, SZUL_HELY, ANYJA_NEVE, TAJ_SZAM, LAKCIM), MAI_DATUM,
-        ''' KELTEZES and the <paramref name="extra"/> values. The document is shown and returned
+        ''' panels' records, those of the kinds in <paramref name="kinds"/> when given), the window's
+        ''' patient's data (its ExtraID: BETEG_NEVE, SZUL_IDO, SZUL_HELY, ANYJA_NEVE, TAJ_SZAM, LAKCIM),
+        ''' MAI_DATUM, KELTEZES and the <paramref name="extra"/> values. <paramref name="extraID"/> is
+        ''' the card's Kartonok.ExtraID (an MD sheet's practice). The document is shown and returned
         ''' (Nothing without a database or template).
         ''' </summary>
         Private Function ShowSheet(form As Form, extraID As Object, template As StreamReader, docName As String, title As String, extra As Dictionary(Of String, String), callBack As EventHandler, Optional kinds As List(Of String) = Nothing) As RTFDocument
@@ -527,7 +530,7 @@ Namespace telroZo.Nucleus
             Dim rtf = template.ReadToEnd()
             template.Dispose()
             Dim recID = Lng(CallByName(form, "RecID", CallType.Get))
-            Dim root = If(IsNumeric(extraID), CLng(extraID), 0L)
+            Dim root = Lng(CallByName(form, "ExtraID", CallType.Get))
             Dim values = SheetValues(recID, kinds)
             Dim p = Person.GetPerson(root, True)
             If p IsNot Nothing Then

@@ -1,0 +1,40 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports Xunit
+
+''' <summary>
+''' GP job 25 behind the licence gate: a master card leaves one practice in a file and comes into another.
+''' </summary>
+Public Class GPAdminCardTests
+
+    <Fact>
+    Public Sub GP25_CardExportAndImport_MovesThePatient()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Dim pid = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
+        Dim folder = Path.Combine(App.AppDataFolder, "export")
+        Directory.CreateDirectory(folder)
+        gp.FolderBrowserDialog.SelectedPath = folder
+        Dialogs.Answer(DialogResult.OK)     ' the patient search: the one patient
+        Dialogs.Answer(DialogResult.OK)     ' the folder
+        Dialogs.Answer(DialogResult.Yes)    ' deregister the patient
+        Click(gp.MainMenu, "TKEXP")
+        Assert.Contains("KIJELENT_IDO", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE ID={pid}")))
+        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={pid}")))
+
+        gp = BeginGP()          ' the other practice
+        gp.OpenFileDialog.FileName = Path.Combine(folder, "111 111 110.exp")
+        Dialogs.Answer(Sub(f) f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick())
+        Click(gp.MainMenu, "TKIMP")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Dim root = App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'")
+        Assert.Equal(card.ExtraID, CLng(root))
+        card.Close()
+    End Sub
+
+End Class

@@ -1,0 +1,166 @@
+Imports System.Windows.Forms
+Imports Nucleus
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
+Imports Xunit
+Imports Sheets = NucleusGP.Tests.UGYSheetTests
+
+''' <summary>
+''' The on-call jobs of the main menu (UGY 11-25) behind the licence gate, each from its menu item.
+''' </summary>
+Public Class UGYMenuTests
+
+    <Fact>
+    Public Sub UGY15_CallLog_CallsAreLoggedAndListedAndAnEmptyOneIsRefused()
+        Dim ugy = Sheets.Begin()
+        Click(ugy.MainMenu, "Btn04")
+        Dim log = Application.OpenForms.OfType(Of CallLog)().Single()
+        Dim p = log.Controls.OfType(Of nedFormPanel)().Single()
+        Sheets.Press(log, "_SAVE")
+        Assert.Equal({"Hívásnapló: Nincs minden kötelező adat kitöltve. Kérem pótolja, majd próbálja újra!"}, Dialogs.Messages)
+        For Each c In {("Minta Mária", "Magas láz"), ("Kovács Béla", "Mellkasi fájdalom")}
+            p.SetControlValue("HIVO", c.Item1)
+            p.SetControlValue("TELEFON", "+36 1 234 5678")
+            p.SetControlValue("PANASZ", c.Item2)
+            Sheets.Press(log, "_SAVE")
+        Next
+        Dim calls = log.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
+        Assert.Equal({"Kovács Béla (+36 1 234 5678): Mellkasi fájdalom", "Minta Mária (+36 1 234 5678): Magas láz"}, calls)
+        Assert.Equal("", p.GetControlValue("HIVO"))
+        log.Close()
+    End Sub
+
+    <Fact>
+    Public Sub UGY19_DorStatement_OpensWithTheDoctorFilledIn()
+        Dim ugy = Sheets.Begin()
+        Click(ugy.MainMenu, "TDBtn2")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Dim text = doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
+        Assert.Equal("DÖR rendelkezések felülbírálása nyilatkozat", doc.Title)
+    End Sub
+
+    ''' <summary>The text of the document window with that title, shown now.</summary>
+    Friend Shared Function DocumentText(titleStart As String) As String
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single(Function(d) d.Title.StartsWith(titleStart))
+        Return doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+    End Function
+
+    <Fact>
+    Public Sub UGY13_Statistics_VisitsPerTownFromTheMenu()
+        Dim ugy = Sheets.Begin()
+        For Each p In {("111 111 110", "Minta", "Szeged"), ("123 456 788", "Kovács", "Pécs"), ("888 888 880", "Nagy", "Pécs")}
+            Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
+            f.FindPanel("CIM").SetControlValue("HELYSEG", p.Item3)
+            Sheets.Press(f, "BtnSave")
+        Next
+        Dim text As String = Nothing
+        Dialogs.Answer(Sub(w)
+                           Ctl(Of RadioButton)(w, "RB_FORG2").Checked = True
+                           Ctl(Of DateTimePicker)(w, "TO_FORG2").Value = Today
+                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                           text = DocumentText("Esetszámok")
+                           w.Close()
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0104")
+        Assert.Matches("Pécs\s+0\s+2\s+2", text)
+        Assert.Matches("Szeged\s+0\s+1\s+1", text)
+    End Sub
+
+    ''' <summary>The control of a window with that name, however deep.</summary>
+    Friend Shared Function Ctl(Of T As Control)(w As Control, name As String) As T
+        Return w.Controls.Find(name, True).OfType(Of T)().Single()
+    End Function
+
+    <Fact>
+    Public Sub UGY14_Reports_MonthlyOnCallReportIsWritten()
+        Dim ugy = Sheets.Begin()
+        ' The NEAK files are named from the provider's nine-character identifier.
+        App.SzolgaltatoAdatok.Azonosito = "112233445"
+        For Each p In {("111 111 110", "Minta"), ("123 456 788", "Kovács")}
+            Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
+            f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_OK", "2")
+            f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_HELY", "2 - A beteg lakásán")
+            Sheets.Press(f, "BtnSave")
+        Next
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "jelentes")
+        IO.Directory.CreateDirectory(folder)
+        Dialogs.Answer(Sub(w)
+                           Ctl(Of CheckBox)(w, "B300JEL").Checked = True
+                           Ctl(Of MaskedTextBox)(w, "B300TOLEV").Text = Today.ToString("yyyy")
+                           Ctl(Of MaskedTextBox)(w, "B300TOLHO").Text = Today.ToString("MM")
+                           Ctl(Of TextBox)(w, "KimenetiFolder").Text = folder
+                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                       End Sub)
+        Click(ugy.MainMenu, "Btn0108")
+        Dim file = IO.Path.Combine(folder, "U0113445." & Today.ToString("yyyy").Substring(3) & Today.ToString("MM"))
+        Assert.True(IO.File.Exists(file), String.Join("|", Dialogs.Messages))
+        Dim lines = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding(852))
+        ' A visit line: the log number, the doctor, the TAJ, … the place and the reason of care.
+        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("U_100 ")))
+        Assert.Contains(lines, Function(l) l.Contains("12345111111110") AndAlso l.Contains("Minta Anna") AndAlso l.Contains(Today.ToString("yyyyMMdd") & "22"))
+        Assert.Contains("Jelentések: A havi ügyeleti jelentés elkészült.", Dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub UGY20_TajChecks_SavedSheetIsCheckedAndTheChecksCanBeSuspended()
+        Dim ugy = Sheets.Begin()
+        Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"111 111 110;Z;1"})
+            App.DBConn.SetConfig("OjoteURL", neak.Url)
+            App.DBConn.SetConfig("OjoteUSR", neak.User)
+            App.DBConn.SetConfig("OjotePWD", neak.Password)
+            ' Saving the sheet checks the patient's entitlement; the answer shows on the sheet.
+            Dim f = Sheets.SavedSheet(ugy)
+            Dim label = f.FindPanel("BETEGFORGNAPLO").GetControl("_TAJELL")
+            Assert.True(Dialogs.WaitFor(Function() label.Text = "Biztosítási jogviszony rendben"), label.Text)
+            Assert.Equal(1, CInt(App.DBConn.RunScalarQry("SELECT Valid FROM TAJ WHERE TAJ='111 111 110'")))
+            ' Suspended, the checks wait; the console shows them.
+            Click(ugy.MainMenu, "TAJELL_OFF")
+            Assert.True(App.AppForms.TAJKonzol.Suspended)
+            Click(ugy.MainMenu, "TAJELL_STATUS")
+            Dim console = CType(App.AppForms.TAJKonzol, Form)
+            Assert.True(console.Visible)
+            Dim lines = console.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text))).ToList()
+            Assert.Contains(lines, Function(l) l.Contains("A TAJ ellenőrzés felfüggesztve."))
+            console.Hide()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UGY16_DrugSearch_FindsTheDrugsByName()
+        Dim ugy = Sheets.Begin()
+        Sheets.Drug("123456789", "Algopyrin 500 mg tabletta")
+        Sheets.Drug("123456780", "Algoflex 400 mg tabletta")
+        Sheets.Drug("223456789", "Panadol 500 mg tabletta")
+        Click(ugy.MainMenu, "Btn0601")
+        Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Single()
+        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
+        Sheets.AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+        Dim names = finder.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
+        Assert.Equal({"Algoflex 400 mg tabletta", "Algopyrin 500 mg tabletta"}, names)
+        finder.Close()
+    End Sub
+
+    <Fact>
+    Public Sub UGY18_Calendar_ShowsTheDaysVisitsAndTakesAnEvent()
+        Dim ugy = Sheets.Begin()
+        Sheets.SavedSheet(ugy).Close()
+        Sheets.Press(Sheets.NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
+        Click(ugy.MainMenu, "Btn07")
+        Dim cal = CType(App.AppForms.Naptar, Form)
+        Dim views = AllOf(Of ListView)(cal).ToList()
+        Assert.Equal({"Minta Mária (1950.01.01)", "Kovács Béla (1960.02.02)"}, views(1).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        AllOf(Of FlowLayoutPanel)(cal).Single().Controls.OfType(Of TextBox)().Single().Text = "Ügyeleti megbeszélés"
+        Sheets.AllButtons(cal).Single(Function(b) b.Text = "Új esemény").PerformClick()
+        Assert.Equal("Ügyeleti megbeszélés", views(0).Items.Cast(Of ListViewItem)().Single().SubItems(2).Text)
+        cal.Close()
+        Assert.Null(App.AppForms.Naptar)
+    End Sub
+
+    ''' <summary>Every control of that type in a window, in the order of its controls.</summary>
+    Private Shared Function AllOf(Of T As Control)(c As Control) As IEnumerable(Of T)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is T, {CType(x, T)}, AllOf(Of T)(x)))
+    End Function
+
+End Class

@@ -94,9 +94,12 @@ Friend Module BehindTheGate
         Return md
     End Function
 
-    ''' <summary>The CO front-end behind the gate.</summary>
-    Friend Function BeginCO() As Global.Nucleus.NucleusCO
+    ''' <summary>The CO front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
+    Friend Function BeginCO(ParamArray settings() As String) As Global.Nucleus.NucleusCO
         NewPractice(NucleusApplication.FE.CO, "CO")
+        For Each s In settings
+            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
+        Next
         RemoveHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         AddHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         Program.CO = New Global.Nucleus.NucleusCO
@@ -119,13 +122,26 @@ Friend Module BehindTheGate
         App.NetServerURL = App.DBConn.GetConfig("NucleusNetURL")
         App.SetArchiveFile()
         PraxisCalendar.ProcessCalendarStatus()
+        SetField(co, "eMedWorkSEnabled", App.DBConn.GetConfigTrue("eMedWorkSEnabled"))
+        If CBool(Field(co, "eMedWorkSEnabled")) Then
+            Dim emedw = CType(Field(co, "EMEDW"), DevComponents.DotNetBar.ButtonItem)
+            emedw.Enabled = True
+            AddHandler emedw.Click, Handler(co, "OpenEmedWorksDialog")
+        End If
         co.UpdateBackupInfo()
         App.LoadUserPars(co.OrvosAdatok.Nev, "CO")
         Run(co, "EESZTInit")
         App.AppForms.BetegKereso = New Betegkereso
         App.AppForms.MunkltKereso = New Munkaltatok
+        Dim munk = App.DBConn.RunSqlToRow("SELECT TOP(1) K.RecordID, D.RecordKey FROM Kartonok K INNER JOIN Data D ON D.ID=K.RecordID WHERE K.Type='Munkáltató' AND K.Status=0 ORDER BY D.RecordKey")
+        If munk IsNot Nothing Then co.SetActiveMunkaltato(CLng(munk(0)), CStr(munk(1)))
         App.EGYSEEnabled = True
         App.EDOCEnabled = True
+        Dim splash = Global.Nucleus.My.MyProject.Forms.SplashScreen
+        If Not splash.IsDisposed Then splash.Close() : splash.Dispose()
+        If Not String.IsNullOrEmpty(App.SzolgaltatoAdatok.OTHAzon) Then CloudLog.SendLogin(App.SzolgaltatoAdatok.OTHAzon, "CO", App.Ver, App.GUID)
+        co.MainMenu.StartWatchDog()
+        NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)
         Return co
     End Function
 

@@ -4,6 +4,8 @@ Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
 Imports Xunit
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The CO windows of the main menu behind the licence gate (statistics, export, group changes,
 ''' care list, drug search, calendar, backup, DÖR statement …), driven as a user drives them.

@@ -4,7 +4,6 @@ Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
 Imports Xunit
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' The CO windows of the main menu behind the licence gate (statistics, export, group changes,

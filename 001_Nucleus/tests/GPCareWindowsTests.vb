@@ -7,8 +7,9 @@ Imports Xunit
 
 ''' <summary>
 ''' GP jobs behind the licence gate that work in a window of their own, opened from the main
-''' menu: the cooperating doctor, statistics, indicators, the drug finder, the calendar and the
-''' full backup.
+''' menu: the cooperating doctor (8), statistics (10) and the OSAP 1021 counts (11), the NEAK
+''' reports and their eJelentés upload (13), the drug finder (18), the full backup (22), the sync
+''' with the main system (23) and the circular e-mail (24).
 ''' </summary>
 Public Class GPCareWindowsTests
 
@@ -76,6 +77,141 @@ Public Class GPCareWindowsTests
         Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
         Assert.Single(Directory.GetFiles(Path.Combine(App.AppDataFolder, "Backup"), "praxis.sdf.*.backup"))
         Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A biztonsági mentés elkészült."))
+    End Sub
+
+    <Fact>
+    Public Sub GP13_NEAKReports_WriteTheMonthsRegistrationsFile()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        App.SzolgaltatoAdatok.Azonosito = "012345678"                 ' the provider's NEAK code
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+        IO.Directory.CreateDirectory(folder)
+        Dim window As Form = Nothing
+        Dialogs.Answer(Sub(f)
+                           window = f
+                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
+                           f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
+                           f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
+                           CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Btn0108")
+        Assert.IsType(Of Jelentesek)(window)
+        Dim lines = IO.File.ReadAllLines(IO.Directory.GetFiles(folder, "B00*").Single(), Text.Encoding.GetEncoding(852))
+        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("BK_1012")))
+        Assert.Contains(lines, Function(l) l.Contains("111111110"))
+        Assert.Contains(lines, Function(l) l.Contains("333333330"))
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A be- és kijelentkezettek jelentése elkészült."))
+        Dim summary = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains(IO.Path.GetFileName(IO.Directory.GetFiles(folder, "B00*").Single()), PlainText(summary.Rtf))
+        summary.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP13_EJelentes_UploadsTheReportFiles()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), $"ejelentes-{Guid.NewGuid():N}")
+        Using server As New EJelentes.EJelentes(0, folder, "ejel", "titok")
+            Dialogs.Reset()
+            Dim gp = BeginGP("Password:eJelentes=ejel|titok", $"EJelentesURL={server.Url}")
+            App.SzolgaltatoAdatok.Azonosito = "012345678"
+            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+            Dim output = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+            IO.Directory.CreateDirectory(output)
+            Dialogs.Answer(Sub(f)
+                               f.Controls.Find("KimenetiFolder", True).Single().Text = output
+                               f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
+                               f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
+                               CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
+                               f.BeginInvoke(Sub() CType(f.Controls.Find("B_EJEL", True).Single(), Button).PerformClick())
+                           End Sub)
+            Click(gp.MainMenu, "Btn0108")
+            Dim upload = CType(App.AppForms.EJelentes, Form)
+            ButtonOf(upload, "Feladás").PerformClick()
+            Dim row = upload.Controls.OfType(Of ListView)().Single().Items(0)
+            Assert.Equal("Elfogadva", row.SubItems(1).Text)
+            Assert.Equal(IO.Path.GetFileName(row.Text), IO.Path.GetFileName(server.Received().Single()))
+            upload.Close()
+            Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP24_MassEMail_ReachesThePatientsWithAnAddress()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), $"mail-{Guid.NewGuid():N}")
+        Using server As New MailServer.MailServer(folder, 0, 0)
+            Dialogs.Reset()
+            Dim gp = BeginGP()
+            App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|{server.SmtpPort}|rendelo@praxis.hu|titok|-")
+            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110", "maria@example.hu").Close()
+            NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330", "tamas@example.hu").Close()
+            NewPatient(gp, "Cím", "Nélküli", "1970.03.03", "1 - Férfi", "444 444 440").Close()
+            Dim listed As New List(Of String)
+            Dialogs.Answer(Sub(f)
+                               Dim list = f.Controls.OfType(Of ListView)().Single()
+                               listed.AddRange(list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+                               f.Controls.OfType(Of TextBox)().First(Function(t) Not t.Multiline).Text = "Influenza oltás"
+                               f.Controls.OfType(Of TextBox)().First(Function(t) t.Multiline).Text = "Az oltóanyag megérkezett."
+                               f.BeginInvoke(Sub() ButtonOf(f, "Küldés").PerformClick())
+                           End Sub)
+            Click(gp.MainMenu, "EMAIL")
+            Assert.Equal({"maria@example.hu", "tamas@example.hu"}, listed)
+            Assert.True(Dialogs.WaitFor(Function() server.Messages().Length = 2))
+            Assert.All(server.Messages(), Sub(m) Assert.Contains("Influenza oltás", IO.File.ReadAllText(m)))
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("2 levél elküldve."))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP23_SyncWithTheMainSystem_TakesOverThePracticesPatients()
+        Dialogs.Reset()
+        ' The main system: a Nucleus database where the practice's two patients were registered.
+        Dim main = BeginGP()
+        NewPatient(main, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        NewPatient(main, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim mainFile = App.AppConfig.DBFile
+        ' The practice's own (subordinate) database, pointed at the main system.
+        Dim gp = BeginGP($"MainSystem={mainFile}", "WorkPlaceCode=2")
+        Dim log As String = ""
+        Dialogs.Answer(Sub(f)
+                           f.BeginInvoke(Sub()
+                                             ButtonOf(f, "Szinkronizálás indítása").PerformClick()
+                                             log = f.Controls.OfType(Of TextBox)().Single().Text
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Click(gp.MainMenu, "SYNC")
+        Assert.Contains("Átvett páciensek: 2", log)
+        Assert.Equal({"Minta Mária (1950.01.01)", "Teszt Tamás (1960.02.02)"}, App.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE RecordType='SzemAdatok' ORDER BY RecordKey"))
+        Assert.Equal(2L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Kartonok WHERE Type LIKE 'Törzskarton%'")))
+    End Sub
+
+    <Fact>
+    Public Sub GP11_OSAP1021_CountsTheRegisteredPopulation()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        For Each p In {("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110"), ("Teszt", "Tamás", "1990.02.02", "1 - Férfi", "333 333 330")}
+            Click(gp.MainMenu, "Btn0401")
+            Dim f = OpenCard("Új saját beteg")
+            FillPatient(f, p.Item1, p.Item2, p.Item3, p.Item4, p.Item5)
+            f.SetControlValue("REGISZTER", "BEJELENT_IDO", "2020.01.02")      ' registered before the statistics' year
+            Press(f, "BtnSave")
+            Application.OpenForms.OfType(Of nedForm)().Last().Close()
+        Next
+        Dim total As String = ""
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                CType(f.Controls.Find("OSAPXML", True).Single(), Button).PerformClick()
+                                                f.Close()
+                                            End Sub))
+        Dialogs.Answer(Sub(f)
+                           Press(f, "BREFRESH")
+                           Dim row = CType(f.Controls.Find("BEJLAKOS", True).Single(), ListView).Items(13)
+                           total = String.Join(" ", row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Skip(2).Select(Function(s) s.Text))
+                           f.Close()
+                       End Sub)
+        Click(gp.MainMenu, "Btn0104")
+        Assert.Equal("1 1 2", total)                                    ' men, women, all
     End Sub
 
 End Class

@@ -20,7 +20,7 @@ Friend Module Gate
     ''' <summary>A new database with the practice: provider and doctor (the user).</summary>
     Friend Sub NewPractice(frontEnd As NucleusApplication.FE, name As String)
         ' Each test is a new start of the program: the earlier test's windows go (its main window
-        ' without ending this run) and so do the panel definitions read from its database.
+        ' without ending this run), so do its single-window slots and the panel definitions read from its database.
         For Each old In Application.OpenForms.Cast(Of Form)().ToList()
             If TypeOf old Is NucleusMenubar Then GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
             old.Dispose()
@@ -28,6 +28,9 @@ Friend Module Gate
         For Each cache In {GetType(ResourceMgr).GetField("_panels", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.ResMgr),
                            GetType(FormManager).GetField("_forms", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.FormMgr)}
             cache.Clear()
+        Next
+        For Each slot In App.AppForms.GetType().GetProperties().Where(Function(p) p.CanWrite)
+            slot.SetValue(App.AppForms, Nothing)
         Next
         App.FrontEnd = frontEnd
         App.Ver = "1.0"

@@ -59,6 +59,15 @@ Public Class COCardTests
     End Sub
 
     <Fact>
+    Public Sub CO04_NewEmployee_WithoutAnyEmployerIsRefusedWithAMessage()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Click(co.MainMenu, "Btn04")
+        Assert.Contains("Új dolgozó: Az adatbázisban még nincs munkáltató rögzítve!" & vbCrLf & "Új dolgozó rögzítése előtt egy munkáltatót is fel kell vinnie!", Dialogs.Messages)
+        Assert.Empty(Application.OpenForms.OfType(Of nedForm))
+    End Sub
+
+    <Fact>
     Public Sub CO01_FindEmployee_OpensTheMasterCardOfTheChosenEmployee()
         Dialogs.Reset()
         Dim co = BeginCO()
@@ -147,6 +156,48 @@ Public Class COCardTests
         master.Close()
     End Sub
 
+    <Fact>
+    Public Sub CO38_ExposureSurvey_TheTickedExposureIsSavedWithTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = OpenCard("Törzskarton")
+        Dim surveyed = ""
+        Dialogs.Answer(Sub(f)
+                           surveyed = f.Controls.Find("L_NEV", True).Single().Text
+                           CType(f.Controls.Find("EXP2_3", True).Single(), CheckBox).Checked = True
+                           Press(f, "B_OK")
+                           f.Close()
+                       End Sub)
+        Press(master, "_EXPFELM")
+        Press(master, "BtnSave")
+        master.Close()
+        Assert.Equal("Kiss Éva (1980.02.02)", surveyed)
+        Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='DolgExpoz'")
+        Assert.Contains("Baleseti veszély", xml)
+        Assert.Contains("Tűz- és robbanásveszéllyel járó munka", xml)
+    End Sub
+
+    <Fact>
+    Public Sub CO30_SaveCards_AChangedMasterCardIsSavedUnderItsEmployee()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = OpenCard("Törzskarton")
+        Press(master, "BtnEdit")
+        master.SetControlValue("SZEMADAT", "CSALADI_NEV", "Kovácsné Kiss")
+        master.SetControlValue("ALL_CIM", "HELYSEG", "Szeged")
+        Press(master, "BtnSave")
+        master.Close()
+        Assert.Equal("Kovácsné Kiss Éva (1980.02.02)", App.DBConn.GetRecordKey(root, "SzemAdatok"))
+        Assert.Contains("Szeged", App.DBConn.GetDataXML($"Root={root} AND RecordType='Lakcim' AND RecordKey='Állandó lakcím'"))
+        Assert.Equal(1, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE Root={root}")))
+    End Sub
+
     ''' <summary>The card window whose title starts with the text, once it is open.</summary>
     Friend Shared Function OpenCard(title As String) As nedForm
         Dim card As nedForm = Nothing
@@ -159,7 +210,14 @@ Public Class COCardTests
 
     ''' <summary>Clicks the window's button of that name.</summary>
     Friend Shared Sub Press(f As Control, name As String)
-        f.Controls.Find(name, True).OfType(Of Button).First().PerformClick()
+        Dim b = f.Controls.Find(name, True).OfType(Of Button).First()
+        ' A button on another page of a card is clicked once its page is chosen.
+        Dim p = b.Parent
+        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
+            p = p.Parent
+        End While
+        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
+        b.PerformClick()
     End Sub
 
 End Class

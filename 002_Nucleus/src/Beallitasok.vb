@@ -453,8 +453,8 @@ Public Class Beallitasok
         ' ==============================================================================================================
         ' Az adatbázis csatlakozás ellenőrzése
         Dim ConnOK As Boolean
-        If DBType.SelectedIndex = 0 Then
-            ConnOK = NucleusApp.DBConnect("3.5", DBFileName.Text, "<SQLCE_PASSWORD>")
+        If DBType.SelectedIndex = 0 OrElse DBType.SelectedIndex = 1 Then
+            ConnOK = NucleusApp.DBConnect(dbver, DBFileName.Text, "<SQLCE_PASSWORD>")
         Else
             ConnOK = NucleusApp.DBConnect(MSSQLDBServer.Text, MSSQLDBName.Text, "NucleusCOUser", "<SQLSERVER_PASSWORD>")
         End If

@@ -76,18 +76,19 @@ Public Class Munkaltatok
 
     ''' <summary>
     ''' Closing with the window button or by setting DialogResult only hides the form, so the
-    ''' instance and its list survive for the next ShowDlg. Only the window button resets the
-    ''' returned value to 0 and cancels (a DialogResult of OK, which Mono also reports as the
-    ''' user's closing, keeps it).
+    ''' instance and its list survive for the next ShowDlg (a dialog's own closing hides it, and
+    ''' only that closing lets Mono enable again the windows the dialog disabled). Only the window
+    ''' button resets the returned value to 0 and cancels (a DialogResult of OK, which Mono also
+    ''' reports as the user's closing, keeps it).
     ''' </summary>
     Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
         If e.CloseReason = CloseReason.UserClosing OrElse e.CloseReason = CloseReason.None Then
-            e.Cancel = True
+            e.Cancel = Not Modal
             If e.CloseReason = CloseReason.UserClosing AndAlso Visible AndAlso DialogResult <> DialogResult.OK Then
                 SELECTED = 0
                 DialogResult = DialogResult.Cancel
             End If
-            Hide()
+            If Not Modal Then Hide()
         Else
             MyBase.OnFormClosing(e)
         End If

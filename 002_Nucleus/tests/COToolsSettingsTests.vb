@@ -13,11 +13,17 @@ Public Class COToolsSettingsTests
 
     ''' <summary>Opens the settings from the menu, does <paramref name="work"/> on the dialog (the windows it opens answered by the next answers) and closes it.</summary>
     Private Shared Sub InSettings(co As Global.Nucleus.NucleusCO, work As Action(Of Form))
+        Dim failed As Exception = Nothing
         Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                work(f)
+                                                Try
+                                                    work(f)
+                                                Catch ex As Exception
+                                                    failed = ex
+                                                End Try
                                                 If Not f.IsDisposed Then f.Close()
                                             End Sub))
         Click(co.MainMenu, "Setup")
+        If failed IsNot Nothing Then Throw New Exception("The settings dialog's work failed", failed)
     End Sub
 
     ''' <summary>Clicks the dialog's button of that name once its page is chosen.</summary>
@@ -58,7 +64,7 @@ Public Class COToolsSettingsTests
             Assert.Equal(arch, App.ArchiveFolder)
             Assert.Contains("06 1 234 5678", App.DBConn.GetSzolgXml(1))
         Finally
-            App.AppConfig.ArchFolder = ""
+            App.AppConfig.ArchFolder = "" : App.AppConfig.ColorScheme = "default" : App.GUI.Colors = "default"
         End Try
     End Sub
 
@@ -149,6 +155,94 @@ Public Class COToolsSettingsTests
         Assert.Equal(rows.Take(2), offered)
         Assert.Equal({"false", "true"}, App.DBConn.RunSqlToList("SELECT ConfigString FROM Config WHERE ResourceName='UserPar' ORDER BY Version").Take(2))
         Assert.True(CBool(GetType(NucleusApplication.Options).GetProperty(rows(1)).GetValue(App.GlobalOptions)))
+    End Sub
+
+    ''' <summary>An employee's fitness exam (as the card saves one: the sheet and its opinion) with the next exam's day.</summary>
+    Private Shared Sub FitnessExam(root As Long, opinion As String, nextDate As String)
+        Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 2, "", root, 0, "<Record ELL_TIP=""2 - Időszakos alkalmassági vizsgálat"" />")
+        App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({id},{root},'Alkalmassagi','20240301',0,0)")
+        App.DBConn.RunSqlAddRecord("Alkvel", 1, opinion, id, id, $"<Record ALK_VEL=""{opinion}"" NEXTDATE=""{nextDate}"" />")
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_UserCorrection_MovesTheEmployeeToAnotherEmployer()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim other = COData.Employer(co, "Bánya Zrt.")
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        App.DBConn.RunSqlCmd($"UPDATE Data SET XML='<Record MUNKALTATO=""Gyár Kft."" DIVIZIO=""Gyártás"" MUNKAHELY=""Üzem"" />' WHERE RecordType='DolgMunkh' AND Root={root}")
+        InSettings(co, Sub(f)
+                           Dialogs.Answer(Sub(k) COData.Later(k, Sub()
+                                                  Dialogs.Answer(Sub(d) COData.ChooseInFinder(d, "Kiss"))
+                                                  Press(k, "B_DolgSel")
+                                              End Sub,
+                                              Sub()
+                                                  Field(Of RadioButton)(k, "OP3").Checked = True
+                                                  Dim list = Field(Of ComboBox)(k, "NewMunktato")
+                                                  list.SelectedItem = list.Items.Cast(Of Object)().Single(Function(i) i.ToString().Contains("Bánya"))
+                                                  Press(k, "Button1")
+                                                  k.Close()
+                                              End Sub))
+                           Press(f, "B_KORR")
+                       End Sub)
+        Assert.Contains("Korrekciók: A korrekció végrehajtva.", Dialogs.Messages)
+        Assert.Equal(other, CLng(App.DBConn.RunScalarQry($"SELECT ExtraID FROM Kartonok WHERE Type LIKE 'Törzskarton%' AND Root={root}")))
+        Dim xml = App.DBConn.GetDataXML($"RecordType='DolgMunkh' AND Root={root}")
+        Assert.Contains("MUNKALTATO=""Bánya Zrt.""", xml)
+        Assert.Contains("DIVIZIO=""Gyártás""", xml)
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_AdminCorrection_RenewsTheMasterCardsFromTheLastFitnessExam()
+        Dim co = BeginWithAdmin()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        FitnessExam(root, "ALKALMAS", "2030.06.30 08:00")
+        InSettings(co, Sub(f)
+                           AdminLogin(f)
+                           Dialogs.Answer(Sub(d) Press(d, "OPT3"))
+                           Dialogs.Answer(DialogResult.Yes)
+                           Press(f, "B_KorrAdmin")
+                       End Sub)
+        Assert.Contains("Korrekció: Az alkalmassági érvényességek frissítése befejeződött.", Dialogs.Messages)
+        Assert.Equal("2030.06.30", App.DBConn.GetRecordKey(root, "Torzskart"))
+        Assert.Contains("ALK_STAT=""ALKALMAS""", App.DBConn.GetDataXML($"Root={root} AND RecordType='Torzskart'"))
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_FEORRecoding_GivesTheJobsTheNewCodes()
+        Dim co = BeginWithAdmin()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        App.DBConn.RunSqlCmd($"UPDATE Data SET XML='<Record BEOSZTAS=""Lakatos"" FEOR=""7431 - Lakatos"" _FEOR=""7431"" />' WHERE RecordType='Beosztas' AND Root={root}")
+        App.DBConn.RunSqlCmd("INSERT INTO FEOR (FEOR_KOD, FEOR_NEV) VALUES ('7322', 'Lakatos')")
+        App.DBConn.RunSqlCmd("INSERT INTO _FEOR_UPDT (FEOR_93, FEOR_08) VALUES ('7431', '7322')")
+        InSettings(co, Sub(f)
+                           AdminLogin(f)
+                           Dialogs.Answer(DialogResult.Yes)
+                           Press(f, "B_FEOR")
+                       End Sub)
+        Dim xml = App.DBConn.GetDataXML($"RecordType='Beosztas' AND Root={root}")
+        Assert.Contains("FEOR=""7322 - Lakatos""", xml)
+        Assert.Contains("_FEOR=""7322""", xml)
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_BulkFitnessDocuments_StoresTheOpinionsOfTheEmployersEmployees()
+        Dim co = BeginWithAdmin()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dim roots = {COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220"), COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")}
+        For Each r In roots
+            FitnessExam(r, "ALKALMAS", "2030.06.30 08:00")
+        Next
+        InSettings(co, Sub(f)
+                           AdminLogin(f)
+                           Dialogs.Answer(Sub(m)
+                                              Field(Of ListView)(m, "MunkaltatokList").Items(0).Selected = True
+                                              Press(m, "B_OK")
+                                          End Sub)
+                           Press(f, "B_CreateDocs")
+                       End Sub)
+        Assert.Equal(roots, App.DBConn.RunSqlToList("SELECT Root FROM Dokumentumok WHERE DocType='Alkalmassági' ORDER BY Root").Select(Function(r) CLng(r)))
+        Assert.Empty(Application.OpenForms.OfType(Of telroZo.Common.nedForms.nedForm)())
     End Sub
 
 End Class

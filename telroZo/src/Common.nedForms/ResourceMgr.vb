@@ -39,7 +39,8 @@ Namespace telroZo.Common.nedForms
                 Me.Name = name
                 Me.Version = version
                 Definition = If(String.IsNullOrWhiteSpace(xml), New XElement("nedPanel"), XElement.Parse(xml))
-                Dim clr = If(Definition.Attribute("BackColor." & colors), Definition.Attribute("BackColor"))
+                ' Compared by name: a scheme's name (as the settings offer them, "Nucleus kék") may hold spaces.
+                Dim clr = If(Definition.Attributes().FirstOrDefault(Function(a) a.Name.LocalName = "BackColor." & colors), Definition.Attribute("BackColor"))
                 If clr IsNot Nothing Then BackColor = ColorTranslator.FromHtml(clr.Value)
             End Sub
 

@@ -2,8 +2,10 @@ Namespace telroZo.Nucleus.Common
 
     ''' <summary>
     ''' Keeps the open card and document windows, so that a card opened twice comes to the front
-    ''' instead. A window's kind is its FormType property when it has one, otherwise its class
-    ''' name; its IDs are its RecID, ExtraID (the patient) and RecordID properties.
+    ''' instead. A window's kind is its FormType property when it has one; a card window (nedForm)
+    ''' is of each of the card kinds the front-ends look cards up by (<see cref="CardKinds"/>);
+    ''' otherwise the kind is its class name. Its IDs are its RecID, ExtraID (the patient) and
+    ''' RecordID properties.
     ''' </summary>
     Public Class FormManager
 
@@ -133,9 +135,15 @@ Namespace telroZo.Nucleus.Common
             Next
         End Sub
 
+        ''' <summary>The kinds under which the front-ends look up their card windows (nedForm).</summary>
+        Private Shared ReadOnly CardKinds As FormTypes() = {FormTypes.Karton, FormTypes.Kartonok, FormTypes.KartonForm, FormTypes.frmKarton, FormTypes.Torzskarton,
+                                                            FormTypes.VizsgalatiLap, FormTypes.VIZSGLAPFORM, FormTypes.BetegForgalmiNaplo, FormTypes.Kapcsolo_Napló,
+                                                            FormTypes.FormFrame, FormTypes.Legacyform}
+
         Private Shared Function IsOfType(f As Form, type As FormTypes) As Boolean
             Dim ft = Member(f, "FormType")
             If ft IsNot Nothing Then Return String.Equals(ft.ToString(), type.ToString(), StringComparison.OrdinalIgnoreCase)
+            If TypeOf f Is Global.telroZo.Common.nedForms.nedForm Then Return CardKinds.Contains(type)
             Dim n = f.GetType().Name
             Return n.Equals(type.ToString(), StringComparison.OrdinalIgnoreCase) OrElse
                    n.Equals(type.ToString() & "Form", StringComparison.OrdinalIgnoreCase)

@@ -114,6 +114,7 @@ Namespace telroZo.Common.nedForms
                     If items <> "" Then cb.Items.AddRange(items.Split("|"c))
                     ctl = cb
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
+                Case "WebBrowser" : ctl = New WebBrowser With {.Size = New Size(600, 300)}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
                 Case "ListView"
@@ -143,6 +144,15 @@ Namespace telroZo.Common.nedForms
                 Return
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
+            If TypeOf ctl Is WebBrowser Then
+                ' A link of the page to "about:…" is the program's: its address goes as Source, the page stays.
+                AddHandler CType(ctl, WebBrowser).Navigating, Sub(s, e)
+                                                                  If changeMsg = "" OrElse e.Url Is Nothing OrElse e.Url.Scheme <> "about" OrElse e.Url.OriginalString = "about:blank" Then Return
+                                                                  e.Cancel = True
+                                                                  _callback?.Invoke(Me, New oEventArgs(changeMsg, ctl, e.Url.OriginalString))
+                                                              End Sub
+                Return
+            End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True

@@ -299,13 +299,14 @@ Namespace telroZo.Nucleus
         End Sub
 
         ''' <summary>
-        ''' Makes a draft invoice (SzlaSzamlak Statusz 0, no number yet) of the exam for the
-        ''' patient: issuer the provider, customer the patient, fulfilment the day of the exam,
-        ''' cash, due today. Its one line is the driving-licence exam (<paramref name="gyik"/> 1)
+        ''' Issues an invoice (SzlaSzamlak Statusz 1, numbered "year/serial" from the series
+        ''' "Számla" + year) of the exam for the patient: issuer the provider, customer the patient,
+        ''' fulfilment the day of the exam, cash, due today, and reports it to NAV online
+        ''' (<see cref="NAVOnline.Send"/>, whose calls go to <paramref name="callBack"/>). Its one line is the driving-licence exam (<paramref name="gyik"/> 1)
         ''' or the default item of the price list (else "Vizsgálat") at its list price; the VAT
         ''' rate is the leading number of the item's VAT group (TM, AM … = 0).
         ''' </summary>
-        ''' <param name="callBack">The front-end's callback for the invoice window's events.</param>
+        ''' <param name="callBack">The front-end's callback for the NAV report's events.</param>
         ''' <returns>The ID of the new invoice; 0 when it could not be made.</returns>
         Public Function NewSzla(beteg As Person, gyik As Integer, vizsgDate As Date, callBack As EventHandler) As Long
             If DBConn Is Nothing OrElse beteg Is Nothing Then Return 0
@@ -323,12 +324,13 @@ Namespace telroZo.Nucleus
             Dim brutto = netto + afa
             Dim sz = SzolgaltatoAdatok
             DBConn.BeginTransaction()
-            Dim id = DBConn.DBClient.RunSqlCmdID("INSERT INTO SzlaSzamlak (KibocsatoId, KibocsatoNev, KibocsatoCimsor1, KibocsatoCimsor2, VevoId, VevoNev, VevoCimsor1, VevoCimsor2, Teljesites, Kibocsatas, FizMod, FizHatido, NettoTotal, BruttoTotal, Fizetendo, Statusz) " &
-                                                 "VALUES (@KId, @KNev, @KC1, @KC2, 0, @VNev, @VC1, @VC2, @Telj, @Kib, @FizMod, @Hat, @Netto, @Brutto, @Fizetendo, 0)",
+            Dim szamlaSzam = $"{Today:yyyy}/{DBConn.GetNewSerieNum("Számla" & Today.Year):00000}"
+            Dim id = DBConn.DBClient.RunSqlCmdID("INSERT INTO SzlaSzamlak (KibocsatoId, KibocsatoNev, KibocsatoCimsor1, KibocsatoCimsor2, VevoId, VevoNev, VevoCimsor1, VevoCimsor2, Teljesites, Kibocsatas, FizMod, FizHatido, NettoTotal, BruttoTotal, Fizetendo, Statusz, SzamlaSzam) " &
+                                                 "VALUES (@KId, @KNev, @KC1, @KC2, 0, @VNev, @VC1, @VC2, @Telj, @Kib, @FizMod, @Hat, @Netto, @Brutto, @Fizetendo, 1, @Szam)",
                                                  "@KId", sz.Praxis, "@KNev", sz.Nev, "@KC1", $"{sz.Irszam} {sz.Telepules}".Trim(), "@KC2", sz.Cimsor,
                                                  "@VNev", beteg.Nev, "@VC1", $"{beteg.Irszam} {beteg.LcTelepules}".Trim(), "@VC2", beteg.LcCimsor,
                                                  "@Telj", vizsgDate, "@Kib", Today, "@FizMod", "Készpénz", "@Hat", Today,
-                                                 "@Netto", netto, "@Brutto", brutto, "@Fizetendo", $"{brutto:#,0} Ft")
+                                                 "@Netto", netto, "@Brutto", brutto, "@Fizetendo", $"{brutto:#,0} Ft", "@Szam", szamlaSzam)
             Dim ok = id > 0 AndAlso
                 DBConn.RunParametricSql("INSERT INTO SzlaTetelsor (SzamlaId, Sor, CikkId, SzJSzam, Megnevezes, AfaCsop, Mennyiseg, ME, AfaErtek, NettoEgysegar, BruttoEgysegar, NettoOssz, BruttoOssz) VALUES (@Id, 1, @Cikk, @SzJ, @Nev, @Afa, 1, @ME, @AfaErtek, @Netto, @Brutto, @Netto, @Brutto)",
                                         "@Id", id, "@Cikk", item(0), "@SzJ", item(2), "@Nev", item(1), "@Afa", afaCsop, "@ME", item(3), "@AfaErtek", afa, "@Netto", netto, "@Brutto", brutto) AndAlso
@@ -340,7 +342,8 @@ Namespace telroZo.Nucleus
                 Return 0
             End If
             DBConn.CommitTransaction()
-            ShowInfo("Számlázás", $"A számla piszkozata elkészült: {beteg.Nev}, {item(1)}, {brutto:#,0} Ft.", Nothing)
+            Dim nav = NAVOnline.Send(id, callBack)
+            ShowInfo("Számlázás", $"A számla elkészült: {szamlaSzam}, {beteg.Nev}, {item(1)}, {brutto:#,0} Ft.<br/>NAV: {nav}", Nothing)
             Return id
         End Function
 

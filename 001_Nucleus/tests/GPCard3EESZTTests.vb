@@ -1,0 +1,101 @@
+Imports System.Windows.Forms
+Imports telroZo.Common.nedForms
+Imports telroZo.Nucleus.Common.ReportWindows
+Imports telroZo.Nucleus.EESZT
+Imports Xunit
+
+''' <summary>
+''' GP job 45 behind the licence gate, against the EESZT stand-in: the master card's eProfile page
+''' (the download, the DÖR override for a patient who closed the profile, the profile changes sent)
+''' and the visit sheet's eKatalógus answer.
+''' </summary>
+Public Class GPCard3EESZTTests
+
+    ''' <summary>The stand-in knowing the doctor and the patient (who closed the eProfile by DÖR) with two profile entries.</summary>
+    Private Shared Function Server() As EESZTStandIn.EESZTServer
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01;DOR",
+            "PROFIL;111 111 110;Kategoria=Allergia;Nev=Penicillin", "PROFIL;111 111 110;Kategoria=Krónikus betegség;Nev=Asztma"})
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Return s
+    End Function
+
+    ''' <summary>The doctor signs in to EESZT from the menu (Btn12).</summary>
+    Private Shared Sub SignIn(gp As Global.Nucleus.NucleusGP)
+        Click(gp.MainMenu, "Btn12")
+        Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Last()
+        ButtonOf(login, "Bejelentkezés").PerformClick()
+        login.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP45_EProfil_TheDOROverrideOpensThePatientsClosedProfile()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Using s = Server()
+            Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Press(card, "_DLNDEPROFIL")
+            Assert.Contains("eProfil: Az eProfil megtekintéséhez be kell jelentkezni az EESZT rendszerbe.", Dialogs.Messages)
+            SignIn(gp)
+            ' The override asks for the DÖR statement, which opens for the doctor to sign.
+            Dialogs.Answer(Sub(f) ButtonOf(f, "DÖR nyilatkozat").PerformClick())
+            Dim breakGlass = CType(card.FindPanel("EPROFIL").GetControl("BREAKGL"), CheckBox)
+            breakGlass.Checked = True
+            Assert.True(breakGlass.Checked)
+            Dim statement = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            Assert.Contains("Dr. Teszt Elek", statement.Rtf)
+            statement.Close()
+            ' Mono's browser control has no engine to write the "in progress" page into, the step
+            ' the button takes first; the download the button then starts runs as it does.
+            Dim page = CType(card.FindPanel("EPROFIL").GetControl("EPROFIL"), WebBrowser)
+            Run(gp, "EESZTStartGetProfil", card.RecID, page, breakGlass.Checked)
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='PG'")) = 1))
+            Dim asked = s.Submissions.Single(Function(q) q.@Type = "PG")
+            Assert.Equal({"111 111 110", "true"}, {asked.@TAJ, asked.@BreakGlass})
+            Assert.Equal(1, CInt(App.DBConn.RunScalarQry("SELECT Status FROM EESZTTasks WHERE TaskType='PG'")))
+            card.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP45_SendToEProfil_TheChronicDiseasesAreSent()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Using s = Server()
+            Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
+            Application.OpenForms.OfType(Of nedForm)().Single().Close()
+            For Each d In {("J4590", "Asztma"), ("I10H0", "Magasvérnyomás-betegség")}
+                App.DBConn.DBClient.RunParametricSql("INSERT INTO DIAG (PID, DGT, BNO, BNT, DTM, RCR, RCH) VALUES (@P, 'K', @B, @N, '2020.01.01', @Now, @Now)", "@P", root, "@B", d.Item1, "@N", d.Item2, "@Now", Date.Now)
+            Next
+            SignIn(gp)
+            Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+            Click(gp.MainMenu, "Btn02")
+            Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+            Press(card, "SendToEPRO")
+            Assert.Contains("eProfil frissítés: Az egészségügyi profilváltozások beküldése elkezdődött.", Dialogs.Messages)
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Where(Function(t) t.@Type = "PB").Count() = 2))
+            Assert.Equal({"Asztma", "Magasvérnyomás-betegség"}, s.Submissions.Where(Function(t) t.@Type = "PB").Select(Function(t) t.Element("Record").@BNT).OrderBy(Function(n) n))
+            card.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP45_EKatalogusAnswer_TheVisitsCatalogueEntryIsShown()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Using s = Server()
+            SignIn(gp)
+            Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Press(card, "UjVizsgalat")
+            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+            sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+            Press(sheet, "BtnSave")
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "KS")))
+            Dialogs.Messages.Clear()
+            Press(sheet, "_EKAT")
+            Assert.Contains(Dialogs.Messages, Function(m) m.StartsWith("A beküldés eredménye:") AndAlso m.Contains("beküldve"))
+            sheet.Close()
+            card.Close()
+        End Using
+    End Sub
+
+End Class

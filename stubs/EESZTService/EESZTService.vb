@@ -1,9 +1,7 @@
 ' Stand-in for the national e-health service EESZT: the sign-in that issues SAML-like tickets, the desk that takes the submissions and the queries that answer from them and from a data file.
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 
 Namespace EESZTStandIn
 
@@ -21,7 +19,7 @@ Namespace EESZTStandIn
     Public Class EESZTServer
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Tickets As New Dictionary(Of String, Date)
         Private ReadOnly _Lock As New Object
         Private ReadOnly _Store As EESZTStore
@@ -50,19 +48,10 @@ Namespace EESZTStandIn
         ''' </summary>
         Public Sub New(port As Integer, techUser As String, userName As String, Optional dataLines As IEnumerable(Of String) = Nothing)
             _Store = New EESZTStore(If(dataLines, {}))
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = DirectCast(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
             Me.TechUser = techUser
             Me.UserName = userName
-            _Listener.Prefixes.Add(URL)
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer, concurrent:=True)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>
@@ -79,45 +68,21 @@ Namespace EESZTStandIn
             Dispose()
         End Sub
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                ThreadPool.QueueUserWorkItem(Sub() Answer(ctx))
-            Loop
-        End Sub
-
-        Private Sub Answer(ctx As HttpListenerContext)
-            Dim status = 200, body = ""
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
+            type = "text/xml; charset=utf-8"
             Try
-                Dim text As String
-                Using r As New StreamReader(ctx.Request.InputStream, Encoding.UTF8)
-                    text = r.ReadToEnd()
-                End Using
+                Dim text = LoopbackHttpServer.Text(request)
                 SyncLock _Lock
-                    body = Handle(ctx.Request.Url.AbsolutePath.TrimEnd("/"c).ToLowerInvariant(), text, If(ctx.Request.Headers("Authorization"), ""))
+                    Return Handle(request.Url.AbsolutePath.TrimEnd("/"c).ToLowerInvariant(), text, If(request.Headers("Authorization"), ""))
                 End SyncLock
             Catch ex As Refusal
                 status = ex.Status
-                body = ex.Message
+                Return ex.Message
             Catch ex As Exception
                 status = 400
-                body = ex.Message
+                Return ex.Message
             End Try
-            Try
-                Dim data = Encoding.UTF8.GetBytes(body)
-                ctx.Response.StatusCode = status
-                ctx.Response.ContentType = "text/xml; charset=utf-8"
-                ctx.Response.ContentLength64 = data.Length
-                ctx.Response.OutputStream.Write(data, 0, data.Length)
-                ctx.Response.Close()
-            Catch
-            End Try
-        End Sub
+        End Function
 
         Private Function Handle(path As String, text As String, auth As String) As String
             If path = "/login" Then Return SignIn(text)
@@ -150,11 +115,7 @@ Namespace EESZTStandIn
 
         ''' <summary>Stops listening.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            Try
-                _Listener.Stop()
-                _Listener.Close()
-            Catch
-            End Try
+            _Server.Dispose()
         End Sub
     End Class
 

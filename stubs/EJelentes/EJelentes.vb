@@ -1,9 +1,6 @@
 ' Stand-in for the NEAK eJelentés service (Config EJelentesURL) that takes the practice's monthly report files.
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace EJelentes
 
@@ -18,7 +15,8 @@ Namespace EJelentes
     Public Class EJelentes
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
+        Private ReadOnly _Lock As New Object
         Private _Counter As Integer
 
         ''' <summary>The port (the one chosen when 0 was asked for).</summary>
@@ -41,17 +39,8 @@ Namespace EJelentes
             Directory.CreateDirectory(Me.Folder)
             Me.User = user
             Me.Password = password
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The files accepted so far (their paths in the folder).</summary>
@@ -59,35 +48,11 @@ Namespace EJelentes
             Return Directory.GetFiles(Folder).OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).ToArray()
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim ans = Answer(ctx.Request, status)
-                    Dim bytes = Encoding.UTF8.GetBytes(ans.ToString(SaveOptions.DisableFormatting))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/xml; charset=utf-8"
-                    ctx.Response.ContentLength64 = bytes.Length
-                    ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As XElement
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As XElement
+            type = "text/xml; charset=utf-8"
             Dim req As XElement, content As Byte()
             Try
-                Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                    req = XElement.Parse(r.ReadToEnd())
-                End Using
+                req = XElement.Parse(LoopbackHttpServer.Text(request))
                 content = Convert.FromBase64String(If(req.<Tartalom>.Value, ""))
             Catch
                 status = 400
@@ -103,7 +68,7 @@ Namespace EJelentes
             End If
             Dim name = Path.GetFileName(req.<FajlNev>.Value)
             If content.Length = 0 Then Return <EJelentesValasz><HibaKod>2</HibaKod><Kozlemeny>Üres jelentésfájl: <%= name %></Kozlemeny></EJelentesValasz>
-            SyncLock _Listener
+            SyncLock _Lock
                 Dim file = Path.Combine(Folder, name)
                 If IO.File.Exists(file) Then Return <EJelentesValasz><HibaKod>3</HibaKod><Kozlemeny>A fájl már be lett küldve: <%= name %></Kozlemeny></EJelentesValasz>
                 IO.File.WriteAllBytes(file, content)
@@ -114,7 +79,7 @@ Namespace EJelentes
 
         ''' <summary>Stops the service.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

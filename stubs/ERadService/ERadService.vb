@@ -2,9 +2,6 @@
 ' "eRad WS", login in Config "eRad Credentials"), both answering from a file of studies and their reports.
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace ERadService
 
@@ -24,7 +21,7 @@ Namespace ERadService
 
         Private Const Ns As String = "http://erad.hu/webservice/"
         Private Shared ReadOnly Soap As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
 
         ''' <summary>The port (the one chosen when 0 was asked for).</summary>
         Public ReadOnly Property Port As Integer
@@ -45,40 +42,13 @@ Namespace ERadService
             Me.File = Path.GetFullPath(file)
             Me.User = user
             Me.Password = password
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200, type = "text/plain; charset=utf-8"
-                    Dim body = Encoding.UTF8.GetBytes(If(ctx.Request.HttpMethod = "POST", WebService(ctx.Request, status, type), Query(ctx.Request)))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = type
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
+            Return If(request.HttpMethod = "POST", WebService(request, status, type), Query(request))
+        End Function
 
         Private Function Studies() As IEnumerable(Of XElement)
             If Not IO.File.Exists(File) Then Return Enumerable.Empty(Of XElement)()
@@ -108,9 +78,7 @@ Namespace ERadService
             type = "text/xml; charset=utf-8"
             Dim n As XNamespace = Ns
             Dim req As XElement
-            Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                req = XElement.Parse(r.ReadToEnd()).Descendants(n + "GetReport").First()
-            End Using
+            req = XElement.Parse(LoopbackHttpServer.Text(request)).Descendants(n + "GetReport").First()
             If req.Element(n + "UserName")?.Value <> User OrElse req.Element(n + "Password")?.Value <> Password Then
                 status = 500
                 Return New XElement(Soap + "Envelope", New XAttribute(XNamespace.Xmlns + "soap", Soap), New XElement(Soap + "Body", New XElement(Soap + "Fault",
@@ -132,7 +100,7 @@ Namespace ERadService
 
         ''' <summary>Stops the server.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

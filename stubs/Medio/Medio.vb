@@ -1,9 +1,6 @@
 ' Stand-in for the Medio GlobalAPI, the outside patient-data service that NucleusMD and NucleusNetService connect to
 ' (Config Medio: ResourceName the endpoint).
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace Medio
 
@@ -14,7 +11,7 @@ Namespace Medio
     Public Class MedioServer
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Requests As New List(Of String)
         Private ReadOnly _Started As Date = Date.Now
 
@@ -29,17 +26,8 @@ Namespace Medio
 
         ''' <summary>Starts on 127.0.0.1; port 0 takes a free port.</summary>
         Public Sub New(port As Integer)
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The requests received ("METHOD path"), oldest first.</summary>
@@ -49,39 +37,21 @@ Namespace Medio
             End SyncLock
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim text As String
-                    SyncLock _Requests
-                        _Requests.Add($"{ctx.Request.HttpMethod} {ctx.Request.Url.PathAndQuery}")
-                        If ctx.Request.HttpMethod = "GET" AndAlso ctx.Request.Url.AbsolutePath.TrimEnd("/"c) = "/globalapi" Then
-                            text = $"{{""service"":""Medio GlobalAPI"",""started"":""{_Started:s}"",""calls"":{_Requests.Count}}}"
-                        Else
-                            ctx.Response.StatusCode = 404
-                            text = "{""error"":""not found""}"
-                        End If
-                    End SyncLock
-                    Dim body = Encoding.UTF8.GetBytes(text)
-                    ctx.Response.ContentType = "application/json; charset=utf-8"
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
+            type = "application/json; charset=utf-8"
+            SyncLock _Requests
+                _Requests.Add($"{request.HttpMethod} {request.Url.PathAndQuery}")
+                If request.HttpMethod = "GET" AndAlso request.Url.AbsolutePath.TrimEnd("/"c) = "/globalapi" Then
+                    Return $"{{""service"":""Medio GlobalAPI"",""started"":""{_Started:s}"",""calls"":{_Requests.Count}}}"
+                End If
+                status = 404
+                Return "{""error"":""not found""}"
+            End SyncLock
+        End Function
 
         ''' <summary>Stops the server.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

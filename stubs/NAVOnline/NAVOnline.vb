@@ -1,10 +1,6 @@
 ' Stand-in for the NAV online invoice service (Config NAVOnlineURL) that takes the practice's invoice reports and
 ' tells their processing status.
-Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace NAVOnline
 
@@ -19,7 +15,7 @@ Namespace NAVOnline
     Public Class NAVOnline
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Transactions As New Dictionary(Of String, (Invoice As XElement, Errors As List(Of String)))
         Private _Counter As Integer
 
@@ -39,17 +35,8 @@ Namespace NAVOnline
         Public Sub New(port As Integer, user As String, password As String)
             Me.User = user
             Me.Password = password
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The invoices reported and accepted (status DONE), in order.</summary>
@@ -59,34 +46,11 @@ Namespace NAVOnline
             End SyncLock
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim bytes = Encoding.UTF8.GetBytes(Answer(ctx.Request, status).ToString(SaveOptions.DisableFormatting))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/xml; charset=utf-8"
-                    ctx.Response.ContentLength64 = bytes.Length
-                    ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As XElement
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As XElement
+            type = "text/xml; charset=utf-8"
             Dim req As XElement
             Try
-                Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                    req = XElement.Parse(r.ReadToEnd())
-                End Using
+                req = XElement.Parse(LoopbackHttpServer.Text(request))
             Catch
                 status = 400
                 Return <Error>Hibás kérés.</Error>
@@ -137,7 +101,7 @@ Namespace NAVOnline
 
         ''' <summary>Stops the service.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

@@ -1,9 +1,5 @@
 ' Stand-in for the NEAK TAJ entitlement web service (OJOTE): answers TAJ checks from a small table of known TAJ numbers.
-Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace NEAKService
 
@@ -22,7 +18,7 @@ Namespace NEAKService
     Public Class NEAKService
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Table As New Dictionary(Of String, String())
         Private ReadOnly _Checks As New Dictionary(Of String, String)
         Private _Counter As Integer
@@ -48,52 +44,19 @@ Namespace NEAKService
                 If line.Trim() = "" OrElse line.TrimStart().StartsWith("#") OrElse f.Length < 2 Then Continue For
                 _Table(Digits(f(0))) = {f(1).Trim(), If(f.Length > 2, f(2).Trim(), "0")}
             Next
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         Private Shared Function Digits(taj As String) As String
             Return New String(taj.Where(AddressOf Char.IsDigit).ToArray())
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim ans = Answer(ctx.Request, status)
-                    Dim bytes = Encoding.UTF8.GetBytes(ans.ToString(SaveOptions.DisableFormatting))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/xml; charset=utf-8"
-                    ctx.Response.ContentLength64 = bytes.Length
-                    ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As XElement
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As XElement
+            type = "text/xml; charset=utf-8"
             Dim req As XElement
             Try
-                Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                    req = XElement.Parse(r.ReadToEnd())
-                End Using
+                req = XElement.Parse(LoopbackHttpServer.Text(request))
             Catch
                 status = 400
                 Return <Hiba><Kozlemeny>Hibás kérés.</Kozlemeny></Hiba>
@@ -129,7 +92,7 @@ Namespace NEAKService
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

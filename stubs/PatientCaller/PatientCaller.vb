@@ -1,8 +1,5 @@
 ' Stand-in for the waiting-room patient caller (Config BHivoURL): the doctors' queues and the calls shown on its screen.
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace PatientCaller
 
@@ -17,7 +14,7 @@ Namespace PatientCaller
     Public Class PatientCaller
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Queues As New Dictionary(Of String, List(Of (Patient As String, Time As String)))
         Private ReadOnly _Called As New Dictionary(Of String, String)
         Private ReadOnly _Serving As New Dictionary(Of String, String)
@@ -33,17 +30,8 @@ Namespace PatientCaller
 
         ''' <summary>Starts on 127.0.0.1; port 0 takes a free port.</summary>
         Public Sub New(port As Integer)
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add(Url)
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The patient last called to the doctor's room ("" when none).</summary>
@@ -67,29 +55,7 @@ Namespace PatientCaller
             End SyncLock
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim body = Encoding.UTF8.GetBytes(Answer(ctx.Request, status))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/plain; charset=utf-8"
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As String
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
             Dim q = request.QueryString
             Dim command = request.Url.AbsolutePath.Trim("/"c).ToLowerInvariant()
             SyncLock _Queues
@@ -124,7 +90,7 @@ Namespace PatientCaller
 
         ''' <summary>Stops the caller.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

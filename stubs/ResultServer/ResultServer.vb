@@ -3,9 +3,7 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 
 Namespace ResultServer
 
@@ -19,7 +17,7 @@ Namespace ResultServer
     Public Class ResultServer
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private Shared ReadOnly Hu As CultureInfo = CultureInfo.GetCultureInfo("hu-HU")
 
         ''' <summary>The port (the one chosen when 0 was asked for).</summary>
@@ -36,39 +34,8 @@ Namespace ResultServer
         ''' <summary>Starts on 127.0.0.1 over the result file; port 0 takes a free port.</summary>
         Public Sub New(port As Integer, file As String)
             Me.File = Path.GetFullPath(file)
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add(Url)
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
-        End Sub
-
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim body = Encoding.UTF8.GetBytes(Answer(ctx.Request, status))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/plain; charset=utf-8"
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The results of the file: TAJ (digits), day and the line's fields.</summary>
@@ -82,7 +49,7 @@ Namespace ResultServer
             Next
         End Function
 
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As String
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
             Dim from As Date
             If request.QueryString("from") IsNot Nothing AndAlso Date.TryParse(request.QueryString("from"), Hu, DateTimeStyles.None, from) Then
                 Return String.Join(vbLf, Results().Where(Function(r) r.Day >= from).Select(Function(r) String.Join(";", r.Fields)))
@@ -99,7 +66,7 @@ Namespace ResultServer
 
         ''' <summary>Stops the server.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

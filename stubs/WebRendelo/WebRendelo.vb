@@ -4,9 +4,6 @@
 Imports System.Data.Common
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Namespace WebRendelo
 
@@ -21,7 +18,7 @@ Namespace WebRendelo
     Public Class WebRendeloServer
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
 
         ''' <summary>The port (the one chosen when 0 was asked for).</summary>
         Public ReadOnly Property Port As Integer
@@ -37,53 +34,14 @@ Namespace WebRendelo
         ''' <summary>Starts on 127.0.0.1 over the database file; port 0 takes a free port.</summary>
         Public Sub New(port As Integer, database As String)
             Me.Database = Path.GetFullPath(database)
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add(Url)
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer)
+            Me.Port = _Server.Port
         End Sub
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim status = 200
-                    Dim body = Encoding.UTF8.GetBytes(Answer(ctx.Request, status))
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = "text/plain; charset=utf-8"
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer) As String
-            Dim values As New List(Of KeyValuePair(Of String, String))
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As String
             Dim text = request.Url.Query.TrimStart("?"c)
-            If request.HttpMethod = "POST" Then
-                Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                    text &= "&" & r.ReadToEnd()
-                End Using
-            End If
-            For Each pair In text.Split({"&"c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim kv = pair.Split({"="c}, 2)
-                values.Add(New KeyValuePair(Of String, String)(WebUtility.UrlDecode(kv(0)), If(kv.Length > 1, WebUtility.UrlDecode(kv(1)), "")))
-            Next
+            If request.HttpMethod = "POST" Then text &= "&" & LoopbackHttpServer.Text(request)
+            Dim values = LoopbackHttpServer.Form(text).ToList()
             Dim value = Function(k As String) values.Where(Function(v) v.Key = k).Select(Function(v) v.Value).FirstOrDefault()
             Using c As New SqlServerCe.CeConnection With {.ConnectionString = "Data Source=" & Database}
                 c.Open()
@@ -139,7 +97,7 @@ Namespace WebRendelo
 
         ''' <summary>Stops the consulting room.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

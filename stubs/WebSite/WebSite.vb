@@ -3,10 +3,8 @@
 Imports System.Collections.Specialized
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
 Imports System.Text.RegularExpressions
-Imports System.Threading
 
 Namespace WebSite
 
@@ -21,7 +19,7 @@ Namespace WebSite
     Public Class WebSite
         Implements IDisposable
 
-        Private ReadOnly _Listener As New HttpListener
+        Private ReadOnly _Server As LoopbackHttpServer
         Private ReadOnly _Log As New List(Of NameValueCollection)
 
         ''' <summary>The port (the one chosen when 0 was asked for).</summary>
@@ -44,18 +42,8 @@ Namespace WebSite
         ''' <summary>Starts serving the folder; port 0 takes a free port.</summary>
         Public Sub New(port As Integer, folder As String)
             Me.Folder = Path.GetFullPath(folder)
-            If port = 0 Then
-                Dim t As New TcpListener(IPAddress.Loopback, 0)
-                t.Start()
-                port = CType(t.LocalEndpoint, IPEndPoint).Port
-                t.Stop()
-            End If
-            Me.Port = port
-            _Listener.Prefixes.Add($"http://127.0.0.1:{port}/")
-            _Listener.Prefixes.Add($"http://localhost:{port}/")
-            _Listener.Start()
-            Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
-            th.Start()
+            _Server = New LoopbackHttpServer(port, AddressOf Answer, hosts:={"127.0.0.1", "localhost"})
+            Me.Port = _Server.Port
         End Sub
 
         ''' <summary>The usage log reports received, oldest first.</summary>
@@ -65,41 +53,15 @@ Namespace WebSite
             End SyncLock
         End Function
 
-        Private Sub Serve()
-            Do
-                Dim ctx As HttpListenerContext
-                Try
-                    ctx = _Listener.GetContext()
-                Catch
-                    Return
-                End Try
-                Try
-                    Dim type = "text/plain; charset=utf-8"
-                    Dim status = 200
-                    Dim body = Answer(ctx.Request, type, status)
-                    ctx.Response.StatusCode = status
-                    ctx.Response.ContentType = type
-                    ctx.Response.ContentLength64 = body.Length
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Catch
-                    ctx.Response.Abort()
-                End Try
-            Loop
-        End Sub
-
-        Private Function Answer(request As HttpListenerRequest, ByRef type As String, ByRef status As Integer) As Byte()
+        Private Function Answer(request As HttpListenerRequest, ByRef status As Integer, ByRef type As String) As Byte()
             Dim name = Uri.UnescapeDataString(request.Url.AbsolutePath).Trim("/"c)
             If name.Equals("cloudlog", StringComparison.OrdinalIgnoreCase) Then
                 SyncLock _Log
                     If request.HttpMethod = "POST" Then
                         Dim form As New NameValueCollection
-                        Using r As New StreamReader(request.InputStream, Encoding.UTF8)
-                            For Each pair In r.ReadToEnd().Split({"&"c}, StringSplitOptions.RemoveEmptyEntries)
-                                Dim kv = pair.Split({"="c}, 2)
-                                form.Add(WebUtility.UrlDecode(kv(0)), If(kv.Length > 1, WebUtility.UrlDecode(kv(1)), ""))
-                            Next
-                        End Using
+                        For Each kv In LoopbackHttpServer.Form(LoopbackHttpServer.Text(request))
+                            form.Add(kv.Key, kv.Value)
+                        Next
                         _Log.Add(form)
                         Return Encoding.UTF8.GetBytes("OK")
                     End If
@@ -143,7 +105,7 @@ Namespace WebSite
 
         ''' <summary>Stops the site.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
+            _Server.Dispose()
         End Sub
     End Class
 

@@ -7,7 +7,7 @@ Imports Xunit
 Imports Sheets = NucleusGP.Tests.UGYSheetTests
 
 ''' <summary>
-''' The on-call jobs that talk to EESZT (UGY 7, 10, 11, 12, 17, 19), against the EESZT stand-in.
+''' The on-call jobs that talk to EESZT (UGY 7, 10, 11, 12, 17), against the EESZT stand-in.
 ''' </summary>
 Public Class UGYEESZTTests
 

@@ -163,4 +163,97 @@ Public Class UGYMenuTests
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is T, {CType(x, T)}, AllOf(Of T)(x)))
     End Function
 
+    <Fact>
+    Public Sub UGY21_FullBackup_CopiesTheDatabase()
+        Dim ugy = Sheets.Begin()
+        Sheets.SavedSheet(ugy).Close()
+        Dialogs.Answer(DialogResult.Yes)
+        Click(ugy.MainMenu, "Btn13")
+        Assert.Equal({"Biztonsági mentés: Biztos, hogy elvégzi a teljes biztonsági mentést?", "Biztonsági mentés: A biztonsági mentés elkészült."}, Dialogs.Messages)
+        Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
+        Dim copy = IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Backup"), "praxis.sdf.*.backup").Single()
+        Assert.True(New IO.FileInfo(copy).Length > 0)
+    End Sub
+
+    <Fact>
+    Public Sub UGY22_Settings_SavesTheProviderData()
+        Dim ugy = Sheets.Begin()
+        Dialogs.Answer(Sub(f)
+                           Ctl(Of TextBox)(f, "SzolgTelefon").Text = "06-1-234-5678"
+                           Ctl(Of CheckBox)(f, "CB_AskOnSave").Checked = True
+                           f.BeginInvoke(Sub() Ctl(Of Button)(f, "OK_Button").PerformClick())
+                       End Sub)
+        Click(ugy.MainMenu, "Setup")
+        Assert.True(App.AppConfig.AskOnSave)
+        Assert.Contains("06-1-234-5678", App.DBConn.GetSzolgXml(0))
+        Assert.Empty(Dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub UGY23_Corrections_BirthDateIsCorrectedByTaj()
+        ' No menu of the first commit opens the on-call corrections: the controller's own member runs.
+        Dim ugy = Sheets.Begin()
+        Sheets.Press(Sheets.NewSheet(ugy, "111 111 110", "Minta", "Mária", "1951.01.01"), "BtnSave")
+        Dialogs.Answer(Sub(f) Ctl(Of Button)(f, "OPT1").PerformClick())
+        Dialogs.Answer(Sub(f)
+                           Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
+                           p.SetControlValue("TAJSZAM", "111 111 110")
+                           p.SetControlValue("SZUL_IDO", "1950.01.01")
+                           f.DialogResult = DialogResult.OK
+                       End Sub)
+        Dialogs.Answer(DialogResult.Yes)
+        ugy.UserKorrekciok()
+        Assert.Contains("TAJ - szül.idő változtatás: Paciens neve: Minta Mária", Dialogs.Messages(0))
+        Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
+        Assert.Equal("Minta Mária (1950.01.01)", App.DBConn.GetRecordKey(patient))
+        Assert.Contains("SZUL_IDO=""1950.01.01""", App.DBConn.GetDataXML(patient))
+    End Sub
+
+    <Fact>
+    Public Sub UGY24_AboutHelpAndReleaseNotes_ShowTheirPages()
+        Dim ugy = Sheets.Begin()
+        Dim pages As New List(Of String)
+        Dialogs.Answer(Sub(f)
+                           pages.Add(f.Text & "|" & String.Join("|", f.Controls.OfType(Of Label)().Select(Function(l) l.Text)))
+                           f.Close()
+                       End Sub)
+        Click(ugy.MainMenu, "Btn14")
+        Using site As New WebSite.WebSite(18080, IO.Path.Combine(AppContext.BaseDirectory, "site"))
+            ' The help opens beside the program, the release notes as a dialog.
+            Click(ugy.MainMenu, "Help")
+            Dim help = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Controls.Find("HelpText", True).Any())
+            pages.Add(help.Text & ": " & Ctl(Of RichTextBox)(help, "HelpText").Text)
+            help.Close()
+            Dialogs.Answer(Sub(f)
+                               pages.Add(f.Text & ": " & Ctl(Of RichTextBox)(f, "HelpText").Text)
+                               f.Close()
+                           End Sub)
+            Click(ugy.MainMenu, "VerInfo")
+        End Using
+        Assert.StartsWith("Névjegy", pages(0))
+        Assert.Contains("EESZT modul:", pages(0))
+        Assert.Matches("(?s)^Nucleus felhasználói segédlet - On-line segítség: .*Nucleus Kommunikátor", pages(1))
+        Assert.Matches("(?s)^Változások a Nucleus GP \(Ügyelet\) programban - 1.0.0.0: ", pages(2))
+    End Sub
+
+    <Fact>
+    Public Sub UGY25_Exit_AsksAndWarnsOfUnsavedDocuments()
+        Dim ugy = Sheets.Begin()
+        Dialogs.Answer(DialogResult.No)
+        Click(ugy.MainMenu, "Exit")
+        ' A changed document open: the question says it closes without saving.
+        Sheets.SavedSheet(ugy).Close()
+        Dialogs.Answer(Sub(w) Sheets.ChooseTemplate(w, "OrvosiIgazolas"))
+        Dialogs.Answer(Sub(w)
+                           w.Controls.OfType(Of TextBox)().Single().Text = "minta"
+                           w.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(ugy.MainMenu, "Btn05")
+        Dialogs.Answer(DialogResult.No)
+        Click(ugy.MainMenu, "Exit")
+        Assert.Equal({"Kilépés a programból: Biztos, hogy ki akar lépni a programból?",
+                      "Kilépés a programból: Biztos, hogy mentés nélkül bezár minden ablakot, és kilép a programból?"}, Dialogs.Messages)
+        Assert.True(ugy.MainMenu.Visible)
+    End Sub
+
 End Class

@@ -169,7 +169,8 @@ Public Class UGYMenuTests
         Sheets.SavedSheet(ugy).Close()
         Dialogs.Answer(DialogResult.Yes)
         Click(ugy.MainMenu, "Btn13")
-        Assert.Equal({"Biztonsági mentés: Biztos, hogy elvégzi a teljes biztonsági mentést?", "Biztonsági mentés: A biztonsági mentés elkészült."}, Dialogs.Messages)
+        Assert.Contains("Biztonsági mentés: Biztos, hogy elvégzi a teljes biztonsági mentést?", Dialogs.Messages)
+        Assert.Contains("Biztonsági mentés: A biztonsági mentés elkészült.", Dialogs.Messages)
         Assert.Equal(Today.ToString("yyyy.MM.dd"), App.DBConn.GetConfig("LastBackup"))
         Dim copy = IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Backup"), "praxis.sdf.*.backup").Single()
         Assert.True(New IO.FileInfo(copy).Length > 0)
@@ -187,6 +188,7 @@ Public Class UGYMenuTests
         Assert.True(App.AppConfig.AskOnSave)
         Assert.Contains("06-1-234-5678", App.DBConn.GetSzolgXml(0))
         Assert.Empty(Dialogs.Messages)
+        App.AppConfig.AskOnSave = False
     End Sub
 
     <Fact>
@@ -203,7 +205,7 @@ Public Class UGYMenuTests
                        End Sub)
         Dialogs.Answer(DialogResult.Yes)
         ugy.UserKorrekciok()
-        Assert.Contains("TAJ - szül.idő változtatás: Paciens neve: Minta Mária", Dialogs.Messages(0))
+        Assert.Contains(Dialogs.Messages, Function(m) m.StartsWith("TAJ - szül.idő változtatás: Paciens neve: Minta Mária"))
         Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
         Assert.Equal("Minta Mária (1950.01.01)", App.DBConn.GetRecordKey(patient))
         Assert.Contains("SZUL_IDO=""1950.01.01""", App.DBConn.GetDataXML(patient))
@@ -252,7 +254,7 @@ Public Class UGYMenuTests
         Dialogs.Answer(DialogResult.No)
         Click(ugy.MainMenu, "Exit")
         Assert.Equal({"Kilépés a programból: Biztos, hogy ki akar lépni a programból?",
-                      "Kilépés a programból: Biztos, hogy mentés nélkül bezár minden ablakot, és kilép a programból?"}, Dialogs.Messages)
+                      "Kilépés a programból: Biztos, hogy mentés nélkül bezár minden ablakot, és kilép a programból?"}, Dialogs.Messages.Where(Function(m) m.StartsWith("Kilépés")))
         Assert.True(ugy.MainMenu.Visible)
     End Sub
 

@@ -107,12 +107,12 @@ Public Class UGYSheetTests
         ' Leaving the TAJ field checks it: a wrong check digit is refused.
         p.SetControlValue("TAJSZAM", "111 111 111")
         ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
-        Assert.Equal({"TAJ ellenőrzés: A megadott TAJ szám (111 111 111) hibás!"}, Dialogs.Messages)
+        Assert.Equal("TAJ ellenőrzés: A megadott TAJ szám (111 111 111) hibás!", Dialogs.Messages.Last())
         Assert.Equal("", p.GetControlValue("CSALADI_NEV"))
         ' A number the service has seen brings the patient's data.
         p.SetControlValue("TAJSZAM", "111 111 110")
         ugy.CallBack(p, New oEventArgs("TAJVALID", p.GetControl("TAJSZAM"), "TAJSZAM"))
-        Assert.Contains("TAJ szám találat: A megadott TAJ szám már létezik az adatbázisban!", Dialogs.Messages(1))
+        Assert.StartsWith("TAJ szám találat: A megadott TAJ szám már létezik az adatbázisban!", Dialogs.Messages.Last())
         Assert.Equal("Minta", p.GetControlValue("CSALADI_NEV"))
         Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
     End Sub

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
@@ -14,9 +15,13 @@ Imports Xunit
 ''' </summary>
 Friend Module BehindTheGate
 
-    ''' <summary>The MD front-end behind the gate.</summary>
-    Friend Function BeginMD() As Global.Nucleus.NucleusMD
+    ''' <summary>The MD front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
+    Friend Function BeginMD(ParamArray settings() As String) As Global.Nucleus.NucleusMD
         NewPractice(NucleusApplication.FE.MD, "MD")
+        App.ProgramOptions = ""
+        For Each s In settings
+            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
+        Next
         Program.MD = New Global.Nucleus.NucleusMD
         Dim md = Program.MD
         ShowMenu(md.MainMenu, Handler(md, "CallBack"))
@@ -61,6 +66,7 @@ Friend Module BehindTheGate
         App.LoadUserPars(md.OrvosAdatok.Nev, "MD")
         App.MainUnitID = App.DBConn.GetConfig("SzuroUnitID")
         Run(md, "EESZTInit")
+        md.MainMenu.SetPraxisTitle($"{App.SzolgaltatoAdatok.Nev}  |  {App.SzolgaltatoAdatok.Azonosito}", Drawing.Color.Empty)
         App.AppForms.BetegKereso = New Betegkereso
         AddHandler DirectCast(App.AppForms.BetegKereso, Betegkereso).NewPatient, Handler(md, "NewPatient")
         App.EGYSEEnabled = True
@@ -75,6 +81,13 @@ Friend Module BehindTheGate
         App.CustomFooter = File.Exists($"{App.AppDataFolder}\footer.rtf")
         App.LnkUrl = App.DBConn.GetConfig("LnkUrl")
         If App.IsFemina AndAlso App.DBConn.GetConfig("UseBNOLat").ToLower <> "false" Then DataModel.Lists.UpdtBNOLat()
+        Dim splash = Global.Nucleus.My.MyProject.Forms.SplashScreen
+        If Not splash.IsDisposed Then splash.Close() : splash.Dispose()
+        If Not String.IsNullOrEmpty(App.SzolgaltatoAdatok.OTHAzon) Then CloudLog.SendLogin(App.SzolgaltatoAdatok.OTHAzon, "MD", App.Ver, App.GUID)
+        md.MainMenu.StartWatchDog()
+        NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)
+        App.InitializeCognitiveFunctions()
+        CloudLog.SendLicInfo(App.GUID, "??")
         Dim medio As New NucleusApplication.ConfigPar("Medio")
         If medio.Version <> -1 Then App.InitializeMedio(medio.Resource, medio.ConfigString, App.LoggedInUser.Azonosito)
         App.Idopontfoglalo = New NucleusApplication.ConfigPar("Idopontfoglalo")
@@ -84,6 +97,8 @@ Friend Module BehindTheGate
     ''' <summary>The CO front-end behind the gate.</summary>
     Friend Function BeginCO() As Global.Nucleus.NucleusCO
         NewPractice(NucleusApplication.FE.CO, "CO")
+        RemoveHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
+        AddHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         Program.CO = New Global.Nucleus.NucleusCO
         Dim co = Program.CO
         ShowMenu(co.MainMenu, Handler(co, "CallBack"))

@@ -29,6 +29,10 @@ Friend Module Gate
                            GetType(FormManager).GetField("_forms", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.FormMgr)}
             cache.Clear()
         Next
+        ' The program's one-window slots (AppForms) are empty again: their windows went above.
+        For Each slot In App.AppForms.GetType().GetProperties().Where(Function(p) p.CanWrite AndAlso TypeOf p.GetValue(App.AppForms) Is Form)
+            slot.SetValue(App.AppForms, Nothing)
+        Next
         App.FrontEnd = frontEnd
         App.Ver = "1.0"
         App.SWInfo = $"Nucleus {name} {App.Ver}"

@@ -251,7 +251,7 @@ Public Class EllNaplo
     EllNaploView.DataSource = DT
     ' Column 0 holds PID for the double-click handler and stays hidden. The other widths are
     ' fractions of the grid width.
-    EllNaploView.Columns(0).Width = 0
+    EllNaploView.Columns(0).Width = EllNaploView.Columns(0).MinimumWidth
     EllNaploView.Columns(0).Visible = False
     EllNaploView.Columns(1).Width = EllNaploView.Width * 0.3
     EllNaploView.Columns(2).Width = EllNaploView.Width * 0.03
@@ -277,7 +277,7 @@ Public Class EllNaplo
   End Sub
   Private Sub TPNaploView_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles EllNaploView.ColumnWidthChanged
     ' Keeps the hidden ID column at zero width when columns are resized.
-    If e.Column.Index = 0 Then e.Column.Width = 0
+    If e.Column.Index = 0 Then e.Column.Width = e.Column.MinimumWidth
   End Sub
 
   Private Sub EllNaplo_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing

@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
 Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel.Kartonok
 Imports Xunit
 
@@ -43,6 +44,61 @@ Public Class COCard2Tests
         Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root}")))
         Assert.False(File.Exists(stored))
     End Sub
+
+    <Fact>
+    Public Sub CO32_DocumentsAndReferrals_AReferralAndACertificateAreWrittenOnTheSheet()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim sheet = NewSheet(co)
+        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        Press(sheet, "_BEUTALO")
+        Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
+        Verify(beu.GetReportPanel(), "KGY_KOD", "123456789")
+        Dim text = Box(beu).Text
+        Assert.Contains("Kiss Éva", text)
+        Assert.Contains("Gyár Kft.", text)
+        Assert.Contains("Beutalva: 123456789 - Városi Kórház,  Kardiológia", text)
+        CType(Field(beu, "_save"), ToolStripButton).PerformClick()
+
+        Dialogs.Answer(Sub(d) Template(d, "Igazolás"))
+        Press(sheet, "_UJIRAT")
+        Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
+        CType(Field(iga, "_save"), ToolStripButton).PerformClick()
+        beu.Close() : iga.Close() : sheet.Close()
+        Dim docs = App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID")
+        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
+    End Sub
+
+    ''' <summary>A saved new exam sheet of a new employee (Kiss Éva at Gyár Kft.), with the institution 123456789 known.</summary>
+    Private Shared Function NewSheet(co As Global.Nucleus.NucleusCO) As nedForm
+        COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('123456789', 'Kardiológia', 'Városi Kórház')")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn0306")
+        Dim sheet = COCardTests.OpenCard("Kiss Éva")
+        Press(sheet, "BtnSave")
+        Return sheet
+    End Function
+
+    ''' <summary>Answers the template tree with the template of that title.</summary>
+    Private Shared Sub Template(d As Form, title As String)
+        Dim tree = All(d).OfType(Of TreeView).Single()
+        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = title)
+        All(d).OfType(Of Button).First(Function(b) b.Text = "Kiválaszt").PerformClick()
+    End Sub
+
+    ''' <summary>Types the value into the panel's input and leaves it (its Verify message runs).</summary>
+    Private Shared Sub Verify(panel As nedFormPanel, name As String, value As String)
+        Dim c = panel.GetControl(name)
+        c.Text = value
+        GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Box(doc As Form) As RichTextBox
+        Return CType(doc.Controls.Find("RTB", True).Single(), RichTextBox)
+    End Function
 
     Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
         For Each x As Control In c.Controls

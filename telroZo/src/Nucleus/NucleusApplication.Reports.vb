@@ -45,7 +45,8 @@ Namespace telroZo.Nucleus
 
         ''' <summary>
         ''' A new, editable RTF document of the template (Resources 'nedReport', an "rtf_…" name)
-        ''' for the patient root and the owner record parent, not yet shown. The doctor's text
+        ''' for the patient root and the owner record parent, not yet shown, titled as the template list
+        ''' names it when no title is given. The doctor's text
         ''' fields ORVOS_NEV and PECSETSZAM are filled from <paramref name="orvos"/>; the others are
         ''' left to the caller. Nothing, after a message, when the template is missing.
         ''' </summary>
@@ -55,7 +56,7 @@ Namespace telroZo.Nucleus
             If template Is Nothing Then Return Nothing
             Dim doc As New RTFDocument(GUI.DPIScale, printPreview, True, ExtCallBackHandler) With {
                 .DocName = name, .DocVersion = version, .RootID = root, .ParentID = parent, .NewParentID = parent}
-            doc.LoadTemplate(title, template)
+            doc.LoadTemplate(If(title, ResourceList.TemplateTitle(name, template)), template)
             If orvos IsNot Nothing Then
                 doc.SetTextField("ORVOS_NEV", $"{orvos.Titulus} {orvos.Nev}".Trim())
                 doc.SetTextField("PECSETSZAM", orvos.PecsetSzam)

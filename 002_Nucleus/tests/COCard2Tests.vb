@@ -71,6 +71,68 @@ Public Class COCard2Tests
         Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
     End Sub
 
+    <Fact>
+    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedAndReopened()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn()
+            Dim sheet = NewSheet(co)
+            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
+            LogIn(co)
+            For Each kod In {"123456789", "987654321"}
+                Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+                Press(sheet, "_BEUTALO")
+                Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+                beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
+                Verify(beu.GetReportPanel(), "KGY_KOD", kod)
+                CType(Field(beu, "_save"), ToolStripButton).PerformClick()
+                beu.Close()
+            Next
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Where(Function(x) x.@Type = "BS").Count() = 2))
+            Dim id = sheet.RecID
+            sheet.Close()
+
+            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Click(co.MainMenu, "Btn02")
+            Dim master = COCardTests.OpenCard("Törzskarton")
+            Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), nedTableView)
+            DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
+            sheet = COCardTests.OpenCard("Kiss Éva")
+            Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
+            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Megyei Kórház,  Szemészet"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            DoubleClick(list, list.Items(1))
+            Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
+            Assert.Contains("Beutalva: 987654321 - Megyei Kórház,  Szemészet", Box(opened).Text)
+            opened.Close() : sheet.Close() : master.Close()
+        End Using
+    End Sub
+
+    ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
+    Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Return s
+    End Function
+
+    ''' <summary>Logs the doctor in to EESZT from the menu (Btn12) as a user does.</summary>
+    Private Shared Sub LogIn(co As Global.Nucleus.NucleusCO)
+        Click(co.MainMenu, "Btn12")
+        All(CType(App.AppForms.EESZTLogin, Form)).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
+    End Sub
+
+    ''' <summary>Double-clicks the row of a list.</summary>
+    Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)
+        Dim p = list.Parent
+        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
+            p = p.Parent
+        End While
+        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
+        item.Selected = True
+        Dim b = GetType(Control)
+        b.GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
+        b.GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 2, item.Position.X + 2, item.Position.Y + 2, 0)})
+    End Sub
+
     ''' <summary>A saved new exam sheet of a new employee (Kiss Éva at Gyár Kft.), with the institution 123456789 known.</summary>
     Private Shared Function NewSheet(co As Global.Nucleus.NucleusCO) As nedForm
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")

@@ -42,7 +42,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
-        ''' callback: Event/Verify of a control, a button's click, F1/F2/F3/Alt+F1 on an input
+        ''' callback: Event/Verify of a control, a button's click, a list row's double click, F1/F2/F3/Alt+F1 on an input
         ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
@@ -143,6 +143,8 @@ Namespace telroZo.Common.nedForms
                 Return
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
+            ' A list sends its Event when one of its rows is double-clicked (Target = the list).
+            If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True

@@ -78,6 +78,7 @@ Partial Public Class NucleusCO
           ' The allergy warning is shown only when the allergy list yields a first item.
           If allergia <> "" Then Panel.HideControl("_GYOGYSZALLERG", False)
           body.LoadAllGyogyszerLista(Panel.GetControl("_ALL_GYOGYSZEREK"))
+          body.LoadAkutGyogyszerLista(Panel.GetControl("_AKT_GYOGYSZ"))
 
           Panel = Form.FindPanel("DOKUMENTUMOK")
           body.LoadDokumentumok(Panel.GetControl("_DOKUMENTUMOK"), "A vizs")

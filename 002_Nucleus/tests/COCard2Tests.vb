@@ -107,6 +107,34 @@ Public Class COCard2Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CO34_Prescribing_ADrugWrittenOnTheSheetIsSentAsERecept()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn()
+            App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'ALGOPYRIN 500 MG TABLETTA')")
+            Dim sheet = NewSheet(co)
+            LogIn(co)
+            Dialogs.Answer(Sub(f)
+                               Dim ttt = f.Controls.Find("TTT", True).Single()
+                               ttt.Text = "100000001"
+                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
+                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
+                               f.Controls.Find("DOZIS", True).Single().Text = "2x1"
+                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJAKUTGY")
+            Dim rx = App.DBConn.RunSqlToRow($"SELECT R.Type, D.XML FROM Receptek R INNER JOIN Data D ON D.ID=R.RecordID WHERE R.Parent={sheet.RecID}")
+            Assert.Equal("T", rx(0))
+            Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
+            Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
+
+            Press(sheet, "_EESZTRCP")
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
+            sheet.Close()
+        End Using
+    End Sub
+
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
     Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
         Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())

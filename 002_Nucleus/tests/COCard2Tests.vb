@@ -5,6 +5,7 @@ Imports telroZo.Common.nedForms.Controls
 Imports telroZo.Nucleus
 Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel.Kartonok
+Imports telroZo.Nucleus.EESZT
 Imports Xunit
 
 ''' <summary>
@@ -133,6 +134,35 @@ Public Class COCard2Tests
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
             sheet.Close()
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CO35_EESZTFromTheCard_TheVisitGoesToTheEKatalogusAndTheCardQueriesItAndTheEHR()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn("KATALOGUS;222 222 220;Ellatas=Háziorvosi vizsgálat", "EHR;222 222 220;Cim=Zárójelentés", "EHR;222 222 220;Cim=Laborlelet")
+            LogIn(co)
+            NewSheet(co).Close()
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "KS")))
+
+            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Click(co.MainMenu, "Btn02")
+            Dim master = COCardTests.OpenCard("Törzskarton")
+            Tool(master, "_MEGJELENESEK", "eKatalógus lekérdezése")
+            Dim ehr = CType(App.AppForms.EHRDldr, Form)
+            Dim pages = All(ehr).OfType(Of QueryPanel).ToList()
+            Assert.Equal(2, pages(0).List.Items.Count)
+            Tool(master, "_DOKUMENTUMOK", "eHr dokumentumok")
+            Assert.Equal({"Laborlelet", "Zárójelentés"}, pages(1).List.Items.Cast(Of ListViewItem).Select(Function(i) CType(i.Tag, XElement).@Cim).OrderBy(Function(c) c).ToArray())
+            ehr.Close() : master.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu).</summary>
+    Private Shared Sub Tool(card As Form, table As String, text As String)
+        Dim bar = card.Controls.Find(table, True).Single().Controls.OfType(Of ToolStrip).Single()
+        Dim items = bar.Items.Cast(Of ToolStripItem).Concat(bar.Items.OfType(Of ToolStripDropDownButton).SelectMany(Function(d) d.DropDownItems.Cast(Of ToolStripItem)))
+        items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>

@@ -13,6 +13,13 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' <summary>The patient's root ID.</summary>
         Public Property Root As Long
 
+        ''' <summary>The patient's root ID, under the name the programs read it from any card's content.</summary>
+        Public ReadOnly Property PID As Long
+            Get
+                Return Root
+            End Get
+        End Property
+
         ''' <summary>
         ''' The master card of the patient <paramref name="root"/>; <paramref name="full"/> is
         ''' handed to <see cref="Person.GetPerson(Long, Boolean)"/> when the patient is read.

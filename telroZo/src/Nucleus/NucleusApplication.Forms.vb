@@ -42,6 +42,8 @@ Namespace telroZo.Nucleus
             End Try
             For Each p As nedFormPanel In form.Panels
                 ExtCallBackHandler?.Invoke(p, New oEventArgs("PanelCreated", p, p.Name))
+                ' CO's front-end builds its panels itself (PanelCreated) and then prepares them (their tables' tool bars, the buttons' menus).
+                If FrontEnd = FE.CO AndAlso p.IsInitialized Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.onPanelLoad))
                 If p.IsInitialized Then Continue For
                 If Not ResMgr.GetPanel(p.PanelXMLName, p.PanelXMLVersion, p.Descriptor) Then
                     p.Descriptor = ResMgr.AddPanel(p.PanelXMLName, p.PanelXMLVersion, ResourceXml("nedPanel", p.PanelXMLName, p.PanelXMLVersion), GUI.Colors)

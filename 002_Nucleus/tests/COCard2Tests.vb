@@ -165,6 +165,37 @@ Public Class COCard2Tests
         items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
+    <Fact>
+    Public Sub CO36_Vaccinations_AreEnteredListedAndDeletedOnTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        For Each v In {("2024.03.01", "Tetanusz"), ("2024.10.15", "Influenza")}
+            Dialogs.Answer(Sub(d)
+                               Dim p = CType(d, PanelDialog).GetDialogPanel()
+                               p.SetControlValue("DATUM", v.Item1)
+                               p.SetControlValue("Oltóanyag", v.Item2)
+                               p.SetControlValue("OLT_A_SZ", "A123")
+                               CType(d.AcceptButton, Button).PerformClick()
+                           End Sub)
+            Press(master, "_UJOLT")
+        Next
+        Dim list = CType(master.Controls.Find("_OLTASOK", True).Single(), ListView)
+        Assert.Equal({"Influenza", "Tetanusz"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+
+        list.Items(1).Selected = True
+        Dialogs.Answer(DialogResult.Yes)
+        Press(master, "_TORLOLT")
+        master.Close()
+        Assert.Equal({"Influenza"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+        Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='Oltasok'")
+        Assert.Contains("Influenza", xml)
+        Assert.DoesNotContain("Tetanusz", xml)
+    End Sub
+
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
     Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
         Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())

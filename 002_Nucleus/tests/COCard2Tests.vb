@@ -196,6 +196,53 @@ Public Class COCard2Tests
         Assert.DoesNotContain("Tetanusz", xml)
     End Sub
 
+    <Fact>
+    Public Sub CO37_EmployerMasterData_AWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("MunkaltatokList", True).OfType(Of ListView).Single().Items(0).Selected = True
+                           Press(f, "B_OK")
+                       End Sub)
+        Click(co.MainMenu, "Btn05")
+        Dim card = COCardTests.OpenCard("Munkáltató")
+        Press(card, "_UJMH")
+        card.SetControlValue("MUNKAHELY_INFO", "NEV", "Szerelőcsarnok")
+        Press(card, "_UJMK")
+        card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Hegesztő")
+        Press(card, "BtnSave")
+        Dim workplaces = CType(card.Controls.Find("_MUNKAHELYEK", True).Single(), ListView)
+        Assert.Equal({"Szerelőcsarnok"}, workplaces.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Assert.Equal({"Hegesztő"}, CType(card.Controls.Find("_MUNKAKOROK", True).Single(), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Press(card, "_UJMH")
+        DoubleClick(workplaces, workplaces.Items(0))
+        Assert.Equal("Szerelőcsarnok", card.GetControlValue("MUNKAHELY_INFO", "NEV"))
+        card.Close()
+        Assert.Equal(employer, CLng(App.DBConn.RunScalarQry("SELECT Root FROM Data WHERE RecordType='Uzemegyseg'")))
+        Assert.Equal("Hegesztő", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE RecordType='Munkakor' AND Root={employer}"))
+    End Sub
+
+    <Fact>
+    Public Sub CO37_EmployeeMasterData_ASignedOutEmployeesCardIsClosedOnTheDay()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Press(master, "BtnEdit")
+        Press(master, "_KIJEL")
+        master.SetControlValue("REGISZTER", "KIJELENT_IDO", "2024.06.30")
+        master.SetControlValue("REGISZTER", "KIJELENT_JC", "Munkaviszonya megszűnt")
+        Press(master, "BtnSave")
+        master.Close()
+        Assert.Contains("STATUSZ=""Kijelentett dolgozó""", App.DBConn.GetDataXML($"ID={root}"))
+        Dim k = App.DBConn.RunSqlToRow($"SELECT DateClose, Status FROM Kartonok WHERE Root={root}")
+        Assert.Equal("20240630", k(0))
+        Assert.Equal(10, CInt(k(1)) And 10)
+    End Sub
+
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
     Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
         Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())

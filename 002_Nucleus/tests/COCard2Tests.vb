@@ -243,6 +243,64 @@ Public Class COCard2Tests
         Assert.Equal(10, CInt(k(1)) And 10)
     End Sub
 
+    <Fact>
+    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAndAMacroFillsTheComplaints()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlAddRecord("Makro", 2, "Hátfájás", 0, 0, "<Record MAKRO=""Deréktáji fájdalom, előrehajláskor erősödik."" />")
+        App.DBConn.RunSqlAddRecord("Makro", 3, "Fejfájás", 0, 0, "<Record MAKRO=""Halántéktáji fejfájás."" />")
+        Dim sheet = NewSheet(co)
+        Dim employer = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='Munkáltató'"))
+        For Each m In {"Hegesztő", "Esztergályos"}
+            App.DBConn.RunSqlAddRecord("Munkakor", 1, m, employer, employer, $"<Record MKOR_NEV=""{m}"" />")
+        Next
+        Press(sheet, "_MAKRO")
+        Dim popup = OpenPopup()
+        Dim list = popup.Controls.OfType(Of ListView).Single()
+        Assert.Equal({"Fejfájás", "Hátfájás"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+        list.Items(1).Selected = True
+        Run(popup, "Pick")
+        Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
+        sheet.Close()
+
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim beosztas = master.FindPanel("BEOSZTAS").GetControl("BEOSZTAS")
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(beosztas, {New KeyEventArgs(Keys.F1)})
+        popup = OpenPopup()
+        Assert.Equal({"Esztergályos", "Hegesztő"}, popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+        popup.Close()
+        master.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CO39_CodeChecks_WrongBNOAndInstitutionCodesAreRefusedAndARightCodeNamesTheDiagnosis()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL) VALUES ('M5450', 'Derékfájás', '')")
+        Dim sheet = NewSheet(co)
+        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        Press(sheet, "_BEUTALO")
+        Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Dim panel = beu.GetReportPanel()
+        Verify(panel, "BNO", "X9990")
+        Verify(panel, "KGY_KOD", "000000000")
+        Assert.Contains("BNO hiba: A beírt BNO szám hibás!", Dialogs.Messages)
+        Assert.Contains("Intézmény kód hiba: A beírt intézmény kód hibás!", Dialogs.Messages)
+        Assert.Equal({"", ""}, {panel.GetControlValue("BNO"), panel.GetControlValue("KGY_KOD")})
+        Verify(panel, "BNO", "M5450")
+        Assert.Equal("Derékfájás", panel.GetControlValue("BNO_NEV"))
+        Assert.Contains("Diagnózis: M5450 - Derékfájás", Box(beu).Text)
+        beu.Close() : sheet.Close()
+    End Sub
+
+    ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open).</summary>
+    Private Shared Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
+
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
     Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
         Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())

@@ -23,7 +23,7 @@ Namespace telroZo.Nucleus.Common
 
         ''' <summary>
         ''' The callback of the macro lists (a <see cref="nedPopup"/>): the texts of the picked
-        ''' macros, one per line, go into the list's field: at the caret (the field itself or the
+        ''' macros, one per line, go into the list's field (a button's: the field of its panel): at the caret (the field itself or the
         ''' text box in focus inside it), or in place of its text when the popup's action is a
         ''' filling one on a text box; then the popup closes.
         ''' </summary>
@@ -36,7 +36,8 @@ Namespace telroZo.Nucleus.Common
             Dim text = String.Join(vbCrLf, picks.Select(Function(p) GetMakroText(p)).Where(Function(t) t <> ""))
             If text <> "" Then
                 Dim target = popup.GetTargetCtl()
-                Dim box = TextTarget(target)
+                ' A macro button's macros go into the text box of its panel.
+                Dim box = TextTarget(If(TypeOf target Is ButtonBase, target.Parent, target))
                 Const inserts = nedPopup.SelectionAction.InsertToCursor Or nedPopup.SelectionAction.Insert Or nedPopup.SelectionAction.SelectisInsert
                 If box Is Nothing Then
                     popup.ApplySelection(text)

@@ -301,6 +301,49 @@ Public Class COCard2Tests
         Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
     End Function
 
+    ''' <summary>
+    ''' No entry of CO's menus opens the communicator (CO's communication button opens eMedworks), so the
+    ''' test opens the window itself, as the monthly reports' test does.
+    ''' </summary>
+    <Fact>
+    Public Sub CO42_LabResultsByEMail_AreArchivedToTheEmployeeAndShownOnTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO("NucleusCOMMEnabled=true")
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4).AddText("Beteg TAJ:222222220", 12, New UglyToad.PdfPig.Core.PdfPoint(50, 720), font)
+        Dim pdf = builder.Build()
+        Using server As New MailServer.MailServer(Path.Combine(App.AppDataFolder, "mail"), 0, 0)
+            App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|rendelo|titok|-")
+            Using smtp As New System.Net.Mail.SmtpClient("127.0.0.1", server.SmtpPort), msg As New System.Net.Mail.MailMessage("eredmeny@centrumlab.hu", "rendelo@example.hu", "Laborlelet", "Mellékelve a lelet.")
+                msg.Attachments.Add(New System.Net.Mail.Attachment(New MemoryStream(pdf), "lelet.pdf", "application/pdf"))
+                smtp.Send(msg)
+            End Using
+            Using comm As New Global.Nucleus.NucleusComm
+                comm.Show()
+                Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
+                activate()
+                Dim status = CType(comm.Controls.Find("StatusStrip1", True).Single(), StatusStrip).Items("CommStatus")
+                Assert.True(Dialogs.WaitFor(Function() status.Text = "Inicializálva"))
+                Press(comm, "B_GetDocs")
+                Assert.True(Dialogs.WaitFor(Function() status.Text = "Adatok fogadása kész"))
+                activate()
+                Dim row = CType(comm.Controls.Find("ReceivedDocs", True).Single(), ListView).Items.Cast(Of ListViewItem).Single()
+                row.Checked = True
+                Dialogs.Answer(Sub(q) CType(q.AcceptButton, Button).PerformClick())
+                Press(comm, "B_ProcDoc")
+            End Using
+        End Using
+        Assert.Equal("Laborlelet", App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE Root={root}"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim docs = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).Rows.Cast(Of DokumentumRec)
+        Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
+        master.Close()
+    End Sub
+
     ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
     Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
         Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())

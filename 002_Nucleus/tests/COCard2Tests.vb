@@ -3,7 +3,9 @@ Imports System.Windows.Forms
 Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
 Imports telroZo.Nucleus
+Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel.Kartonok
+Imports telroZo.Nucleus.EESZT
 Imports Xunit
 
 ''' <summary>
@@ -43,6 +45,359 @@ Public Class COCard2Tests
         Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root}")))
         Assert.False(File.Exists(stored))
     End Sub
+
+    <Fact>
+    Public Sub CO32_DocumentsAndReferrals_AReferralAndACertificateAreWrittenOnTheSheet()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim sheet = NewSheet(co)
+        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        Press(sheet, "_BEUTALO")
+        Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
+        Verify(beu.GetReportPanel(), "KGY_KOD", "123456789")
+        Dim text = Box(beu).Text
+        Assert.Contains("Kiss Éva", text)
+        Assert.Contains("Gyár Kft.", text)
+        Assert.Contains("Beutalva: 123456789 - Városi Kórház,  Kardiológia", text)
+        CType(Field(beu, "_save"), ToolStripButton).PerformClick()
+
+        Dialogs.Answer(Sub(d) Template(d, "Igazolás"))
+        Press(sheet, "_UJIRAT")
+        Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
+        CType(Field(iga, "_save"), ToolStripButton).PerformClick()
+        beu.Close() : iga.Close() : sheet.Close()
+        Dim docs = App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID")
+        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedAndReopened()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn()
+            Dim sheet = NewSheet(co)
+            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
+            LogIn(co)
+            For Each kod In {"123456789", "987654321"}
+                Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+                Press(sheet, "_BEUTALO")
+                Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+                beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
+                Verify(beu.GetReportPanel(), "KGY_KOD", kod)
+                CType(Field(beu, "_save"), ToolStripButton).PerformClick()
+                beu.Close()
+            Next
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Where(Function(x) x.@Type = "BS").Count() = 2))
+            Dim id = sheet.RecID
+            sheet.Close()
+
+            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Click(co.MainMenu, "Btn02")
+            Dim master = COCardTests.OpenCard("Törzskarton")
+            Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), nedTableView)
+            DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
+            sheet = COCardTests.OpenCard("Kiss Éva")
+            Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
+            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Megyei Kórház,  Szemészet"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            DoubleClick(list, list.Items(1))
+            Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
+            Assert.Contains("Beutalva: 987654321 - Megyei Kórház,  Szemészet", Box(opened).Text)
+            opened.Close() : sheet.Close() : master.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CO34_Prescribing_ADrugWrittenOnTheSheetIsSentAsERecept()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn()
+            App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'ALGOPYRIN 500 MG TABLETTA')")
+            Dim sheet = NewSheet(co)
+            LogIn(co)
+            Dialogs.Answer(Sub(f)
+                               Dim ttt = f.Controls.Find("TTT", True).Single()
+                               ttt.Text = "100000001"
+                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
+                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
+                               f.Controls.Find("DOZIS", True).Single().Text = "2x1"
+                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJAKUTGY")
+            Dim rx = App.DBConn.RunSqlToRow($"SELECT R.Type, D.XML FROM Receptek R INNER JOIN Data D ON D.ID=R.RecordID WHERE R.Parent={sheet.RecID}")
+            Assert.Equal("T", rx(0))
+            Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
+            Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
+
+            Press(sheet, "_EESZTRCP")
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
+            sheet.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CO35_EESZTFromTheCard_TheVisitGoesToTheEKatalogusAndTheCardQueriesItAndTheEHR()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Using server = StandIn("KATALOGUS;222 222 220;Ellatas=Háziorvosi vizsgálat", "EHR;222 222 220;Cim=Zárójelentés", "EHR;222 222 220;Cim=Laborlelet")
+            LogIn(co)
+            NewSheet(co).Close()
+            Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "KS")))
+
+            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Click(co.MainMenu, "Btn02")
+            Dim master = COCardTests.OpenCard("Törzskarton")
+            Tool(master, "_MEGJELENESEK", "eKatalógus lekérdezése")
+            Dim ehr = CType(App.AppForms.EHRDldr, Form)
+            Dim pages = All(ehr).OfType(Of QueryPanel).ToList()
+            Assert.Equal(2, pages(0).List.Items.Count)
+            Tool(master, "_DOKUMENTUMOK", "eHr dokumentumok")
+            Assert.Equal({"Laborlelet", "Zárójelentés"}, pages(1).List.Items.Cast(Of ListViewItem).Select(Function(i) CType(i.Tag, XElement).@Cim).OrderBy(Function(c) c).ToArray())
+            ehr.Close() : master.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu).</summary>
+    Private Shared Sub Tool(card As Form, table As String, text As String)
+        Dim bar = card.Controls.Find(table, True).Single().Controls.OfType(Of ToolStrip).Single()
+        Dim items = bar.Items.Cast(Of ToolStripItem).Concat(bar.Items.OfType(Of ToolStripDropDownButton).SelectMany(Function(d) d.DropDownItems.Cast(Of ToolStripItem)))
+        items.First(Function(i) i.Text = text).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub CO36_Vaccinations_AreEnteredListedAndDeletedOnTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        For Each v In {("2024.03.01", "Tetanusz"), ("2024.10.15", "Influenza")}
+            Dialogs.Answer(Sub(d)
+                               Dim p = CType(d, PanelDialog).GetDialogPanel()
+                               p.SetControlValue("DATUM", v.Item1)
+                               p.SetControlValue("Oltóanyag", v.Item2)
+                               p.SetControlValue("OLT_A_SZ", "A123")
+                               CType(d.AcceptButton, Button).PerformClick()
+                           End Sub)
+            Press(master, "_UJOLT")
+        Next
+        Dim list = CType(master.Controls.Find("_OLTASOK", True).Single(), ListView)
+        Assert.Equal({"Influenza", "Tetanusz"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+
+        list.Items(1).Selected = True
+        Dialogs.Answer(DialogResult.Yes)
+        Press(master, "_TORLOLT")
+        master.Close()
+        Assert.Equal({"Influenza"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+        Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='Oltasok'")
+        Assert.Contains("Influenza", xml)
+        Assert.DoesNotContain("Tetanusz", xml)
+    End Sub
+
+    <Fact>
+    Public Sub CO37_EmployerMasterData_AWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("MunkaltatokList", True).OfType(Of ListView).Single().Items(0).Selected = True
+                           Press(f, "B_OK")
+                       End Sub)
+        Click(co.MainMenu, "Btn05")
+        Dim card = COCardTests.OpenCard("Munkáltató")
+        Press(card, "_UJMH")
+        card.SetControlValue("MUNKAHELY_INFO", "NEV", "Szerelőcsarnok")
+        Press(card, "_UJMK")
+        card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Hegesztő")
+        Press(card, "BtnSave")
+        Dim workplaces = CType(card.Controls.Find("_MUNKAHELYEK", True).Single(), ListView)
+        Assert.Equal({"Szerelőcsarnok"}, workplaces.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Assert.Equal({"Hegesztő"}, CType(card.Controls.Find("_MUNKAKOROK", True).Single(), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Press(card, "_UJMH")
+        DoubleClick(workplaces, workplaces.Items(0))
+        Assert.Equal("Szerelőcsarnok", card.GetControlValue("MUNKAHELY_INFO", "NEV"))
+        card.Close()
+        Assert.Equal(employer, CLng(App.DBConn.RunScalarQry("SELECT Root FROM Data WHERE RecordType='Uzemegyseg'")))
+        Assert.Equal("Hegesztő", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE RecordType='Munkakor' AND Root={employer}"))
+    End Sub
+
+    <Fact>
+    Public Sub CO37_EmployeeMasterData_ASignedOutEmployeesCardIsClosedOnTheDay()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Press(master, "BtnEdit")
+        Press(master, "_KIJEL")
+        master.SetControlValue("REGISZTER", "KIJELENT_IDO", "2024.06.30")
+        master.SetControlValue("REGISZTER", "KIJELENT_JC", "Munkaviszonya megszűnt")
+        Press(master, "BtnSave")
+        master.Close()
+        Assert.Contains("STATUSZ=""Kijelentett dolgozó""", App.DBConn.GetDataXML($"ID={root}"))
+        Dim k = App.DBConn.RunSqlToRow($"SELECT DateClose, Status FROM Kartonok WHERE Root={root}")
+        Assert.Equal("20240630", k(0))
+        Assert.Equal(10, CInt(k(1)) And 10)
+    End Sub
+
+    <Fact>
+    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAndAMacroFillsTheComplaints()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlAddRecord("Makro", 2, "Hátfájás", 0, 0, "<Record MAKRO=""Deréktáji fájdalom, előrehajláskor erősödik."" />")
+        App.DBConn.RunSqlAddRecord("Makro", 3, "Fejfájás", 0, 0, "<Record MAKRO=""Halántéktáji fejfájás."" />")
+        Dim sheet = NewSheet(co)
+        Dim employer = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='Munkáltató'"))
+        For Each m In {"Hegesztő", "Esztergályos"}
+            App.DBConn.RunSqlAddRecord("Munkakor", 1, m, employer, employer, $"<Record MKOR_NEV=""{m}"" />")
+        Next
+        Press(sheet, "_MAKRO")
+        Dim popup = OpenPopup()
+        Dim list = popup.Controls.OfType(Of ListView).Single()
+        Assert.Equal({"Fejfájás", "Hátfájás"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+        list.Items(1).Selected = True
+        Run(popup, "Pick")
+        Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
+        sheet.Close()
+
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim beosztas = master.FindPanel("BEOSZTAS").GetControl("BEOSZTAS")
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(beosztas, {New KeyEventArgs(Keys.F1)})
+        popup = OpenPopup()
+        Assert.Equal({"Esztergályos", "Hegesztő"}, popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+        popup.Close()
+        master.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CO39_CodeChecks_WrongBNOAndInstitutionCodesAreRefusedAndARightCodeNamesTheDiagnosis()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL) VALUES ('M5450', 'Derékfájás', '')")
+        Dim sheet = NewSheet(co)
+        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        Press(sheet, "_BEUTALO")
+        Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Dim panel = beu.GetReportPanel()
+        Verify(panel, "BNO", "X9990")
+        Verify(panel, "KGY_KOD", "000000000")
+        Assert.Contains("BNO hiba: A beírt BNO szám hibás!", Dialogs.Messages)
+        Assert.Contains("Intézmény kód hiba: A beírt intézmény kód hibás!", Dialogs.Messages)
+        Assert.Equal({"", ""}, {panel.GetControlValue("BNO"), panel.GetControlValue("KGY_KOD")})
+        Verify(panel, "BNO", "M5450")
+        Assert.Equal("Derékfájás", panel.GetControlValue("BNO_NEV"))
+        Assert.Contains("Diagnózis: M5450 - Derékfájás", Box(beu).Text)
+        beu.Close() : sheet.Close()
+    End Sub
+
+    ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open).</summary>
+    Private Shared Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
+
+    ''' <summary>
+    ''' No entry of CO's menus opens the communicator (CO's communication button opens eMedworks), so the
+    ''' test opens the window itself, as the monthly reports' test does.
+    ''' </summary>
+    <Fact>
+    Public Sub CO42_LabResultsByEMail_AreArchivedToTheEmployeeAndShownOnTheMasterCard()
+        Dialogs.Reset()
+        Dim co = BeginCO("NucleusCOMMEnabled=true")
+        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4).AddText("Beteg TAJ:222222220", 12, New UglyToad.PdfPig.Core.PdfPoint(50, 720), font)
+        Dim pdf = builder.Build()
+        Using server As New MailServer.MailServer(Path.Combine(App.AppDataFolder, "mail"), 0, 0)
+            App.DBConn.SetConfig("CommClient", $"127.0.0.1|{server.Pop3Port}|rendelo|titok|-")
+            Using smtp As New System.Net.Mail.SmtpClient("127.0.0.1", server.SmtpPort), msg As New System.Net.Mail.MailMessage("eredmeny@centrumlab.hu", "rendelo@example.hu", "Laborlelet", "Mellékelve a lelet.")
+                msg.Attachments.Add(New System.Net.Mail.Attachment(New MemoryStream(pdf), "lelet.pdf", "application/pdf"))
+                smtp.Send(msg)
+            End Using
+            Using comm As New Global.Nucleus.NucleusComm
+                comm.Show()
+                Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
+                activate()
+                Dim status = CType(comm.Controls.Find("StatusStrip1", True).Single(), StatusStrip).Items("CommStatus")
+                Assert.True(Dialogs.WaitFor(Function() status.Text = "Inicializálva"))
+                Press(comm, "B_GetDocs")
+                Assert.True(Dialogs.WaitFor(Function() status.Text = "Adatok fogadása kész"))
+                activate()
+                Dim row = CType(comm.Controls.Find("ReceivedDocs", True).Single(), ListView).Items.Cast(Of ListViewItem).Single()
+                row.Checked = True
+                Dialogs.Answer(Sub(q) CType(q.AcceptButton, Button).PerformClick())
+                Press(comm, "B_ProcDoc")
+            End Using
+        End Using
+        Assert.Equal("Laborlelet", App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE Root={root}"))
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn02")
+        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim docs = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).Rows.Cast(Of DokumentumRec)
+        Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
+        master.Close()
+    End Sub
+
+    ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
+    Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Return s
+    End Function
+
+    ''' <summary>Logs the doctor in to EESZT from the menu (Btn12) as a user does.</summary>
+    Private Shared Sub LogIn(co As Global.Nucleus.NucleusCO)
+        Click(co.MainMenu, "Btn12")
+        All(CType(App.AppForms.EESZTLogin, Form)).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
+    End Sub
+
+    ''' <summary>Double-clicks the row of a list.</summary>
+    Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)
+        Dim p = list.Parent
+        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
+            p = p.Parent
+        End While
+        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
+        item.Selected = True
+        Dim b = GetType(Control)
+        b.GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
+        b.GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 2, item.Position.X + 2, item.Position.Y + 2, 0)})
+    End Sub
+
+    ''' <summary>A saved new exam sheet of a new employee (Kiss Éva at Gyár Kft.), with the institution 123456789 known.</summary>
+    Private Shared Function NewSheet(co As Global.Nucleus.NucleusCO) As nedForm
+        COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('123456789', 'Kardiológia', 'Városi Kórház')")
+        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Click(co.MainMenu, "Btn0306")
+        Dim sheet = COCardTests.OpenCard("Kiss Éva")
+        Press(sheet, "BtnSave")
+        Return sheet
+    End Function
+
+    ''' <summary>Answers the template tree with the template of that title.</summary>
+    Private Shared Sub Template(d As Form, title As String)
+        Dim tree = All(d).OfType(Of TreeView).Single()
+        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = title)
+        All(d).OfType(Of Button).First(Function(b) b.Text = "Kiválaszt").PerformClick()
+    End Sub
+
+    ''' <summary>Types the value into the panel's input and leaves it (its Verify message runs).</summary>
+    Private Shared Sub Verify(panel As nedFormPanel, name As String, value As String)
+        Dim c = panel.GetControl(name)
+        c.Text = value
+        GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Box(doc As Form) As RichTextBox
+        Return CType(doc.Controls.Find("RTB", True).Single(), RichTextBox)
+    End Function
 
     Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
         For Each x As Control In c.Controls

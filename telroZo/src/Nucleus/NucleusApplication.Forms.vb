@@ -42,6 +42,8 @@ Namespace telroZo.Nucleus
             End Try
             For Each p As nedFormPanel In form.Panels
                 ExtCallBackHandler?.Invoke(p, New oEventArgs("PanelCreated", p, p.Name))
+                ' CO's front-end builds its panels itself (PanelCreated) and then prepares them (their tables' tool bars, the buttons' menus).
+                If FrontEnd = FE.CO AndAlso p.IsInitialized Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.onPanelLoad))
                 If p.IsInitialized Then Continue For
                 If Not ResMgr.GetPanel(p.PanelXMLName, p.PanelXMLVersion, p.Descriptor) Then
                     p.Descriptor = ResMgr.AddPanel(p.PanelXMLName, p.PanelXMLVersion, ResourceXml("nedPanel", p.PanelXMLName, p.PanelXMLVersion), GUI.Colors)
@@ -105,6 +107,8 @@ Namespace telroZo.Nucleus
         ''' <param name="parent">The record's Parent (0 = the panel's own RecordParent).</param>
         Public Function SavePanelToDB(panel As nedFormPanel, root As Long, parent As Long) As Long
             If DBConn Is Nothing OrElse panel Is Nothing OrElse panel.RecordType = "" Then Return 0
+            ' A panel the card keeps hidden (not shown for input yet) makes no new record.
+            If panel.RecordID = 0 AndAlso Not panel.Enabled Then Return 0
             If root > 0 Then panel.RecordRoot = root
             If parent > 0 Then panel.RecordParent = parent
             Dim key = panel.GetRecordKey()

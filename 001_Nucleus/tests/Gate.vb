@@ -32,6 +32,11 @@ Friend Module Gate
         For Each slot In App.AppForms.GetType().GetProperties().Where(Function(p) p.CanWrite)
             slot.SetValue(App.AppForms, Nothing)
         Next
+        ' The configuration, screen settings and options start as a new program's (no configuration file yet).
+        For Each part In {"AppConfig", "GUI", "GlobalOptions"}
+            Dim f = GetType(NucleusApplication).GetField($"_{part}", BindingFlags.Instance Or BindingFlags.NonPublic)
+            f.SetValue(App, Activator.CreateInstance(f.FieldType))
+        Next
         App.FrontEnd = frontEnd
         App.Ver = "1.0"
         App.SWInfo = $"Nucleus {name} {App.Ver}"

@@ -40,7 +40,8 @@ Namespace telroZo.Common.nedForms
                 Me.Name = name
                 Me.Version = version
                 Definition = If(String.IsNullOrWhiteSpace(xml), New XElement("nedPanel"), XElement.Parse(xml))
-                Dim clr = If(Definition.Attribute("BackColor." & colors), Definition.Attribute("BackColor"))
+                ' A scheme's name may hold what no XML name can (a space), so the attribute is looked up by its text.
+                Dim clr = If(Definition.Attributes().FirstOrDefault(Function(a) a.Name.LocalName = "BackColor." & colors), Definition.Attribute("BackColor"))
                 If clr IsNot Nothing Then BackColor = ColorTranslator.FromHtml(clr.Value)
             End Sub
 

@@ -16,12 +16,16 @@ Imports Xunit
 Public Class COCard2Tests
 
     <Fact>
-    Public Sub CO40_CardDocuments_AScannedDocumentIsListedOnTheCardAndDeleted()
+    Public Sub CO40_CardDocuments_AScannedDocumentIsListedWithTheStoredOnesWhichOpenAndIsDeleted()
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim scan = Path.Combine(App.AppDataFolder, "lelet.pdf")
         File.WriteAllText(scan, "%PDF-1.4 lelet")
+        ' A certificate stored earlier, as the documents' saving stores one.
+        Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent.}"" />")
+        App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, @Rep, 0, 'rtf_Igazolás', 1, 'Egyéb dokumentum', 'Igazolás', 0, @T, @T)",
+                                             "@R", root, "@Rep", rep, "@T", Date.Now.AddDays(-1))
         Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
         Click(co.MainMenu, "Btn02")
         Dim master = COCardTests.OpenCard("Törzskarton")
@@ -33,16 +37,20 @@ Public Class COCard2Tests
                        End Sub)
         Press(master, "_DOKSCAN")
         Dim table = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView)
-        Dim row = table.Rows.Cast(Of DokumentumRec).Single()
-        Assert.Equal({"Beutaló", "Vérkép"}, {CStr(row.Tipus.Value), CStr(row.Leiras.Value)})
-        Dim stored = Path.Combine(App.ArchiveFolder, CStr(App.DBConn.RunScalarQry($"SELECT ArchiveFile FROM Dokumentumok WHERE Root={root}")).Replace("\"c, Path.DirectorySeparatorChar))
+        Assert.Equal({"Beutaló|Vérkép", "Egyéb dokumentum|Igazolás"}, table.Rows.Cast(Of DokumentumRec).Select(Function(r) $"{r.Tipus.Value}|{r.Leiras.Value}").ToArray())
+        Dim stored = Path.Combine(App.ArchiveFolder, CStr(App.DBConn.RunScalarQry($"SELECT ArchiveFile FROM Dokumentumok WHERE Root={root} AND ArchiveFile IS NOT NULL")).Replace("\"c, Path.DirectorySeparatorChar))
         Assert.Equal("%PDF-1.4 lelet", File.ReadAllText(stored))
 
+        table.TableControl.Items(1).Selected = True
+        Press(master, "_DOKOPEN")
+        Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Assert.Contains("Igazolom, hogy Kiss Éva megjelent.", Box(opened).Text)
+        opened.Close()
         table.TableControl.Items(0).Selected = True
         Press(master, "_DOKDEL")
         master.Close()
-        Assert.Empty(table.Rows)
-        Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root}")))
+        Assert.Single(table.Rows)
+        Assert.Equal(rep, CLng(App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root}")))
         Assert.False(File.Exists(stored))
     End Sub
 

@@ -283,10 +283,11 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO39_CodeChecks_WrongBNOAndInstitutionCodesAreRefusedAndARightCodeNamesTheDiagnosis()
+    Public Sub CO39_CodeChecksAndTemplates_WrongCodesAreRefusedARightBNONamesTheDiagnosisAndATemplateIsFilled()
         Dialogs.Reset()
         Dim co = BeginCO()
         App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL) VALUES ('M5450', 'Derékfájás', '')")
+        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonokB', 'Code', 'Kardiológia', 'Kérem <#BETEG_NEVE> kardiológiai kivizsgálását.')")
         Dim sheet = NewSheet(co)
         Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
         Press(sheet, "_BEUTALO")
@@ -300,6 +301,9 @@ Public Class COCard2Tests
         Verify(panel, "BNO", "M5450")
         Assert.Equal("Derékfájás", panel.GetControlValue("BNO_NEV"))
         Assert.Contains("Diagnózis: M5450 - Derékfájás", Box(beu).Text)
+        ' The doctor's referral template, chosen from the document's template menu, is filled for the patient.
+        beu.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = "Sablonok").DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Kardiológia").PerformClick()
+        Assert.Contains("Kérem Kiss Éva kardiológiai kivizsgálását.", Box(beu).Text)
         beu.Close() : sheet.Close()
     End Sub
 

@@ -40,7 +40,8 @@ Namespace telroZo.Common.nedForms
                 Me.Name = name
                 Me.Version = version
                 Definition = If(String.IsNullOrWhiteSpace(xml), New XElement("nedPanel"), XElement.Parse(xml))
-                Dim clr = If(Definition.Attribute("BackColor." & colors), Definition.Attribute("BackColor"))
+                ' A scheme's name ("Nucleus pasztel") is written in the attribute's name as an XML name.
+                Dim clr = If(Definition.Attribute(System.Xml.XmlConvert.EncodeLocalName("BackColor." & colors)), Definition.Attribute("BackColor"))
                 If clr IsNot Nothing Then BackColor = ColorTranslator.FromHtml(clr.Value)
             End Sub
 

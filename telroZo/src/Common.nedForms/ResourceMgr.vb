@@ -11,7 +11,8 @@ Namespace telroZo.Common.nedForms
     ''' &lt;/nedPanel&gt;
     ''' </code>
     ''' Type is TextBox (default), TextInput (the same), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b",
-    ''' CheckBoxes="True") or TableView (a table of records, Columns="PROPERTY|…" naming what each column shows); X/Y are optional (the
+    ''' CheckBoxes="True"), TableView (a table of records, Columns="PROPERTY|…" naming what each column shows) or WebBrowser (a page
+    ''' the program writes; its Event is raised for a link to "about:…", the address as Source); X/Y are optional (the
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes
@@ -39,7 +40,7 @@ Namespace telroZo.Common.nedForms
                 Me.Name = name
                 Me.Version = version
                 Definition = If(String.IsNullOrWhiteSpace(xml), New XElement("nedPanel"), XElement.Parse(xml))
-                ' Compared by name: a scheme's name (as the settings offer them, "Nucleus kék") may hold spaces.
+                ' A scheme's name may hold what no XML name can (a space), so the attribute is looked up by its text.
                 Dim clr = If(Definition.Attributes().FirstOrDefault(Function(a) a.Name.LocalName = "BackColor." & colors), Definition.Attribute("BackColor"))
                 If clr IsNot Nothing Then BackColor = ColorTranslator.FromHtml(clr.Value)
             End Sub

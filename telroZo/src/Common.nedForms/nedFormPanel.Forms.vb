@@ -42,7 +42,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
-        ''' callback: Event/Verify of a control, a button's click, F1/F2/F3/Alt+F1 on an input
+        ''' callback: Event/Verify of a control, a button's click, a list row's double click, F1/F2/F3/Alt+F1 on an input
         ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
@@ -114,6 +114,7 @@ Namespace telroZo.Common.nedForms
                     If items <> "" Then cb.Items.AddRange(items.Split("|"c))
                     ctl = cb
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
+                Case "WebBrowser" : ctl = New WebBrowser With {.Size = New Size(600, 300)}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
                 Case "ListView"
@@ -143,6 +144,17 @@ Namespace telroZo.Common.nedForms
                 Return
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
+            If TypeOf ctl Is WebBrowser Then
+                ' A link of the page to "about:…" is the program's: its address goes as Source, the page stays.
+                AddHandler CType(ctl, WebBrowser).Navigating, Sub(s, e)
+                                                                  If changeMsg = "" OrElse e.Url Is Nothing OrElse e.Url.Scheme <> "about" OrElse e.Url.OriginalString = "about:blank" Then Return
+                                                                  e.Cancel = True
+                                                                  _callback?.Invoke(Me, New oEventArgs(changeMsg, ctl, e.Url.OriginalString))
+                                                              End Sub
+                Return
+            End If
+            ' A list sends its Event when one of its rows is double-clicked (Target = the list).
+            If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True

@@ -245,4 +245,73 @@ Public Class COToolsSettingsTests
         Assert.Empty(Application.OpenForms.OfType(Of telroZo.Common.nedForms.nedForm)())
     End Sub
 
+    ''' <summary>Clicks the button of that caption in the window.</summary>
+    Private Shared Sub PressCaption(f As Control, caption As String)
+        For Each c As Control In f.Controls
+            If TypeOf c Is Button AndAlso c.Text = caption Then
+                CType(c, Button).PerformClick()
+                Return
+            End If
+        Next
+        For Each c As Control In f.Controls
+            If c.Controls.Count > 0 AndAlso Descendants(c).Any(Function(b) TypeOf b Is Button AndAlso b.Text = caption) Then
+                PressCaption(c, caption)
+                Return
+            End If
+        Next
+    End Sub
+
+    Private Shared Iterator Function Descendants(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y In Descendants(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    <Fact>
+    Public Sub CO20_Settings_Templates_TheDocumentTemplateAndTheMacroAreStored()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        InSettings(co, Sub(f)
+                           Dialogs.Answer(Sub(t)
+                                              CType(Gate.Field(t, "_name"), TextBox).Text = "Alkalmas"
+                                              CType(Gate.Field(t, "_box"), RichTextBox).Text = "A munkavállaló a munkakörre alkalmas."
+                                              COData.Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
+                                          End Sub)
+                           Press(f, "B_RTF_Sablonok")
+                           Dialogs.Answer(Sub(m)
+                                              CType(Gate.Field(m, "_name"), TextBox).Text = "Látásvizsgálat"
+                                              CType(Gate.Field(m, "_vizsg"), CheckBox).Checked = True
+                                              CType(Gate.Field(m, "_text"), TextBox).Text = "Látásélesség: "
+                                              PressCaption(m, "Mentés")
+                                              m.Close()
+                                          End Sub)
+                           Press(f, "B_Makrok")
+                       End Sub)
+        Assert.Contains("A munkavállaló a munkakörre alkalmas.", New RichTextBox With {.Rtf = CStr(App.DBConn.RunScalarQry("SELECT Value FROM Lists WHERE Name='RTFSablonok' AND Code='Alkalmas'"))}.Text)
+        Assert.Equal({"Látásvizsgálat"}, App.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE RecordType='Makro' AND Version=2"))
+        Assert.Contains("Látásélesség: ", App.DBConn.GetDataXML("RecordType='Makro'"))
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_Templates_AnUncheckedDocumentTemplateIsNoLongerOffered()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim listed As String() = Nothing
+        InSettings(co, Sub(f)
+                           Dialogs.Answer(Sub(d)
+                                              Dim list = Descendants(d).OfType(Of ListView)().Single()
+                                              listed = list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                                              list.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(1).Text = "rtf_Beutaló").Checked = False
+                                              PressCaption(d, "Mentés")
+                                          End Sub)
+                           Press(f, "B_Iratok")
+                       End Sub)
+        Assert.Contains("rtf_Igazolás", listed)
+        Assert.True(CInt(App.DBConn.RunScalarQry("SELECT Status FROM Resources WHERE ResourceName='rtf_Beutaló'")) < 0)
+        Assert.True(CInt(App.DBConn.RunScalarQry("SELECT Status FROM Resources WHERE ResourceName='rtf_Igazolás'")) > 0)
+    End Sub
+
 End Class

@@ -314,4 +314,47 @@ Public Class COToolsSettingsTests
         Assert.True(CInt(App.DBConn.RunScalarQry("SELECT Status FROM Resources WHERE ResourceName='rtf_Igazolás'")) > 0)
     End Sub
 
+    <Fact>
+    Public Sub CO20_Settings_Templates_APrescriptionTemplateIsStored()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
+        InSettings(co, Sub(f)
+                           Dialogs.Answer(Sub(r)
+                                              Dialogs.Answer(Sub(n)
+                                                                 n.Controls.Find("Value", True).Single().Text = "Fájdalomcsillapító"
+                                                                 n.DialogResult = DialogResult.OK
+                                                             End Sub)
+                                              Dialogs.Answer(Sub(d)
+                                                                 For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                                                                     d.Controls(fld.Item1).Text = fld.Item2
+                                                                 Next
+                                                                 d.BeginInvoke(Sub() PressCaption(d, "Mentés"))
+                                                             End Sub)
+                                              COData.Later(r, Sub() PressCaption(r, "Új sablon"), Sub() r.Close())
+                                          End Sub)
+                           Press(f, "B_Recept_Sablonok")
+                       End Sub)
+        Dim xml = CStr(App.DBConn.RunScalarQry("SELECT Value FROM Lists WHERE Name='ReceptSablon' AND Code='Fájdalomcsillapító'"))
+        Assert.Contains("Algopyrin 500 mg tabletta", xml)
+        Assert.Contains("3x1", xml)
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_Templates_ATextTemplateIsStoredInItsList()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        InSettings(co, Sub(f)
+                           Dialogs.Answer(Sub(t)
+                                              CType(Gate.Field(t, "_lists"), ComboBox).Text = "PANASZOK"
+                                              CType(Gate.Field(t, "_code"), TextBox).Text = "Hátfájás"
+                                              CType(Gate.Field(t, "_value"), TextBox).Text = "Ágyéki hátfájás, mozgásra fokozódik."
+                                              COData.Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
+                                          End Sub)
+                           Press(f, "B_Sablonok")
+                       End Sub)
+        Assert.Equal("Ágyéki hátfájás, mozgásra fokozódik.", telroZo.Nucleus.Common.Sablonok.GetListItem("PANASZOK", "Hátfájás"))
+        Assert.Contains("Szöveg sablonok: A(z) Hátfájás sablon mentése megtörtént.", Dialogs.Messages)
+    End Sub
+
 End Class

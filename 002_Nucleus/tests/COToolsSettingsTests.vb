@@ -173,16 +173,16 @@ Public Class COToolsSettingsTests
         App.DBConn.RunSqlCmd($"UPDATE Data SET XML='<Record MUNKALTATO=""Gyár Kft."" DIVIZIO=""Gyártás"" MUNKAHELY=""Üzem"" />' WHERE RecordType='DolgMunkh' AND Root={root}")
         InSettings(co, Sub(f)
                            Dialogs.Answer(Sub(k) COData.Later(k, Sub()
-                                                  Dialogs.Answer(Sub(d) COData.ChooseInFinder(d, "Kiss"))
-                                                  Press(k, "B_DolgSel")
-                                              End Sub,
-                                              Sub()
-                                                  Field(Of RadioButton)(k, "OP3").Checked = True
-                                                  Dim list = Field(Of ComboBox)(k, "NewMunktato")
-                                                  list.SelectedItem = list.Items.Cast(Of Object)().Single(Function(i) i.ToString().Contains("Bánya"))
-                                                  Press(k, "Button1")
-                                                  k.Close()
-                                              End Sub))
+                                                                     Dialogs.Answer(Sub(d) COData.ChooseInFinder(d, "Kiss"))
+                                                                     Press(k, "B_DolgSel")
+                                                                 End Sub,
+                                                                 Sub()
+                                                                     Field(Of RadioButton)(k, "OP3").Checked = True
+                                                                     Dim list = Field(Of ComboBox)(k, "NewMunktato")
+                                                                     list.SelectedItem = list.Items.Cast(Of Object)().Single(Function(i) i.ToString().Contains("Bánya"))
+                                                                     Press(k, "Button1")
+                                                                     k.Close()
+                                                                 End Sub))
                            Press(f, "B_KORR")
                        End Sub)
         Assert.Contains("Korrekciók: A korrekció végrehajtva.", Dialogs.Messages)
@@ -355,6 +355,28 @@ Public Class COToolsSettingsTests
                        End Sub)
         Assert.Equal("Ágyéki hátfájás, mozgásra fokozódik.", telroZo.Nucleus.Common.Sablonok.GetListItem("PANASZOK", "Hátfájás"))
         Assert.Contains("Szöveg sablonok: A(z) Hátfájás sablon mentése megtörtént.", Dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub CO20_Settings_DatabaseCommand_ListsTheAdministratorsQuery()
+        Dim co = BeginWithAdmin()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        Dim status = "", rows = 0
+        InSettings(co, Sub(f)
+                           AdminLogin(f)
+                           Dialogs.Answer(Sub(d)
+                                              d.Controls.Find("Sql", True).Single().Text = "SELECT TAJ FROM TAJ ORDER BY TAJ"
+                                              Press(d, "Run")
+                                              status = d.Controls.Find("Status", True).Single().Text
+                                              rows = Field(Of DataGridView)(d, "Result").Rows.Count
+                                              d.Close()
+                                          End Sub)
+                           Press(f, "B_RunSQLCMD")
+                       End Sub)
+        Assert.Equal("2 sor.", status)
+        Assert.Equal(2, rows)
     End Sub
 
 End Class

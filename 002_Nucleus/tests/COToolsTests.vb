@@ -111,6 +111,8 @@ Public Class COToolsTests
         Click(co.MainMenu, "TAJELL_PWD")
         Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
         Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
+        ' The checks log in as the doctor with the password typed.
+        Assert.Equal({"OBVN-12345USER", "titok"}, {console.User, console.Pwd})
         Click(co.MainMenu, "TAJELL_OFF")
         Assert.True(console.Suspended)
         Click(co.MainMenu, "TAJELL_STATUS")

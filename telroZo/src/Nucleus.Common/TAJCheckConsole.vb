@@ -197,6 +197,9 @@ Namespace telroZo.Nucleus.Common
                 If pwd = "" Then Return False
                 db.SetConfig("OjoteUSR", usr)
                 db.SetConfig("OjotePWD", pwd)
+                ' MD and CO check with their doctor's login, whose password they read as OJOTE_<stamp number>.
+                Dim stamp = NucleusApplication.NucleusApp.LoggedInUser?.OrvosInfo?.PecsetSzam
+                If Not String.IsNullOrEmpty(stamp) Then db.SetConfig($"OJOTE_{stamp}", pwd)
             End If
             Return db.GetConfig("OjoteUSR") <> "" AndAlso db.GetConfig("OjotePWD") <> ""
         End Function

@@ -14,10 +14,6 @@ Public Class BeallitasokGPTests
 
     Private ReadOnly App As NucleusApplication = NucleusApplication.NucleusApp
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
-
     Private Shared Function TempName(prefix As String) As String
         Return Path.Combine(Path.GetTempPath(), $"{prefix}-{Guid.NewGuid():N}")
     End Function

@@ -116,22 +116,6 @@ Friend Module BehindTheGate
         Return ugy
     End Function
 
-    ''' <summary>The card (nedForm) open with that title.</summary>
-    Friend Function OpenCard(title As String) As nedForm
-        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.Text = title)
-    End Function
-
-    ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
-    Friend Sub Press(f As Form, name As String)
-        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
-        Dim page = b.Parent
-        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
-            page = page.Parent
-        End While
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        b.PerformClick()
-    End Sub
-
     ''' <summary>
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
     ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
@@ -144,16 +128,6 @@ Friend Module BehindTheGate
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Press(f, "BtnSave")
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)
-    End Function
-
-    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
-    Friend Function ButtonOf(f As Control, text As String) As Button
-        For Each c As Control In f.Controls
-            If TypeOf c Is Button AndAlso c.Text = text Then Return CType(c, Button)
-            Dim b = ButtonOf(c, text)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
     End Function
 
     ''' <summary>Fills the personal data and the address of a new-patient form.</summary>

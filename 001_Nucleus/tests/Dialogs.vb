@@ -42,7 +42,7 @@ Friend Module Dialogs
     ''' <summary>The text of a message box.</summary>
     Friend Function TextOf(f As Form) As String
         Dim t = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        If t Is Nothing Then Return f.Text & ": " & String.Join(" ", Labels(f))
+        If t Is Nothing Then Return f.Text & ": " & Labels(f)
         Return f.Text & ": " & CStr(t.GetValue(f))
     End Function
 
@@ -73,13 +73,31 @@ Friend Module Dialogs
         Return condition()
     End Function
 
-    Private Iterator Function Labels(c As Control) As IEnumerable(Of String)
-        For Each x As Control In c.Controls
-            If TypeOf x Is Label Then Yield x.Text
-            For Each t In Labels(x)
-                Yield t
-            Next
-        Next
-    End Function
+    ''' <summary>
+    ''' Runs the steps one after the other in the window's message loop once the answer that calls
+    ''' this has returned, so that the windows they open are answered in turn.
+    ''' </summary>
+    Friend Sub Later(f As Form, ParamArray steps As Action())
+        If steps.Length = 0 Then Return
+        f.BeginInvoke(Sub()
+                          Try
+                              steps(0)()
+                          Finally
+                              Later(f, steps.Skip(1).ToArray())
+                          End Try
+                      End Sub)
+    End Sub
+
+    ''' <summary>Answers an open (or save) file dialog with the file: types its path and clicks Open (or Save).</summary>
+    Friend Sub PickFile(d As Form, file As String, Optional button As String = "Open")
+        All(d).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+        PressCaption(d, button)
+    End Sub
+
+    ''' <summary>Answers Mono's folder dialog: its dialog gets the folder the tree would select, and OK is pressed.</summary>
+    Friend Sub PickFolder(d As Form, folder As String)
+        CType(d.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(d), FolderBrowserDialog).SelectedPath = folder
+        PressCaption(d, "OK")
+    End Sub
 
 End Module

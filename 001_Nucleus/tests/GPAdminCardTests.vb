@@ -28,7 +28,7 @@ Public Class GPAdminCardTests
 
         gp = BeginGP()          ' the other practice
         gp.OpenFileDialog.FileName = Path.Combine(folder, "111 111 110.exp")
-        Dialogs.Answer(Sub(f) f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick())
+        Dialogs.Answer(Sub(f) PressCaption(f, "Open"))
         Click(gp.MainMenu, "TKIMP")
         Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
         Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))

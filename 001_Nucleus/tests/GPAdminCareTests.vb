@@ -20,7 +20,7 @@ Public Class GPAdminCareTests
                                .SetControlValue("Oltóanyag", "Influvac Tetra")
                                .SetControlValue("OLT_A_SZ", "X1234")
                            End With
-                           GPAdminMenuTests.PressCaption(f, "OK")
+                           PressCaption(f, "OK")
                        End Sub)
         Press(card, "UjOltas")
         Assert.Contains("Influvac Tetra", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
@@ -76,7 +76,7 @@ Public Class GPAdminCareTests
                            For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                f.Controls(fld.Item1).Text = fld.Item2
                            Next
-                           f.BeginInvoke(Sub() GPAdminMenuTests.PressCaption(f, "Mentés"))
+                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
                        End Sub)
         Press(sheet, "UjAkutGyszer")
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))

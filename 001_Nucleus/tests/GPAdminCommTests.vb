@@ -9,10 +9,6 @@ Imports Xunit
 ''' </summary>
 Public Class GPAdminCommTests
 
-    Private Shared Sub Activate(f As Form)
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
-    End Sub
-
     <Fact>
     Public Sub GP31_Communicator_FilesTheReceivedReport()
         Dialogs.Reset()

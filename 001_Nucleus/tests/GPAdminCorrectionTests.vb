@@ -27,8 +27,8 @@ Public Class GPAdminCorrectionTests
         card.Close()
         ' Deregistered (moved to another practice) and not yet reported.
         App.DBConn.RunSqlCmd($"UPDATE Kartonok SET Status=10, DateClose='{Today:yyyyMMdd}' WHERE Root={root}")
-        InSettings(Sub(f) GPAdminMenuTests.PressCaption(f, "Korrekciók"))
-        Dialogs.Answer(Sub(f) GPAdminMenuTests.PressCaption(f, "Téves kijelentés visszavonása (még nem lejelentett)"))
+        InSettings(Sub(f) PressCaption(f, "Korrekciók"))
+        Dialogs.Answer(Sub(f) PressCaption(f, "Téves kijelentés visszavonása (még nem lejelentett)"))
         Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
         Dialogs.Answer(DialogResult.Yes)      ' take it back?
         Click(gp.MainMenu, "Setup")
@@ -49,11 +49,11 @@ Public Class GPAdminCorrectionTests
         Dim locked = True
         InSettings(Sub(f)
                        f.Controls.Find("AdminPWD", True).Single().Text = "rendszergazda"
-                       GPAdminMenuTests.PressCaption(f, "Belépés")
+                       PressCaption(f, "Belépés")
                        locked = Not f.Controls.Find("B_KorrAdmin", True).Single().Enabled
-                       GPAdminMenuTests.PressCaption(f, "Adatkorrekciók")
+                       PressCaption(f, "Adatkorrekciók")
                    End Sub)
-        Dialogs.Answer(Sub(f) GPAdminMenuTests.PressCaption(f, "TAJ szám bekötések javítása"))
+        Dialogs.Answer(Sub(f) PressCaption(f, "TAJ szám bekötések javítása"))
         Dialogs.Answer(DialogResult.Yes)      ' run it?
         Click(gp.MainMenu, "Setup")
         Assert.False(locked)

@@ -10,27 +10,6 @@ Imports Xunit
 ''' </summary>
 Public Class GPAdminMenuTests
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
-
-    ''' <summary>Clicks the button of that caption anywhere in the window, its page brought forward.</summary>
-    Friend Shared Sub PressCaption(f As Control, caption As String)
-        Dim b = Descendants(f).OfType(Of Button)().First(Function(x) x.Text = caption)
-        Dim page = TryCast(b.Parent, TabPage)
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
-        b.PerformClick()
-    End Sub
-
-    Friend Shared Iterator Function Descendants(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In Descendants(x)
-                Yield y
-            Next
-        Next
-    End Function
-
     <Fact>
     Public Sub GP33_Settings_SavesTheProviderData()
         Dialogs.Reset()

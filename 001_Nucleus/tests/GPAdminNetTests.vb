@@ -42,7 +42,7 @@ Public Class GPAdminNetTests
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
         Dim users As String() = Nothing
         Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                GPAdminMenuTests.PressCaption(f, "Új felhasználó")
+                                                PressCaption(f, "Új felhasználó")
                                                 users = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & ";" & i.SubItems(1).Text).ToArray()
                                                 f.Close()
                                             End Sub))

@@ -10,13 +10,6 @@ Imports Xunit
 ''' </summary>
 Public Class GPAdminOutsideTests
 
-    ''' <summary>Picks a folder in Mono's folder dialog (its window's dialog gets the folder the tree would select) and presses OK.</summary>
-    Private Shared Sub PickFolder(f As Form, folder As String)
-        Dim dlg = CType(f.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), FolderBrowserDialog)
-        dlg.SelectedPath = folder
-        GPAdminMenuTests.PressCaption(f, "OK")
-    End Sub
-
     ''' <summary>The results of a result file: two tests of the patient's day, one of an unknown TAJ.</summary>
     Private Shared Function ResultFile() As String
         Dim file = Path.Combine(App.AppDataFolder, "leletek.txt")
@@ -41,8 +34,8 @@ Public Class GPAdminOutsideTests
             File.Copy(ResultFile(), results.File)
             Dim log = ""
             Dialogs.Answer(Sub(f)
-                               GPAdminMenuTests.PressCaption(f, "Letöltés")
-                               log = GPAdminMenuTests.Descendants(f).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
+                               PressCaption(f, "Letöltés")
+                               log = All(f).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
                                f.Close()
                            End Sub)
             Click(gp.MainMenu, "DIAGON")
@@ -60,13 +53,10 @@ Public Class GPAdminOutsideTests
         root.Close()
         Dim file = ResultFile()
         Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                GPAdminMenuTests.PressCaption(f, "Leletfájlok betöltése...")
+                                                PressCaption(f, "Leletfájlok betöltése...")
                                                 f.Close()
                                             End Sub))
-        Dialogs.Answer(Sub(f)
-                           f.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "" OrElse c.Text.EndsWith(".txt") OrElse Not c.Items.Contains(c.Text)).Text = file
-                           GPAdminMenuTests.PressCaption(f, "Open")
-                       End Sub)
+        Dialogs.Answer(Sub(f) PickFile(f, file))
         Click(gp.MainMenu, "FONIX")
         AssertLabStored(root.ExtraID)
     End Sub
@@ -84,8 +74,8 @@ Public Class GPAdminOutsideTests
             Click(gp.MainMenu, "EMEDW")
             Dim w = CType(App.AppForms.EMedworksKomm, Form)
             Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-            GPAdminMenuTests.PressCaption(w, "Páciens...")
-            Dim answer = GPAdminMenuTests.Descendants(w).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
+            PressCaption(w, "Páciens...")
+            Dim answer = All(w).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
             Assert.Contains("Koleszterin", answer)
             Assert.DoesNotContain("6.1 mmol", answer)
             w.Close()
@@ -103,7 +93,7 @@ Public Class GPAdminOutsideTests
         File.WriteAllText(Path.Combine(folder, "111111110_zarojelentes.pdf"), "%PDF-1.4 zárójelentés")
         File.WriteAllText(Path.Combine(folder, "ismeretlen.pdf"), "%PDF-1.4")
         Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                GPAdminMenuTests.PressCaption(f, "Mappa beolvasása...")
+                                                PressCaption(f, "Mappa beolvasása...")
                                                 f.Close()
                                             End Sub))
         Dialogs.Answer(Sub(f) PickFolder(f, folder))

@@ -13,19 +13,8 @@ Public Class GPCard3EESZTTests
 
     ''' <summary>The stand-in knowing the doctor and the patient (who closed the eProfile by DÖR) with two profile entries.</summary>
     Private Shared Function Server() As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01;DOR",
-            "PROFIL;111 111 110;Kategoria=Allergia;Nev=Penicillin", "PROFIL;111 111 110;Kategoria=Krónikus betegség;Nev=Asztma"})
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
+        Return StandIn(MintaMaria & ";DOR", "PROFIL;111 111 110;Kategoria=Allergia;Nev=Penicillin", "PROFIL;111 111 110;Kategoria=Krónikus betegség;Nev=Asztma")
     End Function
-
-    ''' <summary>The doctor signs in to EESZT from the menu (Btn12).</summary>
-    Private Shared Sub SignIn(gp As Global.Nucleus.NucleusGP)
-        Click(gp.MainMenu, "Btn12")
-        Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Last()
-        ButtonOf(login, "Bejelentkezés").PerformClick()
-        login.Close()
-    End Sub
 
     <Fact>
     Public Sub GP45_EProfil_TheDOROverrideOpensThePatientsClosedProfile()
@@ -35,7 +24,7 @@ Public Class GPCard3EESZTTests
             Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Press(card, "_DLNDEPROFIL")
             Assert.Contains("eProfil: Az eProfil megtekintéséhez be kell jelentkezni az EESZT rendszerbe.", Dialogs.Messages)
-            SignIn(gp)
+            SignIn(gp.MainMenu).Close()
             ' The override asks for the DÖR statement, which opens for the doctor to sign.
             Dialogs.Answer(Sub(f) ButtonOf(f, "DÖR nyilatkozat").PerformClick())
             Dim breakGlass = CType(card.FindPanel("EPROFIL").GetControl("BREAKGL"), CheckBox)
@@ -66,7 +55,7 @@ Public Class GPCard3EESZTTests
             For Each d In {("J4590", "Asztma"), ("I10H0", "Magasvérnyomás-betegség")}
                 App.DBConn.DBClient.RunParametricSql("INSERT INTO DIAG (PID, DGT, BNO, BNT, DTM, RCR, RCH) VALUES (@P, 'K', @B, @N, '2020.01.01', @Now, @Now)", "@P", root, "@B", d.Item1, "@N", d.Item2, "@Now", Date.Now)
             Next
-            SignIn(gp)
+            SignIn(gp.MainMenu).Close()
             Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
             Click(gp.MainMenu, "Btn02")
             Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
@@ -83,7 +72,7 @@ Public Class GPCard3EESZTTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Using s = Server()
-            SignIn(gp)
+            SignIn(gp.MainMenu).Close()
             Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Press(card, "UjVizsgalat")
             Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")

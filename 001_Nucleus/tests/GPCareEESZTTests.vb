@@ -10,34 +10,10 @@ Imports Xunit
 ''' </summary>
 Public Class GPCareEESZTTests
 
-    ''' <summary>The EESZT stand-in knowing the doctor, the patient and what EESZT holds of them.</summary>
-    Private Shared Function Server() As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01",
-            "EHR;111 111 110;EID=EHR-1;Cim=Zárójelentés", "EHR;111 111 110;EID=EHR-2;Cim=Ambuláns lap",
-            "BEUTALO;111 111 110;EID=BEU-1;Szakma=Kardiológia", "BEUTALO;111 111 110;EID=BEU-2;Szakma=Szemészet",
-            "NYILATKOZAT;111 111 110;EID=NY-1;Tipus=Szociális nyilatkozat", "SZERZODES;E12345;EID=SZ-1;Nev=Teszt Háziorvosi Praxis"})
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
-    End Function
-
-    ''' <summary>Signs in to EESZT from the menu (Btn12) as the doctor; returns the login window's texts.</summary>
-    Private Shared Function SignIn(gp As Global.Nucleus.NucleusGP) As String
-        Click(gp.MainMenu, "Btn12")
-        Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Last()
-        ButtonOf(login, "Bejelentkezés").PerformClick()
-        Dim shown = String.Join(" ", Texts(login))
-        login.Close()
-        Return shown
-    End Function
-
-    Private Shared Iterator Function Texts(c As Control) As IEnumerable(Of String)
-        For Each x As Control In c.Controls
-            If TypeOf x Is Label Then Yield x.Text
-            For Each t In Texts(x)
-                Yield t
-            Next
-        Next
-    End Function
+    ''' <summary>What EESZT holds of the patient and the practice.</summary>
+    Private Shared ReadOnly Entries As String() = {"EHR;111 111 110;EID=EHR-1;Cim=Zárójelentés", "EHR;111 111 110;EID=EHR-2;Cim=Ambuláns lap",
+        "BEUTALO;111 111 110;EID=BEU-1;Szakma=Kardiológia", "BEUTALO;111 111 110;EID=BEU-2;Szakma=Szemészet",
+        "NYILATKOZAT;111 111 110;EID=NY-1;Tipus=Szociális nyilatkozat", "SZERZODES;E12345;EID=SZ-1;Nev=Teszt Háziorvosi Praxis"}
 
     ''' <summary>The rows of the answer list of a look-up panel (its item's attribute values).</summary>
     Private Shared Function Rows(panel As QueryPanel) As List(Of String)
@@ -48,8 +24,8 @@ Public Class GPCareEESZTTests
     Public Sub GP21_EESZTLogin_TheDoctorSignsIn()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Using s = Server()
-            Assert.Contains("Bejelentkezve: Dr. Teszt Elek (12345)", SignIn(gp))
+        Using s = StandIn(MintaMaria, Entries)
+            Assert.Contains("Bejelentkezve: Dr. Teszt Elek (12345)", Labels(SignIn(gp.MainMenu)))
         End Using
     End Sub
 
@@ -57,11 +33,10 @@ Public Class GPCareEESZTTests
     Public Sub GP21_EHRSearch_ListsThePatientsDocuments()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Click(gp.MainMenu, "EHRDLR")
             Dim f = CType(App.AppForms.EHRDldr, eHRComm)
-            Dim panel = AllOf(Of QueryPanel)(f).ElementAt(1)
+            Dim panel = All(f).OfType(Of QueryPanel)().ElementAt(1)
             panel.Term = "111 111 110"
             ButtonOf(panel, "Keresés").PerformClick()
             Assert.Equal(2, Rows(panel).Count)
@@ -74,11 +49,10 @@ Public Class GPCareEESZTTests
     Public Sub GP21_EBeutaloSearch_ListsThePatientsReferrals()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Click(gp.MainMenu, "EBEUT")
             Dim f = CType(App.AppForms.EBEUSrc, eBeutSearch)
-            Dim panel = AllOf(Of QueryPanel)(f).Single()
+            Dim panel = All(f).OfType(Of QueryPanel)().Single()
             panel.Term = "111 111 110"
             ButtonOf(panel, "Keresés").PerformClick()
             Assert.Equal(2, Rows(panel).Count)
@@ -91,11 +65,10 @@ Public Class GPCareEESZTTests
     Public Sub GP19_SocialDeclarationSearch_ListsDeclarationsAndContracts()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Dim found As New List(Of String)
             Dialogs.Answer(Sub(f)
-                               Dim panel = AllOf(Of QueryPanel)(f).Single()
+                               Dim panel = All(f).OfType(Of QueryPanel)().Single()
                                ButtonOf(panel, "Keresés").PerformClick()
                                found.AddRange(Rows(panel))
                                f.Close()
@@ -116,8 +89,7 @@ Public Class GPCareEESZTTests
             Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, d.Item1, root, 0, $"<Record GYOGYSZER_NEV=""{d.Item2}"" MENNYISEG=""1"" TTT=""{d.Item1}"" />")
             App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({id}, {root}, 0, 'T', 1)")
         Next
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Dim listed As New List(Of String)
             Dialogs.Answer(Sub(f)
                                Dim list = f.Controls.OfType(Of ListView)().Single()
@@ -140,10 +112,9 @@ Public Class GPCareEESZTTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Dialogs.Answer(Sub(f)
-                               AllOf(Of QueryPanel)(f).Single().Term = "111 111 110"
+                               All(f).OfType(Of QueryPanel)().Single().Term = "111 111 110"
                                f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
                                f.BeginInvoke(Sub()
                                                  ButtonOf(f, "Gyorsteszt rögzítése").PerformClick()
@@ -162,13 +133,10 @@ Public Class GPCareEESZTTests
     Public Sub GP16_TestResultsSearch_ListsThePatientsResults()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Using s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01",
-                                                "COVID;111 111 110;EID=C-1;Tipus=PCR;Eredmeny=Negatív", "COVID;111 111 110;EID=C-2;Tipus=Antigén;Eredmeny=Pozitív"})
-            App.DBConn.SetConfig("EESZTURL", s.URL)
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, "COVID;111 111 110;EID=C-1;Tipus=PCR;Eredmeny=Negatív", "COVID;111 111 110;EID=C-2;Tipus=Antigén;Eredmeny=Pozitív")
             Dim found As New List(Of String)
             Dialogs.Answer(Sub(f)
-                               Dim panel = AllOf(Of QueryPanel)(f).Single()
+                               Dim panel = All(f).OfType(Of QueryPanel)().Single()
                                panel.Term = "111 111 110"
                                ButtonOf(panel, "Keresés").PerformClick()
                                found.AddRange(Rows(panel))
@@ -192,8 +160,7 @@ Public Class GPCareEESZTTests
             App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, Description, ReportRecordID, ReportName, ReportVersion, DocType, Created) VALUES (@R, 0, @D, @Rep, 'rtf_Iga', 1, 'Igazolás', @Now)",
                                                  "@R", root, "@D", title, "@Rep", rep, "@Now", Date.Now)
         Next
-        Using s = Server()
-            SignIn(gp)
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Click(gp.MainMenu, "Btn0501")
             Dim manager = CType(App.AppForms.EDocuments, TreeNaplo)
             Assert.Equal(2, manager.Tree.Items.Count)
@@ -206,14 +173,5 @@ Public Class GPCareEESZTTests
             manager.Close()
         End Using
     End Sub
-
-    Private Shared Iterator Function AllOf(Of T As Control)(c As Control) As IEnumerable(Of T)
-        For Each x As Control In c.Controls
-            If TypeOf x Is T Then Yield CType(x, T)
-            For Each y In AllOf(Of T)(x)
-                Yield y
-            Next
-        Next
-    End Function
 
 End Class

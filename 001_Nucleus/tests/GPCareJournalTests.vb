@@ -9,15 +9,6 @@ Imports Xunit
 ''' </summary>
 Public Class GPCareJournalTests
 
-    Private Shared Iterator Function AllControls(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In AllControls(x)
-                Yield y
-            Next
-        Next
-    End Function
-
     <Fact>
     Public Sub GP12_Indicators_ShowEachPatientsIndicators()
         Dialogs.Reset()
@@ -29,7 +20,7 @@ Public Class GPCareJournalTests
         App.DBConn.RunSqlCmd("UPDATE TAJ SET Indikacio=4 WHERE TAJ='333 333 330'")
         Dim rows As New List(Of String)
         Dialogs.Answer(Sub(f)
-                           GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                           Activate(f)
                            For Each it As ListViewItem In CType(f.Controls.Find("IndikatorList", True).Single(), ListView).Items
                                rows.Add(String.Join("|", it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(4).Select(Function(s) s.Text)))
                            Next
@@ -94,7 +85,7 @@ Public Class GPCareJournalTests
         Dim cal = Application.OpenForms.OfType(Of NaptarForm)().Last()
         ButtonOf(cal, "Új esemény").Parent.Controls.OfType(Of TextBox)().Single().Text = "Team meeting"
         ButtonOf(cal, "Új esemény").PerformClick()
-        Dim views = AllControls(cal).OfType(Of ListView)().ToList()
+        Dim views = All(cal).OfType(Of ListView)().ToList()
         Assert.Equal("Team meeting", views(0).Items(0).SubItems(2).Text)
         Assert.Equal("Minta Mária (1950.01.01)", views(1).Items(0).Text)
         cal.Close()

@@ -88,6 +88,105 @@ Friend Module Gate
         App.LoggedInUser = New UserInfo(Doctor)
     End Sub
 
+    ''' <summary>Every control of a window, however deep.</summary>
+    Friend Iterator Function All(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y In All(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    ''' <summary>The texts of a window's labels, however deep, one after the other.</summary>
+    Friend Function Labels(c As Control) As String
+        Return String.Join(" ", All(c).OfType(Of Label)().Select(Function(l) l.Text))
+    End Function
+
+    ''' <summary>The window's one control of that name, however deep.</summary>
+    Friend Function Find(Of T As Control)(f As Control, name As String) As T
+        Dim found = f.Controls.Find(name, True)
+        Assert.True(found.Length = 1, $"{name}: {found.Length} in {f.Controls.Count}")
+        Return CType(found(0), T)
+    End Function
+
+    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
+    Friend Function ButtonOf(f As Control, text As String) As Button
+        Return All(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = text)
+    End Function
+
+    ''' <summary>Turns the window to the page (tab) that holds the control, as the user clicks its tab.</summary>
+    Friend Sub Turn(c As Control)
+        Dim page = c.Parent
+        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+    End Sub
+
+    ''' <summary>Clicks a window's button of that name (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
+    Friend Sub Press(f As Control, name As String)
+        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
+        Turn(b)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>Clicks the window's button that shows that text, its page brought forward.</summary>
+    Friend Sub PressCaption(f As Control, caption As String)
+        Dim b = ButtonOf(f, caption)
+        Turn(b)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>The card window whose title starts with the text, once it is open.</summary>
+    Friend Function OpenCard(title As String) As nedForm
+        Dim card As nedForm = Nothing
+        Assert.True(Dialogs.WaitFor(Function()
+                                        card = Application.OpenForms.OfType(Of nedForm).LastOrDefault(Function(f) f.Text.StartsWith(title) AndAlso Not f.IsDisposed)
+                                        Return card IsNot Nothing
+                                    End Function), $"no card {title}")
+        Return card
+    End Function
+
+    ''' <summary>Raises the window's Activated: Xvfb has no window manager to activate it.</summary>
+    Friend Sub Activate(f As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Clicks the save button (Mentés) of a document window's tool bar.</summary>
+    Friend Sub SaveDocument(w As Form)
+        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+    End Sub
+
+    ''' <summary>The patient whom the EESZT stand-in knows in the GP, on-call and MD tests (TAJ;name;birth).</summary>
+    Friend Const MintaMaria As String = "111 111 110;Minta Mária;1950.01.01"
+
+    ''' <summary>
+    ''' The EESZT stand-in, its address in EESZTURL, knowing the doctor (on call as "O" + the stamp
+    ''' number), the patient (TAJ;name;birth) and the other entries.
+    ''' </summary>
+    Friend Function StandIn(patient As String, ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim user = If(App.FrontEnd = NucleusApplication.FE.UGY, "O12345", "12345")
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {$"USER;{user};Dr. Teszt Elek", "PATIENT;" & patient}.Concat(entries).ToArray())
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Return s
+    End Function
+
+    ''' <summary>Signs the doctor in to EESZT from the main menu (Btn12) as a user does; returns the login window, still open.</summary>
+    Friend Function SignIn(menu As Form) As EESZT.AuthenticationForm
+        Click(menu, "Btn12")
+        Dim login = CType(App.AppForms.EESZTLogin, EESZT.AuthenticationForm)
+        PressCaption(login, "Bejelentkezés")
+        Return login
+    End Function
+
+    ''' <summary>The EESZT stand-in (<see cref="StandIn"/>) with the doctor signed in from the menu, the login window closed.</summary>
+    Friend Function SignedIn(menu As Form, patient As String, ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim s = StandIn(patient, entries)
+        SignIn(menu).Close()
+        Return s
+    End Function
+
     ''' <summary>Clicks the main window's menu entry of that name, as a user does.</summary>
     Friend Sub Click(menu As Form, name As String)
         Dim item = menu.Controls.OfType(Of ToolStrip)().SelectMany(Function(s) Items(s.Items)).First(Function(i) i.Name = name)

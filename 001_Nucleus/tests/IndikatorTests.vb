@@ -23,8 +23,7 @@ Public Class IndikatorTests
 
         Using ind As New Indikator
             ind.Show()
-            ' Xvfb has no window manager to activate the window, so the test activates it.
-            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ind, {EventArgs.Empty})
+            Activate(ind)
             Dim list = CType(ind.Controls.Find("IndikatorList", True).Single(), ListView)
             Assert.Equal(13, list.Columns.Count)
             Dim row = list.Items.Cast(Of ListViewItem).Single()

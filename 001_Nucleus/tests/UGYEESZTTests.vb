@@ -11,44 +11,23 @@ Imports Sheets = NucleusGP.Tests.UGYSheetTests
 ''' </summary>
 Public Class UGYEESZTTests
 
-    ''' <summary>The EESZT stand-in knowing the on-call doctor ("O" + stamp number) and the patient.</summary>
-    Private Shared Function Server(ParamArray entries As String()) As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;O12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
-    End Function
-
-    ''' <summary>Signs in to EESZT from the menu (Btn12) as the on-call doctor; returns the login window's status line.</summary>
-    Private Shared Function SignIn(ugy As NucleusUGY) As String
-        Click(ugy.MainMenu, "Btn12")
-        Dim login = Application.OpenForms.OfType(Of AuthenticationForm)().Single()
-        Sheets.AllButtons(login).First(Function(b) b.Text = "Bejelentkezés").PerformClick()
-        Return String.Join(" ", AllLabels(login))
-    End Function
-
-
-
-    Private Shared Function AllLabels(c As Control) As IEnumerable(Of String)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Label, {x.Text}, AllLabels(x)))
-    End Function
-
     <Fact>
     Public Sub UGY10_EESZTLogin_TheOnCallDoctorSignsIn()
         Dim ugy = Sheets.Begin()
-        Using s = Server()
-            Assert.Contains("Bejelentkezve: Dr. Teszt Elek (O12345)", SignIn(ugy))
+        Using s = StandIn(MintaMaria)
+            Assert.Contains("Bejelentkezve: Dr. Teszt Elek (O12345)", Labels(SignIn(ugy.MainMenu)))
         End Using
     End Sub
 
     <Fact>
     Public Sub UGY07_ERecept_ThePrescriptionIsSentToEESZT()
         Dim ugy = Sheets.Begin()
-        Using s = Server()
-            SignIn(ugy)
+        Using s = StandIn(MintaMaria)
+            SignIn(ugy.MainMenu)
             Sheets.Drug("123456789", "Algopyrin 500 mg tabletta")
             Dim f = Sheets.SavedSheet(ugy)
             Sheets.Prescribe(f, "123456789")
-            Sheets.Press(f, "_EESZTSEND")
+            Press(f, "_EESZTSEND")
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS")))
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RS")
             Assert.Contains("Algopyrin 500 mg tabletta", sent.ToString())
@@ -59,14 +38,14 @@ Public Class UGYEESZTTests
     <Fact>
     Public Sub UGY11_CovidTests_RapidTestIsRecordedAndSentToEESZT()
         Dim ugy = Sheets.Begin()
-        Using s = Server()
-            SignIn(ugy)
+        Using s = StandIn(MintaMaria)
+            SignIn(ugy.MainMenu)
             Sheets.SavedSheet(ugy).Close()
             Dialogs.Answer(Sub(w)
                                w.Controls.OfType(Of QueryPanel)().Single().Term = "111 111 110"
                                Dim result = w.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of ComboBox)().Single()
                                result.SelectedItem = "Pozitív"
-                               Dim save = Sheets.AllButtons(w).Single(Function(b) b.Text = "Gyorsteszt rögzítése")
+                               Dim save = ButtonOf(w, "Gyorsteszt rögzítése")
                                w.BeginInvoke(New Action(Sub()
                                                             save.PerformClick()
                                                             w.Close()
@@ -90,10 +69,9 @@ Public Class UGYEESZTTests
         Dialogs.Answer(Sub(w)
                            Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
                            bno.Text = "A0800"
-                           Dim press = Sub(t As String) Sheets.AllButtons(w).Single(Function(b) b.Text = t).PerformClick()
                            w.BeginInvoke(New Action(Sub()
-                                                        press("Új bejelentés")
-                                                        press("Beküldés")
+                                                        PressCaption(w, "Új bejelentés")
+                                                        PressCaption(w, "Beküldés")
                                                         listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
                                                         w.Close()
                                                     End Sub))
@@ -113,8 +91,8 @@ Public Class UGYEESZTTests
     <Fact>
     Public Sub UGY17_NeakSearch_ContractsAreListed()
         Dim ugy = Sheets.Begin()
-        Using s = Server("SZERZODES;E12345;Nev=Teszt Háziorvosi Praxis;Tipus=Ügyelet", "SZERZODES;E12346;Nev=Szomszéd Praxis;Tipus=Háziorvos")
-            SignIn(ugy)
+        Using s = StandIn(MintaMaria, "SZERZODES;E12345;Nev=Teszt Háziorvosi Praxis;Tipus=Ügyelet", "SZERZODES;E12346;Nev=Szomszéd Praxis;Tipus=Háziorvos")
+            SignIn(ugy.MainMenu)
             Dim found As String() = Nothing
             Dialogs.Answer(Sub(w)
                                Dim p = w.Controls.OfType(Of QueryPanel)().Single()

@@ -17,13 +17,13 @@ Public Class UGYMenuTests
         Click(ugy.MainMenu, "Btn04")
         Dim log = Application.OpenForms.OfType(Of CallLog)().Single()
         Dim p = log.Controls.OfType(Of nedFormPanel)().Single()
-        Sheets.Press(log, "_SAVE")
+        Press(log, "_SAVE")
         Assert.Equal({"Hívásnapló: Nincs minden kötelező adat kitöltve. Kérem pótolja, majd próbálja újra!"}, Dialogs.Messages)
         For Each c In {("Minta Mária", "Magas láz"), ("Kovács Béla", "Mellkasi fájdalom")}
             p.SetControlValue("HIVO", c.Item1)
             p.SetControlValue("TELEFON", "+36 1 234 5678")
             p.SetControlValue("PANASZ", c.Item2)
-            Sheets.Press(log, "_SAVE")
+            Press(log, "_SAVE")
         Next
         Dim calls = log.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
         Assert.Equal({"Kovács Béla (+36 1 234 5678): Mellkasi fájdalom", "Minta Mária (+36 1 234 5678): Magas láz"}, calls)
@@ -53,13 +53,13 @@ Public Class UGYMenuTests
         For Each p In {("111 111 110", "Minta", "Szeged"), ("123 456 788", "Kovács", "Pécs"), ("888 888 880", "Nagy", "Pécs")}
             Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
             f.FindPanel("CIM").SetControlValue("HELYSEG", p.Item3)
-            Sheets.Press(f, "BtnSave")
+            Press(f, "BtnSave")
         Next
         Dim text As String = Nothing
         Dialogs.Answer(Sub(w)
-                           Ctl(Of RadioButton)(w, "RB_FORG2").Checked = True
-                           Ctl(Of DateTimePicker)(w, "TO_FORG2").Value = Today
-                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                           Find(Of RadioButton)(w, "RB_FORG2").Checked = True
+                           Find(Of DateTimePicker)(w, "TO_FORG2").Value = Today
+                           Find(Of Button)(w, "OK_Button").PerformClick()
                            text = DocumentText("Esetszámok")
                            w.Close()
                        End Sub)
@@ -67,11 +67,6 @@ Public Class UGYMenuTests
         Assert.Matches("Pécs\s+0\s+2\s+2", text)
         Assert.Matches("Szeged\s+0\s+1\s+1", text)
     End Sub
-
-    ''' <summary>The control of a window with that name, however deep.</summary>
-    Friend Shared Function Ctl(Of T As Control)(w As Control, name As String) As T
-        Return w.Controls.Find(name, True).OfType(Of T)().Single()
-    End Function
 
     <Fact>
     Public Sub UGY14_Reports_MonthlyOnCallReportIsWritten()
@@ -82,16 +77,16 @@ Public Class UGYMenuTests
             Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
             f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_OK", "2")
             f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_HELY", "2 - A beteg lakásán")
-            Sheets.Press(f, "BtnSave")
+            Press(f, "BtnSave")
         Next
         Dim folder = IO.Path.Combine(App.AppDataFolder, "jelentes")
         IO.Directory.CreateDirectory(folder)
         Dialogs.Answer(Sub(w)
-                           Ctl(Of CheckBox)(w, "B300JEL").Checked = True
-                           Ctl(Of MaskedTextBox)(w, "B300TOLEV").Text = Today.ToString("yyyy")
-                           Ctl(Of MaskedTextBox)(w, "B300TOLHO").Text = Today.ToString("MM")
-                           Ctl(Of TextBox)(w, "KimenetiFolder").Text = folder
-                           Ctl(Of Button)(w, "OK_Button").PerformClick()
+                           Find(Of CheckBox)(w, "B300JEL").Checked = True
+                           Find(Of MaskedTextBox)(w, "B300TOLEV").Text = Today.ToString("yyyy")
+                           Find(Of MaskedTextBox)(w, "B300TOLHO").Text = Today.ToString("MM")
+                           Find(Of TextBox)(w, "KimenetiFolder").Text = folder
+                           Find(Of Button)(w, "OK_Button").PerformClick()
                        End Sub)
         Click(ugy.MainMenu, "Btn0108")
         Dim file = IO.Path.Combine(folder, "U0113445." & Today.ToString("yyyy").Substring(3) & Today.ToString("MM"))
@@ -136,7 +131,7 @@ Public Class UGYMenuTests
         Click(ugy.MainMenu, "Btn0601")
         Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Single()
         finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
-        Sheets.AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+        PressCaption(finder, "Keresés")
         Dim names = finder.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
         Assert.Equal({"Algoflex 400 mg tabletta", "Algopyrin 500 mg tabletta"}, names)
         finder.Close()
@@ -146,22 +141,17 @@ Public Class UGYMenuTests
     Public Sub UGY18_Calendar_ShowsTheDaysVisitsAndTakesAnEvent()
         Dim ugy = Sheets.Begin()
         Sheets.SavedSheet(ugy).Close()
-        Sheets.Press(Sheets.NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
+        Press(Sheets.NewSheet(ugy, "123 456 788", "Kovács", "Béla", "1960.02.02"), "BtnSave")
         Click(ugy.MainMenu, "Btn07")
         Dim cal = CType(App.AppForms.Naptar, Form)
-        Dim views = AllOf(Of ListView)(cal).ToList()
+        Dim views = All(cal).OfType(Of ListView)().ToList()
         Assert.Equal({"Minta Mária (1950.01.01)", "Kovács Béla (1960.02.02)"}, views(1).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
-        AllOf(Of FlowLayoutPanel)(cal).Single().Controls.OfType(Of TextBox)().Single().Text = "Ügyeleti megbeszélés"
-        Sheets.AllButtons(cal).Single(Function(b) b.Text = "Új esemény").PerformClick()
+        All(cal).OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of TextBox)().Single().Text = "Ügyeleti megbeszélés"
+        PressCaption(cal, "Új esemény")
         Assert.Equal("Ügyeleti megbeszélés", views(0).Items.Cast(Of ListViewItem)().Single().SubItems(2).Text)
         cal.Close()
         Assert.Null(App.AppForms.Naptar)
     End Sub
-
-    ''' <summary>Every control of that type in a window, in the order of its controls.</summary>
-    Private Shared Function AllOf(Of T As Control)(c As Control) As IEnumerable(Of T)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is T, {CType(x, T)}, AllOf(Of T)(x)))
-    End Function
 
     <Fact>
     Public Sub UGY21_FullBackup_CopiesTheDatabase()
@@ -180,9 +170,9 @@ Public Class UGYMenuTests
     Public Sub UGY22_Settings_SavesTheProviderData()
         Dim ugy = Sheets.Begin()
         Dialogs.Answer(Sub(f)
-                           Ctl(Of TextBox)(f, "SzolgTelefon").Text = "06-1-234-5678"
-                           Ctl(Of CheckBox)(f, "CB_AskOnSave").Checked = True
-                           f.BeginInvoke(Sub() Ctl(Of Button)(f, "OK_Button").PerformClick())
+                           Find(Of TextBox)(f, "SzolgTelefon").Text = "06-1-234-5678"
+                           Find(Of CheckBox)(f, "CB_AskOnSave").Checked = True
+                           f.BeginInvoke(Sub() Find(Of Button)(f, "OK_Button").PerformClick())
                        End Sub)
         Click(ugy.MainMenu, "Setup")
         Assert.True(App.AppConfig.AskOnSave)
@@ -195,8 +185,8 @@ Public Class UGYMenuTests
     Public Sub UGY23_Corrections_BirthDateIsCorrectedByTaj()
         ' No menu of the first commit opens the on-call corrections: the controller's own member runs.
         Dim ugy = Sheets.Begin()
-        Sheets.Press(Sheets.NewSheet(ugy, "111 111 110", "Minta", "Mária", "1951.01.01"), "BtnSave")
-        Dialogs.Answer(Sub(f) Ctl(Of Button)(f, "OPT1").PerformClick())
+        Press(Sheets.NewSheet(ugy, "111 111 110", "Minta", "Mária", "1951.01.01"), "BtnSave")
+        Dialogs.Answer(Sub(f) Find(Of Button)(f, "OPT1").PerformClick())
         Dialogs.Answer(Sub(f)
                            Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
                            p.SetControlValue("TAJSZAM", "111 111 110")
@@ -224,10 +214,10 @@ Public Class UGYMenuTests
             ' The help opens beside the program, the release notes as a dialog.
             Click(ugy.MainMenu, "Help")
             Dim help = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Controls.Find("HelpText", True).Any())
-            pages.Add(help.Text & ": " & Ctl(Of RichTextBox)(help, "HelpText").Text)
+            pages.Add(help.Text & ": " & Find(Of RichTextBox)(help, "HelpText").Text)
             help.Close()
             Dialogs.Answer(Sub(f)
-                               pages.Add(f.Text & ": " & Ctl(Of RichTextBox)(f, "HelpText").Text)
+                               pages.Add(f.Text & ": " & Find(Of RichTextBox)(f, "HelpText").Text)
                                f.Close()
                            End Sub)
             Click(ugy.MainMenu, "VerInfo")

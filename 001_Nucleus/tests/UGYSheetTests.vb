@@ -33,18 +33,6 @@ Public Class UGYSheetTests
         Return f
     End Function
 
-    ''' <summary>Clicks a button of a card (its bar or a panel).</summary>
-    Friend Shared Sub Press(f As Form, name As String)
-        Dim b = CType(f.Controls.Find(name, True).Single(), Button)
-        ' A button on another page is clicked after turning to its page.
-        Dim page = b.Parent
-        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
-            page = page.Parent
-        End While
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        b.PerformClick()
-    End Sub
-
     ''' <summary>A saved examination sheet of a patient.</summary>
     Friend Shared Function SavedSheet(ugy As NucleusUGY, Optional taj As String = "111 111 110") As nedForm
         Dim f = NewSheet(ugy, taj, "Minta", "Mária", "1950.01.01")
@@ -228,17 +216,7 @@ Public Class UGYSheetTests
     ''' <summary>Chooses a template in the template list.</summary>
     Friend Shared Sub ChooseTemplate(w As Form, name As String)
         w.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) CStr(i.Tag) = name).Selected = True
-        AllButtons(w).Single(Function(b) b.Text = "Kiválaszt").PerformClick()
-    End Sub
-
-    ''' <summary>Every button of a window, however deep.</summary>
-    Friend Shared Function AllButtons(c As Control) As IEnumerable(Of Button)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Button, {CType(x, Button)}, AllButtons(x)))
-    End Function
-
-    ''' <summary>Clicks the save button of a document window's tool bar.</summary>
-    Friend Shared Sub SaveDocument(w As Form)
-        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+        PressCaption(w, "Kiválaszt")
     End Sub
 
     <Fact>

@@ -11,12 +11,6 @@ Imports Xunit
 
 Public Class UgyeletTervTests
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Dim found = form.Controls.Find(name, True)
-        Assert.True(found.Length = 1, $"{name}: {found.Length} in {form.Controls.Count}")
-        Return CType(found(0), T)
-    End Function
-
     <Fact>
     Public Sub SavedWeekPlanComesBackWhenTheRosterIsOpenedAgain()
         Dim app = NucleusApplication.NucleusApp

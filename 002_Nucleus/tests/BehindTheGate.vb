@@ -145,4 +145,12 @@ Friend Module BehindTheGate
         Return co
     End Function
 
+    ''' <summary>Answers the next patient (employee) search by typing the name and choosing the first patient found.</summary>
+    Friend Sub Choose(name As String)
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of TextBox)().First().Text = name
+                           f.AcceptButton.PerformClick()
+                       End Sub)
+    End Sub
+
 End Module

@@ -26,10 +26,10 @@ Public Class COCard2Tests
         Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent.}"" />")
         App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, @Rep, 0, 'rtf_Igazolás', 1, 'Egyéb dokumentum', 'Igazolás', 0, @T, @T)",
                                              "@R", root, "@Rep", rep, "@T", Date.Now.AddDays(-1))
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
-        Dim master = COCardTests.OpenCard("Törzskarton")
-        Dialogs.Answer(Sub(d) OpenFile(d, scan))
+        Dim master = OpenCard("Törzskarton")
+        Dialogs.Answer(Sub(d) PickFile(d, scan))
         Dialogs.Answer(Sub(d) Press(d, "OPT1"))
         Dialogs.Answer(Sub(d)
                            d.Controls.Find("Value", True).Single().Text = "Vérkép"
@@ -84,10 +84,10 @@ Public Class COCard2Tests
     Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedAndReopened()
         Dialogs.Reset()
         Dim co = BeginCO()
-        Using server = StandIn()
+        Using server = StandIn(COData.KissEva)
             Dim sheet = NewSheet(co)
             App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
-            LogIn(co)
+            SignIn(co.MainMenu)
             For Each kod In {"123456789", "987654321"}
                 Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
                 Press(sheet, "_BEUTALO")
@@ -101,12 +101,12 @@ Public Class COCard2Tests
             Dim id = sheet.RecID
             sheet.Close()
 
-            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Choose("Kiss")
             Click(co.MainMenu, "Btn02")
-            Dim master = COCardTests.OpenCard("Törzskarton")
+            Dim master = OpenCard("Törzskarton")
             Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), nedTableView)
             DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
-            sheet = COCardTests.OpenCard("Kiss Éva")
+            sheet = OpenCard("Kiss Éva")
             Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
             Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Megyei Kórház,  Szemészet"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
             DoubleClick(list, list.Items(1))
@@ -120,10 +120,10 @@ Public Class COCard2Tests
     Public Sub CO34_Prescribing_ADrugWrittenOnTheSheetIsSentAsERecept()
         Dialogs.Reset()
         Dim co = BeginCO()
-        Using server = StandIn()
+        Using server = StandIn(COData.KissEva)
             App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'ALGOPYRIN 500 MG TABLETTA')")
             Dim sheet = NewSheet(co)
-            LogIn(co)
+            SignIn(co.MainMenu)
             Dialogs.Answer(Sub(f)
                                Dim ttt = f.Controls.Find("TTT", True).Single()
                                ttt.Text = "100000001"
@@ -148,14 +148,14 @@ Public Class COCard2Tests
     Public Sub CO35_EESZTFromTheCard_TheVisitGoesToTheEKatalogusAndTheCardQueriesItAndTheEHR()
         Dialogs.Reset()
         Dim co = BeginCO()
-        Using server = StandIn("KATALOGUS;222 222 220;Ellatas=Háziorvosi vizsgálat", "EHR;222 222 220;Cim=Zárójelentés", "EHR;222 222 220;Cim=Laborlelet")
-            LogIn(co)
+        Using server = StandIn(COData.KissEva, "KATALOGUS;222 222 220;Ellatas=Háziorvosi vizsgálat", "EHR;222 222 220;Cim=Zárójelentés", "EHR;222 222 220;Cim=Laborlelet")
+            SignIn(co.MainMenu)
             NewSheet(co).Close()
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "KS")))
 
-            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Choose("Kiss")
             Click(co.MainMenu, "Btn02")
-            Dim master = COCardTests.OpenCard("Törzskarton")
+            Dim master = OpenCard("Törzskarton")
             Tool(master, "_MEGJELENESEK", "eKatalógus lekérdezése")
             Dim ehr = CType(App.AppForms.EHRDldr, Form)
             Dim pages = All(ehr).OfType(Of QueryPanel).ToList()
@@ -178,9 +178,9 @@ Public Class COCard2Tests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
-        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim master = OpenCard("Törzskarton")
         For Each v In {("2024.03.01", "Tetanusz"), ("2024.10.15", "Influenza")}
             Dialogs.Answer(Sub(d)
                                Dim p = CType(d, PanelDialog).GetDialogPanel()
@@ -214,7 +214,7 @@ Public Class COCard2Tests
                            Press(f, "B_OK")
                        End Sub)
         Click(co.MainMenu, "Btn05")
-        Dim card = COCardTests.OpenCard("Munkáltató")
+        Dim card = OpenCard("Munkáltató")
         Press(card, "_UJMH")
         card.SetControlValue("MUNKAHELY_INFO", "NEV", "Szerelőcsarnok")
         Press(card, "_UJMK")
@@ -236,9 +236,9 @@ Public Class COCard2Tests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
-        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim master = OpenCard("Törzskarton")
         Press(master, "BtnEdit")
         Press(master, "_KIJEL")
         master.SetControlValue("REGISZTER", "KIJELENT_IDO", "2024.06.30")
@@ -271,9 +271,9 @@ Public Class COCard2Tests
         Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
         sheet.Close()
 
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
-        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim master = OpenCard("Törzskarton")
         Dim beosztas = master.FindPanel("BEOSZTAS").GetControl("BEOSZTAS")
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(beosztas, {New KeyEventArgs(Keys.F1)})
         popup = OpenPopup()
@@ -334,13 +334,12 @@ Public Class COCard2Tests
             End Using
             Using comm As New Global.Nucleus.NucleusComm
                 comm.Show()
-                Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
-                activate()
+                Activate(comm)
                 Dim status = CType(comm.Controls.Find("StatusStrip1", True).Single(), StatusStrip).Items("CommStatus")
                 Assert.True(Dialogs.WaitFor(Function() status.Text = "Inicializálva"))
                 Press(comm, "B_GetDocs")
                 Assert.True(Dialogs.WaitFor(Function() status.Text = "Adatok fogadása kész"))
-                activate()
+                Activate(comm)
                 Dim row = CType(comm.Controls.Find("ReceivedDocs", True).Single(), ListView).Items.Cast(Of ListViewItem).Single()
                 row.Checked = True
                 Dialogs.Answer(Sub(q) CType(q.AcceptButton, Button).PerformClick())
@@ -348,34 +347,17 @@ Public Class COCard2Tests
             End Using
         End Using
         Assert.Equal("Laborlelet", App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE Root={root}"))
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
-        Dim master = COCardTests.OpenCard("Törzskarton")
+        Dim master = OpenCard("Törzskarton")
         Dim docs = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).Rows.Cast(Of DokumentumRec)
         Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
         master.Close()
     End Sub
 
-    ''' <summary>The EESZT stand-in knowing the doctor and the employee; its address in EESZTURL.</summary>
-    Private Shared Function StandIn(ParamArray entries() As String) As EESZTStandIn.EESZTServer
-        Dim s = New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
-    End Function
-
-    ''' <summary>Logs the doctor in to EESZT from the menu (Btn12) as a user does.</summary>
-    Private Shared Sub LogIn(co As Global.Nucleus.NucleusCO)
-        Click(co.MainMenu, "Btn12")
-        All(CType(App.AppForms.EESZTLogin, Form)).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
-    End Sub
-
     ''' <summary>Double-clicks the row of a list.</summary>
     Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)
-        Dim p = list.Parent
-        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
-            p = p.Parent
-        End While
-        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
+        Turn(list)
         item.Selected = True
         Dim b = GetType(Control)
         b.GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
@@ -386,9 +368,9 @@ Public Class COCard2Tests
     Private Shared Function NewSheet(co As Global.Nucleus.NucleusCO) As nedForm
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('123456789', 'Kardiológia', 'Városi Kórház')")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn0306")
-        Dim sheet = COCardTests.OpenCard("Kiss Éva")
+        Dim sheet = OpenCard("Kiss Éva")
         Press(sheet, "BtnSave")
         Return sheet
     End Function
@@ -397,7 +379,7 @@ Public Class COCard2Tests
     Private Shared Sub Template(d As Form, title As String)
         Dim tree = All(d).OfType(Of TreeView).Single()
         tree.SelectedNode = tree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = title)
-        All(d).OfType(Of Button).First(Function(b) b.Text = "Kiválaszt").PerformClick()
+        PressCaption(d, "Kiválaszt")
     End Sub
 
     ''' <summary>Types the value into the panel's input and leaves it (its Verify message runs).</summary>
@@ -410,24 +392,5 @@ Public Class COCard2Tests
     Private Shared Function Box(doc As Form) As RichTextBox
         Return CType(doc.Controls.Find("RTB", True).Single(), RichTextBox)
     End Function
-
-    Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
-    End Function
-
-    ''' <summary>Answers a file dialog with the file.</summary>
-    Private Shared Sub OpenFile(d As Form, file As String)
-        All(d).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-        All(d).OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
-    End Sub
-
-    Private Shared Sub Press(f As Control, name As String)
-        COCardTests.Press(f, name)
-    End Sub
 
 End Class

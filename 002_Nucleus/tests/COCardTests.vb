@@ -74,7 +74,7 @@ Public Class COCardTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim root = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Nagy Ilona"))
+        Choose("Nagy Ilona")
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
@@ -88,7 +88,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn0305")
         Dim card = OpenCard("Kiss Éva")
         Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
@@ -108,7 +108,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn0306")
         Dim card = OpenCard("Kiss Éva")
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
@@ -126,7 +126,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn0306")
         Dim sheet = OpenCard("Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
@@ -135,7 +135,7 @@ Public Class COCardTests
         Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
         sheet.Close()
 
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn0305")
         Dim alk = OpenCard("Kiss Éva")
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
@@ -148,7 +148,7 @@ Public Class COCardTests
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Press(master, "BtnPrint")
@@ -161,7 +161,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Dim surveyed = ""
@@ -185,7 +185,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+        Choose("Kiss")
         Click(co.MainMenu, "Btn02")
         Dim master = OpenCard("Törzskarton")
         Press(master, "BtnEdit")
@@ -198,35 +198,13 @@ Public Class COCardTests
         Assert.Equal(1, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE Root={root}")))
     End Sub
 
-    ''' <summary>The card window whose title starts with the text, once it is open.</summary>
-    Friend Shared Function OpenCard(title As String) As nedForm
-        Dim card As nedForm = Nothing
-        Assert.True(Dialogs.WaitFor(Function()
-                                        card = Application.OpenForms.OfType(Of nedForm).LastOrDefault(Function(f) f.Text.StartsWith(title) AndAlso Not f.IsDisposed)
-                                        Return card IsNot Nothing
-                                    End Function), $"no card {title}")
-        Return card
-    End Function
-
-    ''' <summary>Clicks the window's button of that name.</summary>
-    Friend Shared Sub Press(f As Control, name As String)
-        Dim b = f.Controls.Find(name, True).OfType(Of Button).First()
-        ' A button on another page of a card is clicked once its page is chosen.
-        Dim p = b.Parent
-        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
-            p = p.Parent
-        End While
-        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
-        b.PerformClick()
-    End Sub
-
 End Class
 
-''' <summary>
-''' Employers and employees as the CO cards store them (the test's input), and the choice of an
-''' employee in the finder.
-''' </summary>
+''' <summary>Employers and employees as the CO cards store them (the test's input).</summary>
 Friend Module COData
+
+    ''' <summary>The employee whom the EESZT stand-in knows in the CO tests (TAJ;name;birth).</summary>
+    Friend Const KissEva As String = "222 222 220;Kiss Éva;1980.02.02"
 
     ''' <summary>An employer's card; it becomes the active employer as the start makes the first one.</summary>
     Friend Function Employer(co As Global.Nucleus.NucleusCO, name As String) As Long
@@ -256,32 +234,5 @@ Friend Module COData
         rep.Close()
         Return text
     End Function
-
-    ''' <summary>
-    ''' Runs the steps one after the other in the window's message loop once the answer that calls
-    ''' this has returned, so that the windows they open are answered in turn.
-    ''' </summary>
-    Friend Sub Later(f As Form, ParamArray steps As Action())
-        If steps.Length = 0 Then Return
-        f.BeginInvoke(Sub()
-                          Try
-                              steps(0)()
-                          Finally
-                              Later(f, steps.Skip(1).ToArray())
-                          End Try
-                      End Sub)
-    End Sub
-
-    ''' <summary>Answers a save dialog with the file.</summary>
-    Friend Sub SaveAs(d As Form, file As String)
-        d.Controls.OfType(Of ComboBox).First(Function(c) c.Text.Contains(".")).Text = file
-        d.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
-    End Sub
-
-    ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>
-    Friend Sub ChooseInFinder(finder As Form, name As String)
-        finder.Controls.OfType(Of TextBox).First().Text = name
-        finder.AcceptButton.PerformClick()
-    End Sub
 
 End Module

@@ -11,10 +11,6 @@ Imports Xunit
 ''' </summary>
 Public Class COMenuTests
 
-    Private Shared Function Find(Of T As Control)(f As Control, name As String) As T
-        Return f.Controls.Find(name, True).OfType(Of T).First()
-    End Function
-
     ''' <summary>An exam sheet (the way CO saves one) of the employee with the care type.</summary>
     Private Shared Sub Sheet(root As Long, type As String, ellTip As String, Optional day As String = Nothing)
         Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "", root, 0, $"<Record ELL_TIP=""{ellTip}"" />")
@@ -58,7 +54,7 @@ Public Class COMenuTests
         Assert.Equal({"Kiss Éva: Magasvérnyomás", "Nagy Ilona: Cukorbetegség"}, names.OrderBy(Function(n) n))
         naplo.Grid.Rows(0).Selected = True
         Find(Of Button)(naplo, "BtnAdd").PerformClick()
-        Dim sheet = COCardTests.OpenCard(CStr(naplo.GridData.Rows(0)("Név")))
+        Dim sheet = OpenCard(CStr(naplo.GridData.Rows(0)("Név")))
         Assert.Equal("VizsgalatiLap", sheet.ResourceName)
         sheet.Close()
         naplo.Close()
@@ -119,8 +115,8 @@ Public Class COMenuTests
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            Find(Of Button)(f, "B_Mindenki").PerformClick()
-                           Dialogs.Answer(Sub(d) COData.SaveAs(d, file))
-                           COData.Later(f, Sub() Find(Of Button)(f, "B_CreateTevDoc").PerformClick(), Sub() f.Close())
+                           Dialogs.Answer(Sub(d) PickFile(d, file, "Save"))
+                           Later(f, Sub() Find(Of Button)(f, "B_CreateTevDoc").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0106")
         Assert.Equal({"Kiss Éva (1980.02.02)"}, listed)
@@ -145,7 +141,7 @@ Public Class COMenuTests
                            list.Items(0).Checked = True
                            Dialogs.Answer(DialogResult.Yes)
                            Find(Of Control)(f, "UjBeoszt").Text = "Raktáros"
-                           COData.Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
+                           Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0502")
         Assert.Equal({"Kiss Éva (1980.02.02)", "Nagy Ilona (1985.03.03)"}, listed)
@@ -197,10 +193,6 @@ Public Class COMenuTests
         Assert.Equal({"R54321001 - Üzemorvosi (Győr, Fő tér 2.)"}, offered)
         Assert.Equal(2, App.LoggedInUser.Praxis)
         Assert.Equal("Második Rendelő", App.SzolgaltatoAdatok.Nev)
-    End Sub
-
-    Private Shared Sub Press(f As Control, name As String)
-        COCardTests.Press(f, name)
     End Sub
 
 End Class

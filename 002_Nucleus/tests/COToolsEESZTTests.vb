@@ -14,37 +14,14 @@ Public Class COToolsEESZTTests
     Private Shared Function Begin(ByRef co As Global.Nucleus.NucleusCO, ParamArray entries() As String) As EESZTServer
         Dialogs.Reset()
         co = BeginCO()
-        Dim s = New EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;222 222 220;Kiss Éva;1980.02.02"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
+        Return StandIn(COData.KissEva, entries)
     End Function
-
-    ''' <summary>Signs the doctor in to EESZT from the menu (Btn12) as a user does; returns the login window.</summary>
-    Private Shared Function LogIn(co As Global.Nucleus.NucleusCO) As AuthenticationForm
-        Click(co.MainMenu, "Btn12")
-        Dim f = CType(App.AppForms.EESZTLogin, AuthenticationForm)
-        All(f).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
-        Return f
-    End Function
-
-    Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
-    End Function
-
-    Private Shared Sub Press(f As Control, text As String)
-        All(f).OfType(Of Button)().First(Function(b) b.Text = text).PerformClick()
-    End Sub
 
     <Fact>
     Public Sub CO16_EESZTLogin_SignsTheDoctorIn()
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co)
-            Dim f = LogIn(co)
+            Dim f = SignIn(co.MainMenu)
             Dim signedIn = All(f).OfType(Of Label)().Any(Function(l) l.Text.StartsWith("Bejelentkezve: Dr. Teszt Elek (12345)"))
             f.Close()
             Assert.True(signedIn)
@@ -61,14 +38,14 @@ Public Class COToolsEESZTTests
             Dim listed As String() = Nothing
             Dialogs.Answer(Sub(w)
                                All(w).OfType(Of TextBox)().Single().Text = "A0800"
-                               COData.Later(w, Sub() Press(w, "Új bejelentés"),
-                                               Sub() Press(w, "Beküldés"),
-                                               Sub()
-                                                   listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
-                                                   w.Close()
-                                               End Sub)
+                               Later(w, Sub() PressCaption(w, "Új bejelentés"),
+                                        Sub() PressCaption(w, "Beküldés"),
+                                        Sub()
+                                            listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
+                                            w.Close()
+                                        End Sub)
                            End Sub)
-            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
+            Choose("Kiss")
             Click(co.MainMenu, "Btn0105")
             Assert.Equal({"Kiss Éva", "222 222 220", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
             Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
@@ -84,14 +61,14 @@ Public Class COToolsEESZTTests
             For Each d In {"Vezetői alkalmasság (B)", "Vezetői alkalmasság (C)"}
                 App.DBConn.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, 'rtf_Jogsi', 'Igazolás', @D, 0, @T, @T)", "@R", root, "@D", d, "@T", Date.Now)
             Next
-            LogIn(co)
+            SignIn(co.MainMenu)
             Click(co.MainMenu, "Btn0501")
             Dim docs = CType(App.AppForms.EDocuments, telroZo.Nucleus.Common.TreeNaplo)
             Assert.True(Dialogs.WaitFor(Function() docs.Tree.Items.Count = 2))
             Assert.All(docs.Tree.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal("Kiss Éva (1980.02.02)", i.SubItems(0).Text))
             docs.Tree.Items(0).Selected = True
             Dialogs.Answer(DialogResult.Yes)
-            All(docs).OfType(Of Button)().Single(Function(b) b.Name = "BtnAdd").PerformClick()
+            Press(docs, "BtnAdd")
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
             docs.Close()
         End Using
@@ -102,16 +79,16 @@ Public Class COToolsEESZTTests
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co)
             Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-            LogIn(co)
-            Dialogs.Answer(Sub(f) COData.Later(f, Sub()
-                                                      Dialogs.Answer(Sub(k) COData.ChooseInFinder(k, "Kiss"))
-                                                      Press(f, "Beteg...")
-                                                  End Sub,
-                                                  Sub()
-                                                      All(f).OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
-                                                      Press(f, "Gyorsteszt rögzítése")
-                                                      f.Close()
-                                                  End Sub))
+            SignIn(co.MainMenu)
+            Dialogs.Answer(Sub(f) Later(f, Sub()
+                                               Choose("Kiss")
+                                               PressCaption(f, "Beteg...")
+                                           End Sub,
+                                           Sub()
+                                               All(f).OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
+                                               PressCaption(f, "Gyorsteszt rögzítése")
+                                               f.Close()
+                                           End Sub))
             Click(co.MainMenu, "Btn0311")
             Assert.Contains("EREDMENY=""Pozitív""", App.DBConn.GetDataXML(root, "RAT"))
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RT" AndAlso x.ToString().Contains("Pozitív"))))
@@ -123,16 +100,16 @@ Public Class COToolsEESZTTests
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co, "COVID;222 222 220;Vizsgalat=PCR;Eredmeny=Negatív", "COVID;222 222 220;Vizsgalat=Antigén;Eredmeny=Pozitív")
             COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-            LogIn(co)
+            SignIn(co.MainMenu)
             Dim found As String() = Nothing
-            Dialogs.Answer(Sub(f) COData.Later(f, Sub()
-                                                      Dialogs.Answer(Sub(k) COData.ChooseInFinder(k, "Kiss"))
-                                                      Press(f, "Beteg...")
-                                                  End Sub,
-                                                  Sub()
-                                                      found = All(f).OfType(Of QueryPanel)().Single().List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Eredmeny).ToArray()
-                                                      f.Close()
-                                                  End Sub))
+            Dialogs.Answer(Sub(f) Later(f, Sub()
+                                               Choose("Kiss")
+                                               PressCaption(f, "Beteg...")
+                                           End Sub,
+                                           Sub()
+                                               found = All(f).OfType(Of QueryPanel)().Single().List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Eredmeny).ToArray()
+                                               f.Close()
+                                           End Sub))
             Click(co.MainMenu, "Btn0399")
             Assert.Equal({"Negatív", "Pozitív"}, found.OrderBy(Function(x) x))
         End Using
@@ -142,15 +119,15 @@ Public Class COToolsEESZTTests
     Public Sub CO14_ContractsSearch_ListsTheProvidersContracts()
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co, "SZERZODES;E12345;Nev=Teszt Háziorvosi Praxis;Tipus=Foglalkozás-egészségügy", "SZERZODES;E12346;Nev=Szomszéd Praxis;Tipus=Háziorvos")
-            LogIn(co)
+            SignIn(co.MainMenu)
             Dim found As String() = Nothing
-            Dialogs.Answer(Sub(f) COData.Later(f, Sub()
-                                                      Dim q = All(f).OfType(Of QueryPanel)().Single()
-                                                      q.Term = "1234"
-                                                      Press(f, "Keresés")
-                                                      found = q.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Nev).ToArray()
-                                                      f.Close()
-                                                  End Sub))
+            Dialogs.Answer(Sub(f) Later(f, Sub()
+                                               Dim q = All(f).OfType(Of QueryPanel)().Single()
+                                               q.Term = "1234"
+                                               PressCaption(f, "Keresés")
+                                               found = q.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Nev).ToArray()
+                                               f.Close()
+                                           End Sub))
             Click(co.MainMenu, "Btn0606")
             Assert.Equal({"Szomszéd Praxis", "Teszt Háziorvosi Praxis"}, found.OrderBy(Function(x) x))
         End Using

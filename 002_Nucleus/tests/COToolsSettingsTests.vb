@@ -26,18 +26,9 @@ Public Class COToolsSettingsTests
         If failed IsNot Nothing Then Throw New Exception("The settings dialog's work failed", failed)
     End Sub
 
-    ''' <summary>Clicks the dialog's button of that name once its page is chosen.</summary>
-    Private Shared Sub Press(f As Control, name As String)
-        COCardTests.Press(f, name)
-    End Sub
-
-    Private Shared Function Field(Of T As Control)(f As Control, name As String) As T
-        Return CType(f.Controls.Find(name, True).Single(), T)
-    End Function
-
     ''' <summary>Unlocks the administrator's tools with the password the installation stores.</summary>
     Private Shared Sub AdminLogin(f As Form)
-        Field(Of TextBox)(f, "AdminPWD").Text = "rendszergazda"
+        Find(Of TextBox)(f, "AdminPWD").Text = "rendszergazda"
         Press(f, "B_AdminLogin")
     End Sub
 
@@ -56,8 +47,8 @@ Public Class COToolsSettingsTests
         App.AppConfigFile = "Nucleus.config"
         Try
             InSettings(co, Sub(f)
-                               Field(Of TextBox)(f, "ArchiveFolder").Text = arch
-                               Field(Of TextBox)(f, "SzolgTelefon").Text = "06 1 234 5678"
+                               Find(Of TextBox)(f, "ArchiveFolder").Text = arch
+                               Find(Of TextBox)(f, "SzolgTelefon").Text = "06 1 234 5678"
                                Press(f, "OK_Button")
                            End Sub)
             Assert.Equal(arch, XDocument.Load(Path.Combine(App.AppDataFolder, "Nucleus.config")).Root.Element("ArchFolder").Value)
@@ -78,12 +69,9 @@ Public Class COToolsSettingsTests
                                "<Orvos PECSET=""12345"" NEV=""Dr. Teszt Elek"" /></Licensz>")
         Dim provider = ""
         InSettings(co, Sub(f)
-                           Dialogs.Answer(Sub(d)
-                                              d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = lic
-                                              d.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
-                                          End Sub)
+                           Dialogs.Answer(Sub(d) PickFile(d, lic))
                            Press(f, "B_LoadLicence")
-                           provider = Field(Of TextBox)(f, "SzolgNeve").Text
+                           provider = Find(Of TextBox)(f, "SzolgNeve").Text
                        End Sub)
         Assert.Contains("Licenszfájl olvasása: A licenszfájl korrupt!", Dialogs.Messages)
         Assert.Contains("Licenszfájl hiba: A megadott licenszfájl a kiválasztott adatbázishoz nem használható", Dialogs.Messages)
@@ -100,10 +88,7 @@ Public Class COToolsSettingsTests
         InSettings(co, Sub(f)
                            Press(f, "B_DBConn")
                            Dialogs.Answer(DialogResult.Yes)
-                           Dialogs.Answer(Sub(d)
-                                              CType(d.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(d), FolderBrowserDialog).SelectedPath = folder
-                                              d.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
-                                          End Sub)
+                           Dialogs.Answer(Sub(d) PickFolder(d, folder))
                            Press(f, "B_DBBackup")
                        End Sub)
         Assert.Contains("Csatlakozás az adatbázishoz: Az adatbázis csatlakozás sikerült", Dialogs.Messages)
@@ -128,7 +113,7 @@ Public Class COToolsSettingsTests
                            Dim tools = {"B_Config", "B_CreateDocs", "B_KorrAdmin", "B_FEOR", "RGTools"}
                            AdminLogin(f)
                            unlocked = tools.Select(Function(t) f.Controls.Find(t, True).Single().Enabled).ToArray()
-                           Field(Of TextBox)(f, "AdminPWD").Text = "tévedés"
+                           Find(Of TextBox)(f, "AdminPWD").Text = "tévedés"
                            Press(f, "B_AdminLogin")
                            relocked = tools.Select(Function(t) f.Controls.Find(t, True).Single().Enabled).ToArray()
                        End Sub)
@@ -172,17 +157,17 @@ Public Class COToolsSettingsTests
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         App.DBConn.RunSqlCmd($"UPDATE Data SET XML='<Record MUNKALTATO=""Gyár Kft."" DIVIZIO=""Gyártás"" MUNKAHELY=""Üzem"" />' WHERE RecordType='DolgMunkh' AND Root={root}")
         InSettings(co, Sub(f)
-                           Dialogs.Answer(Sub(k) COData.Later(k, Sub()
-                                                                     Dialogs.Answer(Sub(d) COData.ChooseInFinder(d, "Kiss"))
-                                                                     Press(k, "B_DolgSel")
-                                                                 End Sub,
-                                                                 Sub()
-                                                                     Field(Of RadioButton)(k, "OP3").Checked = True
-                                                                     Dim list = Field(Of ComboBox)(k, "NewMunktato")
-                                                                     list.SelectedItem = list.Items.Cast(Of Object)().Single(Function(i) i.ToString().Contains("Bánya"))
-                                                                     Press(k, "Button1")
-                                                                     k.Close()
-                                                                 End Sub))
+                           Dialogs.Answer(Sub(k) Later(k, Sub()
+                                                              Choose("Kiss")
+                                                              Press(k, "B_DolgSel")
+                                                          End Sub,
+                                                          Sub()
+                                                              Find(Of RadioButton)(k, "OP3").Checked = True
+                                                              Dim list = Find(Of ComboBox)(k, "NewMunktato")
+                                                              list.SelectedItem = list.Items.Cast(Of Object)().Single(Function(i) i.ToString().Contains("Bánya"))
+                                                              Press(k, "Button1")
+                                                              k.Close()
+                                                          End Sub))
                            Press(f, "B_KORR")
                        End Sub)
         Assert.Contains("Korrekciók: A korrekció végrehajtva.", Dialogs.Messages)
@@ -236,7 +221,7 @@ Public Class COToolsSettingsTests
         InSettings(co, Sub(f)
                            AdminLogin(f)
                            Dialogs.Answer(Sub(m)
-                                              Field(Of ListView)(m, "MunkaltatokList").Items(0).Selected = True
+                                              Find(Of ListView)(m, "MunkaltatokList").Items(0).Selected = True
                                               Press(m, "B_OK")
                                           End Sub)
                            Press(f, "B_CreateDocs")
@@ -245,46 +230,21 @@ Public Class COToolsSettingsTests
         Assert.Empty(Application.OpenForms.OfType(Of telroZo.Common.nedForms.nedForm)())
     End Sub
 
-    ''' <summary>Clicks the button of that caption in the window.</summary>
-    Private Shared Sub PressCaption(f As Control, caption As String)
-        For Each c As Control In f.Controls
-            If TypeOf c Is Button AndAlso c.Text = caption Then
-                CType(c, Button).PerformClick()
-                Return
-            End If
-        Next
-        For Each c As Control In f.Controls
-            If c.Controls.Count > 0 AndAlso Descendants(c).Any(Function(b) TypeOf b Is Button AndAlso b.Text = caption) Then
-                PressCaption(c, caption)
-                Return
-            End If
-        Next
-    End Sub
-
-    Private Shared Iterator Function Descendants(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In Descendants(x)
-                Yield y
-            Next
-        Next
-    End Function
-
     <Fact>
     Public Sub CO20_Settings_Templates_TheDocumentTemplateAndTheMacroAreStored()
         Dialogs.Reset()
         Dim co = BeginCO()
         InSettings(co, Sub(f)
                            Dialogs.Answer(Sub(t)
-                                              CType(Gate.Field(t, "_name"), TextBox).Text = "Alkalmas"
-                                              CType(Gate.Field(t, "_box"), RichTextBox).Text = "A munkavállaló a munkakörre alkalmas."
-                                              COData.Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
+                                              CType(Field(t, "_name"), TextBox).Text = "Alkalmas"
+                                              CType(Field(t, "_box"), RichTextBox).Text = "A munkavállaló a munkakörre alkalmas."
+                                              Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
                                           End Sub)
                            Press(f, "B_RTF_Sablonok")
                            Dialogs.Answer(Sub(m)
-                                              CType(Gate.Field(m, "_name"), TextBox).Text = "Látásvizsgálat"
-                                              CType(Gate.Field(m, "_vizsg"), CheckBox).Checked = True
-                                              CType(Gate.Field(m, "_text"), TextBox).Text = "Látásélesség: "
+                                              CType(Field(m, "_name"), TextBox).Text = "Látásvizsgálat"
+                                              CType(Field(m, "_vizsg"), CheckBox).Checked = True
+                                              CType(Field(m, "_text"), TextBox).Text = "Látásélesség: "
                                               PressCaption(m, "Mentés")
                                               m.Close()
                                           End Sub)
@@ -302,7 +262,7 @@ Public Class COToolsSettingsTests
         Dim listed As String() = Nothing
         InSettings(co, Sub(f)
                            Dialogs.Answer(Sub(d)
-                                              Dim list = Descendants(d).OfType(Of ListView)().Single()
+                                              Dim list = All(d).OfType(Of ListView)().Single()
                                               listed = list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
                                               list.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(1).Text = "rtf_Beutaló").Checked = False
                                               PressCaption(d, "Mentés")
@@ -331,7 +291,7 @@ Public Class COToolsSettingsTests
                                                                  Next
                                                                  d.BeginInvoke(Sub() PressCaption(d, "Mentés"))
                                                              End Sub)
-                                              COData.Later(r, Sub() PressCaption(r, "Új sablon"), Sub() r.Close())
+                                              Later(r, Sub() PressCaption(r, "Új sablon"), Sub() r.Close())
                                           End Sub)
                            Press(f, "B_Recept_Sablonok")
                        End Sub)
@@ -346,10 +306,10 @@ Public Class COToolsSettingsTests
         Dim co = BeginCO()
         InSettings(co, Sub(f)
                            Dialogs.Answer(Sub(t)
-                                              CType(Gate.Field(t, "_lists"), ComboBox).Text = "PANASZOK"
-                                              CType(Gate.Field(t, "_code"), TextBox).Text = "Hátfájás"
-                                              CType(Gate.Field(t, "_value"), TextBox).Text = "Ágyéki hátfájás, mozgásra fokozódik."
-                                              COData.Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
+                                              CType(Field(t, "_lists"), ComboBox).Text = "PANASZOK"
+                                              CType(Field(t, "_code"), TextBox).Text = "Hátfájás"
+                                              CType(Field(t, "_value"), TextBox).Text = "Ágyéki hátfájás, mozgásra fokozódik."
+                                              Later(t, Sub() PressCaption(t, "Mentés"), Sub() t.Close())
                                           End Sub)
                            Press(f, "B_Sablonok")
                        End Sub)
@@ -370,7 +330,7 @@ Public Class COToolsSettingsTests
                                               d.Controls.Find("Sql", True).Single().Text = "SELECT TAJ FROM TAJ ORDER BY TAJ"
                                               Press(d, "Run")
                                               status = d.Controls.Find("Status", True).Single().Text
-                                              rows = Field(Of DataGridView)(d, "Result").Rows.Count
+                                              rows = Find(Of DataGridView)(d, "Result").Rows.Count
                                               d.Close()
                                           End Sub)
                            Press(f, "B_RunSQLCMD")

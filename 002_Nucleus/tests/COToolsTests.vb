@@ -10,36 +10,17 @@ Imports Xunit
 ''' </summary>
 Public Class COToolsTests
 
-    Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
-    End Function
-
-    Private Shared Sub Press(f As Control, text As String)
-        All(f).OfType(Of Button)().First(Function(b) b.Text = text).PerformClick()
-    End Sub
-
-    ''' <summary>Answers an open-file dialog with the file.</summary>
-    Private Shared Sub PickFile(d As Form, file As String)
-        d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso Not c.Items.Contains(c.Text)).Text = file
-        Press(d, "Open")
-    End Sub
-
     ''' <summary>Opens the window of the menu entry, presses its button, answers the file dialog with the file and returns the window's log.</summary>
     Private Shared Function RunImport(co As Global.Nucleus.NucleusCO, entry As String, button As String, answer As Action(Of Form)) As String
         Dim log = ""
-        Dialogs.Answer(Sub(f) COData.Later(f, Sub()
-                                                  Dialogs.Answer(answer)
-                                                  Press(f, button)
-                                              End Sub,
-                                              Sub()
-                                                  log = All(f).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
-                                                  f.Close()
-                                              End Sub))
+        Dialogs.Answer(Sub(f) Later(f, Sub()
+                                           Dialogs.Answer(answer)
+                                           PressCaption(f, button)
+                                       End Sub,
+                                       Sub()
+                                           log = All(f).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
+                                           f.Close()
+                                       End Sub))
         Click(co.MainMenu, entry)
         Return log
     End Function
@@ -54,8 +35,8 @@ Public Class COToolsTests
             File.WriteAllLines(results.File, {$"222222220;{Today:yyyy.MM.dd};Glükóz;5.4;mmol/l", $"222222220;{Today:yyyy.MM.dd};Koleszterin;4.9;mmol/l", $"123456788;{Today:yyyy.MM.dd};Glükóz;6.1;mmol/l"})
             Click(co.MainMenu, "Btn23")
             Dim w = CType(App.AppForms.EMedworksKomm, Form)
-            Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-            Press(w, "Páciens...")
+            Choose("Kiss")
+            PressCaption(w, "Páciens...")
             Dim answer = All(w).OfType(Of TextBox)().First(Function(t) t.Multiline).Text
             w.Close()
             Assert.Contains("Glükóz", answer)
@@ -165,10 +146,7 @@ Public Class COToolsTests
         Directory.CreateDirectory(folder)
         File.WriteAllText(Path.Combine(folder, "222222220_laborlelet.pdf"), "%PDF-1.4 lelet")
         File.WriteAllText(Path.Combine(folder, "ismeretlen.pdf"), "%PDF-1.4")
-        RunImport(co, "DOKIMP", "Mappa beolvasása...", Sub(d)
-                                                            CType(d.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(d), FolderBrowserDialog).SelectedPath = folder
-                                                            Press(d, "OK")
-                                                        End Sub)
+        RunImport(co, "DOKIMP", "Mappa beolvasása...", Sub(d) PickFolder(d, folder))
         Assert.Equal("laborlelet", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={root}")))
         Assert.True(File.Exists(Path.Combine(folder, "Beolvasva", "222222220_laborlelet.pdf")))
         Assert.True(File.Exists(Path.Combine(folder, "ismeretlen.pdf")))

@@ -12,20 +12,8 @@ Public Class MDAdminCardTests
 
     ''' <summary>A new exam sheet of Minta Mária, opened from the menu.</summary>
     Private Shared Function NewSheet(md As Global.Nucleus.NucleusMD, ByRef root As Long) As nedForm
-        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Choose("Minta")
-        Click(md.MainMenu, "Btn0301")
-        Return Card("VizsgalatiLap")
+        Return NewCard(md, "Btn0301", "VizsgalatiLap", root)
     End Function
-
-    ''' <summary>Turns the card to the page that shows the panel, as the user clicks its tab.</summary>
-    Private Shared Sub Turn(card As nedForm, panel As String)
-        Dim page = card.FindPanel(panel).Parent
-        While TypeOf page IsNot TabPage
-            page = page.Parent
-        End While
-        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-    End Sub
 
     ''' <summary>Fills the next panel dialog with the values and presses its OK.</summary>
     Private Shared Sub FillDialog(ParamArray values As (Name As String, Value As String)())
@@ -43,7 +31,7 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
@@ -85,7 +73,7 @@ Public Class MDAdminCardTests
             Click(md.MainMenu, "Btn02")
             Dim master = Card("Torzskarton")
             FillDialog(("DATUM", "2024.03.05"), ("Oltóanyag", "Tetanus"), ("OLT_A_SZ", "T42"))
-            Turn(master, "VEDOOLTASOK")
+            Turn(master.FindPanel("VEDOOLTASOK"))
             Press(master, "_UJOLTAS")
             Assert.Contains("Oltóanyag=""Tetanus""", App.DBConn.GetDataXML(root, "Oltasok"))
             Dim list = CType(master.FindPanel("VEDOOLTASOK").GetControl("_OLTASOK"), ListView)
@@ -155,7 +143,7 @@ Public Class MDAdminCardTests
             Dim root As Long
             Dim sheet = NewSheet(md, root)
             Press(sheet, "BtnSave")
-            Turn(sheet, "GYOGYSZERELES")
+            Turn(sheet.FindPanel("GYOGYSZERELES"))
             Dialogs.Answer(Sub(f)
                                For Each v In {("TTT", "123456789"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1"), ("DOZIS", "3x1")}
                                    f.Controls(v.Item1).Text = v.Item2
@@ -176,12 +164,12 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
                 Dim rids = {Prescription(sheet, "Algopyrin 500 mg tabletta"), Prescription(sheet, "Rubophen 500 mg tabletta")}
-                Turn(sheet, "GYOGYSZERELES")
+                Turn(sheet.FindPanel("GYOGYSZERELES"))
                 Press(sheet, "_RCPTSEND")
                 Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
                 Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
@@ -197,19 +185,19 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
                 Dim rid = Prescription(sheet, "Algopyrin 500 mg tabletta")
-                Turn(sheet, "GYOGYSZERELES")
+                Turn(sheet.FindPanel("GYOGYSZERELES"))
                 Press(sheet, "_RCPTSEND")
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RS", rid, True)))
                 Dialogs.Answer(Sub(f)
                                    f.Controls.OfType(Of ListView)().Single().Items(0).Checked = True
                                    Dialogs.Answer(DialogResult.Yes)
                                    f.BeginInvoke(Sub()
-                                                     MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Visszavonás").PerformClick()
+                                                     PressCaption(f, "Visszavonás")
                                                      f.Close()
                                                  End Sub)
                                End Sub)
@@ -248,13 +236,13 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
                 Press(sheet, "BtnPrint")
                 Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                SaveDocument(doc)
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("ES", sheet.RecID, True)))
                 Dim sent = s.Submissions.Single(Function(t) t.@Type = "ES").Element("Record")
                 Assert.Equal("111 111 110", sent.@TAJ)
@@ -274,7 +262,7 @@ Public Class MDAdminCardTests
         App.DBConn.SetConfig("ForceEESZT", "true")
         Run(md, "EESZTInit")
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 Choose("Minta")
                 Click(md.MainMenu, "Btn0321")
@@ -309,13 +297,13 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 Dim lap = EarlierSheet(root)
                 Choose("Minta")
                 Click(md.MainMenu, "Btn02")
                 Dim master = Card("Torzskarton")
-                Turn(master, "MEGJELENESEK")
+                Turn(master.FindPanel("MEGJELENESEK"))
                 Dim table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
                 table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
                 PickMenu(table, "eKatalógus bejegyzés (újra)küldése")
@@ -332,12 +320,12 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 Choose("Minta")
                 Click(md.MainMenu, "Btn02")
                 Dim master = Card("Torzskarton")
-                Turn(master, "EPROFIL")
+                Turn(master.FindPanel("EPROFIL"))
                 Dialogs.Answer(Sub(f)
                                    Dim body = f.Controls.OfType(Of FlowLayoutPanel)().Single()
                                    body.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Penicillin"
@@ -357,13 +345,13 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md, "RECEPT;111 111 110;GYNEV=Algopyrin;EID=R1", "RECEPT;111 111 110;GYNEV=Rubophen;EID=R2")
+            Using s = SignedIn(md.MainMenu, MintaMaria, "RECEPT;111 111 110;GYNEV=Algopyrin;EID=R1", "RECEPT;111 111 110;GYNEV=Rubophen;EID=R2")
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
-                Turn(sheet, "GYOGYSZERELES")
+                Turn(sheet.FindPanel("GYOGYSZERELES"))
                 PickMenu(CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_ALL_GYOGYSZEREK"), Controls.nedTableView), "Gyógyszerfelírások lekérdezése (saját és egyéb szolgáltatók receptjei)")
                 Dim w = Application.OpenForms.OfType(Of eHRComm)().Single()
-                Dim p = MDAdminTests.All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of QueryPanel)().Single()
+                Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of QueryPanel)().Single()
                 Assert.Equal({"Algopyrin", "Rubophen"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@GYNEV))
             End Using
         Finally
@@ -376,19 +364,19 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = MDAdminTests.SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
                 Dialogs.Answer(Sub(f)
                                    Dim tree = f.Controls.OfType(Of TreeView)().Single()
                                    tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
-                                   MDAdminTests.All(f).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                                   PressCaption(f, "Kiválaszt")
                                End Sub)
                 Press(sheet, "_UJIRAT")
                 Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
                 Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
-                doc.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+                SaveDocument(doc)
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
                 Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
                 Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
@@ -430,8 +418,8 @@ Public Class MDAdminCardTests
             Choose("Minta")
             Click(md.MainMenu, "Btn02")
             Dim master = Card("Torzskarton")
-            Turn(master, "DOKUMENTUMOK")
-            Dialogs.Answer(Sub(f) MDAdminTests.PickFile(f, scanned))
+            Turn(master.FindPanel("DOKUMENTUMOK"))
+            Dialogs.Answer(Sub(f) PickFile(f, scanned))
             Dialogs.Answer(Sub(f) CType(f.AcceptButton, Button).PerformClick())
             Press(master, "_DOKSCAN")
             Dim table = CType(master.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), Controls.nedTableView)
@@ -507,7 +495,7 @@ Public Class MDAdminCardTests
             Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
             ' 76 years: 4 points, BMI 31.1: 3 points, a woman's waist of 100 cm: 4 points.
             Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) report.GetReportElement(n).Text))
-            report.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.OfType(Of ToolStripItem)()).Single(Function(b) b.Text = "Mentés").PerformClick()
+            SaveDocument(report)
             Dim rep = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND Parent={sheet.RecID} AND ReportName='FINDRISC2'")
             Assert.Contains("PT2=""3""", App.DBConn.GetDataXML($"ID={rep}"))
         Finally
@@ -627,7 +615,7 @@ Public Class MDAdminCardTests
             Dim root As Long
             Dim sheet = NewSheet(md, root)
             Press(sheet, "BtnSave")
-            Turn(sheet, "ONKOCYT")
+            Turn(sheet.FindPanel("ONKOCYT"))
             Press(sheet, "_BT1")
             Dim p = sheet.FindPanel("ONKOCYT")
             Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
@@ -652,7 +640,7 @@ Public Class MDAdminCardTests
             Choose("Minta")
             Click(md.MainMenu, "Btn0301")
             Dim sheet = Card("VizsgalatiLap")
-            Turn(sheet, "NGYINFO")
+            Turn(sheet.FindPanel("NGYINFO"))
             Dim info = sheet.FindPanel("NGYINFO")
             Assert.Equal({"2026.01.01", "Pirula"}, {info.GetControlValue("UTMENS"), info.GetControlValue("ANTCP")})
             Dim lmp = Today.AddDays(-40).ToString("yyyy.MM.dd")

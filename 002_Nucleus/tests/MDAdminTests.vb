@@ -101,13 +101,13 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = SignedIn(md, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
+            Using s = SignedIn(md.MainMenu, MintaMaria, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
                 Click(md.MainMenu, "EHRDLR")
                 Dim w = Application.OpenForms.OfType(Of EESZT.eHRComm)().Single()
                 Try
                     Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of EESZT.QueryPanel)().Single()
                     p.Term = "111 111 110"
-                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    PressCaption(p, "Keresés")
                     Assert.Equal({"K1", "K2"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@EID))
                 Finally
                     w.Close()
@@ -123,13 +123,13 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = SignedIn(md, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
+            Using s = SignedIn(md.MainMenu, MintaMaria, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
                 Click(md.MainMenu, "EBEUT")
                 Dim w = Application.OpenForms.OfType(Of EESZT.eBeutSearch)().Single()
                 Try
                     Dim p = All(w).OfType(Of EESZT.QueryPanel)().Single()
                     p.Term = "111 111 110"
-                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    PressCaption(p, "Keresés")
                     Assert.Equal({"Dr. Küldő", "Dr. Más"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Bekuldo))
                 Finally
                     w.Close()
@@ -192,7 +192,7 @@ Public Class MDAdminTests
             App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({lap}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}')")
             ' The sheet's catalogue entry waits in the queue (saved while not signed in to EESZT).
             Assert.True(EESZT.EESZTService.QueueTask("KS", lap, 0))
-            Using s = SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
                 Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
                 Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
@@ -226,21 +226,6 @@ Public Class MDAdminTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
-    ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.
-    ''' </summary>
-    Friend Shared Function SignedIn(md As Global.Nucleus.NucleusMD, ParamArray entries As String()) As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Click(md.MainMenu, "Btn12")
-        Dim login = Application.OpenForms.OfType(Of EESZT.AuthenticationForm)().Single()
-        All(login).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
-        login.Close()
-        Return s
-    End Function
-
-
     ''' <summary>A patient as the master card stores one: the root, the personal data, the TAJ link.</summary>
     Private Shared Function NewPatient(family As String, given As String, taj As String, born As String) As Long
         Dim root = App.DBConn.RunSqlAddRecord("Regiszter", 1, "1", 0, 0, "<Record />")
@@ -249,21 +234,6 @@ Public Class MDAdminTests
         App.DBConn.RunSqlCmd($"INSERT INTO TAJ (Root, TAJ) VALUES ({root}, '{taj}')")
         App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({root}, {root}, 'Törzskarton', '{Today:yyyyMMdd}')")
         Return root
-    End Function
-
-    ''' <summary>Picks the file in the open-file dialog as a user does: types its path and clicks Open.</summary>
-    Friend Shared Sub PickFile(dialog As Form, file As String)
-        All(dialog).OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = file
-        All(dialog).OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
-    End Sub
-
-    Friend Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
     End Function
 
 End Class

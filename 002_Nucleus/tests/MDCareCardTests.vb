@@ -93,14 +93,6 @@ Public Class MDCareCardTests
         End Try
     End Sub
 
-    ''' <summary>Opens the card of a menu item for a new patient (chosen in the search), as a user does.</summary>
-    Private Shared Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
-        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Choose("Minta")
-        Click(md.MainMenu, item)
-        Return MDCarePatients.Card(resource)
-    End Function
-
     <Fact>
     Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
         Dialogs.Reset()
@@ -195,7 +187,7 @@ Public Class MDCareCardTests
         Try
             Dim root As Long
             Dim master = NewCard(md, "Btn02", "Torzskarton", root)
-            PressOn(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
+            Press(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
             Dim card = MDCarePatients.Card("Novernaplo")
             Assert.Equal("Minta Mária (1950.01.01)", card.Text)
             card.FindPanel("NOVERNAPLO").SetControlValue("BEJEGYZES", "Vérnyomásmérés")

@@ -10,25 +10,16 @@ Imports Xunit
 ''' </summary>
 Public Class MDCareDocumentTests
 
-    Private Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
-    End Function
-
     ''' <summary>Answers the template list: the template of that title, or the extra button of that text.</summary>
     Private Shared Sub Template(title As String)
         Dialogs.Answer(Sub(f)
                            Dim list = All(f).OfType(Of ListView)().Single()
                            Dim item = list.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(i) i.Text = title)
                            If item Is Nothing Then
-                               All(f).OfType(Of Button)().Single(Function(b) b.Text = title).PerformClick()
+                               PressCaption(f, title)
                            Else
                                item.Selected = True
-                               All(f).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                               PressCaption(f, "Kiválaszt")
                            End If
                        End Sub)
     End Sub
@@ -67,7 +58,7 @@ Public Class MDCareDocumentTests
             Template("Boríték nyomtatás")
             Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                     sender = All(f).OfType(Of TextBox)().ElementAt(1).Text
-                                                    All(f).OfType(Of Button)().Single(Function(b) b.Text = "Nyomtatás").PerformClick()
+                                                    PressCaption(f, "Nyomtatás")
                                                     f.Close()
                                                 End Sub))
             Click(md.MainMenu, "Btn05")
@@ -93,7 +84,7 @@ Public Class MDCareDocumentTests
                                Dim p = CType(f, PanelDialog).GetDialogPanel()
                                p.SetControlValue("IGSZAM", "IG-2024/7")
                                CType(p.GetControl("GYLIST"), ListView).Items(0).Checked = True
-                               All(f).OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                               PressCaption(f, "OK")
                            End Sub)
             Click(md.MainMenu, "Btn05")
             Dim report = App.FormMgr.Forms.OfType(Of nedReportForm)().Single(Function(r) r.ReportName = "GyKivIg")

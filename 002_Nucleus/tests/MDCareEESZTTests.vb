@@ -9,38 +9,14 @@ Imports Xunit
 ''' </summary>
 Public Class MDCareEESZTTests
 
-    ''' <summary>The stand-in knowing the doctor and the patient (with the given entries); its address in EESZTURL.</summary>
-    Private Shared Function StandIn(ParamArray entries() As String) As EESZTServer
-        Dim s = New EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Return s
-    End Function
-
-    ''' <summary>Logs the doctor in to EESZT from the menu (Btn12) as a user does; returns the login window.</summary>
-    Private Shared Function LogIn(md As Global.Nucleus.NucleusMD) As AuthenticationForm
-        Click(md.MainMenu, "Btn12")
-        Dim f = CType(App.AppForms.EESZTLogin, AuthenticationForm)
-        Controls(f).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
-        Return f
-    End Function
-
-    Private Shared Iterator Function Controls(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In Controls(x)
-                Yield y
-            Next
-        Next
-    End Function
-
     <Fact>
     Public Sub MD27_EESZTLogin_SignsInAndOpensTheMenusSearch()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn()
-                Dim f = LogIn(md)
-                Assert.Contains(Controls(f).OfType(Of Label)(), Function(l) l.Text.StartsWith("Bejelentkezve: Dr. Teszt Elek (12345)"))
+            Using server = StandIn(MintaMaria)
+                Dim f = SignIn(md.MainMenu)
+                Assert.Contains(All(f).OfType(Of Label)(), Function(l) l.Text.StartsWith("Bejelentkezve: Dr. Teszt Elek (12345)"))
                 f.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single().DropDownItems("EBEUQRY").PerformClick()
                 Assert.IsType(Of eBeutSearch)(App.AppForms.EBEUSrc)
                 Assert.True(CType(App.AppForms.EBEUSrc, Form).Visible)
@@ -55,14 +31,14 @@ Public Class MDCareEESZTTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn()
+            Using server = StandIn(MintaMaria)
                 Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-                LogIn(md)
+                SignIn(md.MainMenu)
                 Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                         Choose("Minta")
-                                                        Controls(f).OfType(Of Button)().Single(Function(b) b.Text = "Beteg...").PerformClick()
-                                                        Controls(f).OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
-                                                        Controls(f).OfType(Of Button)().Single(Function(b) b.Text = "Gyorsteszt rögzítése").PerformClick()
+                                                        PressCaption(f, "Beteg...")
+                                                        All(f).OfType(Of ComboBox)().Single().SelectedItem = "Pozitív"
+                                                        PressCaption(f, "Gyorsteszt rögzítése")
                                                         f.Close()
                                                     End Sub))
                 Click(md.MainMenu, "Btn0311")
@@ -79,14 +55,14 @@ Public Class MDCareEESZTTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn("COVID;111 111 110;Vizsgalat=PCR;Eredmeny=Negatív", "COVID;111 111 110;Vizsgalat=Antigén;Eredmeny=Pozitív")
+            Using server = StandIn(MintaMaria, "COVID;111 111 110;Vizsgalat=PCR;Eredmeny=Negatív", "COVID;111 111 110;Vizsgalat=Antigén;Eredmeny=Pozitív")
                 Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-                LogIn(md)
+                SignIn(md.MainMenu)
                 Dim found As String() = Nothing
                 Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                         Choose("Minta")
-                                                        Controls(f).OfType(Of Button)().Single(Function(b) b.Text = "Beteg...").PerformClick()
-                                                        found = Controls(f).OfType(Of QueryPanel)().Single().List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Eredmeny).ToArray()
+                                                        PressCaption(f, "Beteg...")
+                                                        found = All(f).OfType(Of QueryPanel)().Single().List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Eredmeny).ToArray()
                                                         f.Close()
                                                     End Sub))
                 Click(md.MainMenu, "Btn0399")
@@ -102,13 +78,13 @@ Public Class MDCareEESZTTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn("NYILATKOZAT;111 111 110;Tipus=Közgyógyellátás", "NYILATKOZAT;111 111 110;Tipus=Ápolási díj")
-                LogIn(md)
+            Using server = StandIn(MintaMaria, "NYILATKOZAT;111 111 110;Tipus=Közgyógyellátás", "NYILATKOZAT;111 111 110;Tipus=Ápolási díj")
+                SignIn(md.MainMenu)
                 Dim found As String() = Nothing
                 Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                        Dim q = Controls(f).OfType(Of QueryPanel)().Single()
+                                                        Dim q = All(f).OfType(Of QueryPanel)().Single()
                                                         q.Term = "111111110"
-                                                        Controls(f).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                                                        PressCaption(f, "Keresés")
                                                         found = q.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Tipus).ToArray()
                                                         f.Close()
                                                     End Sub))
@@ -125,19 +101,19 @@ Public Class MDCareEESZTTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn()
+            Using server = StandIn(MintaMaria)
                 Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 For Each d In {"Iskolai igazolás (torna)", "Iskolai igazolás (tábor)"}
                     App.DBConn.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, 'rtf_Iga', 'Igazolás', @D, 0, @T, @T)", "@R", root, "@D", d, "@T", Date.Now)
                 Next
-                LogIn(md)
+                SignIn(md.MainMenu)
                 Click(md.MainMenu, "Btn0501")
                 Dim docs = CType(App.AppForms.EDocuments, telroZo.Nucleus.Common.TreeNaplo)
                 Assert.True(Dialogs.WaitFor(Function() docs.Tree.Items.Count = 2))
                 Assert.All(docs.Tree.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal("Minta Mária (1950.01.01)", i.SubItems(0).Text))
                 docs.Tree.Items(0).Selected = True
                 Dialogs.Answer(DialogResult.Yes)
-                Controls(docs).OfType(Of Button)().Single(Function(b) b.Name = "BtnAdd").PerformClick()
+                Press(docs, "BtnAdd")
                 Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
             End Using
         Finally
@@ -150,7 +126,7 @@ Public Class MDCareEESZTTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using server = StandIn()
+            Using server = StandIn(MintaMaria)
                 ' The cytology laboratory the requests go to, as the settings store it.
                 App.DBConn.RunSqlCmd("INSERT INTO Config (ConfigPar, ResourceName, Version) VALUES ('CYTOHIS', '654321001', 654321)")
                 Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
@@ -161,13 +137,13 @@ Public Class MDCareEESZTTests
                 Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Cytológiai kérőlap", root, sheet, "<Record text=""{\rtf1 Kérőlap}"" />")
                 Dim doc = App.DBConn.DBClient.RunSqlCmdID("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, @P, @Rep, 0, 'rtf_cyto14', 1, 'Cytológiai kérőlap', 'Kérőlap', 0, @T, @T)",
                                                           "@R", root, "@P", sheet, "@Rep", rep, "@T", Date.Now)
-                LogIn(md)
+                SignIn(md.MainMenu)
                 Click(md.MainMenu, "Btn0106")
                 Dim naplo = CType(App.AppForms.OnkocytNaplo, telroZo.Nucleus.Common.Naplo)
                 Assert.True(Dialogs.WaitFor(Function() naplo.Grid.Rows.Count = 1))
                 naplo.Grid.Rows(0).Selected = True
                 Dialogs.Answer(DialogResult.Yes)
-                Controls(naplo).OfType(Of Button)().Single(Function(b) b.Text = "eBeutalók küldése").PerformClick()
+                PressCaption(naplo, "eBeutalók küldése")
                 Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "BS")))
                 Assert.Contains("BNO=""Z1240""", App.DBConn.GetDataXML($"ID={App.DBConn.RunScalarQry($"SELECT FormDataRecID FROM Dokumentumok WHERE ID={doc}")}"))
                 Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A vizsgálatkérő lapok EESZT-be való beküldése elindult!"))

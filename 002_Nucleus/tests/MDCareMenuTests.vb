@@ -11,10 +11,6 @@ Imports Xunit
 ''' </summary>
 Public Class MDCareMenuTests
 
-    Private Shared Function Find(Of T As Control)(form As Control, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
-
     ''' <summary>Two exam sheets of March 2024 with their care types, as the exam sheet stores them.</summary>
     Private Shared Sub TwoVisits()
         Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
@@ -64,10 +60,7 @@ Public Class MDCareMenuTests
             Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                     VisitsOfMarch(f)
                                                     ' The save dialog is answered with the file's name.
-                                                    Dialogs.Answer(Sub(d)
-                                                                       d.Controls.OfType(Of ComboBox)().First(Function(c) c.Text.EndsWith(".xlsx")).Text = file
-                                                                       AllButtons(d).First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
-                                                                   End Sub)
+                                                    Dialogs.Answer(Sub(d) PickFile(d, file, "Save"))
                                                     Find(Of Button)(f, "EXP_Button").PerformClick()
                                                     f.Close()
                                                 End Sub))
@@ -129,7 +122,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn07")
             Dim cal = CType(App.AppForms.Naptar, Form)
             Dim subject = CType(Field(cal, "_subject"), TextBox)
-            Dim add = AllButtons(cal).First(Function(b) b.Text = "Új esemény")
+            Dim add = ButtonOf(cal, "Új esemény")
             For Each s In {"Konzílium", "Megbeszélés"}
                 subject.Text = s
                 add.PerformClick()
@@ -141,15 +134,6 @@ Public Class MDCareMenuTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
-
-    Private Shared Iterator Function AllButtons(c As Control) As IEnumerable(Of Button)
-        For Each x As Control In c.Controls
-            If TypeOf x Is Button Then Yield CType(x, Button)
-            For Each b In AllButtons(x)
-                Yield b
-            Next
-        Next
-    End Function
 
     <Fact>
     Public Sub MD28_Backup_CopiesTheDatabase()
@@ -196,7 +180,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn0601")
             Dim finder = CType(App.AppForms.GyogyszerKereso, Form)
             CType(Field(finder, "_Search"), TextBox).Text = "ASPIRIN"
-            AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+            PressCaption(finder, "Keresés")
             Dim list = CType(Field(finder, "_List"), ListView)
             Assert.True(Dialogs.WaitFor(Function() list.Items.Count = 2))
             Assert.Equal({"111111111", "222222222"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(x) x))

@@ -6,8 +6,8 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' What the MD job tests share: a patient stored as MD's new-patient card stores one, the answer
-''' to the patient search, the cards a job opens and the buttons on them.
+''' What the MD job tests share: a patient stored as MD's new-patient card stores one, the cards a
+''' job opens, and the windows a test opened closed at its end.
 ''' </summary>
 Friend Module MDCarePatients
 
@@ -29,34 +29,19 @@ Friend Module MDCarePatients
         Return root
     End Function
 
-    ''' <summary>Answers the next patient search by typing the name and choosing the patient found.</summary>
-    Friend Sub Choose(name As String)
-        Dialogs.Answer(Sub(f)
-                           f.Controls.OfType(Of TextBox)().Single().Text = name
-                           CType(f.AcceptButton, Button).PerformClick()
-                       End Sub)
-    End Sub
+    ''' <summary>Opens the card of a menu item for a new patient, Minta Mária (chosen in the search), as a user does.</summary>
+    Friend Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
+        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Choose("Minta")
+        Click(md.MainMenu, item)
+        Return Card(resource)
+    End Function
 
     ''' <summary>The open card whose definition is <paramref name="resource"/>.</summary>
     Friend Function Card(resource As String) As nedForm
         Dialogs.WaitFor(Function() Application.OpenForms.OfType(Of nedForm)().Any(Function(f) f.ResourceName = resource))
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.ResourceName = resource)
     End Function
-
-    ''' <summary>Clicks a button of the card's button row (Mentés: BtnSave, Nyomtatás: BtnPrint).</summary>
-    Friend Sub Press(card As Form, button As String)
-        CType(card.Controls.Find(button, True).Single(), Button).PerformClick()
-    End Sub
-
-    ''' <summary>Clicks a button of a card's panel, on the panel's page of the card, as a user does.</summary>
-    Friend Sub PressOn(panel As nedFormPanel, button As String)
-        Dim page = panel.Parent
-        While Not TypeOf page Is TabPage
-            page = page.Parent
-        End While
-        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        CType(panel.GetControl(button), Button).PerformClick()
-    End Sub
 
     ''' <summary>Closes the windows a test opened and hides the main menu (closing it ends the program).</summary>
     Friend Sub CloseAll(menu As Form)

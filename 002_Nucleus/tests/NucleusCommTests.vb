@@ -14,10 +14,6 @@ Imports Xunit
 ''' </summary>
 Public Class NucleusCommTests
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
-
     ''' <summary>Lets the window work (and the mail thread report) until the condition holds, at most 30 s.</summary>
     Private Shared Sub PumpUntil(done As Func(Of Boolean))
         Dim sw = Stopwatch.StartNew()
@@ -55,9 +51,7 @@ Public Class NucleusCommTests
 
             Click(md.MainMenu, "NUCKOMM")
             Using comm = CType(app.AppForms.NucleusKomm, NucleusComm)
-                ' Xvfb has no window manager to activate the window, so the test activates it.
-                Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
-                activate()
+                Activate(comm)
                 Dim status = Find(Of StatusStrip)(comm, "StatusStrip1").Items("CommStatus")
                 Dim list = Find(Of ListView)(comm, "ReceivedDocs")
                 PumpUntil(Function() status.Text = "Inicializálva")
@@ -66,7 +60,7 @@ Public Class NucleusCommTests
                 PumpUntil(Function() status.Text <> "Adatok fogadása...")
                 Assert.Equal("Adatok fogadása kész", status.Text)
                 ' Back in the window (it was not the active one when the mail came), the new result is listed.
-                activate()
+                Activate(comm)
                 Dim row = list.Items.Cast(Of ListViewItem).Single()
                 Assert.Equal({"Laborlelet", attName, "Új"}, {row.SubItems(3).Text, row.SubItems(4).Text, row.SubItems(5).Text})
                 Assert.Empty(server.Messages())

@@ -130,6 +130,13 @@ Friend Module BehindTheGate
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)
     End Function
 
+    ''' <summary>The sheet that the menu item opens for the patient the search offers (answered OK), as a user opens it.</summary>
+    Friend Function SheetFor(gp As Global.Nucleus.NucleusGP, item As String, Optional rootPanel As String = "BETEGFORGNAPLO") As nedForm
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, item)
+        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = rootPanel)
+    End Function
+
     ''' <summary>Fills the personal data and the address of a new-patient form.</summary>
     Friend Sub FillPatient(f As nedForm, family As String, given As String, birth As String, sex As String, taj As String)
         With f.FindPanel("SZEMADAT")

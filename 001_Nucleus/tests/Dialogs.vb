@@ -34,6 +34,17 @@ Friend Module Dialogs
         Answer(Sub(f) f.DialogResult = result)
     End Sub
 
+    ''' <summary>Queues the answers to the next input boxes: each value typed into the box, and OK.</summary>
+    Friend Sub TypeIn(ParamArray values() As String)
+        For Each v In values
+            Dim value = v
+            Answer(Sub(f)
+                       f.Controls.Find("Value", True).Single().Text = value
+                       f.DialogResult = DialogResult.OK
+                   End Sub)
+        Next
+    End Sub
+
     ''' <summary>A message box, or the program's warning window (ShowWarrning), which is answered like one with its OK.</summary>
     Friend Function IsMessageBox(f As Form) As Boolean
         Return f.GetType().Name = "MessageBoxForm" OrElse f.GetType().Name = "CommandDialog"

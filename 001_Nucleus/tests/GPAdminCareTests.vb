@@ -41,9 +41,7 @@ Public Class GPAdminCareTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Dim bmi = (72 / (1.7 * 1.7)).ToString("0.0")
         With sheet.FindPanel("VIZSGALATOK")
@@ -67,9 +65,7 @@ Public Class GPAdminCareTests
         Dim gp = BeginGP()
         App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
         Dialogs.Answer(Sub(f)
@@ -106,9 +102,7 @@ Public Class GPAdminCareTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         Dim tp = SickLeave(sheet, "J0690")
         Assert.Equal({"0001", "Minta Mária"}, {tp.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"), tp.GetControlValue("TAPPENZNAPLO", "NEV")})
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE Type='TáppénzesLap' AND Root={card.ExtraID}")))

@@ -19,9 +19,7 @@ Public Class GPAdminTAJTests
             Click(gp.MainMenu, "TAJELL_OFF")
             Dim konzol As TAJCheckConsole = App.AppForms.TAJKonzol
             Assert.True(konzol.Suspended)
-            Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-            Click(gp.MainMenu, "Btn03")
-            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+            Dim sheet = SheetFor(gp, "Btn03")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("TERKAT", "01")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")

@@ -100,9 +100,7 @@ Public Class GPCarePatientTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Fejfájás")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")

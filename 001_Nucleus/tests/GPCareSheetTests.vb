@@ -18,9 +18,7 @@ Public Class GPCareSheetTests
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
         root = card.ExtraID
         card.Close()
-        Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, item)
-        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = rootPanel)
+        Return SheetFor(gp, item, rootPanel)
     End Function
 
     ''' <summary>The record (XML) of the patient's card of that type.</summary>

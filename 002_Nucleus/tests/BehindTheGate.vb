@@ -145,6 +145,13 @@ Friend Module BehindTheGate
         Return co
     End Function
 
+    ''' <summary>Another installation's database, a new file, connected now so that the test fills it before the start; returns its path.</summary>
+    Friend Function OtherDatabase() As String
+        Dim source = Path.Combine(Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
+        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Return source
+    End Function
+
     ''' <summary>Answers the next patient (employee) search by typing the name and choosing the first patient found.</summary>
     Friend Sub Choose(name As String)
         Dialogs.Answer(Sub(f)

@@ -26,9 +26,7 @@ Public Class COCard2Tests
         Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent.}"" />")
         App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, @Rep, 0, 'rtf_Igazolás', 1, 'Egyéb dokumentum', 'Igazolás', 0, @T, @T)",
                                              "@R", root, "@Rep", rep, "@T", Date.Now.AddDays(-1))
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Dialogs.Answer(Sub(d) PickFile(d, scan))
         Dialogs.Answer(Sub(d) Press(d, "OPT1"))
         Dialogs.Answer(Sub(d)
@@ -101,9 +99,7 @@ Public Class COCard2Tests
             Dim id = sheet.RecID
             sheet.Close()
 
-            Choose("Kiss")
-            Click(co.MainMenu, "Btn02")
-            Dim master = OpenCard("Törzskarton")
+            Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
             Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), nedTableView)
             DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
             sheet = OpenCard("Kiss Éva")
@@ -153,9 +149,7 @@ Public Class COCard2Tests
             NewSheet(co).Close()
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "KS")))
 
-            Choose("Kiss")
-            Click(co.MainMenu, "Btn02")
-            Dim master = OpenCard("Törzskarton")
+            Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
             Tool(master, "_MEGJELENESEK", "eKatalógus lekérdezése")
             Dim ehr = CType(App.AppForms.EHRDldr, Form)
             Dim pages = All(ehr).OfType(Of QueryPanel).ToList()
@@ -178,9 +172,7 @@ Public Class COCard2Tests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         For Each v In {("2024.03.01", "Tetanusz"), ("2024.10.15", "Influenza")}
             Dialogs.Answer(Sub(d)
                                Dim p = CType(d, PanelDialog).GetDialogPanel()
@@ -236,9 +228,7 @@ Public Class COCard2Tests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnEdit")
         Press(master, "_KIJEL")
         master.SetControlValue("REGISZTER", "KIJELENT_IDO", "2024.06.30")
@@ -271,9 +261,7 @@ Public Class COCard2Tests
         Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
         sheet.Close()
 
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Dim beosztas = master.FindPanel("BEOSZTAS").GetControl("BEOSZTAS")
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(beosztas, {New KeyEventArgs(Keys.F1)})
         popup = OpenPopup()
@@ -347,9 +335,7 @@ Public Class COCard2Tests
             End Using
         End Using
         Assert.Equal("Laborlelet", App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE Root={root}"))
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Dim docs = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).Rows.Cast(Of DokumentumRec)
         Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
         master.Close()
@@ -368,9 +354,7 @@ Public Class COCard2Tests
     Private Shared Function NewSheet(co As Global.Nucleus.NucleusCO) As nedForm
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('123456789', 'Kardiológia', 'Városi Kórház')")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn0306")
-        Dim sheet = OpenCard("Kiss Éva")
+        Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         Press(sheet, "BtnSave")
         Return sheet
     End Function

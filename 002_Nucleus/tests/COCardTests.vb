@@ -74,9 +74,7 @@ Public Class COCardTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim root = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
-        Choose("Nagy Ilona")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Nagy Ilona", "Törzskarton")
         Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("333 333 330", master.GetControlValue("SZEMADAT", "TAJSZAM"))
         Assert.Equal(root, master.ExtraID)
@@ -88,9 +86,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn0305")
-        Dim card = OpenCard("Kiss Éva")
+        Dim card = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "2 - Időszakos alkalmassági vizsgálat")
         card.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
@@ -108,9 +104,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn0306")
-        Dim card = OpenCard("Kiss Éva")
+        Dim card = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
         card.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(card, "BtnSave")
@@ -126,18 +120,14 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn0306")
-        Dim sheet = OpenCard("Kiss Éva")
+        Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(sheet, "BtnSave")
         Press(sheet, "BtnPrint")
         Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
         sheet.Close()
 
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn0305")
-        Dim alk = OpenCard("Kiss Éva")
+        Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
         alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
         Press(alk, "BtnSave")
@@ -148,9 +138,7 @@ Public Class COCardTests
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnPrint")
         Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1"))
         master.Close()
@@ -161,9 +149,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Dim surveyed = ""
         Dialogs.Answer(Sub(f)
                            surveyed = f.Controls.Find("L_NEV", True).Single().Text
@@ -185,9 +171,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Choose("Kiss")
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnEdit")
         master.SetControlValue("SZEMADAT", "CSALADI_NEV", "Kovácsné Kiss")
         master.SetControlValue("ALL_CIM", "HELYSEG", "Szeged")
@@ -225,6 +209,13 @@ Friend Module COData
         db.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({tk},{root},'Törzskarton_NO','20200101',{employer},0)")
         db.RunSqlCmd($"INSERT INTO TAJ (TAJ, Root) VALUES ('{taj}', {root})")
         Return root
+    End Function
+
+    ''' <summary>Opens the card (title starting with <paramref name="title"/>) of a menu item for the employee chosen in the finder, as a user does.</summary>
+    Friend Function OpenFor(co As Global.Nucleus.NucleusCO, item As String, employee As String, title As String) As nedForm
+        Choose(employee)
+        Click(co.MainMenu, item)
+        Return OpenCard(title)
     End Function
 
     ''' <summary>The text of an element of the report window whose title holds the text; the window is closed.</summary>

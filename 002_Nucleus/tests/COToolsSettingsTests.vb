@@ -281,10 +281,7 @@ Public Class COToolsSettingsTests
         App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
         InSettings(co, Sub(f)
                            Dialogs.Answer(Sub(r)
-                                              Dialogs.Answer(Sub(n)
-                                                                 n.Controls.Find("Value", True).Single().Text = "Fájdalomcsillapító"
-                                                                 n.DialogResult = DialogResult.OK
-                                                             End Sub)
+                                              Dialogs.TypeIn("Fájdalomcsillapító")
                                               Dialogs.Answer(Sub(d)
                                                                  For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                                                      d.Controls(fld.Item1).Text = fld.Item2

@@ -82,13 +82,7 @@ Public Class COToolsTests
     Public Sub CO24_TAJCheck_StoresTheLoginSuspendsAndShowsTheConsole()
         Dialogs.Reset()
         Dim co = BeginCO()
-        For Each v In {"OBVN-12345USER", "titok"}
-            Dim value = v
-            Dialogs.Answer(Sub(f)
-                               f.Controls.Find("Value", True).Single().Text = value
-                               f.DialogResult = DialogResult.OK
-                           End Sub)
-        Next
+        Dialogs.TypeIn("OBVN-12345USER", "titok")
         Click(co.MainMenu, "TAJELL_PWD")
         Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
         Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
@@ -104,8 +98,7 @@ Public Class COToolsTests
     <Fact>
     Public Sub CO27_MasterDataTakeOver_TakesOverTheEmployeesWithTheirEmployer()
         Dialogs.Reset()
-        Dim source = Path.Combine(Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
-        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Dim source = OtherDatabase()
         Dim employer = App.DBConn.RunSqlAddRecord("Munkaltato", 1, "Gyár Kft.", 0, 0, "<Record NEV=""Gyár Kft."" />")
         App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({employer},{employer},'Munkáltató','20200101',0,0)")
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")

@@ -33,22 +33,12 @@ Public Class MDAdminTests
     <Fact>
     Public Sub MD38_DataImport_TakesOverThePatientsOfAnotherDatabaseAndConvertsTheirPrescriptions()
         Dialogs.Reset()
-        Dim source = IO.Path.Combine(IO.Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
-        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Dim source = OtherDatabase()
         Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
         App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", root, root, "2|x|2|1x1|1|I10|60")
         Dim md = BeginMD()
         Try
-            Dim log As String = Nothing
-            Dialogs.Answer(Sub(f)
-                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                               f.BeginInvoke(Sub()
-                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                                 log = f.Controls.OfType(Of TextBox).First().Text
-                                                 f.Close()
-                                             End Sub)
-                           End Sub)
-            Click(md.MainMenu, "DATAIMP")
+            Dim log = RunImport(md, "DATAIMP", source)
             Assert.Contains("Minta Mária (111111110): átvéve.", log)
             Dim newRoot = DataModel.Person.GetID("111111110")
             Assert.Equal("Minta Mária", DataModel.Person.GetPerson(newRoot, True).Nev)
@@ -60,11 +50,11 @@ Public Class MDAdminTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
+
     <Fact>
     Public Sub MD39_ScreeningImport_TakesOverTheScreeningsWithTheirPatients()
         Dialogs.Reset()
-        Dim source = IO.Path.Combine(IO.Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
-        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Dim source = OtherDatabase()
         For Each p In {("Minta", "Mária", "111 111 110"), ("Teszt", "Tamás", "222 222 220")}
             Dim r = NewPatient(p.Item1, p.Item2, p.Item3, "1950.01.01")
             Dim card = App.DBConn.RunSqlAddRecord("SZURNAPLO", 1, "", r, r, "<Record />")
@@ -74,16 +64,7 @@ Public Class MDAdminTests
         Dim md = BeginMD()
         Try
             Dim known = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-            Dim log As String = Nothing
-            Dialogs.Answer(Sub(f)
-                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                               f.BeginInvoke(Sub()
-                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                                 log = f.Controls.OfType(Of TextBox).First().Text
-                                                 f.Close()
-                                             End Sub)
-                           End Sub)
-            Click(md.MainMenu, "SZURIMP")
+            Dim log = RunImport(md, "SZURIMP", source)
             Assert.Contains("Minta Mária (111111110), 20240305: átvéve.", log)
             Assert.Contains("Teszt Tamás (222222220), 20240305: átvéve (új páciens).", log)
             Assert.Contains("Kész. Átvett szűrések: 2 / 2.", log)
@@ -225,6 +206,21 @@ Public Class MDAdminTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
+
+    ''' <summary>Runs the menu entry's import window as a user does (its button, the source database picked); returns the window's log.</summary>
+    Private Shared Function RunImport(md As Global.Nucleus.NucleusMD, entry As String, source As String) As String
+        Dim log As String = Nothing
+        Dialogs.Answer(Sub(f)
+                           Dialogs.Answer(Sub(fd) PickFile(fd, source))
+                           f.BeginInvoke(Sub()
+                                             f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
+                                             log = f.Controls.OfType(Of TextBox).First().Text
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Click(md.MainMenu, entry)
+        Return log
+    End Function
 
     ''' <summary>A patient as the master card stores one: the root, the personal data, the TAJ link.</summary>
     Private Shared Function NewPatient(family As String, given As String, taj As String, born As String) As Long

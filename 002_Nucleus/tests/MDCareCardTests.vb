@@ -14,9 +14,7 @@ Public Class MDCareCardTests
         Dim md = BeginMD()
         Try
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn02")
-            Dim card = MDCarePatients.Card("Torzskarton")
+            Dim card = CardFor(md, "Btn02", "Torzskarton")
             Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
             Assert.Equal("111 111 110", card.GetControlValue("SZEMADAT", "TAJSZAM"))
             Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
@@ -74,9 +72,7 @@ Public Class MDCareCardTests
         Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn0301")
-            Dim sheet = MDCarePatients.Card("VizsgalatiLap")
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
             sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
             sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "1")

@@ -216,9 +216,7 @@ Public Class MDCareMenuTests
         Dim md = BeginMD()
         Try
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn03")
-            MDCarePatients.Card("VizsgalatiLap").FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            CardFor(md, "Btn03", "VizsgalatiLap").FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
             ' Leaving ends the program (and the test run): the question is answered No.
             Dialogs.Answer(DialogResult.No)
             Click(md.MainMenu, "Exit")
@@ -234,13 +232,7 @@ Public Class MDCareMenuTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            For Each v In {"OBVN-12345USER", "titok"}
-                Dim value = v
-                Dialogs.Answer(Sub(f)
-                                   f.Controls.Find("Value", True).Single().Text = value
-                                   f.DialogResult = DialogResult.OK
-                               End Sub)
-            Next
+            Dialogs.TypeIn("OBVN-12345USER", "titok")
             Click(md.MainMenu, "TAJELL_PWD")
             Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
             Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)

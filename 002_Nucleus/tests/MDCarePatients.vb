@@ -32,6 +32,11 @@ Friend Module MDCarePatients
     ''' <summary>Opens the card of a menu item for a new patient, Minta Mária (chosen in the search), as a user does.</summary>
     Friend Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
         root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Return CardFor(md, item, resource)
+    End Function
+
+    ''' <summary>Opens the card (definition <paramref name="resource"/>) of a menu item for Minta Mária, chosen in the search, as a user does.</summary>
+    Friend Function CardFor(md As Global.Nucleus.NucleusMD, item As String, resource As String) As nedForm
         Choose("Minta")
         Click(md.MainMenu, item)
         Return Card(resource)

@@ -1,11 +1,6 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.DBConn
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DBConnection
-Imports Xunit
 
 ''' <summary>
 ''' The GP settings dialog driven as a user drives it: fields set, buttons clicked.

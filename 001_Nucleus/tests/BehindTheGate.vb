@@ -1,10 +1,5 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel
-Imports Xunit
 
 ''' <summary>
 ''' Begins the GP and on-call front-ends behind the licence gate: does what Sub Main sets, creates

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Answers the modal windows that a job opens, as a user would: the test queues an answer for each
 ''' window it expects (<see cref="Answer"/>); a message box that no answer waits for is closed with

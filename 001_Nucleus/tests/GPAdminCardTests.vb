@@ -1,9 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' GP job 25 behind the licence gate: a master card leaves one practice in a file and comes into another.

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs 40, 42 and 44 behind the licence gate: the visit sheet's clinical work, vaccinations on

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports Xunit
-
 ''' <summary>
 ''' GP job 31 behind the licence gate: the Nucleus communicator opens from its menu item, receives
 ''' the hospital's mails from the practice's mailbox and files a discharge report in the archive of

@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>
 ''' GP job 37 behind the licence gate: the corrections of the settings dialog's maintenance page, a
 ''' user's (a wrong deregistration taken back) and, after the administrator's password, the data

@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs 38, 39 and 46 behind the licence gate: the master card's own work (the patient

@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs of the Program and Funkciók menus behind the licence gate: settings (33), about (34),

@@ -1,7 +1,5 @@
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Windows.Forms
-Imports Xunit
 
 ''' <summary>
 ''' GP job 32 behind the licence gate: the Nucleus NET server's status window and the web consulting

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
 ''' <summary>
 ''' GP jobs 27–30 behind the licence gate: lab results downloaded from DIAGON and loaded from
 ''' FőnixWeb files, a patient's data asked from eMedworks, scanned documents read into the patients'

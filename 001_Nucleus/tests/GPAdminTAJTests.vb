@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
 ''' <summary>
 ''' GP job 26 behind the licence gate: the entitlement (TAJ) check of a saved visit sheet, held back
 ''' while the checks are suspended, run against the NEAK stand-in once they go on, shown on the sheet

@@ -1,7 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports Xunit
-
 ''' <summary>
 ''' GP job 47 behind the licence gate: the quick invoice of a visit, reported to the NAV online
 ''' invoice service (its stand-in) with the report's state in the status line, and the register

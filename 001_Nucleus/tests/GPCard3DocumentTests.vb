@@ -1,7 +1,5 @@
-Imports System.Windows.Forms
 Imports telroZo.Common.nedReports
 Imports telroZo.Nucleus.Common.ReportWindows
-Imports Xunit
 
 ''' <summary>
 ''' GP job 9 behind the licence gate: the sleep apnoea questionnaire that the driving-licence

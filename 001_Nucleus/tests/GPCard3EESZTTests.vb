@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common.ReportWindows
-Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' GP job 45 behind the licence gate, against the EESZT stand-in: the master card's eProfile page

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Nucleus.Common.ReportWindows
-Imports Xunit
 
 ''' <summary>
 ''' GP job 48 behind the licence gate: NEAK's processing of the change report (or of the full TAJ

@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedReports
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' GP job 9 behind the licence gate: documents from the templates (Btn05 and the cards' buttons),

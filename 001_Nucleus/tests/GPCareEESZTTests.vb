@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' GP's EESZT jobs behind the licence gate, against the EESZT stand-in: the doctor's sign-in and

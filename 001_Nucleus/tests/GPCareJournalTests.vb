@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
 ''' <summary>
 ''' GP jobs behind the licence gate that keep a journal or list of the practice: indicators,
 ''' infectious-disease reports, the practice community's activities and the calendars.

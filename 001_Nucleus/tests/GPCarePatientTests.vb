@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel.Kartonok
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs 1–3 behind the licence gate: registering a patient (own or outpatient, or one who left

@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedReports
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs 4–7 behind the licence gate: the patient's other sheets, each started from its menu

@@ -1,9 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs behind the licence gate that work in a window of their own, opened from the main

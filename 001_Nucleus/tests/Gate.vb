@@ -1,10 +1,4 @@
-Imports System.IO
 Imports System.Reflection
-Imports System.Windows.Forms
-Imports telroZo.Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' What the front-ends' test helpers share (GP and on-call here, MD and CO in 002): a new database

@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' The indicators window (GP job 12): each indicator is two bits of TAJ.Indikacio.

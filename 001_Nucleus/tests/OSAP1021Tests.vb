@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' The OSAP 1021 statistics (GP job 11): the chronic diseases of the registered patients by the

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>The check of a front-end's start, shared by the GP and MD tests.</summary>
 Friend Module StartupCheck
 

@@ -1,5 +1,3 @@
-Imports Xunit
-
 ''' <summary>
 ''' The start of NucleusGP.exe (the start-up job of the GP and on-call front-ends): Sub Main, the
 ''' controller and MainMenu_FormLoaded read the practice's configuration, open its database (a

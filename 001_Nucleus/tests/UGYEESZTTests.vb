@@ -1,9 +1,5 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 Imports Sheets = NucleusGP.Tests.UGYSheetTests
 
 ''' <summary>

@@ -1,9 +1,4 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 Imports Sheets = NucleusGP.Tests.UGYSheetTests
 
 ''' <summary>

@@ -1,10 +1,5 @@
-Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Common
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' The on-call examination sheet and the work done on it (UGY jobs 1-9), behind the licence gate.

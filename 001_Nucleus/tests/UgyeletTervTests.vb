@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' The on-call duty roster (UGY job 26), driven as a user drives it.

@@ -1,9 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' Begins the MD and CO front-ends behind the licence gate: does what Sub Main sets, creates the

@@ -1,12 +1,6 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel.Kartonok
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' The CO cards' further jobs behind the licence gate (CO jobs 32–37, 39, 40, 42): documents,

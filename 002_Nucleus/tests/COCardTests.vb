@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>
 ''' The CO cards behind the licence gate: employers, employees and their master cards, fitness
 ''' exams and exam sheets (CO jobs 1–5, 30, 31, 37), driven from the menu and the cards' buttons.

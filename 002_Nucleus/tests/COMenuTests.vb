@@ -1,10 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
-
 ''' <summary>
 ''' The CO windows of the main menu behind the licence gate (statistics, export, group changes,
 ''' care list, drug search, calendar, backup, DÖR statement …), driven as a user drives them.

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' The monthly NEAK reports window (CO job 41, 002's Jelentesek with its patient log EllNaplo). No menu entry of

@@ -1,7 +1,5 @@
-Imports System.Windows.Forms
 Imports EESZTStandIn
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' CO's EESZT jobs of the main menu behind the licence gate, against the EESZT stand-in: the

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>
 ''' CO's settings dialog (Beallitasok, CO job 20) behind the licence gate, opened from the menu and
 ''' worked as a user works it: the configuration saved, a licence file refused, the database

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
 ''' <summary>
 ''' CO's tools of the main menu behind the licence gate: eMedworks, help and release notes, exit,
 ''' the TAJ check, the master-data take-over, the Excel import and the document import (CO jobs

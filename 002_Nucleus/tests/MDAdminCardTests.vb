@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' MD jobs on the cards (MD 45–70), begun behind the licence gate: the patient's card or sheet is

@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' MD jobs of the Funkciók and Nővér menus that need no card (MD 37–44), begun behind the

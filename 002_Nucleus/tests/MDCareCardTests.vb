@@ -1,7 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports Xunit
-
 ''' <summary>
 ''' MD's card jobs behind the licence gate: the master card, the new patient, the exam sheet and
 ''' the other cards of a visit, each opened from the main menu for a patient chosen in the search.

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
 Imports telroZo.Common.nedReports
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' MD's document jobs behind the licence gate (Iratok / Új irat, Btn05): a document from a

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
-Imports EESZTStandIn
 Imports telroZo.Nucleus.EESZT
-Imports Xunit
 
 ''' <summary>
 ''' MD's EESZT jobs behind the licence gate, against the EESZT stand-in: the login and its menu,

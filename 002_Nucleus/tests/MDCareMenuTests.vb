@@ -1,9 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' MD's menu jobs behind the licence gate: the windows of the Kimutatások, Eszközök and Program

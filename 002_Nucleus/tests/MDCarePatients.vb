@@ -1,7 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports Xunit
-
 ' The tests share the one application object and its windows: they run one after another.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

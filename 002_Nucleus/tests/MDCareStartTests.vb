@@ -1,7 +1,3 @@
-Imports System.IO
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>
 ''' MD's start with the -init switch (MD 73): NucleusMD.exe -init instance name file attaches the
 ''' database file to the LocalDB instance, giving a new file the base schema, answers OK and ends.

@@ -1,12 +1,8 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
 Imports UglyToad.PdfPig.Content
 Imports UglyToad.PdfPig.Core
 Imports UglyToad.PdfPig.Fonts.Standard14Fonts
 Imports UglyToad.PdfPig.Writer
-Imports Xunit
 
 ''' <summary>
 ''' The communicator (MD job 36), opened from MD's menu: a lab's result mail is received from the mail server,

@@ -1,5 +1,3 @@
-Imports Xunit
-
 ''' <summary>
 ''' The start of NucleusMD.exe (the start-up job of the MD and CO front-ends): Sub Main, the
 ''' controller and MainMenu_FormLoaded read the practice's configuration, open its database (a

@@ -11,20 +11,9 @@ Imports telroZo.Nucleus.Common.DataModel
 ''' </summary>
 Friend Module BehindTheGate
 
-    ''' <summary>The GP front-end behind the gate.</summary>
+    ''' <summary>The GP front-end behind the gate; <paramref name="settings"/>: the practice's settings (<see cref="StoreSettings"/>).</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        ' The practice's Config rows ("name=value") as the settings store them before the start;
-        ' "Password:name=user|password" is a login of an outside service (a 'Password' record).
-        Return BeginGP(Sub()
-                           For Each s In settings
-                               Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
-                               If name.StartsWith("Password:") Then
-                                   App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
-                               Else
-                                   App.DBConn.SetConfig(name, value)
-                               End If
-                           Next
-                       End Sub)
+        Return BeginGP(Sub() StoreSettings(settings))
     End Function
 
     ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>

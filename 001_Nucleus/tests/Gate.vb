@@ -11,6 +11,21 @@ Friend Module Gate
     Friend ReadOnly App As NucleusApplication = NucleusApplication.NucleusApp
     Friend Const Doctor As String = "12345 - Dr. Teszt Elek"
 
+    ''' <summary>
+    ''' Stores the practice's Config rows ("name=value") as the settings store them before the start;
+    ''' "Password:name=user|password" is a login of an outside service (a 'Password' record).
+    ''' </summary>
+    Friend Sub StoreSettings(settings As IEnumerable(Of String))
+        For Each s In settings
+            Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
+            If name.StartsWith("Password:") Then
+                App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
+            Else
+                App.DBConn.SetConfig(name, value)
+            End If
+        Next
+    End Sub
+
     ''' <summary>A new database with the practice: provider and doctor (the user).</summary>
     Friend Sub NewPractice(frontEnd As NucleusApplication.FE, name As String)
         ' Each test is a new start of the program: the earlier test's windows go (its main window
@@ -146,6 +161,17 @@ Friend Module Gate
     Friend Sub Activate(f As Form)
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
+
+    ''' <summary>The text box (RTB) of a document window.</summary>
+    Friend Function Box(doc As Form) As RichTextBox
+        Return Find(Of RichTextBox)(doc, "RTB")
+    End Function
+
+    ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>
+    Friend Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
 
     ''' <summary>Clicks the save button (Mentés) of a document window's tool bar.</summary>
     Friend Sub SaveDocument(w As Form)

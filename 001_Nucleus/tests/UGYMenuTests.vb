@@ -31,7 +31,7 @@ Public Class UGYMenuTests
         Dim ugy = Sheets.Begin()
         Click(ugy.MainMenu, "TDBtn2")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-        Dim text = doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        Dim text = Box(doc).Text
         Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
         Assert.Equal("DÖR rendelkezések felülbírálása nyilatkozat", doc.Title)
     End Sub
@@ -39,7 +39,7 @@ Public Class UGYMenuTests
     ''' <summary>The text of the document window with that title, shown now.</summary>
     Friend Shared Function DocumentText(titleStart As String) As String
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single(Function(d) d.Title.StartsWith(titleStart))
-        Return doc.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        Return Box(doc).Text
     End Function
 
     <Fact>

@@ -100,12 +100,6 @@ Public Class UGYSheetTests
         Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
     End Sub
 
-    ''' <summary>The list popup open now (the one F1/F2 open under a field).</summary>
-    Friend Shared Function OpenPopup() As nedPopup
-        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
-    End Function
-
     <Fact>
     Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAndF1ListsTheReasonsOfCare()
         Dim ugy = Begin()
@@ -161,7 +155,7 @@ Public Class UGYSheetTests
         Press(f, "BtnSave")
         Press(f, "BtnPrint")
         Dim sheet = Application.OpenForms.OfType(Of RTFDocument)().Single()
-        Dim text = sheet.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        Dim text = Box(sheet).Text
         For Each expected In {"Ambuláns lap", "Minta Mária", "111 111 110", "E12345", "12345", f.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"),
                               "Magas láz két napja", "Vérnyomás: 150/085", "Paracetamol, folyadékpótlás", "Budapest, " & Today.ToString("yyyy.MM.dd"), "Dr. Teszt Elek (12345)"}
             Assert.Contains(expected, text)

@@ -14,9 +14,7 @@ Friend Module BehindTheGate
     Friend Function BeginMD(ParamArray settings() As String) As Global.Nucleus.NucleusMD
         NewPractice(NucleusApplication.FE.MD, "MD")
         App.ProgramOptions = ""
-        For Each s In settings
-            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        StoreSettings(settings)
         Program.MD = New Global.Nucleus.NucleusMD
         Dim md = Program.MD
         ShowMenu(md.MainMenu, Handler(md, "CallBack"))
@@ -92,9 +90,7 @@ Friend Module BehindTheGate
     ''' <summary>The CO front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
     Friend Function BeginCO(ParamArray settings() As String) As Global.Nucleus.NucleusCO
         NewPractice(NucleusApplication.FE.CO, "CO")
-        For Each s In settings
-            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        StoreSettings(settings)
         RemoveHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         AddHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         Program.CO = New Global.Nucleus.NucleusCO

@@ -289,12 +289,6 @@ Public Class COCard2Tests
         beu.Close() : sheet.Close()
     End Sub
 
-    ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open).</summary>
-    Private Shared Function OpenPopup() As nedPopup
-        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
-    End Function
-
     ''' <summary>
     ''' No entry of CO's menus opens the communicator (CO's communication button opens eMedworks), so the
     ''' test opens the window itself, as the monthly reports' test does.
@@ -366,9 +360,5 @@ Public Class COCard2Tests
         c.Text = value
         GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
-
-    Private Shared Function Box(doc As Form) As RichTextBox
-        Return CType(doc.Controls.Find("RTB", True).Single(), RichTextBox)
-    End Function
 
 End Class

@@ -27,7 +27,7 @@ Public Class COMenuTests
                        End Sub)
         Click(co.MainMenu, "Btn0104")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith("Ellátások száma"))
-        Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+        Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
         Assert.Contains(lines, Function(l) l.StartsWith("5 - Ambuláns ellátás") AndAlso l.EndsWith(" 2"))
         Assert.Contains(lines, Function(l) l.StartsWith("2 - Időszakos alkalmassági vizsgálat") AndAlso l.EndsWith(" 1"))
@@ -87,7 +87,7 @@ Public Class COMenuTests
         Dim co = BeginCO()
         Click(co.MainMenu, "TDBtn2")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()
-        Dim text = Find(Of RichTextBox)(doc, "RTB").Text
+        Dim text = Box(doc).Text
         doc.Close()
         Assert.Contains("Dr. Teszt Elek", text)
     End Sub

@@ -216,7 +216,7 @@ Public Class MDAdminCardTests
             Press(sheet, "BtnSave")
             Press(sheet, "BtnPrint")
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-            Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+            Dim text = Box(doc).Text
             Assert.Contains("Név: Minta Mária", text)
             Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
             Assert.Contains("Fejfájás", text)
@@ -363,7 +363,7 @@ Public Class MDAdminCardTests
                                End Sub)
                 Press(sheet, "_UJIRAT")
                 Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-                Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+                Assert.Contains("Név: Minta Mária", Box(doc).Text)
                 SaveDocument(doc)
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
                 Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
@@ -602,7 +602,7 @@ Public Class MDAdminCardTests
             Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
             Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-            Assert.Contains("Név: Minta Mária", CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text)
+            Assert.Contains("Név: Minta Mária", Box(doc).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try

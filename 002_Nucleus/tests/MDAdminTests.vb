@@ -148,7 +148,7 @@ Public Class MDAdminTests
             Click(md.MainMenu, "TDBtn2")
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Try
-                Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+                Dim text = Box(doc).Text
                 Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
                 Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
             Finally

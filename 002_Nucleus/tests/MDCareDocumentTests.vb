@@ -31,7 +31,7 @@ Public Class MDCareDocumentTests
             Choose("Minta")
             Click(md.MainMenu, "Btn05")
             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument)().Single()
-            Dim text = CType(doc.Controls.Find("RTB", True).Single(), RichTextBox).Text
+            Dim text = Box(doc).Text
             Assert.Contains("Név: Minta Mária", text)
             Assert.Contains("TAJ szám: 111 111 110", text)
             Assert.Contains("Dr. Teszt Elek (12345)", text)
@@ -145,7 +145,7 @@ Public Class MDCareDocumentTests
             Click(md.MainMenu, "Btn05")
             Assert.Equal({Today.ToString("yyMMdd") & "101 - Dr. Teszt Elek", Today.ToString("yyMMdd") & "102 - Dr. Teszt Elek"}, listed)
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-            Dim text = CType(doc.Controls.Find("RTB", True).Single(), RichTextBox).Text
+            Dim text = Box(doc).Text
             Assert.Contains("Szűrőprogrami összefoglaló szakvélemény", text)
             Assert.Contains("Minta Mária", text)
             For Each t In {"Vérnyomás rendben", "Eltérés nem látható", "EKG eltérés nélkül", "Kardiológiai kontroll nem szükséges"}

@@ -36,7 +36,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn0104")
             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
             Assert.StartsWith("Ellátások száma ellátási okok szerint", doc.Text)
-            Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+            Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
             Assert.Contains("Első vizsgálat 1", lines)
             Assert.Contains("Kontroll vizsgálat 1", lines)
             Assert.Contains("Összesen: 2", lines)

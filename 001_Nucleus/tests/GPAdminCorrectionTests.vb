@@ -5,14 +5,6 @@
 ''' </summary>
 Public Class GPAdminCorrectionTests
 
-    ''' <summary>Answers the settings dialog: <paramref name="work"/> on it (the modal windows it opens answered by the next answers), then closes it.</summary>
-    Private Shared Sub InSettings(work As Action(Of Form))
-        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                work(f)
-                                                f.Close()
-                                            End Sub))
-    End Sub
-
     <Fact>
     Public Sub GP37_UserCorrection_TakesBackAWrongDeregistration()
         Dialogs.Reset()
@@ -22,11 +14,12 @@ Public Class GPAdminCorrectionTests
         card.Close()
         ' Deregistered (moved to another practice) and not yet reported.
         App.DBConn.RunSqlCmd($"UPDATE Kartonok SET Status=10, DateClose='{Today:yyyyMMdd}' WHERE Root={root}")
-        InSettings(Sub(f) PressCaption(f, "Korrekciók"))
-        Dialogs.Answer(Sub(f) PressCaption(f, "Téves kijelentés visszavonása (még nem lejelentett)"))
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Dialogs.Answer(DialogResult.Yes)      ' take it back?
-        Click(gp.MainMenu, "Setup")
+        InSettings(gp.MainMenu, Sub(f)
+                                    Dialogs.Answer(Sub(k) PressCaption(k, "Téves kijelentés visszavonása (még nem lejelentett)"))
+                                    Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+                                    Dialogs.Answer(DialogResult.Yes)      ' take it back?
+                                    PressCaption(f, "Korrekciók")
+                                End Sub)
         Assert.Equal({"0", ""}, App.DBConn.RunSqlToRow($"SELECT Status, ISNULL(DateClose,'') FROM Kartonok WHERE Root={root}").Select(Function(v) CStr(v)))
         Dim reopened = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.ExtraID = root)
         reopened.Close()
@@ -42,15 +35,14 @@ Public Class GPAdminCorrectionTests
         App.DBConn.RunSqlCmd("UPDATE Kartonok SET Status=1")
         App.DBConn.RunSqlCmd("DELETE FROM TAJ")
         Dim locked = True
-        InSettings(Sub(f)
-                       f.Controls.Find("AdminPWD", True).Single().Text = "rendszergazda"
-                       PressCaption(f, "Belépés")
-                       locked = Not f.Controls.Find("B_KorrAdmin", True).Single().Enabled
-                       PressCaption(f, "Adatkorrekciók")
-                   End Sub)
-        Dialogs.Answer(Sub(f) PressCaption(f, "TAJ szám bekötések javítása"))
-        Dialogs.Answer(DialogResult.Yes)      ' run it?
-        Click(gp.MainMenu, "Setup")
+        InSettings(gp.MainMenu, Sub(f)
+                                    f.Controls.Find("AdminPWD", True).Single().Text = "rendszergazda"
+                                    PressCaption(f, "Belépés")
+                                    locked = Not f.Controls.Find("B_KorrAdmin", True).Single().Enabled
+                                    Dialogs.Answer(Sub(k) PressCaption(k, "TAJ szám bekötések javítása"))
+                                    Dialogs.Answer(DialogResult.Yes)      ' run it?
+                                    PressCaption(f, "Adatkorrekciók")
+                                End Sub)
         Assert.False(locked)
         Assert.Equal(CLng(App.DBConn.RunScalarQry("SELECT Root FROM Kartonok")), CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'")))
         Assert.Contains("Korrekció: A TAJ összerendelések javítása befejeződött.", Dialogs.Messages)

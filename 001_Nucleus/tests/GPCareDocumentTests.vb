@@ -7,17 +7,6 @@ Imports telroZo.Common.nedReports
 ''' </summary>
 Public Class GPCareDocumentTests
 
-    ''' <summary>Answers the template tree: the template of that title; the titles offered are kept in <paramref name="offered"/>.</summary>
-    Private Shared Sub PickTemplate(title As String, offered As List(Of String))
-        Dialogs.Answer(Sub(f)
-                           Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                           Dim nodes = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).ToList()
-                           offered.AddRange(nodes.Select(Function(n) n.Text))
-                           tree.SelectedNode = nodes.First(Function(n) n.Text = title)
-                           ButtonOf(f, "Kiválaszt").PerformClick()
-                       End Sub)
-    End Sub
-
     ''' <summary>A permanent prescription of the patient as the prescribing stores it (drugs' TTT start with 2, aids' with 4).</summary>
     Private Shared Sub Permanent(root As Long, ttt As String, name As String, dose As String)
         Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, ttt, root, 0, $"<Record GYOGYSZER_NEV=""{name}"" DOZIS=""{dose}"" />")
@@ -60,7 +49,7 @@ Public Class GPCareDocumentTests
     Public Sub GP09_Envelope_HasThePracticeAsSenderAndWantsAnAddressee()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
-        PickTemplate("Boríték", New List(Of String))
+        PickTemplate("Boríték")
         ' The sender is the practice; an envelope without an addressee is refused (no printer is at hand here).
         Dim sender As String = ""
         Dialogs.Answer(Sub(f)
@@ -79,7 +68,7 @@ Public Class GPCareDocumentTests
     Public Sub GP09_DrugExportCertificate_ShowsTheTickedDrug()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
-        PickTemplate("Gyógyszer kiviteli igazolás", New List(Of String))
+        PickTemplate("Gyógyszer kiviteli igazolás")
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Dialogs.Answer(Sub(f)
                            Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
@@ -120,7 +109,7 @@ Public Class GPCareDocumentTests
     Public Sub GP09_GPCertificate2_ListsDrugsAndAidsTogether()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
-        PickTemplate("Háziorvosi igazolás (gyógyszerek és segédeszközök)", New List(Of String))
+        PickTemplate("Háziorvosi igazolás (gyógyszerek és segédeszközök)")
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Dialogs.Answer(Sub(f)
                            Dim p = f.Controls.OfType(Of nedFormPanel)().Single()

@@ -162,6 +162,39 @@ Friend Module Gate
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Answers the next template tree: the template of that title is chosen; the titles offered are added to <paramref name="offered"/>.</summary>
+    Friend Sub PickTemplate(title As String, Optional offered As List(Of String) = Nothing)
+        Dialogs.Answer(Sub(f)
+                           Dim tree = All(f).OfType(Of TreeView)().Single()
+                           Dim nodes = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).ToList()
+                           offered?.AddRange(nodes.Select(Function(n) n.Text))
+                           tree.SelectedNode = nodes.First(Function(n) n.Text = title)
+                           PressCaption(f, "Kiválaszt")
+                       End Sub)
+    End Sub
+
+    ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu), as the user picks it.</summary>
+    Friend Sub TableTool(table As Control, text As String)
+        Dim bar = table.Controls.OfType(Of ToolStrip)().Single()
+        Dim items = bar.Items.Cast(Of ToolStripItem)().Concat(bar.Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(d) d.DropDownItems.Cast(Of ToolStripItem)()))
+        items.First(Function(i) i.Text = text).PerformClick()
+    End Sub
+
+    ''' <summary>Opens the settings from the main menu and does <paramref name="work"/> on the dialog (the windows it opens answered by the answers it queues), then closes it.</summary>
+    Friend Sub InSettings(menu As Form, work As Action(Of Form))
+        Dim failed As Exception = Nothing
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                Try
+                                                    work(f)
+                                                Catch ex As Exception
+                                                    failed = ex
+                                                End Try
+                                                If Not f.IsDisposed Then f.Close()
+                                            End Sub))
+        Click(menu, "Setup")
+        If failed IsNot Nothing Then Throw New Exception("The settings dialog's work failed", failed)
+    End Sub
+
     ''' <summary>The text box (RTB) of a document window.</summary>
     Friend Function Box(doc As Form) As RichTextBox
         Return Find(Of RichTextBox)(doc, "RTB")

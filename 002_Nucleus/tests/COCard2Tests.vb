@@ -51,7 +51,7 @@ Public Class COCard2Tests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim sheet = NewSheet(co)
-        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        PickTemplate("Beutaló")
         Press(sheet, "_BEUTALO")
         Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
         beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
@@ -62,7 +62,7 @@ Public Class COCard2Tests
         Assert.Contains("Beutalva: 123456789 - Városi Kórház,  Kardiológia", text)
         CType(Field(beu, "_save"), ToolStripButton).PerformClick()
 
-        Dialogs.Answer(Sub(d) Template(d, "Igazolás"))
+        PickTemplate("Igazolás")
         Press(sheet, "_UJIRAT")
         Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
         Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
@@ -81,7 +81,7 @@ Public Class COCard2Tests
             App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
             SignIn(co.MainMenu)
             For Each kod In {"123456789", "987654321"}
-                Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+                PickTemplate("Beutaló")
                 Press(sheet, "_BEUTALO")
                 Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
                 beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
@@ -144,21 +144,14 @@ Public Class COCard2Tests
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "KS")))
 
             Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
-            Tool(master, "_MEGJELENESEK", "eKatalógus lekérdezése")
+            TableTool(Find(Of Control)(master, "_MEGJELENESEK"), "eKatalógus lekérdezése")
             Dim ehr = CType(App.AppForms.EHRDldr, Form)
             Dim pages = All(ehr).OfType(Of QueryPanel).ToList()
             Assert.Equal(2, pages(0).List.Items.Count)
-            Tool(master, "_DOKUMENTUMOK", "eHr dokumentumok")
+            TableTool(Find(Of Control)(master, "_DOKUMENTUMOK"), "eHr dokumentumok")
             Assert.Equal({"Laborlelet", "Zárójelentés"}, pages(1).List.Items.Cast(Of ListViewItem).Select(Function(i) CType(i.Tag, XElement).@Cim).OrderBy(Function(c) c).ToArray())
             ehr.Close() : master.Close()
         End Using
-    End Sub
-
-    ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu).</summary>
-    Private Shared Sub Tool(card As Form, table As String, text As String)
-        Dim bar = card.Controls.Find(table, True).Single().Controls.OfType(Of ToolStrip).Single()
-        Dim items = bar.Items.Cast(Of ToolStripItem).Concat(bar.Items.OfType(Of ToolStripDropDownButton).SelectMany(Function(d) d.DropDownItems.Cast(Of ToolStripItem)))
-        items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
     <Fact>
@@ -271,7 +264,7 @@ Public Class COCard2Tests
         App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL) VALUES ('M5450', 'Derékfájás', '')")
         App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonokB', 'Code', 'Kardiológia', 'Kérem <#BETEG_NEVE> kardiológiai kivizsgálását.')")
         Dim sheet = NewSheet(co)
-        Dialogs.Answer(Sub(d) Template(d, "Beutaló"))
+        PickTemplate("Beutaló")
         Press(sheet, "_BEUTALO")
         Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
         Dim panel = beu.GetReportPanel()
@@ -346,13 +339,6 @@ Public Class COCard2Tests
         Press(sheet, "BtnSave")
         Return sheet
     End Function
-
-    ''' <summary>Answers the template tree with the template of that title.</summary>
-    Private Shared Sub Template(d As Form, title As String)
-        Dim tree = All(d).OfType(Of TreeView).Single()
-        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = title)
-        PressCaption(d, "Kiválaszt")
-    End Sub
 
     ''' <summary>Types the value into the panel's input and leaves it (its Verify message runs).</summary>
     Private Shared Sub Verify(panel As nedFormPanel, name As String, value As String)

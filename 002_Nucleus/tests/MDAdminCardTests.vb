@@ -279,11 +279,6 @@ Public Class MDAdminCardTests
         Return id
     End Function
 
-    ''' <summary>Chooses the item of the table's tool-bar menu, as the user picks it.</summary>
-    Private Shared Sub PickMenu(table As Controls.nedTableView, item As String)
-        table.Controls.OfType(Of ToolStrip)().Single().Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(d) d.DropDownItems.OfType(Of ToolStripItem)()).Single(Function(i) i.Text = item).PerformClick()
-    End Sub
-
     <Fact>
     Public Sub MD50_EKatalogusUpkeep_ResendsTheVisitsCatalogueEntry()
         Dialogs.Reset()
@@ -296,7 +291,7 @@ Public Class MDAdminCardTests
                 Turn(master.FindPanel("MEGJELENESEK"))
                 Dim table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
                 table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
-                PickMenu(table, "eKatalógus bejegyzés (újra)küldése")
+                TableTool(table, "eKatalógus bejegyzés (újra)küldése")
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", lap, True)))
                 Assert.Equal("261201001", s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
             End Using
@@ -337,7 +332,7 @@ Public Class MDAdminCardTests
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Turn(sheet.FindPanel("GYOGYSZERELES"))
-                PickMenu(CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_ALL_GYOGYSZEREK"), Controls.nedTableView), "Gyógyszerfelírások lekérdezése (saját és egyéb szolgáltatók receptjei)")
+                TableTool(CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_ALL_GYOGYSZEREK"), Controls.nedTableView), "Gyógyszerfelírások lekérdezése (saját és egyéb szolgáltatók receptjei)")
                 Dim w = Application.OpenForms.OfType(Of eHRComm)().Single()
                 Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of QueryPanel)().Single()
                 Assert.Equal({"Algopyrin", "Rubophen"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@GYNEV))

@@ -4,7 +4,9 @@ Imports System.Reflection
 ''' What the front-ends' test helpers share (GP and on-call here, MD and CO in 002): a new database
 ''' with the practice's data as the settings dialog stores them, the main window shown without its
 ''' start (MainMenu_FormLoaded holds the licence check), the doctor logged in as the login form
-''' logs a user in, calls of the controllers' own members, and clicks on the menu.
+''' logs a user in, calls of the controllers' own members, clicks on the menu, the steps on
+''' windows that every front-end's tests take (controls found, buttons pressed, cards, documents,
+''' the settings dialog) and the EESZT stand-in with the doctor signed in.
 ''' </summary>
 Friend Module Gate
 

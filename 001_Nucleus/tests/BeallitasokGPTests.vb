@@ -1,11 +1,6 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.DBConn
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DBConnection
-Imports Xunit
 
 ''' <summary>
 ''' The GP settings dialog driven as a user drives it: fields set, buttons clicked.
@@ -13,10 +8,6 @@ Imports Xunit
 Public Class BeallitasokGPTests
 
     Private ReadOnly App As NucleusApplication = NucleusApplication.NucleusApp
-
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
 
     Private Shared Function TempName(prefix As String) As String
         Return Path.Combine(Path.GetTempPath(), $"{prefix}-{Guid.NewGuid():N}")

@@ -1,10 +1,5 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel
-Imports Xunit
 
 ''' <summary>
 ''' Begins the GP and on-call front-ends behind the licence gate: does what Sub Main sets, creates
@@ -16,20 +11,9 @@ Imports Xunit
 ''' </summary>
 Friend Module BehindTheGate
 
-    ''' <summary>The GP front-end behind the gate.</summary>
+    ''' <summary>The GP front-end behind the gate; <paramref name="settings"/>: the practice's settings (<see cref="StoreSettings"/>).</summary>
     Friend Function BeginGP(ParamArray settings() As String) As Global.Nucleus.NucleusGP
-        ' The practice's Config rows ("name=value") as the settings store them before the start;
-        ' "Password:name=user|password" is a login of an outside service (a 'Password' record).
-        Return BeginGP(Sub()
-                           For Each s In settings
-                               Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
-                               If name.StartsWith("Password:") Then
-                                   App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
-                               Else
-                                   App.DBConn.SetConfig(name, value)
-                               End If
-                           Next
-                       End Sub)
+        Return BeginGP(Sub() StoreSettings(settings))
     End Function
 
     ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>
@@ -116,22 +100,6 @@ Friend Module BehindTheGate
         Return ugy
     End Function
 
-    ''' <summary>The card (nedForm) open with that title.</summary>
-    Friend Function OpenCard(title As String) As nedForm
-        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.Text = title)
-    End Function
-
-    ''' <summary>Clicks a window's button (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
-    Friend Sub Press(f As Form, name As String)
-        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
-        Dim page = b.Parent
-        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
-            page = page.Parent
-        End While
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        b.PerformClick()
-    End Sub
-
     ''' <summary>
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
     ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
@@ -146,14 +114,11 @@ Friend Module BehindTheGate
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(c) Not before.Contains(c) AndAlso TypeOf c.Content Is Kartonok.Torzskarton)
     End Function
 
-    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
-    Friend Function ButtonOf(f As Control, text As String) As Button
-        For Each c As Control In f.Controls
-            If TypeOf c Is Button AndAlso c.Text = text Then Return CType(c, Button)
-            Dim b = ButtonOf(c, text)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
+    ''' <summary>The sheet that the menu item opens for the patient the search offers (answered OK), as a user opens it.</summary>
+    Friend Function SheetFor(gp As Global.Nucleus.NucleusGP, item As String, Optional rootPanel As String = "BETEGFORGNAPLO") As nedForm
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Click(gp.MainMenu, item)
+        Return Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = rootPanel)
     End Function
 
     ''' <summary>Fills the personal data and the address of a new-patient form.</summary>

@@ -1,7 +1,4 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
 Imports telroZo.Common.nedForms.Controls
-Imports Xunit
 
 ''' <summary>
 ''' GP jobs 40, 42 and 44 behind the licence gate: the visit sheet's clinical work, vaccinations on
@@ -20,7 +17,7 @@ Public Class GPAdminCareTests
                                .SetControlValue("Oltóanyag", "Influvac Tetra")
                                .SetControlValue("OLT_A_SZ", "X1234")
                            End With
-                           GPAdminMenuTests.PressCaption(f, "OK")
+                           PressCaption(f, "OK")
                        End Sub)
         Press(card, "UjOltas")
         Assert.Contains("Influvac Tetra", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
@@ -41,9 +38,7 @@ Public Class GPAdminCareTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Dim bmi = (72 / (1.7 * 1.7)).ToString("0.0")
         With sheet.FindPanel("VIZSGALATOK")
@@ -67,16 +62,14 @@ Public Class GPAdminCareTests
         Dim gp = BeginGP()
         App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
         Dialogs.Answer(Sub(f)
                            For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                f.Controls(fld.Item1).Text = fld.Item2
                            Next
-                           f.BeginInvoke(Sub() GPAdminMenuTests.PressCaption(f, "Mentés"))
+                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
                        End Sub)
         Press(sheet, "UjAkutGyszer")
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
@@ -106,9 +99,7 @@ Public Class GPAdminCareTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-        Click(gp.MainMenu, "Btn03")
-        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Dim sheet = SheetFor(gp, "Btn03")
         Dim tp = SickLeave(sheet, "J0690")
         Assert.Equal({"0001", "Minta Mária"}, {tp.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"), tp.GetControlValue("TAPPENZNAPLO", "NEV")})
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE Type='TáppénzesLap' AND Root={card.ExtraID}")))

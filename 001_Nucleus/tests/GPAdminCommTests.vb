@@ -1,17 +1,9 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports Xunit
-
 ''' <summary>
 ''' GP job 31 behind the licence gate: the Nucleus communicator opens from its menu item, receives
 ''' the hospital's mails from the practice's mailbox and files a discharge report in the archive of
 ''' the patient whose TAJ it names; a report of an unknown patient stays listed.
 ''' </summary>
 Public Class GPAdminCommTests
-
-    Private Shared Sub Activate(f As Form)
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
-    End Sub
 
     <Fact>
     Public Sub GP31_Communicator_FilesTheReceivedReport()

@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
 ''' <summary>
 ''' GP job 26 behind the licence gate: the entitlement (TAJ) check of a saved visit sheet, held back
 ''' while the checks are suspended, run against the NEAK stand-in once they go on, shown on the sheet
@@ -19,9 +14,7 @@ Public Class GPAdminTAJTests
             Click(gp.MainMenu, "TAJELL_OFF")
             Dim konzol As TAJCheckConsole = App.AppForms.TAJKonzol
             Assert.True(konzol.Suspended)
-            Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
-            Click(gp.MainMenu, "Btn03")
-            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+            Dim sheet = SheetFor(gp, "Btn03")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("TERKAT", "01")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")

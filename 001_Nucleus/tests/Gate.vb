@@ -1,21 +1,32 @@
-Imports System.IO
 Imports System.Reflection
-Imports System.Windows.Forms
-Imports telroZo.Nucleus
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' What the front-ends' test helpers share (GP and on-call here, MD and CO in 002): a new database
 ''' with the practice's data as the settings dialog stores them, the main window shown without its
 ''' start (MainMenu_FormLoaded holds the licence check), the doctor logged in as the login form
-''' logs a user in, calls of the controllers' own members, and clicks on the menu.
+''' logs a user in, calls of the controllers' own members, clicks on the menu, the steps on
+''' windows that every front-end's tests take (controls found, buttons pressed, cards, documents,
+''' the settings dialog) and the EESZT stand-in with the doctor signed in.
 ''' </summary>
 Friend Module Gate
 
     Friend ReadOnly App As NucleusApplication = NucleusApplication.NucleusApp
     Friend Const Doctor As String = "12345 - Dr. Teszt Elek"
+
+    ''' <summary>
+    ''' Stores the practice's Config rows ("name=value") as the settings store them before the start;
+    ''' "Password:name=user|password" is a login of an outside service (a 'Password' record).
+    ''' </summary>
+    Friend Sub StoreSettings(settings As IEnumerable(Of String))
+        For Each s In settings
+            Dim name = s.Split("="c)(0), value = s.Substring(s.IndexOf("="c) + 1)
+            If name.StartsWith("Password:") Then
+                App.DBConn.RunSqlAddRecord("Password", 1, name.Substring(9), 1, 0, value)
+            Else
+                App.DBConn.SetConfig(name, value)
+            End If
+        Next
+    End Sub
 
     ''' <summary>A new database with the practice: provider and doctor (the user).</summary>
     Friend Sub NewPractice(frontEnd As NucleusApplication.FE, name As String)
@@ -87,6 +98,149 @@ Friend Module Gate
         Assert.True(App.DBConn.TestConnection)
         App.LoggedInUser = New UserInfo(Doctor)
     End Sub
+
+    ''' <summary>Every control of a window, however deep.</summary>
+    Friend Iterator Function All(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y In All(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    ''' <summary>The texts of a window's labels, however deep, one after the other.</summary>
+    Friend Function Labels(c As Control) As String
+        Return String.Join(" ", All(c).OfType(Of Label)().Select(Function(l) l.Text))
+    End Function
+
+    ''' <summary>The window's one control of that name, however deep.</summary>
+    Friend Function Find(Of T As Control)(f As Control, name As String) As T
+        Dim found = f.Controls.Find(name, True)
+        Assert.True(found.Length = 1, $"{name}: {found.Length} in {f.Controls.Count}")
+        Return CType(found(0), T)
+    End Function
+
+    ''' <summary>The button of a window (anywhere on it) that shows that text; Nothing when it has none.</summary>
+    Friend Function ButtonOf(f As Control, text As String) As Button
+        Return All(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = text)
+    End Function
+
+    ''' <summary>Turns the window to the page (tab) that holds the control, as the user clicks its tab.</summary>
+    Friend Sub Turn(c As Control)
+        Dim page = c.Parent
+        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
+            page = page.Parent
+        End While
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+    End Sub
+
+    ''' <summary>Clicks a window's button of that name (a card's bar or any of its panels) as a user does, its page brought forward.</summary>
+    Friend Sub Press(f As Control, name As String)
+        Dim b = f.Controls.Find(name, True).OfType(Of Button)().First()
+        Turn(b)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>Clicks the window's button that shows that text, its page brought forward.</summary>
+    Friend Sub PressCaption(f As Control, caption As String)
+        Dim b = ButtonOf(f, caption)
+        Turn(b)
+        b.PerformClick()
+    End Sub
+
+    ''' <summary>The card window whose title starts with the text, once it is open.</summary>
+    Friend Function OpenCard(title As String) As nedForm
+        Dim card As nedForm = Nothing
+        Assert.True(Dialogs.WaitFor(Function()
+                                        card = Application.OpenForms.OfType(Of nedForm).LastOrDefault(Function(f) f.Text.StartsWith(title) AndAlso Not f.IsDisposed)
+                                        Return card IsNot Nothing
+                                    End Function), $"no card {title}")
+        Return card
+    End Function
+
+    ''' <summary>Raises the window's Activated: Xvfb has no window manager to activate it.</summary>
+    Friend Sub Activate(f As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Answers the next template tree: the template of that title is chosen; the titles offered are added to <paramref name="offered"/>.</summary>
+    Friend Sub PickTemplate(title As String, Optional offered As List(Of String) = Nothing)
+        Dialogs.Answer(Sub(f)
+                           Dim tree = All(f).OfType(Of TreeView)().Single()
+                           Dim nodes = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).ToList()
+                           offered?.AddRange(nodes.Select(Function(n) n.Text))
+                           tree.SelectedNode = nodes.First(Function(n) n.Text = title)
+                           PressCaption(f, "Kiválaszt")
+                       End Sub)
+    End Sub
+
+    ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu), as the user picks it.</summary>
+    Friend Sub TableTool(table As Control, text As String)
+        Dim bar = table.Controls.OfType(Of ToolStrip)().Single()
+        Dim items = bar.Items.Cast(Of ToolStripItem)().Concat(bar.Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(d) d.DropDownItems.Cast(Of ToolStripItem)()))
+        items.First(Function(i) i.Text = text).PerformClick()
+    End Sub
+
+    ''' <summary>Opens the settings from the main menu and does <paramref name="work"/> on the dialog (the windows it opens answered by the answers it queues), then closes it.</summary>
+    Friend Sub InSettings(menu As Form, work As Action(Of Form))
+        Dim failed As Exception = Nothing
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                Try
+                                                    work(f)
+                                                Catch ex As Exception
+                                                    failed = ex
+                                                End Try
+                                                If Not f.IsDisposed Then f.Close()
+                                            End Sub))
+        Click(menu, "Setup")
+        If failed IsNot Nothing Then Throw New Exception("The settings dialog's work failed", failed)
+    End Sub
+
+    ''' <summary>The text box (RTB) of a document window.</summary>
+    Friend Function Box(doc As Form) As RichTextBox
+        Return Find(Of RichTextBox)(doc, "RTB")
+    End Function
+
+    ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>
+    Friend Function OpenPopup() As nedPopup
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+    End Function
+
+    ''' <summary>Clicks the save button (Mentés) of a document window's tool bar.</summary>
+    Friend Sub SaveDocument(w As Form)
+        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+    End Sub
+
+    ''' <summary>The patient whom the EESZT stand-in knows in the GP, on-call and MD tests (TAJ;name;birth).</summary>
+    Friend Const MintaMaria As String = "111 111 110;Minta Mária;1950.01.01"
+
+    ''' <summary>
+    ''' The EESZT stand-in, its address in EESZTURL, knowing the doctor (on call as "O" + the stamp
+    ''' number), the patient (TAJ;name;birth) and the other entries.
+    ''' </summary>
+    Friend Function StandIn(patient As String, ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim user = If(App.FrontEnd = NucleusApplication.FE.UGY, "O12345", "12345")
+        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {$"USER;{user};Dr. Teszt Elek", "PATIENT;" & patient}.Concat(entries).ToArray())
+        App.DBConn.SetConfig("EESZTURL", s.URL)
+        Return s
+    End Function
+
+    ''' <summary>Signs the doctor in to EESZT from the main menu (Btn12) as a user does; returns the login window, still open.</summary>
+    Friend Function SignIn(menu As Form) As EESZT.AuthenticationForm
+        Click(menu, "Btn12")
+        Dim login = CType(App.AppForms.EESZTLogin, EESZT.AuthenticationForm)
+        PressCaption(login, "Bejelentkezés")
+        Return login
+    End Function
+
+    ''' <summary>The EESZT stand-in (<see cref="StandIn"/>) with the doctor signed in from the menu, the login window closed.</summary>
+    Friend Function SignedIn(menu As Form, patient As String, ParamArray entries() As String) As EESZTStandIn.EESZTServer
+        Dim s = StandIn(patient, entries)
+        SignIn(menu).Close()
+        Return s
+    End Function
 
     ''' <summary>Clicks the main window's menu entry of that name, as a user does.</summary>
     Friend Sub Click(menu As Form, name As String)

@@ -1,10 +1,5 @@
-Imports System.Windows.Forms
 Imports Nucleus
 Imports telroZo.Common
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' The on-call examination sheet and the work done on it (UGY jobs 1-9), behind the licence gate.
@@ -32,18 +27,6 @@ Public Class UGYSheetTests
         p.SetControlValue("SZUL_IDO", born)
         Return f
     End Function
-
-    ''' <summary>Clicks a button of a card (its bar or a panel).</summary>
-    Friend Shared Sub Press(f As Form, name As String)
-        Dim b = CType(f.Controls.Find(name, True).Single(), Button)
-        ' A button on another page is clicked after turning to its page.
-        Dim page = b.Parent
-        While page IsNot Nothing AndAlso Not TypeOf page Is TabPage
-            page = page.Parent
-        End While
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        b.PerformClick()
-    End Sub
 
     ''' <summary>A saved examination sheet of a patient.</summary>
     Friend Shared Function SavedSheet(ugy As NucleusUGY, Optional taj As String = "111 111 110") As nedForm
@@ -117,12 +100,6 @@ Public Class UGYSheetTests
         Assert.Equal("1950.01.01", p.GetControlValue("SZUL_IDO"))
     End Sub
 
-    ''' <summary>The list popup open now (the one F1/F2 open under a field).</summary>
-    Friend Shared Function OpenPopup() As nedPopup
-        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
-    End Function
-
     <Fact>
     Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAndF1ListsTheReasonsOfCare()
         Dim ugy = Begin()
@@ -178,7 +155,7 @@ Public Class UGYSheetTests
         Press(f, "BtnSave")
         Press(f, "BtnPrint")
         Dim sheet = Application.OpenForms.OfType(Of RTFDocument)().Single()
-        Dim text = sheet.Controls.Find("RTB", True).OfType(Of RichTextBox)().Single().Text
+        Dim text = Box(sheet).Text
         For Each expected In {"Ambuláns lap", "Minta Mária", "111 111 110", "E12345", "12345", f.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"),
                               "Magas láz két napja", "Vérnyomás: 150/085", "Paracetamol, folyadékpótlás", "Budapest, " & Today.ToString("yyyy.MM.dd"), "Dr. Teszt Elek (12345)"}
             Assert.Contains(expected, text)
@@ -228,17 +205,7 @@ Public Class UGYSheetTests
     ''' <summary>Chooses a template in the template list.</summary>
     Friend Shared Sub ChooseTemplate(w As Form, name As String)
         w.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) CStr(i.Tag) = name).Selected = True
-        AllButtons(w).Single(Function(b) b.Text = "Kiválaszt").PerformClick()
-    End Sub
-
-    ''' <summary>Every button of a window, however deep.</summary>
-    Friend Shared Function AllButtons(c As Control) As IEnumerable(Of Button)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) If(TypeOf x Is Button, {CType(x, Button)}, AllButtons(x)))
-    End Function
-
-    ''' <summary>Clicks the save button of a document window's tool bar.</summary>
-    Friend Shared Sub SaveDocument(w As Form)
-        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+        PressCaption(w, "Kiválaszt")
     End Sub
 
     <Fact>

@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports Xunit
 
 ''' <summary>
 ''' The on-call duty roster (UGY job 26), driven as a user drives it.
@@ -10,12 +6,6 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class UgyeletTervTests
-
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Dim found = form.Controls.Find(name, True)
-        Assert.True(found.Length = 1, $"{name}: {found.Length} in {form.Controls.Count}")
-        Return CType(found(0), T)
-    End Function
 
     <Fact>
     Public Sub SavedWeekPlanComesBackWhenTheRosterIsOpenedAgain()

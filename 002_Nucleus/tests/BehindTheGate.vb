@@ -1,9 +1,4 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' Begins the MD and CO front-ends behind the licence gate: does what Sub Main sets, creates the
@@ -19,9 +14,7 @@ Friend Module BehindTheGate
     Friend Function BeginMD(ParamArray settings() As String) As Global.Nucleus.NucleusMD
         NewPractice(NucleusApplication.FE.MD, "MD")
         App.ProgramOptions = ""
-        For Each s In settings
-            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        StoreSettings(settings)
         Program.MD = New Global.Nucleus.NucleusMD
         Dim md = Program.MD
         ShowMenu(md.MainMenu, Handler(md, "CallBack"))
@@ -97,9 +90,7 @@ Friend Module BehindTheGate
     ''' <summary>The CO front-end behind the gate; <paramref name="settings"/>: Config rows the settings store before the start ("name=value").</summary>
     Friend Function BeginCO(ParamArray settings() As String) As Global.Nucleus.NucleusCO
         NewPractice(NucleusApplication.FE.CO, "CO")
-        For Each s In settings
-            App.DBConn.SetConfig(s.Substring(0, s.IndexOf("="c)), s.Substring(s.IndexOf("="c) + 1))
-        Next
+        StoreSettings(settings)
         RemoveHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         AddHandler Application.ThreadException, AddressOf NucleusApplication.ExceptionHandler
         Program.CO = New Global.Nucleus.NucleusCO
@@ -144,5 +135,20 @@ Friend Module BehindTheGate
         NucleusApplication.SetStatsLogging(EESZT.EESZTService.STATS)
         Return co
     End Function
+
+    ''' <summary>Another installation's database, a new file, connected now so that the test fills it before the start; returns its path.</summary>
+    Friend Function OtherDatabase() As String
+        Dim source = Path.Combine(Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
+        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Return source
+    End Function
+
+    ''' <summary>Answers the next patient (employee) search by typing the name and choosing the first patient found.</summary>
+    Friend Sub Choose(name As String)
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of TextBox)().First().Text = name
+                           f.AcceptButton.PerformClick()
+                       End Sub)
+    End Sub
 
 End Module

@@ -1,8 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports telroZo.Nucleus
-Imports Xunit
-
 ''' <summary>
 ''' The CO cards behind the licence gate: employers, employees and their master cards, fitness
 ''' exams and exam sheets (CO jobs 1–5, 30, 31, 37), driven from the menu and the cards' buttons.
@@ -74,9 +69,7 @@ Public Class COCardTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim root = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Nagy Ilona"))
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Nagy Ilona", "Törzskarton")
         Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("333 333 330", master.GetControlValue("SZEMADAT", "TAJSZAM"))
         Assert.Equal(root, master.ExtraID)
@@ -88,9 +81,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn0305")
-        Dim card = OpenCard("Kiss Éva")
+        Dim card = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "2 - Időszakos alkalmassági vizsgálat")
         card.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
@@ -108,9 +99,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn0306")
-        Dim card = OpenCard("Kiss Éva")
+        Dim card = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
         card.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(card, "BtnSave")
@@ -126,18 +115,14 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn0306")
-        Dim sheet = OpenCard("Kiss Éva")
+        Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(sheet, "BtnSave")
         Press(sheet, "BtnPrint")
         Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
         sheet.Close()
 
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn0305")
-        Dim alk = OpenCard("Kiss Éva")
+        Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
         alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
         Press(alk, "BtnSave")
@@ -148,9 +133,7 @@ Public Class COCardTests
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnPrint")
         Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1"))
         master.Close()
@@ -161,9 +144,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Dim surveyed = ""
         Dialogs.Answer(Sub(f)
                            surveyed = f.Controls.Find("L_NEV", True).Single().Text
@@ -185,9 +166,7 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        Dialogs.Answer(Sub(f) COData.ChooseInFinder(f, "Kiss"))
-        Click(co.MainMenu, "Btn02")
-        Dim master = OpenCard("Törzskarton")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnEdit")
         master.SetControlValue("SZEMADAT", "CSALADI_NEV", "Kovácsné Kiss")
         master.SetControlValue("ALL_CIM", "HELYSEG", "Szeged")
@@ -198,35 +177,13 @@ Public Class COCardTests
         Assert.Equal(1, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE Root={root}")))
     End Sub
 
-    ''' <summary>The card window whose title starts with the text, once it is open.</summary>
-    Friend Shared Function OpenCard(title As String) As nedForm
-        Dim card As nedForm = Nothing
-        Assert.True(Dialogs.WaitFor(Function()
-                                        card = Application.OpenForms.OfType(Of nedForm).LastOrDefault(Function(f) f.Text.StartsWith(title) AndAlso Not f.IsDisposed)
-                                        Return card IsNot Nothing
-                                    End Function), $"no card {title}")
-        Return card
-    End Function
-
-    ''' <summary>Clicks the window's button of that name.</summary>
-    Friend Shared Sub Press(f As Control, name As String)
-        Dim b = f.Controls.Find(name, True).OfType(Of Button).First()
-        ' A button on another page of a card is clicked once its page is chosen.
-        Dim p = b.Parent
-        While p IsNot Nothing AndAlso Not TypeOf p Is TabPage
-            p = p.Parent
-        End While
-        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
-        b.PerformClick()
-    End Sub
-
 End Class
 
-''' <summary>
-''' Employers and employees as the CO cards store them (the test's input), and the choice of an
-''' employee in the finder.
-''' </summary>
+''' <summary>Employers and employees as the CO cards store them (the test's input).</summary>
 Friend Module COData
+
+    ''' <summary>The employee whom the EESZT stand-in knows in the CO tests (TAJ;name;birth).</summary>
+    Friend Const KissEva As String = "222 222 220;Kiss Éva;1980.02.02"
 
     ''' <summary>An employer's card; it becomes the active employer as the start makes the first one.</summary>
     Friend Function Employer(co As Global.Nucleus.NucleusCO, name As String) As Long
@@ -249,6 +206,13 @@ Friend Module COData
         Return root
     End Function
 
+    ''' <summary>Opens the card (title starting with <paramref name="title"/>) of a menu item for the employee chosen in the finder, as a user does.</summary>
+    Friend Function OpenFor(co As Global.Nucleus.NucleusCO, item As String, employee As String, title As String) As nedForm
+        Choose(employee)
+        Click(co.MainMenu, item)
+        Return OpenCard(title)
+    End Function
+
     ''' <summary>The text of an element of the report window whose title holds the text; the window is closed.</summary>
     Friend Function Printed(title As String, element As String) As String
         Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last(Function(f) f.Text.Contains(title))
@@ -256,32 +220,5 @@ Friend Module COData
         rep.Close()
         Return text
     End Function
-
-    ''' <summary>
-    ''' Runs the steps one after the other in the window's message loop once the answer that calls
-    ''' this has returned, so that the windows they open are answered in turn.
-    ''' </summary>
-    Friend Sub Later(f As Form, ParamArray steps As Action())
-        If steps.Length = 0 Then Return
-        f.BeginInvoke(Sub()
-                          Try
-                              steps(0)()
-                          Finally
-                              Later(f, steps.Skip(1).ToArray())
-                          End Try
-                      End Sub)
-    End Sub
-
-    ''' <summary>Answers a save dialog with the file.</summary>
-    Friend Sub SaveAs(d As Form, file As String)
-        d.Controls.OfType(Of ComboBox).First(Function(c) c.Text.Contains(".")).Text = file
-        d.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
-    End Sub
-
-    ''' <summary>Types the name into the employee finder and chooses the first hit.</summary>
-    Friend Sub ChooseInFinder(finder As Form, name As String)
-        finder.Controls.OfType(Of TextBox).First().Text = name
-        finder.AcceptButton.PerformClick()
-    End Sub
 
 End Module

@@ -1,19 +1,8 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
-
-
 ''' <summary>
 ''' The CO windows of the main menu behind the licence gate (statistics, export, group changes,
 ''' care list, drug search, calendar, backup, DÖR statement …), driven as a user drives them.
 ''' </summary>
 Public Class COMenuTests
-
-    Private Shared Function Find(Of T As Control)(f As Control, name As String) As T
-        Return f.Controls.Find(name, True).OfType(Of T).First()
-    End Function
 
     ''' <summary>An exam sheet (the way CO saves one) of the employee with the care type.</summary>
     Private Shared Sub Sheet(root As Long, type As String, ellTip As String, Optional day As String = Nothing)
@@ -38,7 +27,7 @@ Public Class COMenuTests
                        End Sub)
         Click(co.MainMenu, "Btn0104")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith("Ellátások száma"))
-        Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+        Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
         Assert.Contains(lines, Function(l) l.StartsWith("5 - Ambuláns ellátás") AndAlso l.EndsWith(" 2"))
         Assert.Contains(lines, Function(l) l.StartsWith("2 - Időszakos alkalmassági vizsgálat") AndAlso l.EndsWith(" 1"))
@@ -58,7 +47,7 @@ Public Class COMenuTests
         Assert.Equal({"Kiss Éva: Magasvérnyomás", "Nagy Ilona: Cukorbetegség"}, names.OrderBy(Function(n) n))
         naplo.Grid.Rows(0).Selected = True
         Find(Of Button)(naplo, "BtnAdd").PerformClick()
-        Dim sheet = COCardTests.OpenCard(CStr(naplo.GridData.Rows(0)("Név")))
+        Dim sheet = OpenCard(CStr(naplo.GridData.Rows(0)("Név")))
         Assert.Equal("VizsgalatiLap", sheet.ResourceName)
         sheet.Close()
         naplo.Close()
@@ -98,7 +87,7 @@ Public Class COMenuTests
         Dim co = BeginCO()
         Click(co.MainMenu, "TDBtn2")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()
-        Dim text = Find(Of RichTextBox)(doc, "RTB").Text
+        Dim text = Box(doc).Text
         doc.Close()
         Assert.Contains("Dr. Teszt Elek", text)
     End Sub
@@ -119,8 +108,8 @@ Public Class COMenuTests
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            Find(Of Button)(f, "B_Mindenki").PerformClick()
-                           Dialogs.Answer(Sub(d) COData.SaveAs(d, file))
-                           COData.Later(f, Sub() Find(Of Button)(f, "B_CreateTevDoc").PerformClick(), Sub() f.Close())
+                           Dialogs.Answer(Sub(d) PickFile(d, file, "Save"))
+                           Later(f, Sub() Find(Of Button)(f, "B_CreateTevDoc").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0106")
         Assert.Equal({"Kiss Éva (1980.02.02)"}, listed)
@@ -145,7 +134,7 @@ Public Class COMenuTests
                            list.Items(0).Checked = True
                            Dialogs.Answer(DialogResult.Yes)
                            Find(Of Control)(f, "UjBeoszt").Text = "Raktáros"
-                           COData.Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
+                           Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0502")
         Assert.Equal({"Kiss Éva (1980.02.02)", "Nagy Ilona (1985.03.03)"}, listed)
@@ -197,10 +186,6 @@ Public Class COMenuTests
         Assert.Equal({"R54321001 - Üzemorvosi (Győr, Fő tér 2.)"}, offered)
         Assert.Equal(2, App.LoggedInUser.Praxis)
         Assert.Equal("Második Rendelő", App.SzolgaltatoAdatok.Nev)
-    End Sub
-
-    Private Shared Sub Press(f As Control, name As String)
-        COCardTests.Press(f, name)
     End Sub
 
 End Class

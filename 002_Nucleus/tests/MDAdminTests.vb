@@ -1,8 +1,4 @@
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' MD jobs of the Funkciók and Nővér menus that need no card (MD 37–44), begun behind the
@@ -33,22 +29,12 @@ Public Class MDAdminTests
     <Fact>
     Public Sub MD38_DataImport_TakesOverThePatientsOfAnotherDatabaseAndConvertsTheirPrescriptions()
         Dialogs.Reset()
-        Dim source = IO.Path.Combine(IO.Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
-        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Dim source = OtherDatabase()
         Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
         App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", root, root, "2|x|2|1x1|1|I10|60")
         Dim md = BeginMD()
         Try
-            Dim log As String = Nothing
-            Dialogs.Answer(Sub(f)
-                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                               f.BeginInvoke(Sub()
-                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                                 log = f.Controls.OfType(Of TextBox).First().Text
-                                                 f.Close()
-                                             End Sub)
-                           End Sub)
-            Click(md.MainMenu, "DATAIMP")
+            Dim log = RunImport(md, "DATAIMP", source)
             Assert.Contains("Minta Mária (111111110): átvéve.", log)
             Dim newRoot = DataModel.Person.GetID("111111110")
             Assert.Equal("Minta Mária", DataModel.Person.GetPerson(newRoot, True).Nev)
@@ -60,11 +46,11 @@ Public Class MDAdminTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
+
     <Fact>
     Public Sub MD39_ScreeningImport_TakesOverTheScreeningsWithTheirPatients()
         Dialogs.Reset()
-        Dim source = IO.Path.Combine(IO.Path.GetTempPath(), $"nucleus-src-{Guid.NewGuid():N}.sdf")
-        Assert.True(App.DBConnect("4.0", source, ""), App.DBConnectError)
+        Dim source = OtherDatabase()
         For Each p In {("Minta", "Mária", "111 111 110"), ("Teszt", "Tamás", "222 222 220")}
             Dim r = NewPatient(p.Item1, p.Item2, p.Item3, "1950.01.01")
             Dim card = App.DBConn.RunSqlAddRecord("SZURNAPLO", 1, "", r, r, "<Record />")
@@ -74,16 +60,7 @@ Public Class MDAdminTests
         Dim md = BeginMD()
         Try
             Dim known = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-            Dim log As String = Nothing
-            Dialogs.Answer(Sub(f)
-                               Dialogs.Answer(Sub(fd) PickFile(fd, source))
-                               f.BeginInvoke(Sub()
-                                                 f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
-                                                 log = f.Controls.OfType(Of TextBox).First().Text
-                                                 f.Close()
-                                             End Sub)
-                           End Sub)
-            Click(md.MainMenu, "SZURIMP")
+            Dim log = RunImport(md, "SZURIMP", source)
             Assert.Contains("Minta Mária (111111110), 20240305: átvéve.", log)
             Assert.Contains("Teszt Tamás (222222220), 20240305: átvéve (új páciens).", log)
             Assert.Contains("Kész. Átvett szűrések: 2 / 2.", log)
@@ -101,13 +78,13 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = SignedIn(md, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
+            Using s = SignedIn(md.MainMenu, MintaMaria, "EHR;111 111 110;Nev=Ambuláns lap;EID=K1", "EHR;111 111 110;Nev=Zárójelentés;EID=K2")
                 Click(md.MainMenu, "EHRDLR")
                 Dim w = Application.OpenForms.OfType(Of EESZT.eHRComm)().Single()
                 Try
                     Dim p = All(w).OfType(Of TabControl)().Single().SelectedTab.Controls.OfType(Of EESZT.QueryPanel)().Single()
                     p.Term = "111 111 110"
-                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    PressCaption(p, "Keresés")
                     Assert.Equal({"K1", "K2"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@EID))
                 Finally
                     w.Close()
@@ -123,13 +100,13 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = SignedIn(md, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
+            Using s = SignedIn(md.MainMenu, MintaMaria, "BEUTALO;111 111 110;Bekuldo=Dr. Küldő;EID=B1", "BEUTALO;111 111 110;Bekuldo=Dr. Más;EID=B2")
                 Click(md.MainMenu, "EBEUT")
                 Dim w = Application.OpenForms.OfType(Of EESZT.eBeutSearch)().Single()
                 Try
                     Dim p = All(w).OfType(Of EESZT.QueryPanel)().Single()
                     p.Term = "111 111 110"
-                    All(p).OfType(Of Button)().Single(Function(b) b.Text = "Keresés").PerformClick()
+                    PressCaption(p, "Keresés")
                     Assert.Equal({"Dr. Küldő", "Dr. Más"}, p.List.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, XElement).@Bekuldo))
                 Finally
                     w.Close()
@@ -171,7 +148,7 @@ Public Class MDAdminTests
             Click(md.MainMenu, "TDBtn2")
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Try
-                Dim text = CType(doc.Controls.Find("RTB", True)(0), RichTextBox).Text
+                Dim text = Box(doc).Text
                 Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
                 Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
             Finally
@@ -192,7 +169,7 @@ Public Class MDAdminTests
             App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({lap}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}')")
             ' The sheet's catalogue entry waits in the queue (saved while not signed in to EESZT).
             Assert.True(EESZT.EESZTService.QueueTask("KS", lap, 0))
-            Using s = SignedIn(md)
+            Using s = SignedIn(md.MainMenu, MintaMaria)
                 ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
                 Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
                 Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
@@ -226,20 +203,20 @@ Public Class MDAdminTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The EESZT stand-in knowing the doctor, the patient Minta Mária and the given entries; the
-    ''' doctor signed in through the EESZT login of the menu (Btn12) as a user signs in.
-    ''' </summary>
-    Friend Shared Function SignedIn(md As Global.Nucleus.NucleusMD, ParamArray entries As String()) As EESZTStandIn.EESZTServer
-        Dim s As New EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai", {"USER;12345;Dr. Teszt Elek", "PATIENT;111 111 110;Minta Mária;1950.01.01"}.Concat(entries).ToArray())
-        App.DBConn.SetConfig("EESZTURL", s.URL)
-        Click(md.MainMenu, "Btn12")
-        Dim login = Application.OpenForms.OfType(Of EESZT.AuthenticationForm)().Single()
-        All(login).OfType(Of Button)().Single(Function(b) b.Text = "Bejelentkezés").PerformClick()
-        login.Close()
-        Return s
+    ''' <summary>Runs the menu entry's import window as a user does (its button, the source database picked); returns the window's log.</summary>
+    Private Shared Function RunImport(md As Global.Nucleus.NucleusMD, entry As String, source As String) As String
+        Dim log As String = Nothing
+        Dialogs.Answer(Sub(f)
+                           Dialogs.Answer(Sub(fd) PickFile(fd, source))
+                           f.BeginInvoke(Sub()
+                                             f.Controls.OfType(Of FlowLayoutPanel).First().Controls.OfType(Of Button).First().PerformClick()
+                                             log = f.Controls.OfType(Of TextBox).First().Text
+                                             f.Close()
+                                         End Sub)
+                       End Sub)
+        Click(md.MainMenu, entry)
+        Return log
     End Function
-
 
     ''' <summary>A patient as the master card stores one: the root, the personal data, the TAJ link.</summary>
     Private Shared Function NewPatient(family As String, given As String, taj As String, born As String) As Long
@@ -249,21 +226,6 @@ Public Class MDAdminTests
         App.DBConn.RunSqlCmd($"INSERT INTO TAJ (Root, TAJ) VALUES ({root}, '{taj}')")
         App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen) VALUES ({root}, {root}, 'Törzskarton', '{Today:yyyyMMdd}')")
         Return root
-    End Function
-
-    ''' <summary>Picks the file in the open-file dialog as a user does: types its path and clicks Open.</summary>
-    Friend Shared Sub PickFile(dialog As Form, file As String)
-        All(dialog).OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = file
-        All(dialog).OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
-    End Sub
-
-    Friend Shared Iterator Function All(c As Control) As IEnumerable(Of Control)
-        For Each x As Control In c.Controls
-            Yield x
-            For Each y In All(x)
-                Yield y
-            Next
-        Next
     End Function
 
 End Class

@@ -1,7 +1,3 @@
-Imports System.Windows.Forms
-Imports telroZo.Common.nedForms
-Imports Xunit
-
 ''' <summary>
 ''' MD's card jobs behind the licence gate: the master card, the new patient, the exam sheet and
 ''' the other cards of a visit, each opened from the main menu for a patient chosen in the search.
@@ -14,9 +10,7 @@ Public Class MDCareCardTests
         Dim md = BeginMD()
         Try
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn02")
-            Dim card = MDCarePatients.Card("Torzskarton")
+            Dim card = CardFor(md, "Btn02", "Torzskarton")
             Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
             Assert.Equal("111 111 110", card.GetControlValue("SZEMADAT", "TAJSZAM"))
             Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
@@ -74,9 +68,7 @@ Public Class MDCareCardTests
         Dim md = BeginMD("ProgramOptions=MECT")
         Try
             Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn0301")
-            Dim sheet = MDCarePatients.Card("VizsgalatiLap")
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Assert.Equal("00001", sheet.GetControlValue("BETEGFORGNAPLO", "REGISZTERSZAM"))
             sheet.FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
             sheet.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_TIP", "1")
@@ -92,14 +84,6 @@ Public Class MDCareCardTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
-
-    ''' <summary>Opens the card of a menu item for a new patient (chosen in the search), as a user does.</summary>
-    Private Shared Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
-        root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-        Choose("Minta")
-        Click(md.MainMenu, item)
-        Return MDCarePatients.Card(resource)
-    End Function
 
     <Fact>
     Public Sub MD03_ImagingExam_SavesTheCTMRCaseWithItsExam()
@@ -195,7 +179,7 @@ Public Class MDCareCardTests
         Try
             Dim root As Long
             Dim master = NewCard(md, "Btn02", "Torzskarton", root)
-            PressOn(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
+            Press(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
             Dim card = MDCarePatients.Card("Novernaplo")
             Assert.Equal("Minta Mária (1950.01.01)", card.Text)
             card.FindPanel("NOVERNAPLO").SetControlValue("BEJEGYZES", "Vérnyomásmérés")

@@ -1,19 +1,10 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
-Imports Xunit
 
 ''' <summary>
 ''' MD's menu jobs behind the licence gate: the windows of the Kimutatások, Eszközök and Program
 ''' menus, each opened from the main menu and worked as a user does.
 ''' </summary>
 Public Class MDCareMenuTests
-
-    Private Shared Function Find(Of T As Control)(form As Control, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
 
     ''' <summary>Two exam sheets of March 2024 with their care types, as the exam sheet stores them.</summary>
     Private Shared Sub TwoVisits()
@@ -45,7 +36,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn0104")
             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
             Assert.StartsWith("Ellátások száma ellátási okok szerint", doc.Text)
-            Dim lines = Find(Of RichTextBox)(doc, "RTB").Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+            Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
             Assert.Contains("Első vizsgálat 1", lines)
             Assert.Contains("Kontroll vizsgálat 1", lines)
             Assert.Contains("Összesen: 2", lines)
@@ -64,10 +55,7 @@ Public Class MDCareMenuTests
             Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                     VisitsOfMarch(f)
                                                     ' The save dialog is answered with the file's name.
-                                                    Dialogs.Answer(Sub(d)
-                                                                       d.Controls.OfType(Of ComboBox)().First(Function(c) c.Text.EndsWith(".xlsx")).Text = file
-                                                                       AllButtons(d).First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
-                                                                   End Sub)
+                                                    Dialogs.Answer(Sub(d) PickFile(d, file, "Save"))
                                                     Find(Of Button)(f, "EXP_Button").PerformClick()
                                                     f.Close()
                                                 End Sub))
@@ -129,7 +117,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn07")
             Dim cal = CType(App.AppForms.Naptar, Form)
             Dim subject = CType(Field(cal, "_subject"), TextBox)
-            Dim add = AllButtons(cal).First(Function(b) b.Text = "Új esemény")
+            Dim add = ButtonOf(cal, "Új esemény")
             For Each s In {"Konzílium", "Megbeszélés"}
                 subject.Text = s
                 add.PerformClick()
@@ -141,15 +129,6 @@ Public Class MDCareMenuTests
             CloseAll(md.MainMenu)
         End Try
     End Sub
-
-    Private Shared Iterator Function AllButtons(c As Control) As IEnumerable(Of Button)
-        For Each x As Control In c.Controls
-            If TypeOf x Is Button Then Yield CType(x, Button)
-            For Each b In AllButtons(x)
-                Yield b
-            Next
-        Next
-    End Function
 
     <Fact>
     Public Sub MD28_Backup_CopiesTheDatabase()
@@ -196,7 +175,7 @@ Public Class MDCareMenuTests
             Click(md.MainMenu, "Btn0601")
             Dim finder = CType(App.AppForms.GyogyszerKereso, Form)
             CType(Field(finder, "_Search"), TextBox).Text = "ASPIRIN"
-            AllButtons(finder).Single(Function(b) b.Text = "Keresés").PerformClick()
+            PressCaption(finder, "Keresés")
             Dim list = CType(Field(finder, "_List"), ListView)
             Assert.True(Dialogs.WaitFor(Function() list.Items.Count = 2))
             Assert.Equal({"111111111", "222222222"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(x) x))
@@ -232,9 +211,7 @@ Public Class MDCareMenuTests
         Dim md = BeginMD()
         Try
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Choose("Minta")
-            Click(md.MainMenu, "Btn03")
-            MDCarePatients.Card("VizsgalatiLap").FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
+            CardFor(md, "Btn03", "VizsgalatiLap").FindPanel("PANASZ").SetControlValue("PANASZOK", "Fejfájás")
             ' Leaving ends the program (and the test run): the question is answered No.
             Dialogs.Answer(DialogResult.No)
             Click(md.MainMenu, "Exit")
@@ -250,13 +227,7 @@ Public Class MDCareMenuTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            For Each v In {"OBVN-12345USER", "titok"}
-                Dim value = v
-                Dialogs.Answer(Sub(f)
-                                   f.Controls.Find("Value", True).Single().Text = value
-                                   f.DialogResult = DialogResult.OK
-                               End Sub)
-            Next
+            Dialogs.TypeIn("OBVN-12345USER", "titok")
             Click(md.MainMenu, "TAJELL_PWD")
             Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
             Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)

@@ -1,22 +1,14 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Nucleus
-Imports telroZo.Nucleus
 Imports UglyToad.PdfPig.Content
 Imports UglyToad.PdfPig.Core
 Imports UglyToad.PdfPig.Fonts.Standard14Fonts
 Imports UglyToad.PdfPig.Writer
-Imports Xunit
 
 ''' <summary>
 ''' The communicator (MD job 36), opened from MD's menu: a lab's result mail is received from the mail server,
 ''' listed, and its PDF stored in the archive of the patient whose TAJ it names, as a user does it.
 ''' </summary>
 Public Class NucleusCommTests
-
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
-    End Function
 
     ''' <summary>Lets the window work (and the mail thread report) until the condition holds, at most 30 s.</summary>
     Private Shared Sub PumpUntil(done As Func(Of Boolean))
@@ -55,9 +47,7 @@ Public Class NucleusCommTests
 
             Click(md.MainMenu, "NUCKOMM")
             Using comm = CType(app.AppForms.NucleusKomm, NucleusComm)
-                ' Xvfb has no window manager to activate the window, so the test activates it.
-                Dim activate = Sub() GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(comm, {EventArgs.Empty})
-                activate()
+                Activate(comm)
                 Dim status = Find(Of StatusStrip)(comm, "StatusStrip1").Items("CommStatus")
                 Dim list = Find(Of ListView)(comm, "ReceivedDocs")
                 PumpUntil(Function() status.Text = "Inicializálva")
@@ -66,7 +56,7 @@ Public Class NucleusCommTests
                 PumpUntil(Function() status.Text <> "Adatok fogadása...")
                 Assert.Equal("Adatok fogadása kész", status.Text)
                 ' Back in the window (it was not the active one when the mail came), the new result is listed.
-                activate()
+                Activate(comm)
                 Dim row = list.Items.Cast(Of ListViewItem).Single()
                 Assert.Equal({"Laborlelet", attName, "Új"}, {row.SubItems(3).Text, row.SubItems(4).Text, row.SubItems(5).Text})
                 Assert.Empty(server.Messages())

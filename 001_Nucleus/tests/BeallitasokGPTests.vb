@@ -1,4 +1,4 @@
-Imports Nucleus
+﻿Imports Nucleus
 Imports telroZo.DBConn
 Imports telroZo.Nucleus.Common.DBConnection
 
@@ -51,11 +51,12 @@ Public Class BeallitasokGPTests
                                    "<Szolgaltato AZON=""111222333"" NYILVTSZAM=""010203040"" ANTSZ_ENG=""E-1"" NEV=""Teszt Rendelő"" />" &
                                    "<Orvos PECSET=""12345"" NEV=""Dr. Teszt"" /></Licensz>")
 
-        ' The message boxes of the dialog are closed as they come up; their titles are kept.
+        ' The message boxes of the dialog are closed as they come up; their titles are kept. Only modal
+        ' windows: an earlier test's main window, closed, would end the program.
         Dim titles As New List(Of String)
         Using closer As New Timer With {.Interval = 200}
             AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not TypeOf x Is BeallitasokGP).ToList()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
                                             titles.Add(f.Text)
                                             f.Close()
                                         Next

@@ -1,4 +1,4 @@
-﻿Imports Nucleus
+Imports Nucleus
 Imports telroZo.DBConn
 Imports telroZo.Nucleus.Common.DBConnection
 
@@ -40,6 +40,9 @@ Public Class BeallitasokGPTests
     <Fact>
     Public Sub LicenceFileWithAWrongHashIsRefused()
         Dialogs.Reset()
+        ' A new start: no window of an earlier test is left; the dialog gets a database of its own.
+        NewPractice(NucleusApplication.FE.GP, "GP")
+        App.DBConn.Dispose()
         App.AppDataFolder = TempName("nucleus-gp-lic")
         Dim dbFile = TempName("nucleus-gp-lic") & ".db"
         Dim client As New DBClient(DBTypes.SqlServerCe, "Mono.Data.Sqlite", $"Data Source={dbFile}")
@@ -51,12 +54,11 @@ Public Class BeallitasokGPTests
                                    "<Szolgaltato AZON=""111222333"" NYILVTSZAM=""010203040"" ANTSZ_ENG=""E-1"" NEV=""Teszt Rendelő"" />" &
                                    "<Orvos PECSET=""12345"" NEV=""Dr. Teszt"" /></Licensz>")
 
-        ' The message boxes of the dialog are closed as they come up; their titles are kept. Only modal
-        ' windows: an earlier test's main window, closed, would end the program.
+        ' The message boxes of the dialog are closed as they come up; their titles are kept.
         Dim titles As New List(Of String)
         Using closer As New Timer With {.Interval = 200}
             AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not TypeOf x Is BeallitasokGP).ToList()
                                             titles.Add(f.Text)
                                             f.Close()
                                         Next

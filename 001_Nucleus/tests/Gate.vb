@@ -36,6 +36,10 @@ Friend Module Gate
             If TypeOf old Is NucleusMenubar Then GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
             old.Dispose()
         Next
+        ' The earlier test's garbage is finalized now, while nothing draws: Mono's GDI+ now and then frees
+        ' memory twice ("double free or corruption") when finalizers run beside the drawing of windows.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         For Each cache In {GetType(ResourceMgr).GetField("_panels", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.ResMgr),
                            GetType(FormManager).GetField("_forms", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(App.FormMgr)}
             cache.Clear()

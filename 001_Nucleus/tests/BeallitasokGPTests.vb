@@ -66,6 +66,9 @@ Public Class BeallitasokGPTests
             closer.Start()
             Using dlg As New BeallitasokGP
                 dlg.Show()
+                ' The messages the disposed windows left are handled first, as the program's loop would:
+                ' Mono ends the next modal loop (the first message box) on one of them.
+                Application.DoEvents()
                 Find(Of TextBox)(dlg, "LicFileName").Text = licFile
                 Find(Of Button)(dlg, "B_LoadLicence").PerformClick()
                 Assert.Contains(titles.Concat(Dialogs.Messages), Function(t) t.StartsWith("Licenszfájl olvasása"))

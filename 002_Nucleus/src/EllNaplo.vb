@@ -276,7 +276,7 @@ Public Class EllNaplo
     EllNaploView.Columns(21).Width = EllNaploView.Width * 0.05
   End Sub
   Private Sub TPNaploView_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles EllNaploView.ColumnWidthChanged
-    ' Keeps the hidden ID column at zero width when columns are resized.
+    ' Keeps the hidden ID column at its narrowest when columns are resized.
     If e.Column.Index = 0 Then e.Column.Width = e.Column.MinimumWidth
   End Sub
 

@@ -36,7 +36,7 @@ Friend Module Gate
             If TypeOf old Is NucleusMenubar Then GetType(NucleusMenubar).GetField("AppCloseEvent", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(old, Nothing)
             old.Dispose()
         Next
-        ' The earlier test's garbage is finalized now, while nothing draws: Mono's GDI+ now and then frees
+        ' The earlier test's garbage is finalized now, while nothing draws: Mono's GDI+ can free
         ' memory twice ("double free or corruption") when finalizers run beside the drawing of windows.
         GC.Collect()
         GC.WaitForPendingFinalizers()

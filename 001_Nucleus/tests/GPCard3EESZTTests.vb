@@ -29,14 +29,19 @@ Public Class GPCard3EESZTTests
             Dim statement = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Dr. Teszt Elek", statement.Rtf)
             statement.Close()
-            ' Mono's browser control has no engine to write the "in progress" page into, the step
-            ' the button takes first; the download the button then starts runs as it does.
+            ' The button writes its "in progress" page and downloads the profile into the panel.
             Dim page = CType(card.FindPanel("EPROFIL").GetControl("EPROFIL"), WebBrowser)
-            Run(gp, "EESZTStartGetProfil", card.RecID, page, breakGlass.Checked)
-            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='PG'")) = 1))
+            Press(card, "_DLNDEPROFIL")
+            Assert.True(Dialogs.WaitFor(Function() page.DocumentText.Contains("Asztma")))
             Dim asked = s.Submissions.Single(Function(q) q.@Type = "PG")
             Assert.Equal({"111 111 110", "true"}, {asked.@TAJ, asked.@BreakGlass})
-            Assert.Equal(1, CInt(App.DBConn.RunScalarQry("SELECT Status FROM EESZTTasks WHERE TaskType='PG'")))
+            Assert.Contains("Penicillin", page.DocumentText)
+            ' One entry taken over and one deleted through their links on the page.
+            Dim take = FollowProfileLink(page, "Penicillin", "get"), delete = FollowProfileLink(page, "Asztma", "del")
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
+            Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
+            Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
+            Assert.Contains("Penicillin", page.DocumentText)
             card.Close()
         End Using
     End Sub

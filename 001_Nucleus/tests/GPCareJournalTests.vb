@@ -84,7 +84,9 @@ Public Class GPCareJournalTests
         Assert.Equal("Team meeting", views(0).Items(0).SubItems(2).Text)
         Assert.Equal("Minta Mária (1950.01.01)", views(1).Items(0).Text)
         cal.Close()
-        ' The patient's own calendar from the master card.
+        ' Another patient's card, opened and closed meanwhile, takes its eProfile browser with it.
+        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        ' The patient's own calendar from the master card (its dialog disables the card and its browser).
         Dim patientEvents As New List(Of String)
         Dialogs.Answer(Sub(f)
                            ButtonOf(f, "Új esemény").Parent.Controls.OfType(Of TextBox)().Single().Text = "Kontroll"

@@ -246,6 +246,17 @@ Friend Module Gate
         Return s
     End Function
 
+    ''' <summary>
+    ''' Follows the link of the eProfile page (its kind: get, del, edt) in the row of the entry
+    ''' named, as a user clicks it, with Yes to its question; returns the link.
+    ''' </summary>
+    Friend Function FollowProfileLink(page As WebBrowser, name As String, kind As String) As String
+        Dim link = Text.RegularExpressions.Regex.Match(page.DocumentText, $"{name}</td>.*?href=""(about:{kind}_[^""]+)""").Groups(1).Value
+        Dialogs.Answer(DialogResult.Yes)
+        page.Navigate(link)
+        Return link
+    End Function
+
     ''' <summary>Clicks the main window's menu entry of that name, as a user does.</summary>
     Friend Sub Click(menu As Form, name As String)
         Dim item = menu.Controls.OfType(Of ToolStrip)().SelectMany(Function(s) Items(s.Items)).First(Function(i) i.Name = name)

@@ -305,7 +305,7 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Using s = SignedIn(md.MainMenu, MintaMaria)
+            Using s = SignedIn(md.MainMenu, MintaMaria, "PROFIL;111 111 110;Kategoria=Krónikus betegség;Nev=Asztma")
                 Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 Dim master = CardFor(md, "Btn02", "Torzskarton")
                 Turn(master.FindPanel("EPROFIL"))
@@ -317,6 +317,14 @@ Public Class MDAdminCardTests
                 Press(master, "_UJEPROFIL")
                 Dim sent = s.Submissions.Single(Function(q) q.@Type = "PW")
                 Assert.Equal({"Allergia", "Penicillin", "111 111 110"}, {sent.@Kategoria, sent.@Nev, sent.@TAJ})
+                ' The profile shown in the panel; one entry taken over and one deleted through their links.
+                Dim page = CType(master.FindPanel("EPROFIL").GetControl("EPROFIL"), WebBrowser)
+                Press(master, "_DLNDEPROFIL")
+                Assert.True(Dialogs.WaitFor(Function() page.DocumentText.Contains("Penicillin") AndAlso page.DocumentText.Contains("Asztma")))
+                Dim take = FollowProfileLink(page, "Asztma", "get"), delete = FollowProfileLink(page, "Penicillin", "del")
+                Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
+                Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
+                Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
             End Using
         Finally
             CloseAll(md.MainMenu)

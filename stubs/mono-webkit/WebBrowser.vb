@@ -158,7 +158,7 @@ Namespace Mono.WebKit
                 End If
                 Select Case m.Groups(2).Value.ToLowerInvariant()
                     Case "br", "p", "div", "tr", "table", "li", "h1", "h2", "h3", "h4" : If text.Length > 0 AndAlso text(text.Length - 1) <> vbLf Then text.Append(vbLf)
-                    Case "td", "th" : If m.Groups(1).Value = "" Then text.Append(vbTab)
+                    Case "td", "th" : If m.Groups(1).Value = "" AndAlso text.Length > 0 AndAlso text(text.Length - 1) <> vbLf Then text.Append(vbTab)
                     Case "a"
                         If m.Groups(1).Value = "" Then
                             href = WebUtility.HtmlDecode(Regex.Match(m.Groups(3).Value, "href\s*=\s*[""']([^""']*)").Groups(1).Value)

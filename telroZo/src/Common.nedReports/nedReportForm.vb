@@ -183,21 +183,23 @@ Namespace telroZo.Common.nedReports
             MyBase.OnFormClosing(e)
         End Sub
 
-        ''' <summary>Prints the title and the elements as "label: value" lines, via the print preview.</summary>
+        ''' <summary>Prints the title and the elements as "label: value" lines on the default printer.</summary>
         Private Sub PrintReport(sender As Object, e As EventArgs)
-            Using pd As New PrintDocument, dlg As New PrintPreviewDialog
+            Using pd As New PrintDocument
                 pd.DocumentName = Title
                 AddHandler pd.BeginPrint, Sub()
                                               _printLines = New Queue(Of String)
                                               _printLines.Enqueue(Title)
                                               _printLines.Enqueue("")
                                               For Each kv In _elements
-                                                  If Not TypeOf kv.Value Is Button Then _printLines.Enqueue($"{_labels(kv.Key)}: {GetValue(kv.Value)}")
+                                                  If TypeOf kv.Value Is Button Then Continue For
+                                                  For Each line In $"{_labels(kv.Key)}: {GetValue(kv.Value)}".Split(ControlChars.Lf)
+                                                      _printLines.Enqueue(line.TrimEnd(ControlChars.Cr))
+                                                  Next
                                               Next
                                           End Sub
                 AddHandler pd.PrintPage, AddressOf PrintPage
-                dlg.Document = pd
-                dlg.ShowDialog(Me)
+                pd.Print()
             End Using
         End Sub
 

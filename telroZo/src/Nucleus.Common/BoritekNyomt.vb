@@ -4,8 +4,7 @@ Namespace telroZo.Nucleus.Common
 
     ''' <summary>
     ''' Envelope printing (boríték nyomtatás): the addressee (the patient's name and address, or
-    ''' typed in), the sender (the practice) and the envelope size; printed through the print
-    ''' preview in landscape.
+    ''' typed in), the sender (the practice) and the envelope size; printed in landscape.
     ''' </summary>
     Partial Public Class BoritekNyomt
         Inherits Form
@@ -53,14 +52,13 @@ Namespace telroZo.Nucleus.Common
                 Return
             End If
             Dim s = Sizes(Math.Max(0, _size.SelectedIndex))
-            Using pd As New PrintDocument, dlg As New PrintPreviewDialog
+            Using pd As New PrintDocument
                 pd.DocumentName = Text
                 ' Hundredths of an inch; the envelope goes in landscape.
                 pd.DefaultPageSettings.PaperSize = New PaperSize(s.Item1, CInt(s.Item3 / 0.254), CInt(s.Item2 / 0.254))
                 pd.DefaultPageSettings.Landscape = True
                 AddHandler pd.PrintPage, Sub(o, e) DrawEnvelope(e.Graphics, s.Item2, s.Item3)
-                dlg.Document = pd
-                dlg.ShowDialog(Me)
+                pd.Print()
             End Using
         End Sub
 

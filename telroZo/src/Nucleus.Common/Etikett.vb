@@ -7,8 +7,7 @@ Namespace telroZo.Nucleus.Common
     ''' A label (etikett) printed on a label printer through the system's printing. Its layout is
     ''' an XML template: &lt;Label Width="mm" Height="mm"&gt; with &lt;Text X="mm" Y="mm"
     ''' Size="pt" Bold="1"&gt;…{0}…&lt;/Text&gt; lines whose {n} take the n-th printed value.
-    ''' Without a template the values are printed one per line. A computer without any printer
-    ''' writes each label as a picture (PNG) into the folder Cimkek of the program's data folder.
+    ''' Without a template the values are printed one per line.
     ''' </summary>
     Partial Public Class Etikett
 
@@ -67,10 +66,6 @@ Namespace telroZo.Nucleus.Common
 
         Private Sub Run(quantity As Integer)
             If quantity <= 0 Then Return
-            If PrinterSettings.InstalledPrinters.Count = 0 Then
-                ToFiles(quantity)
-                Return
-            End If
             Using pd As New PrintDocument
                 If PrinterName <> "" Then pd.PrinterSettings.PrinterName = PrinterName
                 pd.DocumentName = "Címke"
@@ -90,22 +85,6 @@ Namespace telroZo.Nucleus.Common
                                          End Sub
                 pd.Print()
             End Using
-        End Sub
-
-        ''' <summary>Without any installed printer the labels go to picture files (96 dpi) in the folder Cimkek of the program's data folder, one a label.</summary>
-        Private Sub ToFiles(quantity As Integer)
-            Dim folder = Path.Combine(NucleusApplication.NucleusApp.AppDataFolder, "Cimkek")
-            Directory.CreateDirectory(folder)
-            Dim w = Mm(Template?.@Width, 54), h = Mm(Template?.@Height, 25)
-            For i = 1 To quantity
-                Using bmp As New Bitmap(CInt(w / 25.4 * 96), CInt(h / 25.4 * 96))
-                    Using g = Graphics.FromImage(bmp)
-                        g.Clear(Color.White)
-                        DrawLabel(g, New Rectangle(0, 0, CInt(w / 0.254), CInt(h / 0.254)))
-                    End Using
-                    bmp.Save(Path.Combine(folder, $"Cimke_{Now:yyyyMMddHHmmssfff}_{i}.png"), Imaging.ImageFormat.Png)
-                End Using
-            Next
         End Sub
 
         ''' <summary>Draws one label into <paramref name="bounds"/> (the graphics in hundredths of an inch).</summary>

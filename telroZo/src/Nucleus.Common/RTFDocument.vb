@@ -22,7 +22,7 @@ Namespace telroZo.Nucleus.Common
 
         ''' <summary>
         ''' A document or report window: a title, an optional parameter line and an RTF body shown
-        ''' in a text box, with a print button (print preview), a save button that asks the
+        ''' in a text box, with a print button, a save button that asks the
         ''' program's callback to store the document ("SaveReportToDB"), and a menu to save the text
         ''' as an RTF file, as a copy ("SaveReportCopyToDB") or as a PDF in the patient's archive
         ''' ("SaveReport", Source = the PDF file).
@@ -114,8 +114,8 @@ Namespace telroZo.Nucleus.Common
 
             ''' <summary>
             ''' A new empty window; scale is the screen's DPI scale, callBack receives the window's
-            ''' requests (save, F1, menu items, context popups). The print-preview and
-            ''' default-font switches are taken for the window's defaults.
+            ''' requests (save, F1, menu items, context popups). The default-font switch
+            ''' is taken for the window's default; the print-preview one is not used (the print button prints).
             ''' </summary>
             Public Sub New(scale As Single, printPreview As Boolean, useDefaultFont As Boolean, callBack As EventHandler)
                 _callBack = callBack
@@ -1170,13 +1170,13 @@ Namespace telroZo.Nucleus.Common
                 End Using
             End Sub
 
-            ''' <summary>Prints the document (through the print preview).</summary>
+            ''' <summary>Prints the document on the default printer.</summary>
             Public Sub PrintDocument()
                 PrintDoc(Me, EventArgs.Empty)
             End Sub
 
             Private Sub PrintDoc(sender As Object, e As EventArgs)
-                Using pd As New PrintDocument, dlg As New PrintPreviewDialog
+                Using pd As New PrintDocument
                     pd.DocumentName = Title
                     pd.DefaultPageSettings.Landscape = _landscape
                     ' Sizes in hundredths of an inch.
@@ -1186,8 +1186,7 @@ Namespace telroZo.Nucleus.Common
                                                   _printPage = 0
                                               End Sub
                     AddHandler pd.PrintPage, AddressOf PrintPage
-                    dlg.Document = pd
-                    dlg.ShowDialog(Me)
+                    pd.Print()
                 End Using
             End Sub
 
@@ -1200,6 +1199,11 @@ Namespace telroZo.Nucleus.Common
                     Dim img = _logoBox.Image, h = Math.Min(80, img.Height), w = CInt(h * img.Width / img.Height)
                     e.Graphics.DrawImage(img, e.MarginBounds.Right - w, e.MarginBounds.Top, w, h)
                     y += h + 8
+                End If
+                If _printPage = 1 Then
+                    ' A line wider than the page (a table's row) wraps within the margins, as in the PDF.
+                    Dim maxChars = CInt(0.9 * e.MarginBounds.Width * 26 / e.Graphics.MeasureString("abcdefghijklmnopqrstuvwxyz", _box.Font).Width)
+                    _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) Wrap(l.Replace(vbTab, "    "), maxChars)))
                 End If
                 Dim lh = _box.Font.GetHeight(e.Graphics)
                 While _printLines.Count > 0 AndAlso y + lh <= e.MarginBounds.Bottom

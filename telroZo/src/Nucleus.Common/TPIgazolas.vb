@@ -6,7 +6,7 @@ Namespace telroZo.Nucleus.Common
     ''' <summary>
     ''' The sick-leave certificate (igazolás keresőképtelenségről) of a saved sick-leave sheet:
     ''' the patient's data from the sheet's TAPPENZNAPLO panel, the period (from TP_DATUM to the
-    ''' chosen day, or to the card's closing day), printed on plain paper through the print preview.
+    ''' chosen day, or to the card's closing day), printed on plain paper.
     ''' </summary>
     Partial Public Class TPIgazolas
         Inherits Form
@@ -81,9 +81,7 @@ Namespace telroZo.Nucleus.Common
         Private Sub PrintClick(sender As Object, e As EventArgs)
             Using doc As New PrintDocument With {.DocumentName = "Táppénzes igazolás"}
                 AddHandler doc.PrintPage, AddressOf PrintPage
-                Using dlg As New PrintPreviewDialog With {.Document = doc}
-                    dlg.ShowDialog(Me)
-                End Using
+                doc.Print()
             End Using
         End Sub
 

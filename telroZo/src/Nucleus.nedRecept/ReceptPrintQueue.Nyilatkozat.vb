@@ -6,7 +6,7 @@ Namespace telroZo.Nucleus.nedRecept
     Partial Public Class ReceptPrintQueue
 
         ''' <summary>
-        ''' Prints the patient's declaration as a document (RTF, through the print preview): the
+        ''' Prints the patient's declaration as a document (RTF, shown and printed): the
         ''' patient <paramref name="root"/>, the drugs prescribed on sheet <paramref name="parent"/>
         ''' and the statement that the patient was informed about getting them, with date and
         ''' signature lines.

@@ -22,7 +22,6 @@ Namespace telroZo.Nucleus.nedRecept
         Private _KeepPageSize As Boolean
         Private _Copies As Integer = 1
         Private _Header As Boolean
-        Private _NoDevice As Boolean
 
         ''' <summary>The prescriptions waiting for <see cref="StartPrinting"/>.</summary>
         Public ReadOnly Property Count As Integer
@@ -33,17 +32,14 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' Sets the printer and layout for the next prints and empties the queue; False (with a
-        ''' message) when the printer is not installed. A computer without any printer writes
-        ''' the pages as pictures (see ToFiles).
+        ''' message) when the printer is not installed.
         ''' </summary>
         Public Function PreparePrinter(printer As String, format As Integer, landscape As Boolean, bold As Boolean, offsetX As Integer, offsetY As Integer,
                                        doNotOverridePageSize As Boolean, kabszCopy As Boolean, header As Boolean, copies As Integer) As Boolean
             _Queue.Clear()
             Dim ps As New PrinterSettings
             If Not String.IsNullOrEmpty(printer) Then ps.PrinterName = printer
-            ' A machine without any printer (a server, a test run) draws the pages without a device.
-            _NoDevice = PrinterSettings.InstalledPrinters.Count = 0
-            If Not ps.IsValid AndAlso Not _NoDevice Then
+            If Not ps.IsValid Then
                 NucleusApplication.ShowWarrning("Recept nyomtatás", $"A recept nyomtató ({printer}) nem érhető el!", Nothing)
                 Return False
             End If
@@ -105,7 +101,6 @@ Namespace telroZo.Nucleus.nedRecept
         Private Function Print(pages As List(Of nedRecept), draw As Action(Of Graphics, nedRecept, Rectangle)) As Boolean
             Dim i = 0
             Try
-                If _NoDevice Then Return ToFiles(pages, draw)
                 Using pd As New PrintDocument
                     pd.PrinterSettings.PrinterName = _Printer
                     pd.DocumentName = "Recept"
@@ -123,24 +118,6 @@ Namespace telroZo.Nucleus.nedRecept
                 NucleusApplication.ShowError("Recept nyomtatás", "A recept nyomtatása nem sikerült: " & ex.Message, Nothing)
                 Return False
             End Try
-        End Function
-
-        ''' <summary>
-        ''' Without any installed printer (Mono's print preview needs one too) the pages go to
-        ''' picture files (A5 at 96 dpi) in the folder Receptek of the program's data folder, one a page.
-        ''' </summary>
-        Private Function ToFiles(pages As List(Of nedRecept), draw As Action(Of Graphics, nedRecept, Rectangle)) As Boolean
-            Dim folder = IO.Path.Combine(NucleusApplication.NucleusApp.AppDataFolder, "Receptek")
-            IO.Directory.CreateDirectory(folder)
-            For n = 0 To pages.Count - 1
-                Using bmp As New Bitmap(559, 794), g = Graphics.FromImage(bmp)
-                    g.Clear(Color.White)
-                    g.TranslateTransform(_OffX, _OffY)
-                    draw(g, pages(n), New Rectangle(38, 38, bmp.Width - 76, bmp.Height - 76))
-                    bmp.Save(IO.Path.Combine(folder, $"Recept_{Now:yyyyMMddHHmmssfff}_{n + 1}.png"), Imaging.ImageFormat.Png)
-                End Using
-            Next
-            Return True
         End Function
 
         Private Sub DrawLines(g As Graphics, b As Rectangle, lines As IEnumerable(Of String))

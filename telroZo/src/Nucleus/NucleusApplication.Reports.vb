@@ -50,7 +50,7 @@ Namespace telroZo.Nucleus
         ''' fields ORVOS_NEV and PECSETSZAM are filled from <paramref name="orvos"/>; the others are
         ''' left to the caller. Nothing, after a message, when the template is missing.
         ''' </summary>
-        ''' <param name="printPreview">Handed to the window: print through the preview.</param>
+        ''' <param name="printPreview">Handed to the window (which prints without a preview).</param>
         Public Function LaunchRTFDoc(name As String, version As Integer, root As Long, parent As Long, orvos As Orvos, title As String, printPreview As Boolean) As RTFDocument
             Dim template = GetTemplate(name, version)
             If template Is Nothing Then Return Nothing

@@ -76,6 +76,9 @@ Public Class GPAdminCareTests
         Assert.Contains("Algopyrin", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
         Assert.Equal(1, list.Items.Count)
+        Dim since = Date.Now
+        Press(sheet, "PrintRecept")
+        PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Algopyrin 500 mg tabletta", "S.: 3x1")
         sheet.Close()
         card.Close()
     End Sub
@@ -110,6 +113,18 @@ Public Class GPAdminCareTests
         tp.FindPanel("TP_LEZARAS").SetComboValue("MEGSZ_MOD", "K")
         Press(tp, "BtnSave")
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE RecordID={tp.RecID}")))
+        ' Printed: the certificate, or the sick-leave form on the documents' printer when the user's option RegiTPNy asks for it.
+        App.AppConfig.IPrinter.PrinterName = "PDF"
+        For Each regi In {True, False}
+            App.GlobalOptions.RegiTPNy = regi
+            Dim since = Date.Now
+            Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                    If regi Then Press(f, "NYOMTATAS") Else PressCaption(f, "Nyomtatás")
+                                                    f.Close()
+                                                End Sub))
+            Press(tp, "BtnPrint")
+            PrintedPdf(since, "Minta Mária", If(regi, "111 111 110", "IGAZOLÁS KERES"))
+        Next
         tp.Close()
         Dim second = SickLeave(sheet, "M5450")
         Assert.Equal("0002", second.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"))

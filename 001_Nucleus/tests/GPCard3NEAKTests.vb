@@ -3,7 +3,7 @@ Imports telroZo.Nucleus.Common.ReportWindows
 ''' <summary>
 ''' GP job 48 behind the licence gate: NEAK's processing of the change report (or of the full TAJ
 ''' list) on the master card's NEAK page: a patient NEAK moved to another doctor reported back
-''' the day after, and the results printed (up to the document window: no printer here).
+''' the day after, and the results printed.
 ''' </summary>
 Public Class GPCard3NEAKTests
 
@@ -14,10 +14,11 @@ Public Class GPCard3NEAKTests
         Return card.FindPanel("VALTFELD")
     End Function
 
-    ''' <summary>The text of the document window that the print opened.</summary>
-    Private Shared Function Printed() As String
+    ''' <summary>The text of the document window that the print opened, whose print button prints the <paramref name="texts"/>.</summary>
+    Private Shared Function Printed(ParamArray texts() As String) As String
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
         Dim text = doc.Text & ": " & PlainText(doc.Rtf)
+        PrintedPdf(PrintOut(doc), texts)
         doc.Close()
         Return text
     End Function
@@ -39,7 +40,7 @@ Public Class GPCard3NEAKTests
         Assert.Equal({"20240316", "", "0"}, mk.Select(Function(v) If(IsDBNull(v), "", CStr(v))))
 
         Press(card, "PrintValtFeld")
-        Dim text = Printed()
+        Dim text = Printed("Minta Mária", "Visszajelentve!!!")
         Assert.StartsWith("Változásjelentés feldolgozása", text)
         Assert.Contains("Visszajelentve!!!", text)
         Assert.Contains("BE  - Elfogadva", text)
@@ -60,7 +61,7 @@ Public Class GPCard3NEAKTests
         answer.Rows.Add("333 333 330", "Teszt Tamás (1960.02.02)", "Más orvosnál")
         page.PopulateListview("VALTFELD", answer)
         Press(card, "PrintTTLista")
-        Dim text = Printed()
+        Dim text = Printed("Teszt Tamás", "Más orvosnál")
         Assert.StartsWith("NEAK teljes taj lista ellenőrzése", text)
         Assert.Contains("Nyilvántartott", text)
         Assert.Contains("Más orvosnál", text)

@@ -42,6 +42,7 @@ Public Class GPCareDocumentTests
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Contains("Név: Minta Mária", Text(report, "TEXT1"))
         Assert.Contains("TAJ szám: 111 111 110", Text(report, "TEXT1"))
+        PrintedPdf(PrintOut(report), "Név: Minta Mária", "TAJ szám: 111 111 110")
         report.Close()
     End Sub
 
@@ -50,18 +51,23 @@ Public Class GPCareDocumentTests
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
         PickTemplate("Boríték")
-        ' The sender is the practice; an envelope without an addressee is refused (no printer is at hand here).
+        ' The sender is the practice; an envelope without an addressee is refused, one with the typed-in addressee printed.
         Dim sender As String = ""
         Dialogs.Answer(Sub(f)
-                           sender = f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of TextBox)().ToList()(1).Text
+                           Dim boxes = f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of TextBox)().ToList()
+                           sender = boxes(1).Text
                            f.BeginInvoke(Sub()
+                                             ButtonOf(f, "Nyomtatás").PerformClick()
+                                             boxes(0).Text = "Minta Mária" & vbCrLf & "1011 Budapest, Fő utca 2."
                                              ButtonOf(f, "Nyomtatás").PerformClick()
                                              f.Close()
                                          End Sub)
                        End Sub)
+        Dim since = Date.Now
         Click(gp.MainMenu, "Btn05")
         Assert.Equal("Teszt Háziorvosi Praxis" & vbCrLf & "Fő utca 1." & vbCrLf & "1011 Budapest", sender)
         Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Adja meg a címzettet!"))
+        PrintedPdf(since, "Minta Mária 1011 Budapest, Fő utca 2.", "Teszt Háziorvosi Praxis")
     End Sub
 
     <Fact>

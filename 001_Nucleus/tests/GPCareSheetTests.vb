@@ -78,6 +78,7 @@ Public Class GPCareSheetTests
         Press(sheet, "_BT1")
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Contains("RR 130/80", CType(report.GetReportElement("TEXT1"), RichTextBox).Text)
+        PrintedPdf(PrintOut(report), "RR 130/80")
         report.Close()
         sheet.Close()
     End Sub

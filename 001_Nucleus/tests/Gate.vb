@@ -217,6 +217,13 @@ Friend Module Gate
         w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
     End Sub
 
+    ''' <summary>Clicks the print button (Nyomtatás) of a document or report window's tool bar; returns the time before the click (for <see cref="PrintedPdf"/>).</summary>
+    Friend Function PrintOut(w As Form) As Date
+        Dim since = Date.Now
+        w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Nyomtatás").PerformClick()
+        Return since
+    End Function
+
     ''' <summary>The patient whom the EESZT stand-in knows in the GP, on-call and MD tests (TAJ;name;birth).</summary>
     Friend Const MintaMaria As String = "111 111 110;Minta Mária;1950.01.01"
 
@@ -244,6 +251,29 @@ Friend Module Gate
         Dim s = StandIn(patient, entries)
         SignIn(menu).Close()
         Return s
+    End Function
+
+    ''' <summary>
+    ''' The text (its spaces and line ends as single spaces) of the PDF that the printer's stand-in, CUPS's PDF queue,
+    ''' wrote since <paramref name="since"/> into the folder PDF of the user's home and that holds all the
+    ''' <paramref name="texts"/>, spaces aside (other runs print on this machine too), once it is written (a minute at most).
+    ''' </summary>
+    Friend Function PrintedPdf(since As Date, ParamArray texts() As String) As String
+        Dim folder = Path.Combine(File.ReadLines("/etc/passwd").Select(Function(l) l.Split(":"c)).First(Function(u) u(0) = Environment.UserName)(5), "PDF")
+        Dim deadline = Date.Now.AddMinutes(1)
+        Do
+            Dim pdfs = If(Directory.Exists(folder), New DirectoryInfo(folder).GetFiles("*.pdf"), {})
+            For Each pdf In pdfs.Where(Function(f) f.LastWriteTime >= since).OrderByDescending(Function(f) f.LastWriteTime)
+                Using p = Process.Start(New ProcessStartInfo("pdftotext", $"""{pdf.FullName}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8})
+                    Dim t = Text.RegularExpressions.Regex.Replace(p.StandardOutput.ReadToEnd(), "\s+", " ")
+                    If texts.All(Function(x) t.Replace(" ", "").Contains(x.Replace(" ", ""))) Then Return t
+                End Using
+            Next
+            Application.DoEvents()
+            Threading.Thread.Sleep(200)
+        Loop While Date.Now < deadline
+        Assert.Fail($"No print since {since:HH:mm:ss} in {folder} holds {String.Join(", ", texts)}")
+        Return Nothing
     End Function
 
     ''' <summary>Clicks the main window's menu entry of that name, as a user does.</summary>

@@ -161,6 +161,7 @@ Public Class UGYSheetTests
             Assert.Contains(expected, text)
         Next
         Assert.Equal(f.RecID, sheet.ParentID)
+        PrintedPdf(PrintOut(sheet), "Ambuláns lap", "Minta Mária", "Magas láz két napja", "Vérnyomás: 150/085")
     End Sub
 
     ''' <summary>A drug of the drug database (test input).</summary>
@@ -197,9 +198,11 @@ Public Class UGYSheetTests
         Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
         Dim table = f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
         Assert.Equal(1, CType(table, telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Count)
-        ' Printing issues it: it is printed today (no printer here: the pages are drawn without a device).
+        ' Printing issues it: it is printed today.
+        Dim since = Date.Now
         Press(f, "_PRINTRCP")
         Assert.Equal(Today, CDate(App.DBConn.RunScalarQry($"SELECT Printed FROM Receptek WHERE Parent={f.RecID}")).Date)
+        PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Algopyrin 500 mg tabletta", "S.: 1-0-1")
     End Sub
 
     ''' <summary>Chooses a template in the template list.</summary>

@@ -119,7 +119,7 @@ Public Class COCardTests
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(sheet, "BtnSave")
         Press(sheet, "BtnPrint")
-        Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg"))
+        Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg", "Vizsgálati Lap", "Panaszok: Hátfájás"))
         sheet.Close()
 
         Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
@@ -127,7 +127,7 @@ Public Class COCardTests
         alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
         Press(alk, "BtnSave")
         Press(alk, "BtnPrint")
-        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg")
+        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Gyár Kft.", "NEM ALKALMAS", "Szédülés")
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion)
         Assert.Contains("Gyár Kft.", opinion)
@@ -135,7 +135,7 @@ Public Class COCardTests
 
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnPrint")
-        Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1"))
+        Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1", "Kiss Éva", "222 222 220"))
         master.Close()
     End Sub
 
@@ -213,10 +213,11 @@ Friend Module COData
         Return OpenCard(title)
     End Function
 
-    ''' <summary>The text of an element of the report window whose title holds the text; the window is closed.</summary>
-    Friend Function Printed(title As String, element As String) As String
+    ''' <summary>The text of an element of the report window whose title holds the text, whose print button prints the <paramref name="texts"/>; the window is closed.</summary>
+    Friend Function Printed(title As String, element As String, ParamArray texts() As String) As String
         Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last(Function(f) f.Text.Contains(title))
         Dim text = rep.GetReportElement(element).Text
+        PrintedPdf(PrintOut(rep), texts)
         rep.Close()
         Return text
     End Function

@@ -81,8 +81,14 @@ Public Class COToolsSettingsTests
     Public Sub CO20_Settings_PrescriptionTestPrintWithoutAChosenPrinterAsksForOne()
         Dialogs.Reset()
         Dim co = BeginCO()
-        InSettings(co.MainMenu, Sub(f) Press(f, "B_TesztRecept"))
+        Dim since = Date.Now
+        InSettings(co.MainMenu, Sub(f)
+                                    Press(f, "B_TesztRecept")
+                                    Find(Of ListView)(f, "Nyomtatok").Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "PDF").Selected = True
+                                    Press(f, "B_TesztRecept")
+                                End Sub)
         Assert.Contains("Teszt nyomtatás: Válasszon ki egy nyomtatót a listából!", Dialogs.Messages)
+        PrintedPdf(since, "Név: Teszt Beteg TAJ: 000 000 000", "TESZT GYÓGYSZER 30x")
     End Sub
 
     <Fact>

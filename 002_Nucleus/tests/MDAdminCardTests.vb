@@ -168,6 +168,11 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
                 Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
                 Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE Parent={sheet.RecID} AND Printed IS NOT NULL")))
+                ' A prescription written after them is printed.
+                Prescription(sheet, "Nurofen 400 mg tabletta")
+                Dim since = Date.Now
+                Press(sheet, "_RCPTPRINT")
+                PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Nurofen 400 mg tabletta")
             End Using
         Finally
             CloseAll(md.MainMenu)
@@ -220,6 +225,7 @@ Public Class MDAdminCardTests
             Assert.Contains("Név: Minta Mária", text)
             Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
             Assert.Contains("Fejfájás", text)
+            PrintedPdf(PrintOut(doc), "Minta Mária", "Fejfájás")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -638,9 +644,10 @@ Public Class MDAdminCardTests
                                CType(f, telroZo.Common.nedReports.PrintQty).Quantity.Value = 2
                                CType(f.AcceptButton, Button).PerformClick()
                            End Sub)
+            Dim since = Date.Now
             Press(ctmr, "_ETIKETT")
-            ' No printer here: the label printer's pages are pictures.
-            Assert.Equal(2, IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Cimkek"), "*.png").Length)
+            Dim label = PrintedPdf(since, "Minta Mária")
+            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(label, "Minta Mária").Count)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -44,8 +44,6 @@ Public Class MDCareDocumentTests
         End Try
     End Sub
 
-    ' The envelope's print preview needs an installed printer, which Mono here has not: the
-    ' job is followed up to the preview.
     <Fact>
     Public Sub MD11_Envelope_TakesThePracticeAsSenderAndRefusesAnEmptyAddressee()
         Dialogs.Reset()
@@ -56,11 +54,15 @@ Public Class MDCareDocumentTests
             Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
                                                     sender = All(f).OfType(Of TextBox)().ElementAt(1).Text
                                                     PressCaption(f, "Nyomtatás")
+                                                    All(f).OfType(Of TextBox)().First().Text = "Minta Mária" & vbCrLf & "1011 Budapest, Fő utca 2."
+                                                    PressCaption(f, "Nyomtatás")
                                                     f.Close()
                                                 End Sub))
+            Dim since = Date.Now
             Click(md.MainMenu, "Btn05")
             Assert.Equal("Teszt Háziorvosi Praxis" & vbCrLf & "Fő utca 1." & vbCrLf & "1011 Budapest", sender)
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Adja meg a címzettet!"))
+            PrintedPdf(since, "Minta Mária 1011 Budapest, Fő utca 2.", "Teszt Háziorvosi Praxis")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -107,10 +109,10 @@ Public Class MDCareDocumentTests
                                asked = TypeOf f Is PrintQty
                                f.DialogResult = DialogResult.OK
                            End Sub)
+            Dim since = Date.Now
             Click(md.MainMenu, "Btn05")
             Assert.True(asked)
-            ' This computer has no printer: the printed page is a picture in the data folder.
-            Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(App.AppDataFolder, "Receptek"), "Recept_*.png"))
+            PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110")
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -425,10 +425,15 @@ Public Class BeallitasokGP
             End If
             If PrimaryUser IsNot Nothing Then LicInfoChanged = True
             ' A szolgáltatói adatok módosultak, ezért a praxis adatokat is mentjük
-            If LicInfoChanged Then NucleusApp.SavePraxisData(lic, PrimaryUser)
+            If LicInfoChanged Then SavePraxisData(lic, PrimaryUser)
         End If
         DialogResult = DialogResult.OK
         Close()
+    End Sub
+
+    ''' <summary>Stores the provider data with the licence key loaded and the licence file's doctor (Nothing when none was loaded).</summary>
+    Protected Overridable Sub SavePraxisData(lic As String, doctor As Orvos)
+        NucleusApp.SavePraxisData(lic, doctor)
     End Sub
 
     Private Sub B_SQLCEFILEBROWSE_Click(sender As Object, e As EventArgs)

@@ -173,7 +173,8 @@ Partial Public Class NucleusUGY
     TAJELL.SubItems.AddRange(New BaseItem() {TAJELL_OFF, TAJELL_STATUS})
     AddHandler TAJELL_OFF.Click, AddressOf TAJELL_OFF_Click
     AddHandler TAJELL_STATUS.Click, AddressOf TAJCheckStatus_Click
-    MainMenu.AddCommItems({TAJELL})
+    MainMenu.AddCommItems({TAJELL, UGYTERV})
+    AddHandler UGYTERV.Click, Sub() Call New UgyeletTerv(UserList.OfType(Of Orvos)().Select(Function(o) o.Nev).ToList(), UserList.OfType(Of String)().ToList()).Show()
   End Sub
   Private Sub MainMenu_BtnClicked(sender As Object, e As EventArgs)
 
@@ -336,6 +337,7 @@ Partial Public Class NucleusUGY
   Private ReadOnly TAJELL_OFF As New ButtonItem("TAJELL_OFF", "TAJ ellenőrzés ideiglenesen leállítva")
   Private ReadOnly TAJELL_STATUS As New ButtonItem("TAJELL_STATUS", "TAJ ellenőrzés státusza")
   Private ReadOnly EHRDLR As New ButtonItem("EHRDLR", "EESZT eKatalógus és eHR Dokumentum keresés")
+  Private ReadOnly UGYTERV As New ButtonItem("UGYTERV", "Ügyeleti beosztás tervezése")
 #End Region
 #Region "Minde"
   Friend MainMenu As New NucleusMenubar("Nucleus GP (Ügyelet)", My.Application.Info.Version.ToString())

@@ -319,6 +319,8 @@ Partial Public Class NucleusUGY
             ' The root panel is saved first because its record ID becomes the root and parent for
             ' all other panels.
             JdRecID = NucleusApp.SavePanelToDB(FOPanel, 0, 0)
+            ' A new log row is the root of its sheet, as the earlier sheets' list joins it (ShowHistoryPopup).
+            If FOPanel.RecordRoot = 0 AndAlso JdRecID > 0 AndAlso Data.Recouple(JdRecID, JdRecID, 0) Then FOPanel.RecordRoot = JdRecID
             If Todate IsNot Nothing Then
                 ' A back-dated save moves the creation time to 08:00 of Todate. A save for today
                 ' keeps the real time.

@@ -321,7 +321,7 @@ Partial Public Class NucleusUGY
 		Else
 			' Outside the Alapstatusz panels, Alapstat values are read from Vizsgalat records.
 			If RecType = "Alapstat" Then RecType = "Vizsgalat"
-			SQL = "SELECT D1.XML, D1.Created FROM Kartonok K INNER JOIN Data D1 ON K.RecordID=D1.Root AND D1.RecordType='" & RecType & "' WHERE K.ROOT=" & Root & " AND K.Type = 'VizsgalatiLap' ORDER BY D1.Created"
+			SQL = "SELECT D1.XML, D1.Created FROM Kartonok K INNER JOIN Data D1 ON K.RecordID=D1.Root AND D1.RecordType='" & RecType & "' WHERE K.EXTRAID=" & Root & " AND K.Type = 'VizsgalatiLap' ORDER BY D1.Created"
 		End If
 
 		DTS = NucleusApp.DBConn.RunSqlToTable(SQL)
@@ -374,6 +374,8 @@ Partial Public Class NucleusUGY
 				ValueStr = XmlFunctions.GetXMLAttribute(DTS.Rows(CNT).Item("XML"), ControlName)
 				' Empty or non-numeric values leave 0 in the chart.
 				If Not String.IsNullOrEmpty(ValueStr) Then
+					' A value kept without its unit (as the on-call sheet stores it) keeps all its characters.
+					If Not IsNumeric(Right(ValueStr, 1)) Then
 					Select Case Target.Name
 						Case "TSULY"
 							' A fixed number of trailing unit characters is removed per field. For
@@ -384,6 +386,7 @@ Partial Public Class NucleusUGY
 						Case "PULZUS", "VERNYOMAS"
 							ValueStr = ValueStr.Substring(0, ValueStr.Length - 4)
 					End Select
+					End If
 					If Target.Name = "VERNYOMAS" Then
 						' Blood pressure must read as three digits, one separator, three digits,
 						' for example "120/080". Systolic goes to column 1 and diastolic to column

@@ -20,7 +20,9 @@ Namespace telroZo.Common.nedForms
     ''' the panel at first. Panels outside a Page stand on the first page (captioned with the
     ''' form's Text). RootPanel defaults to the first panel; TitleRecKey names the record type
     ''' whose key the program shows as the window's title. A button sends its Event (an
-    ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback.
+    ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback, any other
+    ''' Event as a message (oEventArgs) with the button's Source and Key attributes; turning
+    ''' to a page sends SwitchTab for each of its panels (sender = the panel).
     ''' </summary>
     Partial Public Class nedForm
         Inherits Form
@@ -75,9 +77,12 @@ Namespace telroZo.Common.nedForms
             StartPosition = FormStartPosition.CenterScreen
             For Each b In def.Elements("Button")
                 Dim evName = If(b.Attribute("Event")?.Value, "")
-                Dim evType = CType([Enum].Parse(GetType(EventTypes), evName, True), EventTypes)
+                Dim evType As EventTypes
+                Dim isType = [Enum].TryParse(evName, True, evType)
                 Dim btn As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, evName), .AutoSize = True}
-                AddHandler btn.Click, Sub() _callback?.Invoke(Me, New nedEventArgs(evType, Me.RecID))
+                ' An Event that is no EventTypes name goes as a message of the form (Source, Key: the button's).
+                Dim src = If(b.Attribute("Source")?.Value, ""), key = If(b.Attribute("Key")?.Value, "")
+                AddHandler btn.Click, Sub() _callback?.Invoke(Me, If(isType, CType(New nedEventArgs(evType, Me.RecID), EventArgs), New oEventArgs(evName, btn, src, key)))
                 _bar.Controls.Add(btn)
             Next
             If Not editMode Then
@@ -109,6 +114,13 @@ Namespace telroZo.Common.nedForms
             Controls.Add(_pages)
             Controls.Add(_bar)
             AddHandler FormClosed, Sub() _callback?.Invoke(Me, New nedEventArgs(EventTypes.DocClose, Me.RecID))
+            ' Each panel of the page the user turns to is announced (SwitchTab), so that the program prepares its tables.
+            AddHandler _pages.SelectedIndexChanged, Sub()
+                                                        If CurrentPage Is Nothing Then Return
+                                                        For Each p In CurrentPage.Controls.OfType(Of nedFormPanel)().ToList()
+                                                            _callback?.Invoke(p, New nedEventArgs(EventTypes.SwitchTab, Me.RecID))
+                                                        Next
+                                                    End Sub
         End Sub
 
         Private Sub AddPanel(p As XElement, page As nedTabPage, root As Long, editMode As Boolean)

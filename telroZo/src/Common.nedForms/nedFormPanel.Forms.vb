@@ -42,7 +42,8 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
-        ''' callback: Event/Verify of a control, a button's click, a list row's double click, F1/F2/F3/Alt+F1 on an input
+        ''' callback: Event/Verify of a control, a button's click (with For="list": as that list), a list row's double click,
+        ''' the end of typing in a list's cell (Edit="message", as the list), F1/F2/F3/Alt+F1 on an input
         ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
@@ -86,7 +87,7 @@ Namespace telroZo.Common.nedForms
                 If a("Value") <> "" Then ctl.Text = a("Value")
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
-                Wire(ctl, a("Event"), a("Verify"))
+                Wire(ctl, a("Event"), a("Verify"), a("For"), a("Edit"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
@@ -138,10 +139,21 @@ Namespace telroZo.Common.nedForms
             Return ctl
         End Function
 
-        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String)
+        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String, forList As String, editMsg As String)
             If TypeOf ctl Is Button Then
-                AddHandler ctl.Click, Sub() Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
+                ' A button For a list (a table: its rows' list) sends its Event as that list, e.g. to delete its selected row.
+                AddHandler ctl.Click, Sub()
+                                          Dim lst = If(forList = "", Nothing, GetControl(forList, True))
+                                          If TypeOf lst Is Controls.nedTableView Then lst = CType(lst, Controls.nedTableView).TableControl
+                                          If forList = "" OrElse lst Is Nothing Then Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl) Else _callback?.Invoke(lst, New oEventArgs(changeMsg, lst, forList))
+                                      End Sub
                 Return
+            End If
+            ' A list with an Edit message takes typing into its cells and sends the message as the list when a cell's typing ends.
+            If TypeOf ctl Is nedListView AndAlso editMsg <> "" Then
+                CType(ctl, nedListView).Editable = True
+                CType(ctl, nedListView).AddEmptyRow()
+                AddHandler CType(ctl, nedListView).ItemEdited, Sub() _callback?.Invoke(ctl, New oEventArgs(editMsg, ctl, CStr(ctl.Tag)))
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
             If TypeOf ctl Is WebBrowser Then
@@ -268,6 +280,7 @@ Namespace telroZo.Common.nedForms
                     Dim lv = CType(c, ListView)
                     Dim list As New XElement("List", New XAttribute("Name", c.Name))
                     For Each it As ListViewItem In lv.Items
+                        If TypeOf lv Is nedListView AndAlso CType(lv, nedListView).Editable AndAlso CType(lv, nedListView).IsEmptyRow(it.Index) Then Continue For
                         Dim li As New XElement("ListItem")
                         For i = 0 To Math.Min(lv.Columns.Count, it.SubItems.Count) - 1
                             Dim key = XmlConvert.EncodeLocalName(ColumnKey(lv.Columns(i)))
@@ -303,6 +316,8 @@ Namespace telroZo.Common.nedForms
                 If TypeOf c Is ListView Then
                     Dim list = rec.Elements("List").FirstOrDefault(Function(l) CStr(l.Attribute("Name")) = c.Name)
                     If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
+                    ' An editable list keeps an empty row at its end to type a new entry into.
+                    If list IsNot Nothing AndAlso TypeOf c Is nedListView AndAlso CType(c, nedListView).Editable Then CType(c, nedListView).AddEmptyRow()
                 Else
                     Dim a = rec.Attribute(c.Name)
                     Dim code = rec.Attribute("_" & c.Name)

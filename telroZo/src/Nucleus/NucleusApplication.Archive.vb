@@ -50,7 +50,7 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' Stores a file handed to a panel's document list (<paramref name="refer"/>: the file's
         ''' path; when it names no file the user picks one) in the archive of the panel's patient
-        ''' (its window's ExtraID), under the panel's record, dated today.
+        ''' (its window's ExtraID), under the panel's record (or the window's, when the panel has none), dated today.
         ''' </summary>
         ''' <returns>The ID of the new document; -1 when nothing was stored.</returns>
         Public Function AddFileToArchive(panel As nedFormPanel, refer As String) As Long
@@ -63,7 +63,12 @@ Namespace telroZo.Nucleus
             End If
             Dim form = TryCast(panel?.FindForm(), nedForm)
             Dim root = If(form IsNot Nothing, form.ExtraID, If(panel?.RecordRoot, 0L))
-            Return AddFileToArchive(root, If(panel?.RecordID, 0L), file, "Csatolt dokumentum", Path.GetFileNameWithoutExtension(file), Today.ToString("yyyy.MM.dd"), 0)
+            ' A panel that keeps no record of its own (a card's document list) files it under the card's record.
+            Dim parent = If(panel?.RecordID, 0L)
+            If parent = 0 AndAlso form IsNot Nothing Then parent = form.RecID
+            Dim id = AddFileToArchive(root, parent, file, "Csatolt dokumentum", Path.GetFileNameWithoutExtension(file), Today.ToString("yyyy.MM.dd"), 0)
+            If id > 0 Then RefreshDokumentumList(form)
+            Return id
         End Function
 
 #End Region

@@ -251,8 +251,8 @@ Partial Public Class NucleusUGY
                     Dim Changed As Boolean = False
                     ' Moves a space that follows one or two leading characters to the front,
                     ' padding the value on the left. For example, "8 ,5" becomes " 8,5" and "80
-                    ' ,5" becomes " 80,5". The value must be at least three characters long, or
-                    ' Substring throws.
+                    ' ,5" becomes " 80,5". A value shorter than three characters has nothing to move.
+                    If data.Length < 3 Then Exit Select
                     If data.Substring(1, 1) = " " Then
                         data = " " & data.Substring(0, 1) & data.Substring(2)
                         Changed = True

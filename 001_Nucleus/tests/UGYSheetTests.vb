@@ -125,13 +125,25 @@ Public Class UGYSheetTests
         Assert.Equal("2", p.GetComboValue("ELL_OK"))
     End Sub
 
+    ''' <summary>The program's popup (a list, a chart, a field's history).</summary>
+    Friend Shared Function Popup() As ToolStripDropDown
+        Return CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+    End Function
+
+    ''' <summary>The control shown in the program's popup.</summary>
+    Friend Shared Function PopupControl() As Control
+        Return CType(Popup().Items(0), ToolStripControlHost).Control
+    End Function
+
     <Fact>
     Public Sub UGY04_PatientHistory_EarlierVisitsAreListed()
         Dim ugy = Begin()
-        Dim first = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
-        first.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "2")
-        Press(first, "BtnSave")
-        SavedSheet(ugy)
+        For Each pressure In {"150/085", "130/080"}
+            Dim sheet = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+            If pressure = "150/085" Then sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "2")
+            sheet.FindPanel("VIZSGALATOK").SetControlValue("VERNYOMAS", pressure)
+            Press(sheet, "BtnSave")
+        Next
         Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
         Dim visits As String()() = Nothing
         Dialogs.Answer(Sub(w)
@@ -143,6 +155,16 @@ Public Class UGYSheetTests
         Assert.Equal(2, visits.Length)
         Assert.Equal(App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok ORDER BY RecordID DESC"), visits.Select(Function(v) v(0)))
         Assert.Equal("2 - Baleset", visits(1)(3))
+
+        ' F3 on a field of the new sheet shows the earlier sheets' values, on the blood pressure their chart.
+        Dim p = f.FindPanel("BETEGFORGNAPLO")
+        ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("ELL_OK"), "ELL_OK"))
+        Assert.Equal("2 - Baleset", PopupControl().Controls.OfType(Of TextBox)().Single().Text)
+        p = f.FindPanel("VIZSGALATOK")
+        ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("VERNYOMAS"), "VERNYOMAS"))
+        Dim chart = CType(GetType(nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(PopupControl()), Double(,))
+        Assert.Equal({150.0, 85.0, 130.0, 80.0}, {chart(0, 1), chart(0, 0), chart(1, 1), chart(1, 0)})
+        Popup().Close()
     End Sub
 
     <Fact>
@@ -231,6 +253,16 @@ Public Class UGYSheetTests
         Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
         Dim list = CType(again.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+
+        ' Its buttons open it and, once the user agrees, delete it with its records.
+        list.TableControl.Items(0).Selected = True
+        Press(again, "_TOVKNYIT")
+        Assert.Contains("Beteg: Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
+        Dialogs.Answer(DialogResult.Yes)
+        Press(again, "_TOVKTORL")
+        Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={doc(0)}")))
+        Assert.Null(App.DBConn.RunScalarQry($"SELECT ID FROM Data WHERE ID={doc(2)}"))
+        Assert.Empty(list.TableControl.Items)
     End Sub
 
     <Fact>
@@ -259,9 +291,10 @@ Public Class UGYSheetTests
         Dim file = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
         IO.File.WriteAllText(file, "%PDF-1.4 lelet")
         ugy.CallBack(table, New nedEventArgs(EventTypes.AddArchiveFile, 0) With {.Refer = file})
-        Dim archived = App.DBConn.RunSqlToRow($"SELECT Description, ArchiveFile FROM Dokumentumok WHERE Root={f.RecID}")
+        Dim archived = App.DBConn.RunSqlToRow($"SELECT Description, ArchiveFile, ID FROM Dokumentumok WHERE Root={f.RecID} AND Parent={f.RecID}")
         Assert.Equal("lelet", CStr(archived(0)))
         Assert.True(IO.File.Exists(IO.Path.Combine(App.ArchiveFolder, CStr(archived(1)))))
+        Assert.Equal({CStr(archived(2))}, table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
 
         ' A certificate written on the sheet is listed with it, opens and is deleted.
         Dialogs.Answer(Sub(w) ChooseTemplate(w, "OrvosiIgazolas"))
@@ -273,12 +306,12 @@ Public Class UGYSheetTests
         ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
         f = Application.OpenForms.OfType(Of nedForm)().Single()
         table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
-        Assert.Equal(1, table.TableControl.Items.Count)
+        Assert.Equal(2, table.TableControl.Items.Count)
         table.TableControl.Items(0).Selected = True
         Press(f, "_DOKOPEN")
         Assert.Contains("Igazolom, hogy Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
         Press(f, "_DOKDELETE")
-        Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Parent={f.RecID}")))
+        Assert.Equal(CLng(archived(2)), CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Dokumentumok WHERE Parent={f.RecID}")))
     End Sub
 
 End Class

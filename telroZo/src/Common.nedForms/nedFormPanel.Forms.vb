@@ -42,7 +42,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
-        ''' callback: Event/Verify of a control, a button's click (with For="list": as that list), a list row's double click,
+        ''' callback: Event/Verify of a control, a button's click (From="list": as that list; Target="list": with it as Target), a list row's double click,
         ''' the end of typing in a list's cell (Edit="message", as the list), F1/F2/F3/Alt+F1 on an input
         ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
@@ -87,7 +87,7 @@ Namespace telroZo.Common.nedForms
                 If a("Value") <> "" Then ctl.Text = a("Value")
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
-                Wire(ctl, a("Event"), a("Verify"), a("For"), a("Edit"))
+                Wire(ctl, a("Event"), a("Verify"), a("From") & a("Target"), a("From") <> "", a("Edit"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
@@ -139,13 +139,18 @@ Namespace telroZo.Common.nedForms
             Return ctl
         End Function
 
-        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String, forList As String, editMsg As String)
+        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String, listName As String, fromList As Boolean, editMsg As String)
             If TypeOf ctl Is Button Then
-                ' A button For a list (a table: its rows' list) sends its Event as that list, e.g. to delete its selected row.
+                ' A button may act on a list (a table: its rows' list): From="list" sends its Event as that list,
+                ' Target="list" with that list as the Target, e.g. to open or delete the list's selected row.
                 AddHandler ctl.Click, Sub()
-                                          Dim lst = If(forList = "", Nothing, GetControl(forList, True))
+                                          Dim lst = If(listName = "", Nothing, GetControl(listName, True))
                                           If TypeOf lst Is Controls.nedTableView Then lst = CType(lst, Controls.nedTableView).TableControl
-                                          If forList = "" OrElse lst Is Nothing Then Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl) Else _callback?.Invoke(lst, New oEventArgs(changeMsg, lst, forList))
+                                          If lst Is Nothing Then
+                                              Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
+                                          Else
+                                              _callback?.Invoke(If(fromList, lst, CObj(Me)), New oEventArgs(changeMsg, lst, listName))
+                                          End If
                                       End Sub
                 Return
             End If

@@ -59,9 +59,9 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Tovabbkuldesek.Show(list, table)
         End Sub
 
-        ''' <summary>The patient's documents chosen by <paramref name="filter"/> ("A vizs…" the sheet's, "Minden…" or "" all, else a type) into the table.</summary>
+        ''' <summary>The patient's documents (those under <see cref="PID"/>) chosen by <paramref name="filter"/> ("A vizs…" the sheet's, "Minden…" or "" all, else a type) into the table.</summary>
         Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
-            Dokumentumok.Show(KartonData.Dokumentumok(Root, ID, filter), table)
+            Dokumentumok.Show(KartonData.Dokumentumok(PID, ID, filter), table)
         End Sub
 
         ''' <summary>

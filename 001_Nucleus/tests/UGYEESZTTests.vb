@@ -7,11 +7,25 @@ Imports Sheets = NucleusGP.Tests.UGYSheetTests
 ''' </summary>
 Public Class UGYEESZTTests
 
+    ''' <summary>The item of a table's EESZT menu (its tool bar, built when the user turns to the table's page).</summary>
+    Private Shared Function MenuItem(table As telroZo.Common.nedForms.Controls.nedTableView, text As String) As ToolStripItem
+        Return CType(table.ToolsAncor, ToolStrip).Items.OfType(Of ToolStripDropDownButton)().SelectMany(Function(b) b.DropDownItems.Cast(Of ToolStripItem)()).Single(Function(i) i.Text = text)
+    End Function
+
     <Fact>
-    Public Sub UGY10_EESZTLogin_TheOnCallDoctorSignsIn()
+    Public Sub UGY10_EESZTLogin_TheOnCallDoctorSignsInAndLooksUpThePatientsDispensings()
         Dim ugy = Sheets.Begin()
-        Using s = StandIn(MintaMaria)
+        Using s = StandIn(MintaMaria, "RECEPT;111 111 110;EID=R-1;Nev=Aspirin", "RECEPT;111 111 110;EID=R-2;Nev=Cataflam")
             Assert.Contains("Bejelentkezve: Dr. Teszt Elek (O12345)", Labels(SignIn(ugy.MainMenu)))
+            ' The drugs table's EESZT menu looks up the sheet's patient's prescriptions of other providers.
+            Dim f = Sheets.SavedSheet(ugy)
+            Dim table = CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView)
+            Turn(table)
+            MenuItem(table, "Egyéb szolgáltatók által felírt gyógyszerek").PerformClick()
+            Dim panel = All(CType(App.AppForms.EHRDldr, Form)).OfType(Of QueryPanel)().ElementAt(2)
+            Assert.Equal("111 111 110", panel.Term)
+            Assert.Equal(2, panel.List.Items.Count)
+            CType(App.AppForms.EHRDldr, Form).Close()
         End Using
     End Sub
 
@@ -28,6 +42,18 @@ Public Class UGYEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RS")
             Assert.Contains("Algopyrin 500 mg tabletta", sent.ToString())
             Assert.Contains("111 111 110", sent.ToString())
+
+            ' The drugs table's EESZT menu revokes it: the user checks it and confirms.
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='RS' AND Status=1")) = 1))
+            Dim rcp = CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Receptek WHERE Parent={f.RecID}"))
+            Dialogs.Answer(Sub(w)
+                               w.Controls.OfType(Of ListView)().Single().Items(0).Checked = True
+                               Later(w, Sub() PressCaption(w, "Visszavonás"), Sub() w.Close())
+                           End Sub)
+            Dialogs.Answer(DialogResult.Yes)
+            MenuItem(CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView), "eRecept visszavonása").PerformClick()
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RR")))
+            Assert.Equal(rcp, CLng(s.Submissions.Single(Function(x) x.@Type = "RR").@ID))
         End Using
     End Sub
 

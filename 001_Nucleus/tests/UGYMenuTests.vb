@@ -162,17 +162,30 @@ Public Class UGYMenuTests
     End Sub
 
     <Fact>
-    Public Sub UGY22_Settings_SavesTheProviderData()
+    Public Sub UGY22_Settings_SavesTheProviderDataAndTheUsers()
         Dim ugy = Sheets.Begin()
+        Dim listed As String() = Nothing
         Dialogs.Answer(Sub(f)
                            Find(Of TextBox)(f, "SzolgTelefon").Text = "06-1-234-5678"
                            Find(Of CheckBox)(f, "CB_AskOnSave").Checked = True
+                           ' The users page: a doctor and a nurse are added, the nurse removed again.
+                           Find(Of TextBox)(f, "UserName").Text = "Dr. Ügyeletes Ödön"
+                           Find(Of TextBox)(f, "UserStamp").Text = "54321"
+                           Press(f, "B_AddDoctor")
+                           Find(Of TextBox)(f, "UserName").Text = "Nővér Nóra"
+                           Press(f, "B_AddNurse")
+                           Dim users = Find(Of ListBox)(f, "Users")
+                           listed = users.Items.Cast(Of String)().ToArray()
+                           users.SelectedItem = "Nővér Nóra"
+                           Press(f, "B_RemoveUser")
                            f.BeginInvoke(Sub() Find(Of Button)(f, "OK_Button").PerformClick())
                        End Sub)
         Click(ugy.MainMenu, "Setup")
         Assert.True(App.AppConfig.AskOnSave)
         Assert.Contains("06-1-234-5678", App.DBConn.GetSzolgXml(0))
         Assert.Empty(Dialogs.Messages)
+        Assert.Equal({"54321 - Dr. Ügyeletes Ödön", "Nővér Nóra"}, listed)
+        Assert.Equal({"54321 - Dr. Ügyeletes Ödön"}, App.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE (RecordType='Orvos' AND Version=2) OR RecordType='Nover'"))
         App.AppConfig.AskOnSave = False
     End Sub
 

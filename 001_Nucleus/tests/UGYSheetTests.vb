@@ -145,16 +145,22 @@ Public Class UGYSheetTests
             Press(sheet, "BtnSave")
         Next
         Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
-        Dim visits As String()() = Nothing
+        Dim visits As String()() = Nothing, earlier As String = Nothing
         Dialogs.Answer(Sub(w)
-                           visits = w.Controls.Find("_MEGJELENESEK", True).OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().
+                           Dim list = w.Controls.Find("_MEGJELENESEK", True).OfType(Of ListView)().Single()
+                           visits = list.Items.Cast(Of ListViewItem)().
                                Select(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text).ToArray()).ToArray()
+                           ' F3 on a visit shows that earlier sheet.
+                           list.Items(0).Selected = True
+                           ugy.CallBack(list.Parent, New oEventArgs("F3Pressed", list, "_MEGJELENESEK"))
+                           earlier = PopupControl().Controls.OfType(Of RichTextBox)().Single().Text
                            w.Close()
                        End Sub)
         Press(f, "_KORMEGJ")
         Assert.Equal(2, visits.Length)
         Assert.Equal(App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok ORDER BY RecordID DESC"), visits.Select(Function(v) v(0)))
         Assert.Equal("2 - Baleset", visits(1)(3))
+        Assert.Contains("130/080", earlier)
 
         ' F3 on a field of the new sheet shows the earlier sheets' values, on the blood pressure their chart.
         Dim p = f.FindPanel("BETEGFORGNAPLO")

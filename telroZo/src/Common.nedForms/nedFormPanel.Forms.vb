@@ -43,7 +43,7 @@ Namespace telroZo.Common.nedForms
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
         ''' callback: Event/Verify of a control, a button's click (From="list": as that list; Target="list": with it as Target), a list row's double click,
-        ''' the end of typing in a list's cell (Edit="message", as the list), F1/F2/F3/Alt+F1 on an input
+        ''' the end of typing in a list's cell (Edit="message", as the list), F1/F2/F3/Alt+F1 on an input (F3 also on a list)
         ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
@@ -170,8 +170,9 @@ Namespace telroZo.Common.nedForms
                                                               End Sub
                 Return
             End If
-            ' A list sends its Event when one of its rows is double-clicked (Target = the list).
+            ' A list sends its Event when one of its rows is double-clicked (Target = the list), and F3 as an input does.
             If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
+            If TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.F3 Then Input_KeyDown(s, e)
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True

@@ -62,7 +62,7 @@ Public Class GPCard3NEAKTests
         Press(card, "PrintTTLista")
         Dim text = Printed()
         Assert.StartsWith("NEAK teljes taj lista ellenőrzése", text)
-        Assert.Contains("Nyilvántartott", text)
+        Assert.Contains("Nyilvántartott", text, StringComparison.Ordinal)
         Assert.Contains("Más orvosnál", text)
         card.Close()
     End Sub

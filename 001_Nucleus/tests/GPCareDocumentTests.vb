@@ -78,7 +78,7 @@ Public Class GPCareDocumentTests
                        End Sub)
         Click(gp.MainMenu, "Btn05")
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
-        Assert.Contains("Gyógyszer: BERODUAL INHALÁCIÓS OLDAT", Text(report, "TEXT"))
+        Assert.Contains("Gyógyszer: BERODUAL INHALÁCIÓS OLDAT", Text(report, "TEXT"), StringComparison.Ordinal)
         Assert.Contains("Útlevél / igazolvány: AB123456", Text(report, "TEXT"))
         Assert.Contains("Név: Minta Mária", Text(report, "TEXT"))
         report.Close()

@@ -101,6 +101,7 @@ Public Class GPCareWindowsTests
         Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A be- és kijelentkezettek jelentése elkészült."))
         Dim summary = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains(IO.Path.GetFileName(IO.Directory.GetFiles(folder, "B00*").Single()), PlainText(summary.Rtf))
+        Assert.Contains("A háziorvosi szolgálat működtetője: 012345678", PlainText(summary.Rtf), StringComparison.Ordinal)
         summary.Close()
     End Sub
 

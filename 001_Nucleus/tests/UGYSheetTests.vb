@@ -113,6 +113,10 @@ Public Class UGYSheetTests
         Assert.Equal(Drawing.Color.Yellow, v.GetControl("VERNYOMAS").BackColor)
         v.SetControlValue("PULZUS", "072")
         Assert.Equal(Drawing.Color.White, v.GetControl("PULZUS").BackColor)
+        v.SetControlValue("LAZ", "36,6")                    ' the temperature, as the Hungarian locale writes it
+        Assert.Equal(Drawing.Color.White, v.GetControl("LAZ").BackColor)
+        v.SetControlValue("LAZ", "39,4")
+        Assert.Equal(Drawing.Color.Red, v.GetControl("LAZ").BackColor)
 
         ' F1 on the reason of care lists the reasons; the pick is the field's value.
         Dim p = f.FindPanel("BETEGFORGNAPLO")

@@ -17,7 +17,7 @@ Public Class COCard2Tests
         Dim scan = Path.Combine(App.AppDataFolder, "lelet.pdf")
         File.WriteAllText(scan, "%PDF-1.4 lelet")
         ' A certificate stored earlier, as the documents' saving stores one.
-        Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent.}"" />")
+        Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent, ő és ű.}"" />")
         App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, @Rep, 0, 'rtf_Igazolás', 1, 'Egyéb dokumentum', 'Igazolás', 0, @T, @T)",
                                              "@R", root, "@Rep", rep, "@T", Date.Now.AddDays(-1))
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
@@ -36,7 +36,7 @@ Public Class COCard2Tests
         table.TableControl.Items(1).Selected = True
         Press(master, "_DOKOPEN")
         Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
-        Assert.Contains("Igazolom, hogy Kiss Éva megjelent.", Box(opened).Text)
+        Assert.Contains("Igazolom, hogy Kiss Éva megjelent, ő és ű.", Box(opened).Text, StringComparison.Ordinal)
         opened.Close()
         table.TableControl.Items(0).Selected = True
         Press(master, "_DOKDEL")
@@ -78,7 +78,7 @@ Public Class COCard2Tests
         Dim co = BeginCO()
         Using server = StandIn(COData.KissEva)
             Dim sheet = NewSheet(co)
-            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
+            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Bőrgyógyászat', 'Szűcs Kórház')")
             SignIn(co.MainMenu)
             For Each kod In {"123456789", "987654321"}
                 PickTemplate("Beutaló")
@@ -98,10 +98,10 @@ Public Class COCard2Tests
             DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
             sheet = OpenCard("Kiss Éva")
             Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
-            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Megyei Kórház,  Szemészet"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
-            Assert.Contains("Beutalva: 987654321 - Megyei Kórház,  Szemészet", Box(opened).Text)
+            Assert.Contains("Beutalva: 987654321 - Szűcs Kórház,  Bőrgyógyászat", Box(opened).Text, StringComparison.Ordinal)
             opened.Close() : sheet.Close() : master.Close()
         End Using
     End Sub

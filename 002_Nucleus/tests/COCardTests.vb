@@ -129,7 +129,7 @@ Public Class COCardTests
         Press(alk, "BtnPrint")
         Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg")
         Assert.Contains("NEM ALKALMAS", opinion)
-        Assert.Contains("Szédülés", opinion)
+        Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 

@@ -87,7 +87,7 @@ Public Class MDCareDocumentTests
             Dim report = App.FormMgr.Forms.OfType(Of nedReportForm)().Single(Function(r) r.ReportName = "GyKivIg")
             Dim text = report.GetReportElement("TEXT").Text
             Assert.Contains("Igazolás száma: IG-2024/7", text)
-            Assert.Contains("Gyógyszer: Algopyrin 500 mg tabletta", text)
+            Assert.Contains("Gyógyszer: Algopyrin 500 mg tabletta", text, StringComparison.Ordinal)
             Assert.Contains("Adagolás: 2x1", text)
         Finally
             CloseAll(md.MainMenu)
@@ -123,10 +123,10 @@ Public Class MDCareDocumentTests
         Try
             Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             ' Two screening visits of the last days, as the exam sheet stores them.
-            For Each v In {("101", "Vérnyomás rendben", "Eltérés nem látható"), ("102", "EKG eltérés nélkül", "Kardiológiai kontroll nem szükséges")}
+            For Each v In {("101", "Vérnyomás rendben", "Eltérés nem látható"), ("102", "EKG eltérés nélkül", "Epekő, szűkület nincs")}
                 Dim sheet = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, Today.ToString("yyMMdd") & v.Item1, root, 0, "<Record ORVKOD=""12345"" ELL_TIP=""Szűrővizsgálat"" _ELL_TIP=""5"" />")
                 App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({sheet}, {root}, 'VizsgalatiLap', '{Today:yyyyMMdd}', 0)")
-                Using rtb As New RichTextBox
+                Using rtb As New Controls.nedFormattedTextBox      ' the sheet's memo field
                     rtb.Text = v.Item2
                     App.DBConn.RunSqlAddRecord("Vizsgalat", 1, "", sheet, sheet, New XElement("Record", New XAttribute("VIZSGALATOK", rtb.Rtf), New XAttribute("_VIZSGALATOK", v.Item2)).ToString())
                     rtb.Text = v.Item3
@@ -148,8 +148,8 @@ Public Class MDCareDocumentTests
             Dim text = Box(doc).Text
             Assert.Contains("Szűrőprogrami összefoglaló szakvélemény", text)
             Assert.Contains("Minta Mária", text)
-            For Each t In {"Vérnyomás rendben", "Eltérés nem látható", "EKG eltérés nélkül", "Kardiológiai kontroll nem szükséges"}
-                Assert.Contains(t, text)
+            For Each t In {"Vérnyomás rendben", "Eltérés nem látható", "EKG eltérés nélkül", "Epekő, szűkület nincs"}
+                Assert.Contains(t, text, StringComparison.Ordinal)
             Next
         Finally
             CloseAll(md.MainMenu)

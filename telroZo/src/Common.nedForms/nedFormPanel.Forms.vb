@@ -280,7 +280,7 @@ Namespace telroZo.Common.nedForms
                     rec.SetAttributeValue(c.Name, c.Text)
                     rec.SetAttributeValue("_" & c.Name, GetComboValue(c.Name))
                 ElseIf TypeOf c Is RichTextBox Then
-                    rec.SetAttributeValue(c.Name, CType(c, RichTextBox).Rtf)
+                    rec.SetAttributeValue(c.Name, Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(CType(c, RichTextBox)))
                     rec.SetAttributeValue("_" & c.Name, c.Text)
                 Else
                     rec.SetAttributeValue(c.Name, GetControlValue(c.Name))

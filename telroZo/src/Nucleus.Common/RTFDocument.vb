@@ -210,6 +210,9 @@ Namespace telroZo.Nucleus.Common
             ''' </summary>
             Private Shared Function ForDisplay(rtf As String) As String
                 If Type.GetType("Mono.Runtime") Is Nothing Then Return rtf
+                ' Letters written into the RTF as they are (as Windows takes them, in the document's code
+                ' page) are lost by Mono's reader: they go in as \uN.
+                rtf = Regex.Replace(rtf, "[^\x00-\x7F]", Function(m) "\u" & (AscW(m.Value(0)) - If(AscW(m.Value(0)) > 32767, 65536, 0)) & "?")
                 ' Its layout also fails on \uN escapes in bold text, so letters of the document's
                 ' Central European code page go in as \'xx.
                 If rtf.Contains("\ansicpg1250") Then
@@ -258,7 +261,7 @@ Namespace telroZo.Nucleus.Common
             Public ReadOnly Property Rtf As String
                 Get
                     If Not _withTitle AndAlso Not _boxEdited AndAlso _rendered IsNot Nothing Then Return _rendered
-                    Return _box.Rtf
+                    Return Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_box)
                 End Get
             End Property
 

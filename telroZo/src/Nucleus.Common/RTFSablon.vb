@@ -116,7 +116,7 @@ Namespace telroZo.Nucleus.Common
                 Return
             End If
             If name.Length > _maxName Then name = name.Substring(0, _maxName)
-            If Sablonok.AddOrUpdateSablonItem(0, ListName, "CodedItem", name, _box.Rtf) Then
+            If Sablonok.AddOrUpdateSablonItem(0, ListName, "CodedItem", name, Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_box)) Then
                 If Not _list.Items.Contains(name) Then _list.Items.Add(name)
                 NucleusApplication.ShowInfo(Text, $"A(z) {name} {_noun} mentése megtörtént.", Me)
             End If

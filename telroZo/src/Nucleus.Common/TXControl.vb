@@ -36,7 +36,7 @@ Namespace telroZo.Nucleus.Common
                 Dim rtf = NucleusApplication.XmlAttr(If(xml, ""), "text")
                 If rtf = "" Then rtf = ReadTemplate()
                 If rtf.StartsWith("{\rtf") Then _box.Rtf = rtf Else _box.Text = rtf
-                _loaded = _box.Rtf
+                _loaded = Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_box)
             End Set
         End Property
 
@@ -53,13 +53,13 @@ Namespace telroZo.Nucleus.Common
         ''' <summary>The text was changed since it was loaded.</summary>
         Public ReadOnly Property HasChanged As Boolean
             Get
-                Return _box.Rtf <> _loaded
+                Return Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_box) <> _loaded
             End Get
         End Property
 
         ''' <summary>The record XML of the text to store: &lt;Record text="…RTF…" /&gt;.</summary>
         Public Function CreateXML() As String
-            Return New XElement("Record", New XAttribute("text", _box.Rtf)).ToString()
+            Return New XElement("Record", New XAttribute("text", Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_box))).ToString()
         End Function
 
     End Class

@@ -60,20 +60,20 @@ Public Class GPAdminCareTests
     Public Sub GP41_Prescribing_TheDrugIsSavedOnTheSheet()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('111111111', 'Algopyrin 500 mg tabletta')")
+        TakeOverUpdates("Nucleus.GP.update.xml")                      ' the drug database the update site ships
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
         Dialogs.Answer(Sub(f)
-                           For Each fld In {("TTT", "111111111"), ("GYOGYSZER_NEV", "Algopyrin 500 mg tabletta"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                           For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                f.Controls(fld.Item1).Text = fld.Item2
                            Next
                            f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
                        End Sub)
         Press(sheet, "UjAkutGyszer")
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
-        Assert.Contains("Algopyrin", App.DBConn.GetDataXML($"ID={rec}"))
+        Assert.Contains("ALGOPYRIN", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
         Assert.Equal(1, list.Items.Count)
         sheet.Close()

@@ -30,13 +30,14 @@ Public Class GPCareJournalTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
-        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavirus enteritis')")
         Dim listed As String = ""
         Dialogs.Answer(Sub(f)
                            Dim bno = f.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
-                           bno.Text = "A0800"
+                           bno.Text = "A0860"                         ' a code the shipped BNO list does not hold
                            f.BeginInvoke(Sub()
                                              ButtonOf(f, "Új bejelentés").PerformClick()
+                                             ButtonOf(f, "Beküldés").PerformClick()
+                                             bno.Text = "A0800"
                                              ButtonOf(f, "Beküldés").PerformClick()
                                              listed = String.Join("|", f.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))
                                              f.Close()
@@ -44,6 +45,7 @@ Public Class GPCareJournalTests
                        End Sub)
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Click(gp.MainMenu, "Btn0105")
+        Assert.Contains(Dialogs.Messages, Function(m) m.EndsWith("Adja meg a fertőző betegség érvényes BNO kódját!"))
         Assert.Equal($"{Today:yyyy.MM.dd}|Minta Mária|111 111 110|A0800|12345|Beküldetlen", listed)
         Dim doc = App.DBConn.GetDataXML("RecordType='EESZTDoc' AND RecordKey='FertozoJelentes'")
         Assert.Equal("111 111 110", XElement.Parse(doc).Element("Beteg").@TAJ)

@@ -51,15 +51,13 @@ Public Class GPCareWindowsTests
     Public Sub GP18_DrugSearch_ListsTheMatchingDrugs()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        For Each d In {("111111111", "ALGOPYRIN 500 MG TABLETTA", "N02BB02"), ("222222222", "ALGOFLEX 400 MG TABLETTA", "M01AE01"), ("333333333", "BERODUAL INHALÁCIÓS OLDAT", "R03AL01")}
-            App.DBConn.DBClient.RunParametricSql("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_ATC) VALUES (@T, @N, @A)", "@T", d.Item1, "@N", d.Item2, "@A", d.Item3)
-        Next
+        TakeOverUpdates("Nucleus.GP.update.xml")                      ' the drug database the update site ships
         Click(gp.MainMenu, "Btn0601")
         Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Last()
-        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
+        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "no-spa"
         finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Keresés").PerformClick()
         Dim list = finder.Controls.OfType(Of ListView)().Single()
-        Assert.Equal({"ALGOFLEX 400 MG TABLETTA", "ALGOPYRIN 500 MG TABLETTA"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+        Assert.Equal({"NO-SPA 40 MG TABLETTA", "NO-SPA FORTE 80 MG TABLETTA"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
         finder.Close()
     End Sub
 

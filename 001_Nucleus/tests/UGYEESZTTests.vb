@@ -59,14 +59,15 @@ Public Class UGYEESZTTests
     <Fact>
     Public Sub UGY12_InfectiousDiseaseReport_IsQueuedForEESZT()
         Dim ugy = Sheets.Begin()
-        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavírus okozta bélhurut')")
         Sheets.SavedSheet(ugy).Close()
         Dim listed As String() = Nothing
         Dialogs.Answer(Sub(w)
                            Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
-                           bno.Text = "A0800"
+                           bno.Text = "A0860"                         ' a code the shipped BNO list does not hold
                            w.BeginInvoke(New Action(Sub()
                                                         PressCaption(w, "Új bejelentés")
+                                                        PressCaption(w, "Beküldés")
+                                                        bno.Text = "A0800"
                                                         PressCaption(w, "Beküldés")
                                                         listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
                                                         w.Close()
@@ -79,6 +80,7 @@ Public Class UGYEESZTTests
                        End Sub)
         Click(ugy.MainMenu, "Btn0105")
         ' The report waits in the EESZT queue with its structured document.
+        Assert.Contains(Dialogs.Messages, Function(m) m.EndsWith("Adja meg a fertőző betegség érvényes BNO kódját!"))
         Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
         Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
         Assert.Contains("A0800", App.DBConn.GetDataXML(CLng(doc)))

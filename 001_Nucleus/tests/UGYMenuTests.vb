@@ -120,16 +120,19 @@ Public Class UGYMenuTests
     <Fact>
     Public Sub UGY16_DrugSearch_FindsTheDrugsByName()
         Dim ugy = Sheets.Begin()
-        Sheets.Drug("123456789", "Algopyrin 500 mg tabletta")
-        Sheets.Drug("123456780", "Algoflex 400 mg tabletta")
-        Sheets.Drug("223456789", "Panadol 500 mg tabletta")
+        TakeOverUpdates("Nucleus.UGY.update.xml")                     ' the drug database the update site ships
         Click(ugy.MainMenu, "Btn0601")
         Dim finder = Application.OpenForms.OfType(Of telroZo.Nucleus.nedRecept.GyogyszerKereso)().Single()
-        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "algo"
+        finder.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().Single().Text = "no-spa"
         PressCaption(finder, "Keresés")
-        Dim names = finder.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)
-        Assert.Equal({"Algoflex 400 mg tabletta", "Algopyrin 500 mg tabletta"}, names)
+        Dim found = finder.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)()
+        Assert.Equal({"NO-SPA 40 MG TABLETTA", "NO-SPA FORTE 80 MG TABLETTA"}, found.Select(Function(i) i.SubItems(1).Text))
+        Dim ttt = found.First().Text
         finder.Close()
+        ' The drug found is prescribed on a visit sheet.
+        Dim f = Sheets.SavedSheet(ugy)
+        Sheets.Prescribe(f, ttt)
+        Assert.Contains("NO-SPA 40 MG TABLETTA", App.DBConn.GetDataXML("ID=" & CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Parent={f.RecID}"))))
     End Sub
 
     <Fact>

@@ -117,6 +117,10 @@ Public Class UGYSheetTests
         Assert.Equal(Drawing.Color.White, v.GetControl("LAZ").BackColor)
         v.SetControlValue("LAZ", "39,4")
         Assert.Equal(Drawing.Color.Red, v.GetControl("LAZ").BackColor)
+        ' The post code brings its town from the shipped post code list.
+        Dim cim = f.FindPanel("CIM")
+        cim.SetControlValue("IR_SZAM", "6720")
+        Assert.Equal("Szeged", cim.GetControlValue("HELYSEG"))
 
         ' F1 on the reason of care lists the reasons; the pick is the field's value.
         Dim p = f.FindPanel("BETEGFORGNAPLO")

@@ -32,7 +32,6 @@ Public Class COToolsEESZTTests
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co)
             COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-            App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV) VALUES ('A0800', 'Rotavírus enteritis')")
             Dim listed As String() = Nothing
             Dialogs.Answer(Sub(w)
                                All(w).OfType(Of TextBox)().Single().Text = "A0800"
@@ -47,7 +46,7 @@ Public Class COToolsEESZTTests
             Click(co.MainMenu, "Btn0105")
             Assert.Equal({"Kiss Éva", "222 222 220", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
             Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
-            Assert.Contains("Rotavírus enteritis", App.DBConn.GetDataXML(CLng(doc)))
+            Assert.Contains("Entérite à rotavirus", App.DBConn.GetDataXML(CLng(doc)))           ' the shipped BNO list's name
         End Using
     End Sub
 

@@ -46,6 +46,31 @@ Public Class MDCareMenuTests
     End Sub
 
     <Fact>
+    Public Sub MD15_StatisticsOfPoints_NamesTheCodesFromTheShippedOENOList()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            ' A CT/MR visit of March 2024 that NEAK finances, with its procedure code, as the card stores it.
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim ct = App.DBConn.RunSqlAddRecord("CTMR", 1, "20240312", root, 0, "<Record OEPFIN=""true"" />")
+            App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({ct}, {root}, 'CTMR', '20240312', 0)")
+            App.DBConn.RunSqlAddRecord("CTMRVizsg", 1, "", ct, ct, "<Record><List Name=""OENOList""><ListItem OENO_KOD=""95610"" /></List></Record>")
+            Dialogs.Answer(Sub(f)
+                               Find(Of RadioButton)(f, "RB_Pontok").Checked = True
+                               Find(Of DateTimePicker)(f, "FROM_PONT").Value = New Date(2024, 3, 1)
+                               Find(Of DateTimePicker)(f, "TO_PONT").Value = New Date(2024, 3, 31)
+                               Find(Of Button)(f, "OK_Button").PerformClick()
+                               f.Close()
+                           End Sub)
+            Click(md.MainMenu, "Btn0104")
+            Dim text = Box(App.FormMgr.Forms.OfType(Of RTFDocument).Last()).Text
+            Assert.Contains("Ergoterápia, manuális gyakorlás", text, StringComparison.Ordinal)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD16_StatisticToExcel_WritesTheWorkbook()
         Dialogs.Reset()
         Dim md = BeginMD()

@@ -14,9 +14,9 @@ Namespace telroZo.Nucleus.Common.Database
         Private Sub New()
         End Sub
 
-        ''' <summary>The base schema script.</summary>
-        Public Shared Function BaseSchemaScript() As String
-            Using s = GetType(DBSchema).Assembly.GetManifestResourceStream("telroZo.Nucleus.Common.Database.BaseSchema.sql"),
+        ''' <summary>The base schema script (<paramref name="name"/> "BaseData": its base data, the reference lists).</summary>
+        Public Shared Function BaseSchemaScript(Optional name As String = "BaseSchema") As String
+            Using s = GetType(DBSchema).Assembly.GetManifestResourceStream($"telroZo.Nucleus.Common.Database.{name}.sql"),
                   r As New StreamReader(s)
                 Return r.ReadToEnd()
             End Using
@@ -57,14 +57,14 @@ Namespace telroZo.Nucleus.Common.Database
         End Function
 
         ''' <summary>
-        ''' Gives a database that holds no Config table yet (a new one) the base schema. True when
+        ''' Gives a database that holds no Config table yet (a new one) the base schema and its base data. True when
         ''' the database has its base tables afterwards.
         ''' </summary>
         Public Shared Function EnsureBaseSchema(client As DBClient) As Boolean
             Dim n = client.RunScalarQry("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME='Config'")
             If n Is Nothing Then Return False
             If CInt(n) > 0 Then Return True
-            Return RunScript(client, BaseSchemaScript())
+            Return RunScript(client, BaseSchemaScript() & vbLf & "GO" & vbLf & BaseSchemaScript("BaseData"))
         End Function
 
     End Class

@@ -5,7 +5,8 @@ Imports telroZo.Nucleus.Common.DataModel
 ''' Begins the GP and on-call front-ends behind the licence gate: does what Sub Main sets, creates
 ''' the controller as Program does, keeps MainMenu_FormLoaded (which holds the licence check) from
 ''' running and runs the steps that follow the check, in the same order, through the controller's
-''' own members. The update site is not reached, so the steps the start skips then stay skipped.
+''' own members. The update site is not reached, so the steps the start skips then stay skipped
+''' (<see cref="TakeOverUpdates"/> runs its database steps for a test that reaches the site).
 ''' The database is a new one with the practice's data as the settings dialog stores them.
 ''' Modal windows are answered by <see cref="Dialogs"/>.
 ''' </summary>

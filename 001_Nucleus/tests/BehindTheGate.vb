@@ -5,7 +5,8 @@ Imports telroZo.Nucleus.Common.DataModel
 ''' Begins the GP and on-call front-ends behind the licence gate: does what Sub Main sets, creates
 ''' the controller as Program does, keeps MainMenu_FormLoaded (which holds the licence check) from
 ''' running and runs the steps that follow the check, in the same order, through the controller's
-''' own members. The update site is not reached, so the steps the start skips then stay skipped.
+''' own members. The update site is not reached, so the steps the start skips then stay skipped
+''' (<see cref="TakeOverUpdates"/> runs its database steps for a test that reaches the site).
 ''' The database is a new one with the practice's data as the settings dialog stores them.
 ''' Modal windows are answered by <see cref="Dialogs"/>.
 ''' </summary>
@@ -99,6 +100,21 @@ Friend Module BehindTheGate
         App.AppForms.BetegKereso = New Betegkereso
         Return ugy
     End Function
+
+    ''' <summary>
+    ''' The start's steps when the update site answers (its stand-in on the site's address): the drug database
+    ''' (PUPHA) and the institutions (INT) that the front-end's update file offers are taken over by DBUpdater.
+    ''' </summary>
+    Friend Sub TakeOverUpdates(updateFile As String)
+        Using site As New WebSite.WebSite(18080, Path.Combine(AppContext.BaseDirectory, "site"))
+            Dim url = Global.Nucleus.My.Resources.Resources.WebResources & "Update/" & updateFile
+            Dim version = GetType(Global.Nucleus.NucleusGP).Assembly.GetName().Version.ToString()
+            Dim pupha = AutoUpdate.CheckForPUPHAUpdate(url, "PUPHADB", App.PuphaDBDate, version)
+            If pupha <> "" Then App.PuphaDBDate = New DBUpdater().ShowDialog(pupha)
+            Dim int = AutoUpdate.CheckForINTUpdate(url, "INTDB", App.DBConn.GetConfig("GYFINT"), version)
+            If int <> "" Then Call New DBUpdater().ShowDialog("INT", int)
+        End Using
+    End Sub
 
     ''' <summary>
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal

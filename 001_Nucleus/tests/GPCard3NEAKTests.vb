@@ -63,7 +63,7 @@ Public Class GPCard3NEAKTests
         Press(card, "PrintTTLista")
         Dim text = Printed("Teszt Tamás", "Más orvosnál")
         Assert.StartsWith("NEAK teljes taj lista ellenőrzése", text)
-        Assert.Contains("Nyilvántartott", text)
+        Assert.Contains("Nyilvántartott", text, StringComparison.Ordinal)
         Assert.Contains("Más orvosnál", text)
         card.Close()
     End Sub

@@ -17,7 +17,7 @@ Public Class COCard2Tests
         Dim scan = Path.Combine(App.AppDataFolder, "lelet.pdf")
         File.WriteAllText(scan, "%PDF-1.4 lelet")
         ' A certificate stored earlier, as the documents' saving stores one.
-        Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent.}"" />")
+        Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "Igazolás", root, 0, "<Record text=""{\rtf1 Igazolom, hogy Kiss \u201?va megjelent, ő és ű.}"" />")
         App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportRecordID, FormDataRecID, ReportName, ReportVersion, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, @Rep, 0, 'rtf_Igazolás', 1, 'Egyéb dokumentum', 'Igazolás', 0, @T, @T)",
                                              "@R", root, "@Rep", rep, "@T", Date.Now.AddDays(-1))
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
@@ -36,7 +36,7 @@ Public Class COCard2Tests
         table.TableControl.Items(1).Selected = True
         Press(master, "_DOKOPEN")
         Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
-        Assert.Contains("Igazolom, hogy Kiss Éva megjelent.", Box(opened).Text)
+        Assert.Contains("Igazolom, hogy Kiss Éva megjelent, ő és ű.", Box(opened).Text, StringComparison.Ordinal)
         opened.Close()
         table.TableControl.Items(0).Selected = True
         Press(master, "_DOKDEL")
@@ -78,7 +78,7 @@ Public Class COCard2Tests
         Dim co = BeginCO()
         Using server = StandIn(COData.KissEva)
             Dim sheet = NewSheet(co)
-            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Szemészet', 'Megyei Kórház')")
+            App.DBConn.RunSqlCmd("INSERT INTO INTEZMENYEK (KGY_KOD, KGY_NEV, INTEZMENY) VALUES ('987654321', 'Bőrgyógyászat', 'Szűcs Kórház')")
             SignIn(co.MainMenu)
             For Each kod In {"123456789", "987654321"}
                 PickTemplate("Beutaló")
@@ -98,10 +98,10 @@ Public Class COCard2Tests
             DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
             sheet = OpenCard("Kiss Éva")
             Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
-            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Megyei Kórház,  Szemészet"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
-            Assert.Contains("Beutalva: 987654321 - Megyei Kórház,  Szemészet", Box(opened).Text)
+            Assert.Contains("Beutalva: 987654321 - Szűcs Kórház,  Bőrgyógyászat", Box(opened).Text, StringComparison.Ordinal)
             opened.Close() : sheet.Close() : master.Close()
         End Using
     End Sub
@@ -261,21 +261,20 @@ Public Class COCard2Tests
     Public Sub CO39_CodeChecksAndTemplates_WrongCodesAreRefusedARightBNONamesTheDiagnosisAndATemplateIsFilled()
         Dialogs.Reset()
         Dim co = BeginCO()
-        App.DBConn.RunSqlCmd("INSERT INTO BNO (BNO, NEV, JEL) VALUES ('M5450', 'Derékfájás', '')")
         App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonokB', 'Code', 'Kardiológia', 'Kérem <#BETEG_NEVE> kardiológiai kivizsgálását.')")
         Dim sheet = NewSheet(co)
         PickTemplate("Beutaló")
         Press(sheet, "_BEUTALO")
         Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
         Dim panel = beu.GetReportPanel()
-        Verify(panel, "BNO", "X9990")
+        Verify(panel, "BNO", "A0860")                                  ' a code the shipped BNO list does not hold
         Verify(panel, "KGY_KOD", "000000000")
         Assert.Contains("BNO hiba: A beírt BNO szám hibás!", Dialogs.Messages)
         Assert.Contains("Intézmény kód hiba: A beírt intézmény kód hibás!", Dialogs.Messages)
         Assert.Equal({"", ""}, {panel.GetControlValue("BNO"), panel.GetControlValue("KGY_KOD")})
         Verify(panel, "BNO", "M5450")
-        Assert.Equal("Derékfájás", panel.GetControlValue("BNO_NEV"))
-        Assert.Contains("Diagnózis: M5450 - Derékfájás", Box(beu).Text)
+        Assert.Equal("Lombalgie basse", panel.GetControlValue("BNO_NEV"))
+        Assert.Contains("Diagnózis: M5450 - Lombalgie basse", Box(beu).Text)
         ' The doctor's referral template, chosen from the document's template menu, is filled for the patient.
         beu.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = "Sablonok").DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Kardiológia").PerformClick()
         Assert.Contains("Kérem Kiss Éva kardiológiai kivizsgálását.", Box(beu).Text)

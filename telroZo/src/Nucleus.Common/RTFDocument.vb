@@ -926,6 +926,12 @@ Namespace telroZo.Nucleus.Common
                                                     End Function)
             End Function
 
+            ''' <summary>True when <paramref name="asm"/> embeds a resource named <paramref name="name"/> or ending in "." and it (its full name in <paramref name="res"/>).</summary>
+            Friend Shared Function ResourceEndingIn(asm As Assembly, name As String, ByRef res As String) As Boolean
+                res = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase) OrElse n.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
+                Return res IsNot Nothing
+            End Function
+
             ''' <summary>
             ''' Merges the template with the data (<see cref="MergeTemplate"/>), protects it and shows
             ''' the window. Without a reader the template is the program's embedded resource whose
@@ -933,9 +939,10 @@ Namespace telroZo.Nucleus.Common
             ''' </summary>
             Public Sub ShowMergeDocument(name As String, template As StreamReader, title As String, data As DataSet, protect As Protection)
                 If template Is Nothing Then
-                    Dim asm = If(Assembly.GetEntryAssembly(), Assembly.GetCallingAssembly())
-                    Dim res = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase) OrElse n.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
-                    If res Is Nothing Then
+                    ' The program that embeds the template: the calling one where the entry assembly (a test host) lacks it.
+                    Dim res As String = Nothing
+                    Dim asm = {Assembly.GetEntryAssembly(), Assembly.GetCallingAssembly()}.FirstOrDefault(Function(a) a IsNot Nothing AndAlso ResourceEndingIn(a, name, res))
+                    If asm Is Nothing Then
                         NucleusApplication.ShowError("Dokumentum", $"A(z) {name} sablon nem található!", Nothing)
                         Return
                     End If

@@ -42,9 +42,10 @@ Namespace telroZo.Nucleus.Common
 
         Private Function ReadTemplate() As String
             If String.IsNullOrEmpty(TemplateName) Then Return ""
-            Dim asm = If(Assembly.GetEntryAssembly(), Assembly.GetExecutingAssembly())
-            Dim res = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.Equals(TemplateName, StringComparison.OrdinalIgnoreCase) OrElse n.EndsWith("." & TemplateName, StringComparison.OrdinalIgnoreCase))
-            If res Is Nothing Then Return ""
+            ' The program that embeds the template: the entry assembly, or (under a test host) the loaded one that does.
+            Dim res As String = Nothing
+            Dim asm = {Assembly.GetEntryAssembly()}.Concat(AppDomain.CurrentDomain.GetAssemblies()).FirstOrDefault(Function(a) a IsNot Nothing AndAlso Not a.IsDynamic AndAlso RTFDocument.ResourceEndingIn(a, TemplateName, res))
+            If asm Is Nothing Then Return ""
             Using r As New StreamReader(asm.GetManifestResourceStream(res))
                 Return r.ReadToEnd()
             End Using

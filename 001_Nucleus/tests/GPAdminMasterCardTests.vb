@@ -72,6 +72,18 @@ Public Class GPAdminMasterCardTests
         Assert.Contains("Minta Mária", text)
         Assert.Contains("111 111 110", text)
         card.Close()
+        ' A visit sheet prints as the outpatient sheet (VLAP1), a nurse diary entry as the care sheet (VLAP2).
+        For Each c In {("Btn03", "BETEGFORGNAPLO", "Ambuláns lap"), ("NEWNN", "NOVERNAPLO", "Ápolási ellátási lap")}
+            Dim sheet = SheetFor(gp, c.Item1, c.Item2)
+            sheet.FindPanel(c.Item2).SetComboValue("ELL_TIP", "4")
+            Press(sheet, "BtnSave")
+            Press(sheet, "BtnPrint")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+            Assert.Contains(c.Item3, PlainText(doc.Rtf))
+            Assert.Contains("Minta Mária", PlainText(doc.Rtf))
+            doc.Close()
+            sheet.Close()
+        Next
     End Sub
 
 End Class

@@ -140,6 +140,7 @@ Public Class GPCareDocumentTests
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
         Assert.Contains("Területi ellátásra kötelezett", PlainText(doc.Rtf))
+        Assert.Contains("Dr. Teszt Elek (12345)", PlainText(doc.Rtf))
         doc.Close()
         sheet.Close()
     End Sub

@@ -151,11 +151,16 @@ Public Class GPCareEESZTTests
         Dim gp = BeginGP()
         Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
         Application.OpenForms.OfType(Of telroZo.Common.nedForms.nedForm)().Last().Close()
-        ' Two school certificates as the document window stores them (a Report record and its Dokumentumok row).
+        ' Two school certificates written from the template list (Btn05) and saved under the titles the user gives them.
         For Each title In {"Iskolai igazolás (szeptember)", "Iskolai igazolás (október)"}
-            Dim rep = App.DBConn.RunSqlAddRecord("Report", 1, "rtf_Iga", root, 0, "<Record text=""Igazolom, hogy nevezett iskolába járhat."" />")
-            App.DBConn.DBClient.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, Description, ReportRecordID, ReportName, ReportVersion, DocType, Created) VALUES (@R, 0, @D, @Rep, 'rtf_Iga', 1, 'Igazolás', @Now)",
-                                                 "@R", root, "@D", title, "@Rep", rep, "@Now", Date.Now)
+            PickTemplate("Iga")
+            Dialogs.Answer(DialogResult.OK)                           ' the patient search
+            Click(gp.MainMenu, "Btn05")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+            Assert.Contains("Igazolom, hogy Minta Mária (születési id", PlainText(doc.Rtf))
+            doc.DocumentTitle = title
+            SaveDocument(doc)
+            doc.Close()
         Next
         Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Click(gp.MainMenu, "Btn0501")

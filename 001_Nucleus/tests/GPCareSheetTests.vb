@@ -35,6 +35,17 @@ Public Class GPCareSheetTests
         Assert.Equal(Today.ToString("yyyy.MM.dd"), XmlFunctions.GetXMLAttribute(CardXml(root, "SZURES1"), "SZURDAT"))
         Dim tests = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"RecordType='Szuresek' AND Root=(SELECT RecordID FROM Kartonok WHERE Type='SZURES1')"), "SZURES")
         Assert.Equal({"01", "02"}, tests.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("S_KOD"))))
+        Press(sheet, "BtnPrint")                                      ' the screening sheet (PKSZ)
+        Dim printed = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains($"napja: {Today:yyyy.MM.dd} 10:00", PlainText(printed.Rtf))
+        printed.Close()
+        ' The questionnaires that the screening's ticked tests open by name (OpenPKForms).
+        For Each q In {"rtf_deme", "rtf_beck", "rtf_beck7", "rtf_egert", "rtf_dohany", "rtf_alko", "rtf_sdq1", "rtf_sdq2", "rtf_sdq3"}
+            Dim doc = CType(Run(Global.Nucleus.Program.GP, "NewRtfDoc", root, q, 1, True, Nothing), RTFDocument)
+            Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
+            Assert.Contains("Dr. Teszt Elek (12345)", PlainText(doc.Rtf))
+            doc.Close()
+        Next
         sheet.Close()
     End Sub
 

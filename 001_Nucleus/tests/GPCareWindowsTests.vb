@@ -30,21 +30,38 @@ Public Class GPCareWindowsTests
         Dim gp = BeginGP()
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
         NewPatient(gp, "Teszt", "Tamás", "1990.02.02", "1 - Férfi", "333 333 330").Close()
+        Dim nurse = SheetFor(gp, "NEWNN", "NOVERNAPLO")                ' a nurse diary entry for the monthly nurse report
+        nurse.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "4")
+        Press(nurse, "BtnSave")
+        nurse.Close()
         Dim window As Form = Nothing
-        Dim result As String = ""
+        Dim docs As New List(Of String)
+        ' Each statistic chosen with its period (control, text …) writes its document.
+        Dim report = Sub(f As Form, choice As String, period As String())
+                         CType(f.Controls.Find(choice, True).Single(), RadioButton).Checked = True
+                         For i = 0 To period.Length - 1 Step 2
+                             f.Controls.Find(period(i), True).Single().Text = period(i + 1)
+                         Next
+                         CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
+                         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+                         docs.Add(PlainText(doc.Rtf))
+                         doc.Close()
+                     End Sub
         Dialogs.Answer(Sub(f)
                            window = f
-                           CType(f.Controls.Find("RB_KARTYASZAM", True).Single(), RadioButton).Checked = True
-                           CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
-                           Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
-                           result = PlainText(doc.Rtf)
-                           doc.Close()
+                           report(f, "RB_KARTYASZAM", {})
+                           report(f, "RB_ANAPLO", {"ANAPL_EV", Today.Year.ToString(), "ANAPL_HO", Today.ToString("MM")})
+                           report(f, "RB_SZURELO", {"SZ_EV", "2000", "SZ_HO", "2"})
+                           report(f, "RB_OltasIgeny", {"OLIG_EV", "2020", "OLIG_NEV", "1"})
                            f.Close()
                        End Sub)
         Click(gp.MainMenu, "Btn0104")
         Assert.IsType(Of Statisztikak)(window)
-        Dim total = result.Split({vbLf, vbCr}, StringSplitOptions.RemoveEmptyEntries).Single(Function(l) l.Contains("Összesen (5 + 13"))
+        Dim total = docs(0).Split({vbLf, vbCr}, StringSplitOptions.RemoveEmptyEntries).Single(Function(l) l.Contains("Összesen (5 + 13"))
         Assert.Matches("\s1\s+1\s+2\s*$", total)
+        Assert.Contains("Ellátott betegek száma: 1", docs(1))        ' ALAP1
+        Assert.Matches("Teszt Tamás \(1990\.02\.02\)\s*10 éves", docs(2))   ' R4C1: due ten years on
+        Assert.Contains("Orvos: Dr. Teszt Elek", docs(3))             ' Oltig.tx
     End Sub
 
     <Fact>
@@ -186,6 +203,7 @@ Public Class GPCareWindowsTests
     Public Sub GP11_OSAP1021_CountsTheRegisteredPopulation()
         Dialogs.Reset()
         Dim gp = BeginGP()
+        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), $"osap-{Guid.NewGuid():N}")).FullName
         For Each p In {("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110"), ("Teszt", "Tamás", "1990.02.02", "1 - Férfi", "333 333 330")}
             Click(gp.MainMenu, "Btn0401")
             Dim f = OpenCard("Új saját beteg")
@@ -203,10 +221,22 @@ Public Class GPCareWindowsTests
                            Press(f, "BREFRESH")
                            Dim row = CType(f.Controls.Find("BEJLAKOS", True).Single(), ListView).Items(13)
                            total = String.Join(" ", row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Skip(2).Select(Function(s) s.Text))
-                           f.Close()
+                           ' The XML of the statistics from KSH's template, with the practice's data the form requires.
+                           For Each c In {"NEME", "PRAXTIP", "KORZET", "MVISZONY", "TEK", "UGYHNAP", "UGYHVEGE"}
+                               CType(f.Controls.Find(c, True).Single(), ComboBox).SelectedIndex = 0
+                           Next
+                           For Each c In {("M003_G", "12345678"), ("FECA219", "2"), ("JEMAIL", "orvos@example.hu"), ("KEMAIL", "orvos@example.hu"), ("MF291", "1")}
+                               f.Controls.Find(c.Item1, True).Single().Text = c.Item2
+                           Next
+                           Dialogs.Answer(Sub(d) PickFolder(d, folder))
+                           Later(f, Sub() Press(f, "BGenXML"), Sub() f.Close())
                        End Sub)
         Click(gp.MainMenu, "Btn0104")
         Assert.Equal("1 1 2", total)                                    ' men, women, all
+        Dim xml = File.ReadAllText(Path.Combine(folder, "adat_1021_23_0_12345678.xml"))
+        Assert.Contains("<name>id</name>            <value>12345678</value>", xml)
+        Assert.Equal(38, System.Text.RegularExpressions.Regex.Matches(xml, "<identifier>SOR_FIU</identifier>").Count)   ' the KSH disease groups
+        Assert.Equal(40, System.Text.RegularExpressions.Regex.Matches(xml, "<identifier>SOR_NOK</identifier>").Count)
     End Sub
 
 End Class

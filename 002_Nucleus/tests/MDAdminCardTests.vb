@@ -220,6 +220,10 @@ Public Class MDAdminCardTests
             Assert.Contains("Név: Minta Mária", text)
             Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
             Assert.Contains("Fejfájás", text)
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Press(master, "BtnPrint")
+            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Nincs állandó gyógyszer.", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -634,6 +638,9 @@ Public Class MDAdminCardTests
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Dim ctmr = CardFor(md, "Btn0302", "CTMR")
             Press(ctmr, "BtnSave")
+            Press(ctmr, "BtnPrint")
+            Assert.Contains("Radiológiai lelet", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
             Dialogs.Answer(Sub(f)
                                CType(f, telroZo.Common.nedReports.PrintQty).Quantity.Value = 2
                                CType(f.AcceptButton, Button).PerformClick()

@@ -131,6 +131,10 @@ Public Class MDCareCardTests
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
             Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
             Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
+            Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone
+            Press(card, "BtnPrint")
+            Assert.Contains("002000001", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -167,6 +171,8 @@ Public Class MDCareCardTests
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='FIZIO1'")))
             Assert.Contains("KEZELESSZAM=""10""", App.DBConn.GetDataXML(card.RecID, "Kezelesek"))
+            Press(card, "BtnPrint")
+            Assert.Contains("Kezelések száma: 10", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -182,11 +188,14 @@ Public Class MDCareCardTests
             Press(master.FindPanel("MEGJELENESEK"), "_UJNOVER")
             Dim card = MDCarePatients.Card("Novernaplo")
             Assert.Equal("Minta Mária (1950.01.01)", card.Text)
-            card.FindPanel("NOVERNAPLO").SetControlValue("BEJEGYZES", "Vérnyomásmérés")
+            card.FindPanel("NOVERNAPLO").SetControlValue("NOV_TEV_LEIRAS", "Vérnyomásmérés")
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Nővérnapló'")))
             Assert.Equal(Today.ToString("yyMMdd") & "N01", card.GetControlValue("NOVERNAPLO", "NAPLOSORSZAM"))
             Assert.Contains("Vérnyomásmérés", App.DBConn.GetDataXML($"ID={card.RecID}"))
+            Press(card, "BtnPrint")
+            Assert.Contains("Ápolási ellátási lap", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Vérnyomásmérés", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try

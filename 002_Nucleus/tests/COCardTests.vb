@@ -126,7 +126,14 @@ Public Class COCardTests
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
         alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
         Press(alk, "BtnSave")
+        App.GlobalOptions.PrintAlkVizsg = True                          ' the settings' choice: the exam sheet (VLAP1co) or the opinion
+        Dialogs.Answer(Sub(d) Press(d, "OPT1"))
         Press(alk, "BtnPrint")
+        Assert.Contains("Kiss Éva", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
+        Assert.Contains("Dr. Teszt Elek (12345)", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
+        Dialogs.Answer(Sub(d) Press(d, "OPT2"))
+        Press(alk, "BtnPrint")
+        App.GlobalOptions.PrintAlkVizsg = False
         Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg")
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion)

@@ -45,6 +45,8 @@ Public Class COMenuTests
         Dim naplo = CType(App.AppForms.Gondozasok, Naplo)
         Dim names = naplo.GridData.Rows.Cast(Of DataRow).Select(Function(r) $"{r("Név")}: {r("Gondozás")}").ToList()
         Assert.Equal({"Kiss Éva: Magasvérnyomás", "Nagy Ilona: Cukorbetegség"}, names.OrderBy(Function(n) n))
+        Find(Of Button)(naplo, "BtnPrint").PerformClick()                ' the list (CoGondList)
+        Assert.Contains("Nagy Ilona", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         naplo.Grid.Rows(0).Selected = True
         Find(Of Button)(naplo, "BtnAdd").PerformClick()
         Dim sheet = OpenCard(CStr(naplo.GridData.Rows(0)("Név")))

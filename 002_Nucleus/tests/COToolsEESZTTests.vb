@@ -56,9 +56,20 @@ Public Class COToolsEESZTTests
         Dim co As Global.Nucleus.NucleusCO = Nothing
         Using server = Begin(co)
             Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+            ' Two driving certificates written on an exam sheet from the template list and saved under the titles given them.
+            Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
+            Press(sheet, "BtnSave")
             For Each d In {"Vezetői alkalmasság (B)", "Vezetői alkalmasság (C)"}
-                App.DBConn.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, 'rtf_Jogsi', 'Igazolás', @D, 0, @T, @T)", "@R", root, "@D", d, "@T", Date.Now)
+                PickTemplate("Jogsi")
+                Press(sheet, "_UJIRAT")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()
+                Assert.Contains("A vizsgálat: I. fokú", Box(doc).Text)
+                Assert.Contains("Gyár Kft.", Box(doc).Text)
+                doc.DocumentTitle = d
+                CType(Field(doc, "_save"), ToolStripButton).PerformClick()
+                doc.Close()
             Next
+            sheet.Close()
             SignIn(co.MainMenu)
             Click(co.MainMenu, "Btn0501")
             Dim docs = CType(App.AppForms.EDocuments, telroZo.Nucleus.Common.TreeNaplo)

@@ -602,6 +602,17 @@ Public Class MDAdminCardTests
             Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
+            ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).
+            CType(Field(doc, "_save"), ToolStripButton).PerformClick()
+            Click(md.MainMenu, "Btn0106")
+            Dim log = CType(App.AppForms.OnkocytNaplo, Naplo)
+            Assert.True(Dialogs.WaitFor(Function() log.Grid.Rows.Count > 0))
+            For Each view In {"Szalay lista", "Szűkített lista"}
+                log.Grid.Rows(0).Selected = True
+                CType(Field(log, "_view"), ComboBox).SelectedItem = view
+                Find(Of Button)(log, "BtnPrint").PerformClick()
+                Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Next
         Finally
             CloseAll(md.MainMenu)
         End Try

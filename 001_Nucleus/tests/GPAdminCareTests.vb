@@ -31,6 +31,11 @@ Public Class GPAdminCareTests
         Assert.Equal(0L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Assert.Equal(0, list.TableControl.Items.Count)
         card.Close()
+        ' The vaccination notice of a saved visit sheet (OltErt.rtf).
+        Dim sheet = SheetFor(gp, "Btn03")
+        Press(sheet, "BtnSave")
+        Press(sheet, "_OLTERT")
+        Assert.Contains("Oltó orvos: Dr. Teszt Elek", PlainText(Application.OpenForms.OfType(Of RTFDocument)().Last().Rtf))
     End Sub
 
     <Fact>

@@ -161,6 +161,8 @@ Public Class COCardTests
                        End Sub)
         Press(master, "_EXPFELM")
         Press(master, "BtnSave")
+        Press(master, "_EXPBEJ")                                       ' the exposure report (rtf_expBej)
+        Assert.Contains("Munkáltató: Gyár Kft.", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         master.Close()
         Assert.Equal("Kiss Éva (1980.02.02)", surveyed)
         Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='DolgExpoz'")

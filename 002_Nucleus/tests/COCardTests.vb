@@ -126,7 +126,14 @@ Public Class COCardTests
         alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
         alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
         Press(alk, "BtnSave")
+        App.GlobalOptions.PrintAlkVizsg = True                          ' the settings' choice: the exam sheet (VLAP1co) or the opinion
+        Dialogs.Answer(Sub(d) Press(d, "OPT1"))
         Press(alk, "BtnPrint")
+        Assert.Contains("Kiss Éva", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
+        Assert.Contains("Dr. Teszt Elek (12345)", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
+        Dialogs.Answer(Sub(d) Press(d, "OPT2"))
+        Press(alk, "BtnPrint")
+        App.GlobalOptions.PrintAlkVizsg = False
         Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Gyár Kft.", "NEM ALKALMAS", "Szédülés")
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
@@ -154,6 +161,8 @@ Public Class COCardTests
                        End Sub)
         Press(master, "_EXPFELM")
         Press(master, "BtnSave")
+        Press(master, "_EXPBEJ")                                       ' the exposure report (rtf_expBej)
+        Assert.Contains("Munkáltató: Gyár Kft.", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         master.Close()
         Assert.Equal("Kiss Éva (1980.02.02)", surveyed)
         Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='DolgExpoz'")

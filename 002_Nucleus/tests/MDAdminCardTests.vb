@@ -226,6 +226,10 @@ Public Class MDAdminCardTests
             Assert.Contains($"Naplósorszám: {sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM")}", text)
             Assert.Contains("Fejfájás", text)
             PrintedPdf(PrintOut(doc), "Minta Mária", "Fejfájás")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Press(master, "BtnPrint")
+            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Nincs állandó gyógyszer.", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -612,6 +616,17 @@ Public Class MDAdminCardTests
             Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
+            ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).
+            CType(Field(doc, "_save"), ToolStripButton).PerformClick()
+            Click(md.MainMenu, "Btn0106")
+            Dim log = CType(App.AppForms.OnkocytNaplo, Naplo)
+            Assert.True(Dialogs.WaitFor(Function() log.Grid.Rows.Count > 0))
+            For Each view In {"Szalay lista", "Szűkített lista"}
+                log.Grid.Rows(0).Selected = True
+                CType(Field(log, "_view"), ComboBox).SelectedItem = view
+                Find(Of Button)(log, "BtnPrint").PerformClick()
+                Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Next
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -648,6 +663,9 @@ Public Class MDAdminCardTests
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Dim ctmr = CardFor(md, "Btn0302", "CTMR")
             Press(ctmr, "BtnSave")
+            Press(ctmr, "BtnPrint")
+            Assert.Contains("Radiológiai lelet", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
             Dialogs.Answer(Sub(f)
                                CType(f, telroZo.Common.nedReports.PrintQty).Quantity.Value = 2
                                CType(f.AcceptButton, Button).PerformClick()

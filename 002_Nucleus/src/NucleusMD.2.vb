@@ -25,6 +25,9 @@ Partial Public Class NucleusMD
             Select Case .TaskType
                 Case "R"
                     EESZT = Nothing
+                Case "DS", "DR", "DC"
+                    ' The eDocument window waits disabled for its request: it shows the new state and is enabled again.
+                    CType(NucleusApp.AppForms.EDocuments, Common.TreeNaplo)?.ReloadData()
                 Case "KS"
                     Dim f As nedForm = NucleusApp.FormMgr.FindForm(FormManager.FormTypes.Kartonok, .RefId)
                     ' Only a successful KS with no open record form for that RefId queues a KE

@@ -568,7 +568,7 @@ Partial Public Class NucleusMD
                             Case "BtnAdd"
                                 If ShowYesNoQuestion("eDokumentum beküldése", "Biztos, hogy elindítja az eDokumentum beküldését?", tN) Then
                                     ' The window is disabled before each eDocument request starts;
-                                    ' this handler never enables it again.
+                                    ' the EESZT progress handler reloads and enables it.
                                     CType(sender, Control).Enabled = False
                                     eD.SendEDoc(e.Id)
                                 End If

@@ -34,6 +34,10 @@ Partial Public Class NucleusMD
                 Using GrSzerk As New Common.CsoportSzerk
                     GrSzerk.ShowDialog()
                 End Using
+            Case "Btn0108" 'Jelentések
+                Using jel As New Jelentesek
+                    jel.ShowDialog()
+                End Using
             Case "Btn0106" 'Onkocytanaplo
                 ' One log window is kept in AppForms. A new one is built only while the
                 ' reference is Nothing; otherwise the existing one is restored and raised.

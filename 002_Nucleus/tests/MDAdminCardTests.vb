@@ -449,10 +449,19 @@ Public Class MDAdminCardTests
             p.GetControl("MAGASSAG").Text = "170"
             p.GetControl("TESTSULY").Text = "85"
             Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
-            p.GetControl("VERNYOMAS").Text = "165/095"
+            ' The vital signs are checked as they are typed, in the fields' fixed forms.
+            For Each t In {"1", "16", "165", "165/9", "165/95"}
+                p.GetControl("VERNYOMAS").Text = t
+            Next
             Assert.Equal(Drawing.Color.Yellow, p.GetControl("VERNYOMAS").BackColor)
-            p.GetControl("VERNYOMAS").Text = "120/080"
+            p.GetControl("VERNYOMAS").Text = "118/76"
             Assert.Equal(Drawing.Color.White, p.GetControl("VERNYOMAS").BackColor)
+            p.GetControl("PULZUS").Text = "5"
+            p.GetControl("PULZUS").Text = "55"
+            Assert.Equal(Drawing.Color.Red, p.GetControl("PULZUS").BackColor)
+            p.GetControl("LAZ").Text = "3"
+            p.GetControl("LAZ").Text = "38" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "6"
+            Assert.Equal(Drawing.Color.Red, p.GetControl("LAZ").BackColor)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -53,6 +53,11 @@ Public Class MDCareCardTests
             Click(md.MainMenu, "Btn04")
             Dim card = MDCarePatients.Card("UjSajatBeteg")
             card.FindPanel("SZEMADAT").SetControlValue("CSALADI_NEV", "Kovács")
+            ' A wrong check digit is refused as the field is left.
+            Dim taj = card.FindPanel("SZEMADAT").GetControl("TAJSZAM")
+            taj.Text = "111 111 111"
+            GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(taj, {EventArgs.Empty})
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A megadott TAJ szám (111 111 111) hibás!"))
             card.FindPanel("SZEMADAT").SetControlValue("TAJSZAM", "111 111 110")
             Press(card, "BtnSave")
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A megadott TAJ szám aktívan szerepel az adatbázisban!"))

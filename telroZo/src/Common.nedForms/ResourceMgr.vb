@@ -16,8 +16,9 @@ Namespace telroZo.Common.nedForms
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes
-    ''' (for a button: when clicked), Verify the message raised when the value has been entered,
-    ''' Value the value a new panel starts with, Mandatory an input that must be filled.
+    ''' (for a button or a label: when clicked), Verify the message raised when the value has been entered,
+    ''' Value the value a new panel starts with, Mandatory an input that must be filled, Mask the fixed form of an
+    ''' input (a MaskedTextBox mask such as "000/000"; its text keeps every position, blank ones as spaces).
     ''' RecordType names the Data record the panel is saved as, RecordKey the record's key, with
     ''' {NAME} standing for a control's value.
     ''' </summary>

@@ -66,6 +66,8 @@ Namespace telroZo.Common.nedForms
             For Each c In def.Elements("Control")
                 Dim a = Function(n As String) If(c.Attribute(n)?.Value, "")
                 Dim ctl = MakeControl(a("Type"), a("Name"), a("Items"), a("Columns"))
+                ' A Mask gives the input a fixed form ("000/000"): its text always holds every position, blanks for the empty ones.
+                If a("Mask") <> "" Then ctl = New MaskedTextBox With {.Name = a("Name"), .Width = 200, .Mask = a("Mask"), .PromptChar = " "c, .TextMaskFormat = MaskFormat.IncludePromptAndLiterals}
                 Dim x = If(a("X") = "", 4, CInt(a("X")))
                 Dim cy = If(a("Y") = "", y, CInt(a("Y")))
                 If a("Label") = "" Then
@@ -155,6 +157,8 @@ Namespace telroZo.Common.nedForms
             End If
             ' A list sends its Event when one of its rows is double-clicked (Target = the list).
             If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
+            ' A label with an Event sends it when it is clicked (Target = the label).
+            If TypeOf ctl Is Label AndAlso changeMsg <> "" Then AddHandler ctl.Click, Sub() Raise(changeMsg, ctl)
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True

@@ -33,7 +33,7 @@ Namespace telroZo.Nucleus.Common
             "Kimutatások|Btn0104|GUMC|Statisztikák|", "Kimutatások|Btn0105|GUC|Fertőző betegség bejelentése|",
             "Kimutatások|Btn0105|M|Csoport szerkesztő|", "Kimutatások|Btn0106|G|Indikátorok|",
             "Kimutatások|Btn0106|M|Onkocytológiai napló|", "Kimutatások|Btn0106|C|Munkavállalói adatok exportja|",
-            "Kimutatások|Btn0108|GU|Jelentések|", "Kimutatások|Btn0109|G|Praxisközösség|",
+            "Kimutatások|Btn0108|GUM|Jelentések|", "Kimutatások|Btn0109|G|Praxisközösség|",
             "Kimutatások|Btn0309|G|Gyorstesztek|", "Kimutatások|Btn0309|M|Terhesgondozások|FEMINA",
             "Kimutatások|Btn0309|C|Gondozások|", "Kimutatások|Btn0310|G|CoVid'19 követés|",
             "EESZT|Btn12|GUMC|EESZT bejelentkezés|EESZT", "EESZT|Btn0311|GUMC|CoVid'19 gyorsteszt eredmény rögzítése|EESZT",

@@ -169,6 +169,8 @@ Namespace telroZo.Nucleus.Common
                         Case 0 : l.Text = "Nincs érvényes biztosítási jogviszony!" : l.ForeColor = Color.Red
                         Case Else : l.Text = "A TAJ ellenőrzés nem sikerült" : l.ForeColor = Color.DarkOrange
                     End Select
+                    ' Not checked: a click on the label (its DoTAJELL) queues the check once; an answer needs none.
+                    l.Tag = If(valid = 1 OrElse valid = 0, Nothing, CObj(False))
                     l.Visible = True
                 Next
             Next

@@ -83,6 +83,17 @@ Public Class COToolsTests
         Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
         ' The checks log in as the doctor with the password typed.
         Assert.Equal({"OBVN-12345USER", "titok"}, {console.User, console.Pwd})
+        ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK.
+        Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"222 222 220;Z;1"})
+            App.DBConn.SetConfig("OjoteURL", neak.Url)
+            COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+            Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
+            Dim label = sheet.FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+            Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
+            ClickOn(label)
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM TAJ WHERE Valid=1 AND LastChecked IS NOT NULL")) = 1))
+            sheet.Close()
+        End Using
         Click(co.MainMenu, "TAJELL_OFF")
         Assert.True(console.Suspended)
         Click(co.MainMenu, "TAJELL_STATUS")

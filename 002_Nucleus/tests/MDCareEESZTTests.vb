@@ -112,6 +112,8 @@ Public Class MDCareEESZTTests
                 Dialogs.Answer(DialogResult.Yes)
                 Press(docs, "BtnAdd")
                 Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
+                ' The window shows the sent state and works again.
+                Assert.True(Dialogs.WaitFor(Function() docs.Enabled AndAlso docs.Tree.Items.Cast(Of ListViewItem)().Count(Function(i) i.SubItems(5).Text = "Beküldve") = 1))
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -232,6 +232,15 @@ Public Class MDCareMenuTests
             Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
             Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
             Assert.NotNull(console)
+            ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK with the doctor's login.
+            Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"111 111 110;Z;1"})
+                App.DBConn.SetConfig("OjoteURL", neak.Url)
+                Dim root As Long
+                Dim label = NewCard(md, "Btn0301", "VizsgalatiLap", root).FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+                Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
+                ClickOn(label)
+                Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM TAJ WHERE Valid=1 AND LastChecked IS NOT NULL")) = 1))
+            End Using
             Click(md.MainMenu, "TAJELL_OFF")
             Assert.True(console.Suspended)
             Click(md.MainMenu, "TAJELL_STATUS")

@@ -44,6 +44,11 @@ Friend Module MDCarePatients
         Return Application.OpenForms.OfType(Of nedForm)().Single(Function(f) f.ResourceName = resource)
     End Function
 
+    ''' <summary>Clicks a control that is no button (a label) as a user does.</summary>
+    Friend Sub ClickOn(c As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>Closes the windows a test opened and hides the main menu (closing it ends the program).</summary>
     Friend Sub CloseAll(menu As Form)
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot menu AndAlso x.Visible).ToList()

@@ -1,8 +1,8 @@
 Imports Nucleus
 
 ''' <summary>
-''' The monthly NEAK reports window (CO job 41, 002's Jelentesek with its patient log EllNaplo). No menu entry of
-''' the first commit opens it, so the test opens the window as the duty roster's test does (issue 9: it opens).
+''' The monthly NEAK reports window (MD job 74, CO job 41: 002's Jelentesek with its patient log EllNaplo), opened
+''' from MD's Kimutatások menu (Jelentések).
 ''' </summary>
 Public Class COReportsTests
 
@@ -21,17 +21,31 @@ Public Class COReportsTests
             App.DBConn.RunSqlAddRecord("OEPFIN", 1, "", card, card, $"<Record _TERKAT=""1"" KEROORV=""12345"" NAPLOSZ=""{p.Item1}"" />")
         Next
         Dim shown As String() = Nothing
-        Using reports As New Global.Nucleus.Jelentesek
-            reports.Show()
-            reports.Szolgaltato.SelectedIndex = 0
-            Dialogs.Answer(Sub(f)
-                               Dim log = CType(f, EllNaplo)
-                               shown = log.EllNaploView.Rows.Cast(Of DataGridViewRow)().Select(Function(r) $"{r.Cells(1).Value}|{r.Cells(5).Value.ToString().Trim()}").ToArray()
-                               f.Close()
-                           End Sub)
-            reports.Lista_Button.PerformClick()
-        End Using
+        Dim folder = Path.Combine(Path.GetTempPath(), $"neak-{Guid.NewGuid():N}")
+        Directory.CreateDirectory(folder)
+        Dim file = Path.Combine(folder, $"cj5{month:MM}.txt")
+        ' MD's menu opens the reports: the patient log lists the month's exams, and the CT/MR report is written.
+        Dialogs.Answer(Sub(reports)
+                           Dim r = CType(reports, Global.Nucleus.Jelentesek)
+                           r.Szolgaltato.SelectedIndex = 0
+                           Dialogs.Answer(Sub(f)
+                                              Dim log = CType(f, EllNaplo)
+                                              shown = log.EllNaploView.Rows.Cast(Of DataGridViewRow)().Select(Function(x) $"{x.Cells(1).Value}|{x.Cells(5).Value.ToString().Trim()}").ToArray()
+                                              f.Close()
+                                          End Sub)
+                           Dialogs.Later(r, Sub() r.Lista_Button.PerformClick(),
+                                         Sub()
+                                             r.CTMRJEL.Checked = True
+                                             r.KimenetiFolder.Text = folder
+                                             r.OK_Button.PerformClick()
+                                         End Sub,
+                                         Sub() Dialogs.WaitFor(Function() IO.File.Exists(file) AndAlso r.Enabled),
+                                         Sub() r.Close())
+                       End Sub)
+        Click(Program.MD.MainMenu, "Btn0108")
         Assert.Equal({"Kiss Anna|111111110", "Nagy Béla|123456788"}, shown.OrderBy(Function(s) s))
+        Assert.True(IO.File.Exists(file), String.Join(" / ", Dialogs.Messages))
+        Assert.Equal(2, IO.File.ReadAllLines(file).Count(Function(l) l.Contains("34000")))
     End Sub
 
 End Class

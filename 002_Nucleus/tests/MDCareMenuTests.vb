@@ -46,6 +46,49 @@ Public Class MDCareMenuTests
     End Sub
 
     <Fact>
+    Public Sub MD15_Statistics_CountsTheImagingPointsAndTheDiagnosesOfAWorkplace()
+        Dialogs.Reset()
+        Dim md = BeginMD("ProgramOptions=MECT")
+        Try
+            App.DBConn.RunSqlCmd("INSERT INTO OENO (OENO_KOD, OENO_NEV, [INDEX], JEL) VALUES ('34000', 'CT vizsgálat', '31', '')")
+            App.DBConn.RunSqlCmd("INSERT INTO Pontok (OENO, Pont) VALUES ('34000', 150)")
+            Dim root As Long
+            Dim ctmr = NewCard(md, "Btn0302", "CTMR", root)
+            ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
+            Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), ListView)
+            codes.Items.Add(New ListViewItem({"34000", "CT vizsgálat"}))
+            codes.Items.Add(New ListViewItem({"34000", "CT vizsgálat"}))
+            Press(ctmr, "BtnSave")
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
+            Dim diags = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)
+            diags.Items.Add(New ListViewItem({"", "Hypertonia", "I10"}))
+            diags.Items.Add(New ListViewItem({"", "Diabetes mellitus", "E11"}))
+            Press(sheet, "BtnSave")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            master.SetControlValue("MUNKAHELY", "MUNKAHELY", "Gyár Kft.")
+            Press(master, "BtnSave")
+            Dim report = Function(choice As String, title As String)
+                             Dialogs.Answer(Sub(f)
+                                                Find(Of RadioButton)(f, choice).Checked = True
+                                                Find(Of TextBox)(f, "MH_BNO").Text = "Gyár Kft."
+                                                Find(Of Button)(f, "OK_Button").PerformClick()
+                                                f.Close()
+                                            End Sub)
+                             Click(md.MainMenu, "Btn0104")
+                             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
+                             Assert.StartsWith(title, doc.Text)
+                             Return Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+                         End Function
+            Assert.Contains("34000 CT vizsgálat 2 300", report("RB_Pontok", "Ellátások pontértéke"))
+            Dim lines = report("RB_BNOStat", "Betegség statisztika")
+            Assert.Contains("E11 Diabetes mellitus 1", lines)
+            Assert.Contains("I10 Hypertonia 1", lines)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD16_StatisticToExcel_WritesTheWorkbook()
         Dialogs.Reset()
         Dim md = BeginMD()

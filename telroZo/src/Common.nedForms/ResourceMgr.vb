@@ -18,7 +18,9 @@ Namespace telroZo.Common.nedForms
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes
     ''' (for a button or a label: when clicked), Verify the message raised when the value has been entered,
     ''' Value the value a new panel starts with, Mandatory an input that must be filled, Mask the fixed form of an
-    ''' input (a MaskedTextBox mask such as "000/000"; its text keeps every position, blank ones as spaces).
+    ''' input (a MaskedTextBox mask such as "000/000"; its text keeps every position, blank ones as spaces); a list's
+    ''' Edit the message sent, the list as sender, when an in-place edit of a cell ends, its Delete the message sent when
+    ''' the Delete key has taken out the chosen row.
     ''' RecordType names the Data record the panel is saved as, RecordKey the record's key, with
     ''' {NAME} standing for a control's value.
     ''' </summary>

@@ -89,6 +89,7 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
+                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Edit"), a("Delete"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
@@ -174,6 +175,24 @@ Namespace telroZo.Common.nedForms
             End If
             If verifyMsg <> "" Then AddHandler ctl.Validated, Sub() Raise(verifyMsg, ctl)
             AddHandler ctl.KeyDown, AddressOf Input_KeyDown
+        End Sub
+
+        ''' <summary>
+        ''' A list with an Edit message is edited in place and sends it as each cell's edit ends; with a Delete message the
+        ''' Delete key takes the chosen row out and sends it. Both go with the list as sender (Source = its List or name).
+        ''' </summary>
+        Private Sub WireList(lv As nedListView, editMsg As String, deleteMsg As String)
+            If editMsg <> "" Then
+                lv.Editable = True
+                AddHandler lv.ItemEdited, Sub() _callback?.Invoke(lv, New oEventArgs(editMsg, lv, CStr(lv.Tag)))
+            End If
+            If deleteMsg = "" Then Return
+            AddHandler lv.KeyDown, Sub(s, e)
+                                       If e.KeyCode <> Keys.Delete OrElse lv.SelectedItems.Count = 0 OrElse _readOnly Then Return
+                                       lv.Items.Remove(lv.SelectedItems(0))
+                                       HasChanged = True
+                                       _callback?.Invoke(lv, New oEventArgs(deleteMsg, lv, CStr(lv.Tag)))
+                                   End Sub
         End Sub
 
         Private Sub Input_KeyDown(sender As Object, e As KeyEventArgs)

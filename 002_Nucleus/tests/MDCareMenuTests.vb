@@ -55,9 +55,16 @@ Public Class MDCareMenuTests
             Dim root As Long
             Dim ctmr = NewCard(md, "Btn0302", "CTMR", root)
             ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
-            Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), ListView)
-            codes.Items.Add(New ListViewItem({"34000", "CT vizsgálat"}))
-            codes.Items.Add(New ListViewItem({"34000", "CT vizsgálat"}))
+            ' The codes are typed into new rows of the list, which names them and sums their points.
+            Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), nedListView)
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            For i = 1 To 2
+                GetType(Control).GetMethod("OnMouseUp", flags).Invoke(codes, {New MouseEventArgs(MouseButtons.Left, 1, 5, codes.Height - 5, 0)})
+                codes.EditBox.Text = "34000"
+                GetType(Control).GetMethod("OnKeyDown", flags).Invoke(codes.EditBox, {New KeyEventArgs(Keys.Enter)})
+            Next
+            Assert.Equal("CT vizsgálat", codes.Items(1).SubItems(1).Text)
+            Assert.Equal("300", ctmr.GetControlValue("VIZSGADATOK", "_PONTOK").Trim())
             Press(ctmr, "BtnSave")
             Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Dim diags = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)

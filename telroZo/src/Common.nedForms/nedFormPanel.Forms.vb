@@ -280,7 +280,7 @@ Namespace telroZo.Common.nedForms
         ''' <summary>
         ''' The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;;
         ''' a combo box gives the text shown as NAME and its code as _NAME, a memo its RTF as NAME
-        ''' and its plain text as _NAME, a list its rows as
+        ''' and its plain text as _NAME, a list its rows (not a blank entry row) as
         ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
         ''' name starts with "_" only show data and are left out.
         ''' </summary>
@@ -291,6 +291,8 @@ Namespace telroZo.Common.nedForms
                     Dim lv = CType(c, ListView)
                     Dim list As New XElement("List", New XAttribute("Name", c.Name))
                     For Each it As ListViewItem In lv.Items
+                        ' An editable list's blank entry row is no data.
+                        If TypeOf lv Is nedListView AndAlso CType(lv, nedListView).IsEmptyRow(it.Index) Then Continue For
                         Dim li As New XElement("ListItem")
                         For i = 0 To Math.Min(lv.Columns.Count, it.SubItems.Count) - 1
                             Dim key = XmlConvert.EncodeLocalName(ColumnKey(lv.Columns(i)))

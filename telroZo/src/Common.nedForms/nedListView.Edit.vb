@@ -30,6 +30,13 @@ Namespace telroZo.Common.nedForms
             End Get
         End Property
 
+        ''' <summary>The row whose cell is being edited; Nothing when no cell is edited.</summary>
+        Public ReadOnly Property EditRow As ListViewItem
+            Get
+                Return _editItem
+            End Get
+        End Property
+
         ''' <summary>True when the list has no row holding any text.</summary>
         Public ReadOnly Property IsEmpty As Boolean
             Get
@@ -152,6 +159,13 @@ Namespace telroZo.Common.nedForms
                 Dim hit = HitTest(e.Location)
                 If hit.Item IsNot Nothing Then BeginEdit(hit.Item, _clickedColumn)
             End If
+        End Sub
+
+        ''' <summary>A click below the rows of an editable list opens a new row's first cell.</summary>
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            If Not Editable OrElse e.Button <> MouseButtons.Left OrElse HitTest(e.Location).Item IsNot Nothing Then Return
+            BeginEdit(If(Items.Count > 0 AndAlso IsEmptyRow(Items.Count - 1), Items(Items.Count - 1), AddEmptyRow()), 0)
         End Sub
 
         ''' <summary>Opens the input over a cell.</summary>

@@ -434,7 +434,9 @@ Namespace telroZo.Nucleus
             Dim box As Object = lv.EditBox
             If box Is Nothing Then Return False
             Dim boxName = CStr(box.Name), text = If(CStr(box.Text), "")
-            Dim before = If(CStr(lv.GetColumnText("OENO_KOD")), "")
+            ' The code as the cell held it before this edit (the edited cell's text is still the box's).
+            Dim iKod = NLV.ColumnIndexOf("OENO_KOD"), row = NLV.EditRow
+            Dim before = If(row IsNot Nothing AndAlso iKod >= 0 AndAlso iKod < row.SubItems.Count, row.SubItems(iKod).Text, If(CStr(lv.GetColumnText("OENO_KOD")), ""))
             Dim code As String = Nothing, nev As String = Nothing
             If (boxName = "OENO_KOD" OrElse boxName = "OENO_NEV") AndAlso Mid(text, 6, 3) = " - " Then
                 code = Left(text, 5) : nev = Mid(text, 9)

@@ -293,6 +293,9 @@ Partial Public Class NucleusCO
 				' before use.
 				If Not NucleusApp.AppForms.EESZTLogin Is Nothing Then NucleusApp.AppForms.EESZTLogin.Visible = False
 				EESZT = Nothing
+			Case "DS", "DR", "DC"
+				' The eDocument window waits disabled for its request: it shows the new state and is enabled again.
+				CType(NucleusApp.AppForms.EDocuments, TreeNaplo)?.ReloadData()
 			Case "ES", "MS", "ZS"
 				' MS maps to MutLeir, ZS to Zaro and ES to AmbLap, the document subtypes the open
 				' forms are registered under.

@@ -214,8 +214,8 @@ Partial Public Class NucleusCO
                         Select Case e.Refer
                             Case "BtnAdd"
                                 If NucleusApplication.ShowYesNoQuestion("eDokumentum beküldése", "Biztos, hogy elindítja az eDokumentum beküldését?", tnap) Then
-                                    ' The tree is disabled before each EESZT request, and nothing
-                                    ' in this handler enables it again.
+                                    ' The tree is disabled before each EESZT request; the EESZT
+                                    ' progress handler reloads and enables it.
                                     tnap.Enabled = False
                                     edc.SendEDoc(e.Id)
                                 End If

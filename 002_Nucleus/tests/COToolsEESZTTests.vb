@@ -68,6 +68,7 @@ Public Class COToolsEESZTTests
             Dialogs.Answer(DialogResult.Yes)
             Press(docs, "BtnAdd")
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
+            Assert.True(Dialogs.WaitFor(Function() docs.Enabled AndAlso docs.Tree.Items.Cast(Of ListViewItem)().Count(Function(i) i.SubItems(5).Text = "Beküldve") = 1))
             docs.Close()
         End Using
     End Sub

@@ -46,25 +46,50 @@ Public Class MDCareMenuTests
     End Sub
 
     <Fact>
-    Public Sub MD15_StatisticsOfPoints_NamesTheCodesFromTheShippedOENOList()
+    Public Sub MD15_Statistics_CountsTheImagingPointsAndTheDiagnosesOfAWorkplace()
         Dialogs.Reset()
-        Dim md = BeginMD()
+        Dim md = BeginMD("ProgramOptions=MECT")
         Try
-            ' A CT/MR visit of March 2024 that NEAK finances, with its procedure code, as the card stores it.
-            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            Dim ct = App.DBConn.RunSqlAddRecord("CTMR", 1, "20240312", root, 0, "<Record OEPFIN=""true"" />")
-            App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({ct}, {root}, 'CTMR', '20240312', 0)")
-            App.DBConn.RunSqlAddRecord("CTMRVizsg", 1, "", ct, ct, "<Record><List Name=""OENOList""><ListItem OENO_KOD=""95610"" /></List></Record>")
-            Dialogs.Answer(Sub(f)
-                               Find(Of RadioButton)(f, "RB_Pontok").Checked = True
-                               Find(Of DateTimePicker)(f, "FROM_PONT").Value = New Date(2024, 3, 1)
-                               Find(Of DateTimePicker)(f, "TO_PONT").Value = New Date(2024, 3, 31)
-                               Find(Of Button)(f, "OK_Button").PerformClick()
-                               f.Close()
-                           End Sub)
-            Click(md.MainMenu, "Btn0104")
-            Dim text = Box(App.FormMgr.Forms.OfType(Of RTFDocument).Last()).Text
-            Assert.Contains("Ergoterápia, manuális gyakorlás", text, StringComparison.Ordinal)
+            ' The procedure's point value, as the practice keeps it (no list of points ships); its name is the shipped OENO list's.
+            App.DBConn.RunSqlCmd("INSERT INTO Pontok (OENO, Pont) VALUES ('95610', 150)")
+            Dim root As Long
+            Dim ctmr = NewCard(md, "Btn0302", "CTMR", root)
+            ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
+            ' The codes are typed into new rows of the list, which names them and sums their points.
+            Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), nedListView)
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            For i = 1 To 2
+                GetType(Control).GetMethod("OnMouseUp", flags).Invoke(codes, {New MouseEventArgs(MouseButtons.Left, 1, 5, codes.Height - 5, 0)})
+                codes.EditBox.Text = "95610"
+                GetType(Control).GetMethod("OnKeyDown", flags).Invoke(codes.EditBox, {New KeyEventArgs(Keys.Enter)})
+            Next
+            Assert.Equal("Ergoterápia, manuális gyakorlás", codes.Items(1).SubItems(1).Text)
+            Assert.Equal("300", ctmr.GetControlValue("VIZSGADATOK", "_PONTOK").Trim())
+            Press(ctmr, "BtnSave")
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
+            Dim diags = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)
+            diags.Items.Add(New ListViewItem({"", "Hypertonia", "I10"}))
+            diags.Items.Add(New ListViewItem({"", "Diabetes mellitus", "E11"}))
+            Press(sheet, "BtnSave")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            master.SetControlValue("MUNKAHELY", "MUNKAHELY", "Gyár Kft.")
+            Press(master, "BtnSave")
+            Dim report = Function(choice As String, title As String)
+                             Dialogs.Answer(Sub(f)
+                                                Find(Of RadioButton)(f, choice).Checked = True
+                                                Find(Of TextBox)(f, "MH_BNO").Text = "Gyár Kft."
+                                                Find(Of Button)(f, "OK_Button").PerformClick()
+                                                f.Close()
+                                            End Sub)
+                             Click(md.MainMenu, "Btn0104")
+                             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
+                             Assert.StartsWith(title, doc.Text)
+                             Return Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+                         End Function
+            Assert.Contains("95610 Ergoterápia, manuális gyakorlás 2 300", report("RB_Pontok", "Ellátások pontértéke"))
+            Dim lines = report("RB_BNOStat", "Betegség statisztika")
+            Assert.Contains("E11 Diabetes mellitus 1", lines)
+            Assert.Contains("I10 Hypertonia 1", lines)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -257,6 +282,15 @@ Public Class MDCareMenuTests
             Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
             Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
             Assert.NotNull(console)
+            ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK with the doctor's login.
+            Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"111 111 110;Z;1"})
+                App.DBConn.SetConfig("OjoteURL", neak.Url)
+                Dim root As Long
+                Dim label = NewCard(md, "Btn0301", "VizsgalatiLap", root).FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+                Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
+                ClickOn(label)
+                Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM TAJ WHERE Valid=1 AND LastChecked IS NOT NULL")) = 1))
+            End Using
             Click(md.MainMenu, "TAJELL_OFF")
             Assert.True(console.Suspended)
             Click(md.MainMenu, "TAJELL_STATUS")

@@ -67,6 +67,8 @@ Namespace telroZo.Common.nedForms
             For Each c In def.Elements("Control")
                 Dim a = Function(n As String) If(c.Attribute(n)?.Value, "")
                 Dim ctl = MakeControl(a("Type"), a("Name"), a("Items"), a("Columns"))
+                ' A Mask gives the input a fixed form ("000/000"): its text always holds every position, blanks for the empty ones.
+                If a("Mask") <> "" Then ctl = New MaskedTextBox With {.Name = a("Name"), .Width = 200, .Mask = a("Mask"), .PromptChar = " "c, .TextMaskFormat = MaskFormat.IncludePromptAndLiterals}
                 Dim x = If(a("X") = "", 4, CInt(a("X")))
                 Dim cy = If(a("Y") = "", y, CInt(a("Y")))
                 If a("Label") = "" Then
@@ -88,6 +90,7 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"), a("From") & a("Target"), a("From") <> "", a("Edit"))
+                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Delete"))
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
@@ -173,6 +176,8 @@ Namespace telroZo.Common.nedForms
             ' A list sends its Event when one of its rows is double-clicked (Target = the list), and F3 as an input does.
             If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
             If TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.F3 Then Input_KeyDown(s, e)
+            ' A label with an Event sends it when it is clicked (Target = the label).
+            If TypeOf ctl Is Label AndAlso changeMsg <> "" Then AddHandler ctl.Click, Sub() Raise(changeMsg, ctl)
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
@@ -188,6 +193,20 @@ Namespace telroZo.Common.nedForms
             End If
             If verifyMsg <> "" Then AddHandler ctl.Validated, Sub() Raise(verifyMsg, ctl)
             AddHandler ctl.KeyDown, AddressOf Input_KeyDown
+        End Sub
+
+        ''' <summary>
+        ''' A list with a Delete message: the Delete key takes the chosen row out and sends it, with the list as sender
+        ''' (Source = its List or name).
+        ''' </summary>
+        Private Sub WireList(lv As nedListView, deleteMsg As String)
+            If deleteMsg = "" Then Return
+            AddHandler lv.KeyDown, Sub(s, e)
+                                       If e.KeyCode <> Keys.Delete OrElse lv.SelectedItems.Count = 0 OrElse _readOnly Then Return
+                                       lv.Items.Remove(lv.SelectedItems(0))
+                                       HasChanged = True
+                                       _callback?.Invoke(lv, New oEventArgs(deleteMsg, lv, CStr(lv.Tag)))
+                                   End Sub
         End Sub
 
         Private Sub Input_KeyDown(sender As Object, e As KeyEventArgs)
@@ -275,7 +294,7 @@ Namespace telroZo.Common.nedForms
         ''' <summary>
         ''' The values of the panel's inputs as a Data record's XML: &lt;Record NAME="value" … /&gt;;
         ''' a combo box gives the text shown as NAME and its code as _NAME, a memo its RTF as NAME
-        ''' and its plain text as _NAME, a list its rows as
+        ''' and its plain text as _NAME, a list its rows (not a blank entry row) as
         ''' &lt;List Name="NAME"&gt;&lt;ListItem COLUMN="text" … /&gt;&lt;/List&gt;. Controls whose
         ''' name starts with "_" only show data and are left out.
         ''' </summary>

@@ -83,7 +83,7 @@ Public Class GPAdminCareTests
         Assert.Equal(1, list.Items.Count)
         Dim since = Date.Now
         Press(sheet, "PrintRecept")
-        PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Algopyrin 500 mg tabletta", "S.: 3x1")
+        PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "ALGOPYRIN 500 MG TABLETTA", "S.: 3x1")
         sheet.Close()
         card.Close()
     End Sub

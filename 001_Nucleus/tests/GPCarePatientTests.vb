@@ -106,6 +106,19 @@ Public Class GPCarePatientTests
         Assert.Equal("Fejfájás", XmlFunctions.GetXMLAttribute(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Panasz'"), "_PANASZOK"))
         sheet.Close()
         card.Close()
+        ' An outpatient's sheet, started from the outpatient card, is saved once that card is closed.
+        Click(gp.MainMenu, "Btn0402")
+        Dim f = OpenCard("Új ambuláns beteg")
+        FillPatient(f, "Vendég", "Viktor", "1980.05.05", "1 - Férfi", "222 222 220")
+        Press(f, "BtnSave")
+        Dim amb = Application.OpenForms.OfType(Of nedForm)().Last(Function(c) c.RootPanel = "AMB_BETEG_KARTON")
+        Press(amb, "UjVizsgalat")
+        sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(c) c.RootPanel = "BETEGFORGNAPLO")
+        amb.Close()
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE Type='VizsgalatiLap' AND Root={amb.ExtraID}")))
+        sheet.Close()
     End Sub
 
 End Class

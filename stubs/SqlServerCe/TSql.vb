@@ -49,11 +49,13 @@ Namespace SqlServerCe
         Private ReadOnly ReCmpAfter As New Regex("^\s*(=|<>|!=|<=|>=|<|>)\s*(\w+\.)?\[?(\w+)", Opt)
 
         ''' <summary>
-        ''' Rewrites (pattern, replacement) in order; applied to the SQL outside string literals. A column
+        ''' Rewrites (pattern, replacement) in order; applied to the SQL outside string literals. A number
+        ''' running into a keyword ("ROOT=3AND") is read as two tokens, as SQL Server reads it. A column
         ''' before LIKE gets a unary + so that SQLite (3.40) does not answer a LIKE in a LEFT JOIN's ON
         ''' from an index range, which loses the joined rows.
         ''' </summary>
         Private ReadOnly Rules As (Regex, String)() = {
+            (New Regex("(?<![\w.\]])(\d+)(?=[a-z_])(?![e][+-]?\d|x[0-9a-f])", Opt), "$1 "),
             (New Regex("\bWITH\s*\(\s*NOLOCK\s*\)", Opt), ""),
             (New Regex("\bdbo\.", Opt), ""),
             (New Regex("\b(NON)?CLUSTERED\b", Opt), ""),

@@ -214,7 +214,7 @@ Namespace telroZo.Common.nedForms
             For Each p As nedFormPanel In Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, FindPanel(p.ParentPanel))
-                If app.SavePanelToDB(p, RecID, If(parent?.RecordID, RecID)) <= 0 Then ok = False
+                If app.SavePanelToDB(p, RecID, If(parent?.RecordID, RecID)) <= 0 AndAlso Not (p.RecordID = 0 AndAlso p.IsEmpty) Then ok = False
             Next
             For Each p As nedFormPanel In Panels
                 If ok Then p.HasChanged = False

@@ -87,6 +87,15 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"))
+                ' A button group's buttons: <Button Name Label Event/> inside the control.
+                For Each b In c.Elements("Button")
+                    Dim btn As New Button With {.Name = CStr(b.Attribute("Name")), .Text = CStr(b.Attribute("Label")), .AutoSize = True}
+                    btn.Tag = btn.Name
+                    ctl.Controls.Add(btn)
+                    Wire(btn, If(b.Attribute("Event")?.Value, ""), "")
+                Next
+                ' An audiogram draws the rows of the list its List attribute names.
+                If TypeOf ctl Is Audiogramm AndAlso TypeOf GetControl(a("List"), False) Is nedListView Then CType(GetControl(a("List"), False), nedListView).AssignedCtl = ctl
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
@@ -116,6 +125,8 @@ Namespace telroZo.Common.nedForms
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
                 Case "WebBrowser" : ctl = New WebBrowser With {.Size = New Size(600, 300)}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
+                Case "ButtonGroup" : ctl = New Controls.nedButtonGroup With {.AutoSize = True, .WrapContents = False}
+                Case "Audiogram" : ctl = New Audiogramm
                 Case "Button" : ctl = New Button With {.AutoSize = True}
                 Case "ListView"
                     Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
@@ -124,12 +135,17 @@ Namespace telroZo.Common.nedForms
                             lv.Columns.Add(col, col, 100)
                         Next
                     End If
+                    ' Items gives the rows a new list starts with (their first column).
+                    For Each it In items.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                        lv.Items.Add(it)
+                    Next
                     lv.EnableSortOnColumnClick()
                     ctl = lv
                 Case "TableView"
                     Dim tv As New Controls.nedTableView With {.Size = New Size(400, 120)}
+                    ' A column is its record member's name, or "member=header".
                     For Each col In columns.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
-                        tv.TableControl.Columns.Add(col, col, 100)
+                        tv.TableControl.Columns.Add(col.Split("="c)(0), col.Split("="c).Last(), 100)
                     Next
                     ctl = tv
                 Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
@@ -153,8 +169,13 @@ Namespace telroZo.Common.nedForms
                                                               End Sub
                 Return
             End If
-            ' A list sends its Event when one of its rows is double-clicked (Target = the list).
+            ' A list sends its Event when one of its rows is double-clicked (Target = the list); with
+            ' a Verify its cells can be edited, and the list itself sends the Verify when an edit ends.
             If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
+            If TypeOf ctl Is nedListView AndAlso verifyMsg <> "" Then
+                CType(ctl, nedListView).Editable = True
+                AddHandler CType(ctl, nedListView).ItemEdited, Sub() _callback?.Invoke(ctl, New oEventArgs(verifyMsg, ctl, ctl.Name))
+            End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
@@ -175,9 +196,12 @@ Namespace telroZo.Common.nedForms
         Private Sub Input_KeyDown(sender As Object, e As KeyEventArgs)
             Dim msg As String = Nothing
             Select Case e.KeyCode
-                Case Keys.F1 : msg = If(e.Alt, "AltF1Pressed", "F1Pressed")
-                Case Keys.F2 : msg = "F2Pressed"
-                Case Keys.F3 : msg = "F3Pressed"
+                Case Keys.F1
+                    msg = If(e.Alt, "AltF1Pressed", "F1Pressed")
+                Case Keys.F2
+                    msg = "F2Pressed"
+                Case Keys.F3
+                    msg = "F3Pressed"
             End Select
             If msg Is Nothing Then Return
             e.Handled = True
@@ -248,6 +272,13 @@ Namespace telroZo.Common.nedForms
             Return Controls.Cast(Of Control)().Where(Function(c) c.Name <> "" AndAlso Not c.Name.StartsWith("_") AndAlso
                 (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView))
         End Function
+
+        ''' <summary>True when nothing is entered: every saved input is empty, unticked or a list without rows.</summary>
+        Public ReadOnly Property IsEmpty As Boolean
+            Get
+                Return ValueControls().All(Function(c) If(TypeOf c Is ListView, CType(c, ListView).Items.Count = 0, GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
+            End Get
+        End Property
 
         ''' <summary>The key of a list column: its Name, else its header text.</summary>
         Private Shared Function ColumnKey(col As ColumnHeader) As String

@@ -72,7 +72,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' medication and the eRecept task ("RS") for the others.
         ''' </summary>
         Friend Function Gyogyszerek(where As String, ParamArray args() As Object) As List(Of RecordView)
-            Dim dt = Db.RunSqlToTable("SELECT D.ID, R.Type, D.Created, R.Printed FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE " & where & " ORDER BY R.ID", args)
+            Dim dt = Db.RunSqlToTable("SELECT D.ID, R.Type, D.Created, R.Printed, D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE " & where & " ORDER BY R.ID", args)
             Dim list As New List(Of RecordView)
             If dt Is Nothing Then Return list
             Dim seen As New HashSet(Of Long)
@@ -81,7 +81,8 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 If Not seen.Add(id) Then Continue For
                 Dim allando = Txt(r("Type")) = "A"
                 Dim d = If(IsDBNull(r("Printed")), r("Created"), r("Printed"))
-                Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd")))}
+                Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd"))),
+                    .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "GYOGYSZER_NEV"))}
                 SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref")))
                 list.Add(rec)
             Next

@@ -6,6 +6,8 @@ Namespace telroZo.Nucleus.Common.DataModel
     Partial Public Class GyogyszerRec
         Inherits EESZTRec
 
+        ''' <summary>The drug prescribed (the prescription's GYOGYSZER_NEV).</summary>
+        Public Property Gyogyszer As New FieldView("")
         ''' <summary>The day the prescription was written.</summary>
         Public Property Feliras As New FieldView("")
         ''' <summary>True for permanent medication (Receptek type 'A'), False for an acute one ('T').</summary>

@@ -5,7 +5,7 @@ Namespace telroZo.Nucleus.Common
     ''' instead. A window's kind is its FormType property when it has one; a card window (nedForm)
     ''' is of each of the card kinds the front-ends look cards up by (<see cref="CardKinds"/>);
     ''' otherwise the kind is its class name. Its IDs are its RecID, ExtraID (the patient) and
-    ''' RecordID properties.
+    ''' RecordID properties; a card window is found by its own record (RecID), not by its patient.
     ''' </summary>
     Public Class FormManager
 
@@ -98,7 +98,8 @@ Namespace telroZo.Nucleus.Common
                 If f.IsDisposed Then Continue For
                 If type = FormTypes.Patient Then
                     If IdOf(f, "ExtraID") = id Then Return f
-                ElseIf IsOfType(f, type) AndAlso (IdOf(f, "RecID") = id OrElse IdOf(f, "RecordID") = id OrElse IdOf(f, "ExtraID") = id) Then
+                ElseIf IsOfType(f, type) AndAlso (IdOf(f, "RecID") = id OrElse IdOf(f, "RecordID") = id OrElse
+                                                   (Not TypeOf f Is Global.telroZo.Common.nedForms.nedForm AndAlso IdOf(f, "ExtraID") = id)) Then
                     Return f
                 End If
             Next

@@ -107,8 +107,13 @@ Namespace telroZo.Nucleus
         ''' <param name="parent">The record's Parent (0 = the panel's own RecordParent).</param>
         Public Function SavePanelToDB(panel As nedFormPanel, root As Long, parent As Long) As Long
             If DBConn Is Nothing OrElse panel Is Nothing OrElse panel.RecordType = "" Then Return 0
-            ' A panel the card keeps hidden (not shown for input yet) makes no new record.
-            If panel.RecordID = 0 AndAlso Not panel.Enabled Then Return 0
+            ' A panel the card keeps hidden (not shown for input yet) or left empty makes no new record.
+            If panel.RecordID = 0 AndAlso (Not panel.Enabled OrElse panel.IsEmpty) Then Return 0
+            ' A mandatory input left empty stops the panel's save; the input gets the focus.
+            If Not panel.Validate() Then
+                ShowWarrning("Mentés", $"A(z) {panel.Name} kötelező adatai nincsenek kitöltve, ezért nem menthetők!", panel.FindForm())
+                Return 0
+            End If
             If root > 0 Then panel.RecordRoot = root
             If parent > 0 Then panel.RecordParent = parent
             Dim key = panel.GetRecordKey()

@@ -52,6 +52,15 @@ Public Class GPAdminCareTests
         Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
         Assert.Contains("VERNYOMAS=""130/85""", vitals)
         Assert.Contains($"BMI=""{bmi}""", vitals)
+        ' F3 on a measured value charts it over the visits; a diagnosis joins the chronic diseases.
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Assert.IsType(Of telroZo.Common.nedForms.nedChart)(CType(host.Items(0), ToolStripControlHost).Control)
+        Dim diag = sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS")
+        diag.Items.Add(New ListViewItem({"", "Magasvérnyomás-betegség", "I1090"})).Selected = True
+        Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?
+        Press(sheet, "KronikusFelv")
+        Assert.Equal("I1090", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
         sheet.Close()
         card.Close()
     End Sub
@@ -75,7 +84,7 @@ Public Class GPAdminCareTests
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
         Assert.Contains("Algopyrin", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
-        Assert.Equal(1, list.Items.Count)
+        Assert.Equal("Algopyrin 500 mg tabletta", list.Items(0).SubItems(0).Text)
         sheet.Close()
         card.Close()
     End Sub

@@ -31,6 +31,15 @@ Public Class GPAdminMasterCardTests
         Press(card, "BtnSave")
         Assert.Contains("Anya Anna", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='SzemAdatok'"))
         Assert.Contains("06-30-123-4567", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='Elerhet'"))
+        ' Mistakes: a wrong TAJ is told as it is entered (GP 38), a card with an emptied mandatory name is not saved.
+        Dim taj = card.FindPanel("SZEMADAT").GetControl("TAJSZAM")
+        taj.Text = "204 060 801"
+        GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(taj, {EventArgs.Empty})
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("(204 060 801) hibás"))
+        card.SetControlValue("SZEMADAT", "CSALADI_NEV", "")
+        Press(card, "BtnSave")
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("kötelező adatai nincsenek kitöltve"))
+        Assert.Contains("Minta", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='SzemAdatok'"))
         card.Close()
     End Sub
 

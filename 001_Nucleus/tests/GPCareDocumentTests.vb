@@ -140,6 +140,14 @@ Public Class GPCareDocumentTests
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
         Assert.Contains("Területi ellátásra kötelezett", PlainText(doc.Rtf))
+        ' GP 43: the referral's panel orders the transport to the institution.
+        Dim panel = doc.GetReportPanel()
+        panel.SetControlValue("KGY_NEV", "Szent Imre Kórház")
+        CType(panel.GetControl("TOV_ESZK"), ComboBox).SelectedIndex = 1
+        Press(doc, "_BETSZUT")
+        Dim order = Application.OpenForms.OfType(Of nedReportForm)().Last()
+        Assert.Equal("Szent Imre Kórház", order.GetReportElement("HOVA").Text)
+        order.Close()
         doc.Close()
         sheet.Close()
     End Sub

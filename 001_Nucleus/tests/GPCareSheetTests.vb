@@ -35,6 +35,12 @@ Public Class GPCareSheetTests
         Assert.Equal(Today.ToString("yyyy.MM.dd"), XmlFunctions.GetXMLAttribute(CardXml(root, "SZURES1"), "SZURDAT"))
         Dim tests = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"RecordType='Szuresek' AND Root=(SELECT RecordID FROM Kartonok WHERE Type='SZURES1')"), "SZURES")
         Assert.Equal({"01", "02"}, tests.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("S_KOD"))))
+        ' The ticked questionnaire opens for the patient.
+        sheet.SetControlValue("PKFORMS", "PK54", "True")
+        Press(sheet, "OpenPKForms")
+        Dim form = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains("ALVÁSI APNOE", PlainText(form.Rtf))
+        form.Close()
         sheet.Close()
     End Sub
 

@@ -81,6 +81,7 @@ Public Class GPCareWindowsTests
         App.SzolgaltatoAdatok.Azonosito = "012345678"                 ' the provider's NEAK code
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
         NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
+        Assert.Null(App.DBConn.GetDataXML("RecordType='KozgyogyEl'"))    ' B300 refuses a közgyógy record without its data
         Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
         IO.Directory.CreateDirectory(folder)
         Dim window As Form = Nothing

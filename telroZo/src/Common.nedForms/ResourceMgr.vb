@@ -11,15 +11,17 @@ Namespace telroZo.Common.nedForms
     ''' &lt;/nedPanel&gt;
     ''' </code>
     ''' Type is TextBox (default), TextInput (the same), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b",
-    ''' CheckBoxes="True", Items="a|b" the first column of the rows it starts with; a Verify makes its cells editable and the list raises it when an edit ends), TableView (a table of
+    ''' CheckBoxes="True", Items="a|b" the first column of the rows it starts with; a Verify makes its cells editable and the list raises it when an edit ends, Editable="True" makes them editable; also for a TableView), TableView (a table of
     ''' records, Columns="PROPERTY|…" or "PROPERTY=header|…" naming what each column shows), ButtonGroup (a row of buttons
-    ''' written inside it as &lt;Button Name Label Event/&gt;), Audiogram (drawing the rows of the list its List names) or
+    ''' written inside it as &lt;Button Name Label Event/&gt;), Audiogram (drawing the rows of the list its List names), MultiPanel (rows of the
+    ''' fields Items names, showing the root's record of the type List names) or
     ''' WebBrowser (a page the program writes; its Event is raised for a link to "about:…", the address as Source); X/Y are optional (the
     ''' controls are stacked when missing) and a Label stands left of an input (as the caption of a
     ''' check box, label or button); Items fills a combo box; List names the dictionary that
     ''' F1/F2 open (default: the control's name); Event is the message raised when the value changes
     ''' (for a button: when clicked), Verify the message raised when the value has been entered,
-    ''' Value the value a new panel starts with, Mandatory an input that must be filled.
+    ''' Value the value a new panel starts with, Mandatory an input that must be filled; a button's Items
+    ''' are the choices of its menu (right click), each sent with List as its code.
     ''' RecordType names the Data record the panel is saved as, RecordKey the record's key, with
     ''' {NAME} standing for a control's value.
     ''' </summary>

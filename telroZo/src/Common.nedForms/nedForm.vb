@@ -20,7 +20,8 @@ Namespace telroZo.Common.nedForms
     ''' the panel at first. Panels outside a Page stand on the first page (captioned with the
     ''' form's Text). RootPanel defaults to the first panel; TitleRecKey names the record type
     ''' whose key the program shows as the window's title. A button sends its Event (an
-    ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback.
+    ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback; one with
+    ''' Report="name" (and Version) sends "UjReport" (Source the report, Key its version).
     ''' </summary>
     Partial Public Class nedForm
         Inherits Form
@@ -74,6 +75,14 @@ Namespace telroZo.Common.nedForms
             Size = New Size(If(CType(def.Attribute("Width"), Integer?), 900), If(CType(def.Attribute("Height"), Integer?), 700))
             StartPosition = FormStartPosition.CenterScreen
             For Each b In def.Elements("Button")
+                ' A button naming a Report (and its Version) asks the program for that new document ("UjReport").
+                If b.Attribute("Report") IsNot Nothing Then
+                    Dim rep As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, ""), .AutoSize = True}
+                    Dim rName = b.Attribute("Report").Value, rVer = If(b.Attribute("Version")?.Value, "1")
+                    AddHandler rep.Click, Sub() _callback?.Invoke(Me, New oEventArgs("UjReport", rep, rName, rVer))
+                    _bar.Controls.Add(rep)
+                    Continue For
+                End If
                 Dim evName = If(b.Attribute("Event")?.Value, "")
                 Dim evType = CType([Enum].Parse(GetType(EventTypes), evName, True), EventTypes)
                 Dim btn As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, evName), .AutoSize = True}

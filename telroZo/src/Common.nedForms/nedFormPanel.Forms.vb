@@ -43,7 +43,7 @@ Namespace telroZo.Common.nedForms
         ''' <summary>
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
         ''' callback: Event/Verify of a control, a button's click, a list row's double click, F1/F2/F3/Alt+F1 on an input
-        ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
+        ''' ("F1Pressed" …, Source = the control's List or name), F4 on an input ("SpecialKey"), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
         ''' </summary>
@@ -94,9 +94,18 @@ Namespace telroZo.Common.nedForms
                     ctl.Controls.Add(btn)
                     Wire(btn, If(b.Attribute("Event")?.Value, ""), "")
                 Next
+                ' A button's Items are the choices of its menu, each sent with its List as the code.
+                If TypeOf ctl Is Button AndAlso a("Items") <> "" Then AddButtonSubItems(ctl.Name, a("List"), a("Items").Split("|"c))
+                ' A multi-panel shows the root's record of the type its List names, and its changes go to the callback.
+                If TypeOf ctl Is nedMultiPanel Then
+                    CType(ctl, nedMultiPanel).Callback = callback
+                    Dim rec = If(RecordRoot > 0 AndAlso a("List") <> "", telroZo.Nucleus.NucleusApplication.NucleusApp.DBConn?.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE Root=@Root AND RecordType=@Type", "@Root", RecordRoot, "@Type", a("List")), Nothing)
+                    If rec IsNot Nothing AndAlso Not IsDBNull(rec) Then CType(ctl, nedMultiPanel).PopulatePanel(CStr(rec))
+                End If
                 ' An audiogram draws the rows of the list its List attribute names.
                 If TypeOf ctl Is Audiogramm AndAlso TypeOf GetControl(a("List"), False) Is nedListView Then CType(GetControl(a("List"), False), nedListView).AssignedCtl = ctl
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
+                If a("Editable").Equals("True", StringComparison.OrdinalIgnoreCase) AndAlso ListOf(ctl.Name) IsNot Nothing Then CType(ListOf(ctl.Name), nedListView).Editable = True
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
                 right = Math.Max(right, ctl.Right)
@@ -127,6 +136,7 @@ Namespace telroZo.Common.nedForms
                 Case "Label" : ctl = New Label With {.AutoSize = True}
                 Case "ButtonGroup" : ctl = New Controls.nedButtonGroup With {.AutoSize = True, .WrapContents = False}
                 Case "Audiogram" : ctl = New Audiogramm
+                Case "MultiPanel" : ctl = New nedMultiPanel(name, items.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)) With {.Size = New Size(500, 120)}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
                 Case "ListView"
                     Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
@@ -172,9 +182,10 @@ Namespace telroZo.Common.nedForms
             ' A list sends its Event when one of its rows is double-clicked (Target = the list); with
             ' a Verify its cells can be edited, and the list itself sends the Verify when an edit ends.
             If TypeOf ctl Is ListView AndAlso changeMsg <> "" Then AddHandler ctl.DoubleClick, Sub() If CType(ctl, ListView).SelectedItems.Count > 0 Then Raise(changeMsg, ctl)
-            If TypeOf ctl Is nedListView AndAlso verifyMsg <> "" Then
-                CType(ctl, nedListView).Editable = True
-                AddHandler CType(ctl, nedListView).ItemEdited, Sub() _callback?.Invoke(ctl, New oEventArgs(verifyMsg, ctl, ctl.Name))
+            Dim lst = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
+            If lst IsNot Nothing AndAlso verifyMsg <> "" Then
+                lst.Editable = True
+                AddHandler lst.ItemEdited, Sub() _callback?.Invoke(lst, New oEventArgs(verifyMsg, lst, ctl.Name))
             End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
@@ -202,6 +213,9 @@ Namespace telroZo.Common.nedForms
                     msg = "F2Pressed"
                 Case Keys.F3
                     msg = "F3Pressed"
+                Case Keys.F4
+                    ' The special key: a change of a field that is locked on a saved card (a TAJ number, a date).
+                    msg = "SpecialKey"
             End Select
             If msg Is Nothing Then Return
             e.Handled = True
@@ -270,13 +284,13 @@ Namespace telroZo.Common.nedForms
         ''' <summary>The inputs whose values are saved: named ones whose name does not start with "_".</summary>
         Private Function ValueControls() As IEnumerable(Of Control)
             Return Controls.Cast(Of Control)().Where(Function(c) c.Name <> "" AndAlso Not c.Name.StartsWith("_") AndAlso
-                (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView))
+                (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView OrElse TypeOf c Is Controls.nedTableView))
         End Function
 
         ''' <summary>True when nothing is entered: every saved input is empty, unticked or a list without rows.</summary>
         Public ReadOnly Property IsEmpty As Boolean
             Get
-                Return ValueControls().All(Function(c) If(TypeOf c Is ListView, CType(c, ListView).Items.Count = 0, GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
+                Return ValueControls().All(Function(c) If(ListOf(c.Name) IsNot Nothing, ListOf(c.Name).Items.Count = 0, GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
             End Get
         End Property
 
@@ -295,8 +309,8 @@ Namespace telroZo.Common.nedForms
         Public Function CreateXML() As String
             Dim rec As New XElement("Record")
             For Each c In ValueControls()
-                If TypeOf c Is ListView Then
-                    Dim lv = CType(c, ListView)
+                If ListOf(c.Name) IsNot Nothing Then
+                    Dim lv = ListOf(c.Name)
                     Dim list As New XElement("List", New XAttribute("Name", c.Name))
                     For Each it As ListViewItem In lv.Items
                         Dim li As New XElement("ListItem")
@@ -331,7 +345,7 @@ Namespace telroZo.Common.nedForms
             DataXML = xml
             _loading = True
             For Each c In ValueControls().ToList()
-                If TypeOf c Is ListView Then
+                If ListOf(c.Name) IsNot Nothing Then
                     Dim list = rec.Elements("List").FirstOrDefault(Function(l) CStr(l.Attribute("Name")) = c.Name)
                     If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
                 Else

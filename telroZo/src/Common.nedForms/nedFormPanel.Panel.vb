@@ -201,9 +201,15 @@ Namespace telroZo.Common.nedForms
             End Select
         End Function
 
-        ''' <summary>The list with that name; Nothing when the panel has none.</summary>
+        ''' <summary>The list with that name (a table's list); Nothing when the panel has none.</summary>
         Public Function FindListView(name As String) As nedListView
-            Return TryCast(GetControl(name, True), nedListView)
+            Return TryCast(ListOf(name), nedListView)
+        End Function
+
+        ''' <summary>The list control of that name: a list, or the list of a table (nedTableView); Nothing when none.</summary>
+        Private Function ListOf(name As String) As ListView
+            Dim c = GetControl(name, True)
+            Return If(TryCast(c, ListView), TryCast(c, Controls.nedTableView)?.TableControl)
         End Function
 
         ''' <summary>
@@ -212,7 +218,7 @@ Namespace telroZo.Common.nedForms
         ''' expression such as "[Dátum] Desc"; Nothing keeps the table's order).
         ''' </summary>
         Public Sub PopulateListview(name As String, table As DataTable, Optional sort As String = Nothing)
-            Dim lv = TryCast(GetControl(name, True), ListView)
+            Dim lv = ListOf(name)
             If lv Is Nothing Then Return
             lv.BeginUpdate()
             lv.Items.Clear()
@@ -232,7 +238,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>Fills a list with the rows given (sort is not used: the rows come in order).</summary>
         Public Sub PopulateListview(name As String, items As ListViewItem(), Optional sort As String = Nothing)
-            Dim lv = TryCast(GetControl(name, True), ListView)
+            Dim lv = ListOf(name)
             If lv Is Nothing Then Return
             lv.BeginUpdate()
             lv.Items.Clear()
@@ -260,7 +266,7 @@ Namespace telroZo.Common.nedForms
 
         ''' <summary>Adds a row (one text per column) to the end of a list.</summary>
         Public Sub AddRowToListview(name As String, row As String())
-            Dim lv = TryCast(GetControl(name, True), ListView)
+            Dim lv = ListOf(name)
             If lv Is Nothing OrElse row Is Nothing Then Return
             lv.Items.Add(New ListViewItem(row.Select(Function(s) If(s, "")).ToArray()))
             HasChanged = True
@@ -271,7 +277,7 @@ Namespace telroZo.Common.nedForms
         ''' joined by separator; "" when the list is missing or empty.
         ''' </summary>
         Public Function GetListViewContentFormatted(name As String, format As String, separator As String) As String
-            Dim lv = TryCast(GetControl(name, True), ListView)
+            Dim lv = ListOf(name)
             If lv Is Nothing Then Return ""
             Dim cols = Math.Max(lv.Columns.Count, 1)
             Return String.Join(separator, lv.Items.Cast(Of ListViewItem)().Select(

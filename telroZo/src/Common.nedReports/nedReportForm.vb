@@ -15,7 +15,8 @@ Namespace telroZo.Common.nedReports
     ''' The window raises its events through the program's callback
     ''' (<see cref="NucleusApplication.ExtCallBackHandler"/>): "SaveReport" from the save button
     ''' (and on closing a changed report when <see cref="AutoSave"/> is on), "ReportOptionChanged"
-    ''' when a choice list changes and "ReportButtonClicked" from a button, each with the element's
+    ''' when a choice list changes, "ReportButtonClicked" from a button and "ReportOptionClicked" from a
+    ''' questionnaire's option (Type Option, marked "X" by a click), each with the element's
     ''' name as Source and the element as Target.
     ''' </summary>
     Partial Public Class nedReportForm
@@ -99,6 +100,14 @@ Namespace telroZo.Common.nedReports
                     Dim chk As New CheckBox With {.AutoSize = True}
                     AddHandler chk.CheckedChanged, Sub() If Not _loading Then Changed = True
                     ctl = chk
+                Case "Option"
+                    ' An option of a questionnaire: a click marks it (or clears its mark).
+                    Dim opt As New TextBox With {.ReadOnly = True}
+                    AddHandler opt.Click, Sub()
+                                              opt.Text = If(opt.Text = "", "X", "")
+                                              Raise("ReportOptionClicked", name, opt)
+                                          End Sub
+                    ctl = opt
                 Case "Button"
                     ctl = New Button With {.Text = If(el.Attribute("Label")?.Value, name), .AutoSize = True}
                     AddHandler ctl.Click, Sub() Raise("ReportButtonClicked", name, ctl)

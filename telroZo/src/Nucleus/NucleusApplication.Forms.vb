@@ -51,6 +51,8 @@ Namespace telroZo.Nucleus
                 p.Initialize(ExtCallBackHandler)
                 ' MD's front-end prepares each built panel (its tables' tool bars, controls of its own).
                 If FrontEnd = FE.MD Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.CreatingDocument))
+                ' GP's front-end prepares each built panel too (its tables' tool bars, the buttons' menus).
+                If FrontEnd = FE.GP Then ExtCallBackHandler?.Invoke(p, New nedEventArgs(EventTypes.FormCustomControl))
             Next
             If recID > 0 Then LoadFormRecords(form, recID)
             FormMgr.Add(form)

@@ -56,6 +56,7 @@ Public Class GPAdminCareTests
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
         Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
         Assert.IsType(Of telroZo.Common.nedForms.nedChart)(CType(host.Items(0), ToolStripControlHost).Control)
+        host.Close()
         Dim diag = sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS")
         diag.Items.Add(New ListViewItem({"", "Magasvérnyomás-betegség", "I1090"})).Selected = True
         Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?

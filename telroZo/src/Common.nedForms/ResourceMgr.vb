@@ -11,7 +11,7 @@ Namespace telroZo.Common.nedForms
     ''' &lt;/nedPanel&gt;
     ''' </code>
     ''' Type is TextBox (default), TextInput (the same), Memo, ComboBox, CheckBox, Label, Button, ListView (Columns="a|b",
-    ''' CheckBoxes="True", Items="a|b" the first column of the rows it starts with; a Verify makes its cells editable and the list raises it when an edit ends, Editable="True" makes them editable; also for a TableView), TableView (a table of
+    ''' CheckBoxes="True", Items="a|b" the first column of the rows it starts with; a Verify makes its cells editable and the list raises it when an edit ends, Editable="True" makes them editable; also for a TableView; Delete="message": the list sends it when Delete is pressed on a row), TableView (a table of
     ''' records, Columns="PROPERTY|…" or "PROPERTY=header|…" naming what each column shows), ButtonGroup (a row of buttons
     ''' written inside it as &lt;Button Name Label Event/&gt;), Audiogram (drawing the rows of the list its List names), MultiPanel (rows of the
     ''' fields Items names, showing the root's record of the type List names) or

@@ -106,6 +106,10 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is Audiogramm AndAlso TypeOf GetControl(a("List"), False) Is nedListView Then CType(GetControl(a("List"), False), nedListView).AssignedCtl = ctl
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Editable").Equals("True", StringComparison.OrdinalIgnoreCase) AndAlso ListOf(ctl.Name) IsNot Nothing Then CType(ListOf(ctl.Name), nedListView).Editable = True
+                KeepInputRow(ListOf(ctl.Name))
+                ' A list's Delete is the message the list itself sends when Delete is pressed on a row.
+                Dim delMsg = a("Delete")
+                If delMsg <> "" AndAlso TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.Delete AndAlso CType(ctl, ListView).SelectedItems.Count > 0 Then _callback?.Invoke(ctl, New oEventArgs(delMsg, ctl, ctl.Name))
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
                 right = Math.Max(right, ctl.Right)
@@ -290,9 +294,20 @@ Namespace telroZo.Common.nedForms
         ''' <summary>True when nothing is entered: every saved input is empty, unticked or a list without rows.</summary>
         Public ReadOnly Property IsEmpty As Boolean
             Get
-                Return ValueControls().All(Function(c) If(ListOf(c.Name) IsNot Nothing, ListOf(c.Name).Items.Count = 0, GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
+                Return ValueControls().All(Function(c) If(ListOf(c.Name) IsNot Nothing, Not ListOf(c.Name).Items.Cast(Of ListViewItem)().Any(AddressOf HasText), GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
             End Get
         End Property
+
+        ''' <summary>True when a row of a list holds any text (an editable list's empty input row holds none).</summary>
+        Private Shared Function HasText(it As ListViewItem) As Boolean
+            Return it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(s) s.Text.Trim() <> "")
+        End Function
+
+        ''' <summary>An editable list keeps an empty row at its end, where a new entry is typed.</summary>
+        Private Shared Sub KeepInputRow(lv As ListView)
+            Dim nlv = TryCast(lv, nedListView)
+            If nlv IsNot Nothing AndAlso nlv.Editable AndAlso (nlv.Items.Count = 0 OrElse HasText(nlv.Items(nlv.Items.Count - 1))) Then nlv.AddEmptyRow()
+        End Sub
 
         ''' <summary>The key of a list column: its Name, else its header text.</summary>
         Private Shared Function ColumnKey(col As ColumnHeader) As String
@@ -312,7 +327,7 @@ Namespace telroZo.Common.nedForms
                 If ListOf(c.Name) IsNot Nothing Then
                     Dim lv = ListOf(c.Name)
                     Dim list As New XElement("List", New XAttribute("Name", c.Name))
-                    For Each it As ListViewItem In lv.Items
+                    For Each it As ListViewItem In lv.Items.Cast(Of ListViewItem)().Where(AddressOf HasText)
                         Dim li As New XElement("ListItem")
                         For i = 0 To Math.Min(lv.Columns.Count, it.SubItems.Count) - 1
                             Dim key = XmlConvert.EncodeLocalName(ColumnKey(lv.Columns(i)))

@@ -234,6 +234,7 @@ Namespace telroZo.Common.nedForms
                 Next
             End If
             lv.EndUpdate()
+            KeepInputRow(lv)
         End Sub
 
         ''' <summary>Fills a list with the rows given (sort is not used: the rows come in order).</summary>
@@ -244,6 +245,7 @@ Namespace telroZo.Common.nedForms
             lv.Items.Clear()
             If items IsNot Nothing Then lv.Items.AddRange(items)
             lv.EndUpdate()
+            KeepInputRow(lv)
         End Sub
 
         ''' <summary>Fills a list with one line per text, in the order given (sort "Asc"/"Desc" orders them).</summary>

@@ -31,6 +31,15 @@ Public Class GPAdminCareTests
         Assert.Equal(0L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Assert.Equal(0, list.TableControl.Items.Count)
         card.Close()
+        ' A saved visit sheet prints the vaccination notice for the patient.
+        Dim sheet = SheetFor(gp, "Btn03")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        Press(sheet, "PrintOltErt")
+        Dim notice = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains("Minta Mária", PlainText(notice.Rtf))
+        notice.Close()
+        sheet.Close()
     End Sub
 
     <Fact>
@@ -62,6 +71,15 @@ Public Class GPAdminCareTests
         Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?
         Press(sheet, "KronikusFelv")
         Assert.Equal("I1090", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
+        ' The diagnosis is taken into care: the care saved with the sheet is the one the reports read.
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("GOND_KOD", "1")
+                           PressCaption(f, "OK")
+                       End Sub)
+        Press(sheet, "GondozasbaVetel")
+        Press(sheet, "BtnSave")
+        Dim care = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Gondozasok'"), "Gondozások")
+        Assert.Equal({"1", "I1090"}, {CStr(care.Rows(0)("GOND_KOD")), CStr(care.Rows(0)("BNO"))})
         sheet.Close()
         card.Close()
     End Sub

@@ -65,6 +65,11 @@ Public Class GPAdminMasterCardTests
         Assert.Equal({"Belgyógyászat"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
         Assert.False(File.Exists(archived))
         Assert.Equal(1, docs.Items.Count)
+        ' A scanned file is taken into the archive from the card.
+        Dialogs.Answer(Sub(d) PickFile(d, scan))
+        Dialogs.TypeIn("Laborlelet")
+        Press(card, "DokScanIn")
+        Assert.Contains("Laborlelet", App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
         card.Close()
     End Sub
 

@@ -104,6 +104,11 @@ Public Class GPAdminCareTests
         Assert.Contains("Algopyrin", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
         Assert.Equal("Algopyrin 500 mg tabletta", list.Items(0).SubItems(0).Text)
+        ' The prescription is sent as an eRecept from the sheet's prescription buttons.
+        Using s = SignedIn(gp.MainMenu, MintaMaria)
+            Press(sheet, "ESend")
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("Algopyrin"))))
+        End Using
         sheet.Close()
         card.Close()
     End Sub

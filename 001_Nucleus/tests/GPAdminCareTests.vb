@@ -31,11 +31,17 @@ Public Class GPAdminCareTests
         Assert.Equal(0L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Assert.Equal(0, list.TableControl.Items.Count)
         card.Close()
-        ' The vaccination notice of a saved visit sheet (OltErt.rtf).
+        ' A saved visit sheet prints the vaccination notice for the patient.
         Dim sheet = SheetFor(gp, "Btn03")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        Press(sheet, "_OLTERT")
-        Assert.Contains("Oltó orvos: Dr. Teszt Elek", PlainText(Application.OpenForms.OfType(Of RTFDocument)().Last().Rtf))
+        Press(sheet, "PrintOltErt")
+        Dim notice = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains("Minta Mária", PlainText(notice.Rtf))
+        Assert.Contains("Oltó orvos: Dr. Teszt Elek", PlainText(notice.Rtf))
+        PrintedPdf(PrintOut(notice), "Minta Mária", "Dr. Teszt Elek")
+        notice.Close()
+        sheet.Close()
     End Sub
 
     <Fact>
@@ -57,6 +63,25 @@ Public Class GPAdminCareTests
         Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
         Assert.Contains("VERNYOMAS=""130/85""", vitals)
         Assert.Contains($"BMI=""{bmi}""", vitals)
+        ' F3 on a measured value charts it over the visits; a diagnosis joins the chronic diseases.
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
+        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Assert.IsType(Of telroZo.Common.nedForms.nedChart)(CType(host.Items(0), ToolStripControlHost).Control)
+        host.Close()
+        Dim diag = sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS")
+        diag.Items.Add(New ListViewItem({"", "Magasvérnyomás-betegség", "I1090"})).Selected = True
+        Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?
+        Press(sheet, "KronikusFelv")
+        Assert.Equal("I1090", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
+        ' The diagnosis is taken into care: the care saved with the sheet is the one the reports read.
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("GOND_KOD", "1")
+                           PressCaption(f, "OK")
+                       End Sub)
+        Press(sheet, "GondozasbaVetel")
+        Press(sheet, "BtnSave")
+        Dim care = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Gondozasok'"), "Gondozások")
+        Assert.Equal({"1", "I1090"}, {CStr(care.Rows(0)("GOND_KOD")), CStr(care.Rows(0)("BNO"))})
         sheet.Close()
         card.Close()
     End Sub
@@ -80,10 +105,15 @@ Public Class GPAdminCareTests
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
         Assert.Contains("ALGOPYRIN", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
-        Assert.Equal(1, list.Items.Count)
+        Assert.Equal("ALGOPYRIN 500 MG TABLETTA", list.Items(0).SubItems(0).Text)
         Dim since = Date.Now
-        Press(sheet, "PrintRecept")
+        Press(sheet, "PrintRcpt")
         PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "ALGOPYRIN 500 MG TABLETTA", "S.: 3x1")
+        ' The prescription is sent as an eRecept from the sheet's prescription buttons.
+        Using s = SignedIn(gp.MainMenu, MintaMaria)
+            Press(sheet, "ESend")
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
+        End Using
         sheet.Close()
         card.Close()
     End Sub

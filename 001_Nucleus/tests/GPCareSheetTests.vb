@@ -39,12 +39,18 @@ Public Class GPCareSheetTests
         Dim printed = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains($"napja: {Today:yyyy.MM.dd} 10:00", PlainText(printed.Rtf))
         printed.Close()
-        ' The questionnaires that the screening's ticked tests open by name (OpenPKForms).
-        For Each q In {"rtf_deme", "rtf_beck", "rtf_beck7", "rtf_egert", "rtf_dohany", "rtf_alko", "rtf_sdq1", "rtf_sdq2", "rtf_sdq3"}
-            Dim doc = CType(Run(Global.Nucleus.Program.GP, "NewRtfDoc", root, q, 1, True, Nothing), RTFDocument)
-            Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
-            Assert.Contains("Dr. Teszt Elek (12345)", PlainText(doc.Rtf))
-            doc.Close()
+        ' The ticked questionnaires open for the patient (OpenPKForms).
+        Dim before = Application.OpenForms.OfType(Of RTFDocument)().Count()
+        For Each pk In {"PK4", "PK12", "PK16", "PK17", "PK18", "PK54"}
+            sheet.SetControlValue("PKFORMS", pk, "True")
+        Next
+        Press(sheet, "OpenPKForms")
+        Dim forms = Application.OpenForms.OfType(Of RTFDocument)().Skip(before).ToList()
+        Assert.Equal(6, forms.Count)
+        Assert.Contains(forms, Function(f) PlainText(f.Rtf).Contains("ALVÁSI APNOE"))
+        For Each form In forms
+            Assert.Contains("Minta Mária", PlainText(form.Rtf))
+            form.Close()
         Next
         sheet.Close()
     End Sub

@@ -22,7 +22,8 @@ Namespace telroZo.Common.nedForms
     ''' whose key the program shows as the window's title. A button sends its Event (an
     ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback, any other
     ''' Event as a message (oEventArgs) with the button's Source and Key attributes; turning
-    ''' to a page sends SwitchTab for each of its panels (sender = the panel).
+    ''' to a page sends SwitchTab for each of its panels (sender = the panel); one with
+    ''' Report="name" (and Version) sends "UjReport" (Source the report, Key its version).
     ''' </summary>
     Partial Public Class nedForm
         Inherits Form
@@ -76,6 +77,14 @@ Namespace telroZo.Common.nedForms
             Size = New Size(If(CType(def.Attribute("Width"), Integer?), 900), If(CType(def.Attribute("Height"), Integer?), 700))
             StartPosition = FormStartPosition.CenterScreen
             For Each b In def.Elements("Button")
+                ' A button naming a Report (and its Version) asks the program for that new document ("UjReport").
+                If b.Attribute("Report") IsNot Nothing Then
+                    Dim rep As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, ""), .AutoSize = True}
+                    Dim rName = b.Attribute("Report").Value, rVer = If(b.Attribute("Version")?.Value, "1")
+                    AddHandler rep.Click, Sub() _callback?.Invoke(Me, New oEventArgs("UjReport", rep, rName, rVer))
+                    _bar.Controls.Add(rep)
+                    Continue For
+                End If
                 Dim evName = If(b.Attribute("Event")?.Value, "")
                 Dim evType As EventTypes
                 Dim isType = [Enum].TryParse(evName, True, evType)
@@ -226,7 +235,7 @@ Namespace telroZo.Common.nedForms
             For Each p As nedFormPanel In Panels
                 If p Is rootPnl OrElse p.RecordType = "" Then Continue For
                 Dim parent = If(p.ParentPanel = "", rootPnl, FindPanel(p.ParentPanel))
-                If app.SavePanelToDB(p, RecID, If(parent?.RecordID, RecID)) <= 0 Then ok = False
+                If app.SavePanelToDB(p, RecID, If(parent?.RecordID, RecID)) <= 0 AndAlso Not (p.RecordID = 0 AndAlso p.IsEmpty) Then ok = False
             Next
             For Each p As nedFormPanel In Panels
                 If ok Then p.HasChanged = False

@@ -44,7 +44,7 @@ Namespace telroZo.Common.nedForms
         ''' Builds the controls of the definition and sends their messages (oEventArgs) to the
         ''' callback: Event/Verify of a control, a button's click (From="list": as that list; Target="list": with it as Target), a list row's double click,
         ''' the end of typing in a list's cell (Edit="message", as the list), F1/F2/F3/Alt+F1 on an input (F3 also on a list)
-        ''' ("F1Pressed" …, Source = the control's List or name), and "ComboBoxPopulate" for a combo
+        ''' ("F1Pressed" …, Source = the control's List or name), F4 on an input ("SpecialKey"), and "ComboBoxPopulate" for a combo
         ''' box with a Source (Source = its SQL, Key = the value to select) so that the program
         ''' fills it (<see cref="AddComboSource"/>).
         ''' </summary>
@@ -90,8 +90,30 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"), a("From") & a("Target"), a("From") <> "", a("Edit"))
-                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Delete"))
+                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Deleted"))
+                ' A button group's buttons: <Button Name Label Event/> inside the control.
+                For Each b In c.Elements("Button")
+                    Dim btn As New Button With {.Name = CStr(b.Attribute("Name")), .Text = CStr(b.Attribute("Label")), .AutoSize = True}
+                    btn.Tag = btn.Name
+                    ctl.Controls.Add(btn)
+                    Wire(btn, If(b.Attribute("Event")?.Value, ""), "")
+                Next
+                ' A button's Items are the choices of its menu, each sent with its List as the code.
+                If TypeOf ctl Is Button AndAlso a("Items") <> "" Then AddButtonSubItems(ctl.Name, a("List"), a("Items").Split("|"c))
+                ' A multi-panel shows the root's record of the type its List names, and its changes go to the callback.
+                If TypeOf ctl Is nedMultiPanel Then
+                    CType(ctl, nedMultiPanel).Callback = callback
+                    Dim rec = If(RecordRoot > 0 AndAlso a("List") <> "", telroZo.Nucleus.NucleusApplication.NucleusApp.DBConn?.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE Root=@Root AND RecordType=@Type", "@Root", RecordRoot, "@Type", a("List")), Nothing)
+                    If rec IsNot Nothing AndAlso Not IsDBNull(rec) Then CType(ctl, nedMultiPanel).PopulatePanel(CStr(rec))
+                End If
+                ' An audiogram draws the rows of the list its List attribute names.
+                If TypeOf ctl Is Audiogramm AndAlso TypeOf GetControl(a("List"), False) Is nedListView Then CType(GetControl(a("List"), False), nedListView).AssignedCtl = ctl
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
+                If a("Editable").Equals("True", StringComparison.OrdinalIgnoreCase) AndAlso ListOf(ctl.Name) IsNot Nothing Then CType(ListOf(ctl.Name), nedListView).Editable = True
+                KeepInputRow(ListOf(ctl.Name))
+                ' A list's Delete is the message the list itself sends when Delete is pressed on a row.
+                Dim delMsg = a("Delete")
+                If delMsg <> "" AndAlso TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.Delete AndAlso CType(ctl, ListView).SelectedItems.Count > 0 Then _callback?.Invoke(ctl, New oEventArgs(delMsg, ctl, ctl.Name))
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
                 right = Math.Max(right, ctl.Right)
@@ -120,6 +142,9 @@ Namespace telroZo.Common.nedForms
                 Case "CheckBox" : ctl = New CheckBox With {.AutoSize = True}
                 Case "WebBrowser" : ctl = New WebBrowser With {.Size = New Size(600, 300)}
                 Case "Label" : ctl = New Label With {.AutoSize = True}
+                Case "ButtonGroup" : ctl = New Controls.nedButtonGroup With {.AutoSize = True, .WrapContents = False}
+                Case "Audiogram" : ctl = New Audiogramm
+                Case "MultiPanel" : ctl = New nedMultiPanel(name, items.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)) With {.Size = New Size(500, 120)}
                 Case "Button" : ctl = New Button With {.AutoSize = True}
                 Case "ListView"
                     Dim lv As New nedListView With {.View = View.Details, .FullRowSelect = True, .HideSelection = False, .Size = New Size(400, 120)}
@@ -128,12 +153,17 @@ Namespace telroZo.Common.nedForms
                             lv.Columns.Add(col, col, 100)
                         Next
                     End If
+                    ' Items gives the rows a new list starts with (their first column).
+                    For Each it In items.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                        lv.Items.Add(it)
+                    Next
                     lv.EnableSortOnColumnClick()
                     ctl = lv
                 Case "TableView"
                     Dim tv As New Controls.nedTableView With {.Size = New Size(400, 120)}
+                    ' A column is its record member's name, or "member=header".
                     For Each col In columns.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
-                        tv.TableControl.Columns.Add(col, col, 100)
+                        tv.TableControl.Columns.Add(col.Split("="c)(0), col.Split("="c).Last(), 100)
                     Next
                     ctl = tv
                 Case Else : ctl = New Controls.nedTextInput With {.Width = 200}
@@ -142,7 +172,7 @@ Namespace telroZo.Common.nedForms
             Return ctl
         End Function
 
-        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String, listName As String, fromList As Boolean, editMsg As String)
+        Private Sub Wire(ctl As Control, changeMsg As String, verifyMsg As String, Optional listName As String = "", Optional fromList As Boolean = False, Optional editMsg As String = "")
             If TypeOf ctl Is Button Then
                 ' A button may act on a list (a table: its rows' list): From="list" sends its Event as that list,
                 ' Target="list" with that list as the Target, e.g. to open or delete the list's selected row.
@@ -160,7 +190,6 @@ Namespace telroZo.Common.nedForms
             ' A list with an Edit message takes typing into its cells and sends the message as the list when a cell's typing ends.
             If TypeOf ctl Is nedListView AndAlso editMsg <> "" Then
                 CType(ctl, nedListView).Editable = True
-                CType(ctl, nedListView).AddEmptyRow()
                 AddHandler CType(ctl, nedListView).ItemEdited, Sub() _callback?.Invoke(ctl, New oEventArgs(editMsg, ctl, CStr(ctl.Tag)))
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
@@ -178,6 +207,12 @@ Namespace telroZo.Common.nedForms
             If TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.F3 Then Input_KeyDown(s, e)
             ' A label with an Event sends it when it is clicked (Target = the label).
             If TypeOf ctl Is Label AndAlso changeMsg <> "" Then AddHandler ctl.Click, Sub() Raise(changeMsg, ctl)
+            ' With a Verify a list's (or table's) cells can be edited, and the list itself sends the Verify when an edit ends.
+            Dim lst = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
+            If lst IsNot Nothing AndAlso verifyMsg <> "" Then
+                lst.Editable = True
+                AddHandler lst.ItemEdited, Sub() _callback?.Invoke(lst, New oEventArgs(verifyMsg, lst, ctl.Name))
+            End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
@@ -196,25 +231,31 @@ Namespace telroZo.Common.nedForms
         End Sub
 
         ''' <summary>
-        ''' A list with a Delete message: the Delete key takes the chosen row out and sends it, with the list as sender
+        ''' A list with a Deleted message: the Delete key takes the chosen row out and sends it, with the list as sender
         ''' (Source = its List or name).
         ''' </summary>
-        Private Sub WireList(lv As nedListView, deleteMsg As String)
-            If deleteMsg = "" Then Return
+        Private Sub WireList(lv As nedListView, deletedMsg As String)
+            If deletedMsg = "" Then Return
             AddHandler lv.KeyDown, Sub(s, e)
                                        If e.KeyCode <> Keys.Delete OrElse lv.SelectedItems.Count = 0 OrElse _readOnly Then Return
                                        lv.Items.Remove(lv.SelectedItems(0))
                                        HasChanged = True
-                                       _callback?.Invoke(lv, New oEventArgs(deleteMsg, lv, CStr(lv.Tag)))
+                                       _callback?.Invoke(lv, New oEventArgs(deletedMsg, lv, CStr(lv.Tag)))
                                    End Sub
         End Sub
 
         Private Sub Input_KeyDown(sender As Object, e As KeyEventArgs)
             Dim msg As String = Nothing
             Select Case e.KeyCode
-                Case Keys.F1 : msg = If(e.Alt, "AltF1Pressed", "F1Pressed")
-                Case Keys.F2 : msg = "F2Pressed"
-                Case Keys.F3 : msg = "F3Pressed"
+                Case Keys.F1
+                    msg = If(e.Alt, "AltF1Pressed", "F1Pressed")
+                Case Keys.F2
+                    msg = "F2Pressed"
+                Case Keys.F3
+                    msg = "F3Pressed"
+                Case Keys.F4
+                    ' The special key: a change of a field that is locked on a saved card (a TAJ number, a date).
+                    msg = "SpecialKey"
             End Select
             If msg Is Nothing Then Return
             e.Handled = True
@@ -283,8 +324,26 @@ Namespace telroZo.Common.nedForms
         ''' <summary>The inputs whose values are saved: named ones whose name does not start with "_".</summary>
         Private Function ValueControls() As IEnumerable(Of Control)
             Return Controls.Cast(Of Control)().Where(Function(c) c.Name <> "" AndAlso Not c.Name.StartsWith("_") AndAlso
-                (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView))
+                (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView OrElse TypeOf c Is Controls.nedTableView))
         End Function
+
+        ''' <summary>True when nothing is entered: every saved input is empty, unticked or a list without rows.</summary>
+        Public ReadOnly Property IsEmpty As Boolean
+            Get
+                Return ValueControls().All(Function(c) If(ListOf(c.Name) IsNot Nothing, Not ListOf(c.Name).Items.Cast(Of ListViewItem)().Any(AddressOf HasText), GetControlValue(c.Name).Trim() = "" OrElse GetControlValue(c.Name) = "False"))
+            End Get
+        End Property
+
+        ''' <summary>True when a row of a list holds any text (an editable list's empty input row holds none).</summary>
+        Private Shared Function HasText(it As ListViewItem) As Boolean
+            Return it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Any(Function(s) s.Text.Trim() <> "")
+        End Function
+
+        ''' <summary>An editable list keeps an empty row at its end, where a new entry is typed.</summary>
+        Private Shared Sub KeepInputRow(lv As ListView)
+            Dim nlv = TryCast(lv, nedListView)
+            If nlv IsNot Nothing AndAlso nlv.Editable AndAlso (nlv.Items.Count = 0 OrElse HasText(nlv.Items(nlv.Items.Count - 1))) Then nlv.AddEmptyRow()
+        End Sub
 
         ''' <summary>The key of a list column: its Name, else its header text.</summary>
         Private Shared Function ColumnKey(col As ColumnHeader) As String
@@ -301,11 +360,10 @@ Namespace telroZo.Common.nedForms
         Public Function CreateXML() As String
             Dim rec As New XElement("Record")
             For Each c In ValueControls()
-                If TypeOf c Is ListView Then
-                    Dim lv = CType(c, ListView)
+                If ListOf(c.Name) IsNot Nothing Then
+                    Dim lv = ListOf(c.Name)
                     Dim list As New XElement("List", New XAttribute("Name", c.Name))
-                    For Each it As ListViewItem In lv.Items
-                        If TypeOf lv Is nedListView AndAlso CType(lv, nedListView).Editable AndAlso CType(lv, nedListView).IsEmptyRow(it.Index) Then Continue For
+                    For Each it As ListViewItem In lv.Items.Cast(Of ListViewItem)().Where(AddressOf HasText)
                         Dim li As New XElement("ListItem")
                         For i = 0 To Math.Min(lv.Columns.Count, it.SubItems.Count) - 1
                             Dim key = XmlConvert.EncodeLocalName(ColumnKey(lv.Columns(i)))
@@ -338,11 +396,11 @@ Namespace telroZo.Common.nedForms
             DataXML = xml
             _loading = True
             For Each c In ValueControls().ToList()
-                If TypeOf c Is ListView Then
+                If ListOf(c.Name) IsNot Nothing Then
                     Dim list = rec.Elements("List").FirstOrDefault(Function(l) CStr(l.Attribute("Name")) = c.Name)
                     If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
                     ' An editable list keeps an empty row at its end to type a new entry into.
-                    If list IsNot Nothing AndAlso TypeOf c Is nedListView AndAlso CType(c, nedListView).Editable Then CType(c, nedListView).AddEmptyRow()
+                    If list IsNot Nothing Then KeepInputRow(ListOf(c.Name))
                 Else
                     Dim a = rec.Attribute(c.Name)
                     Dim code = rec.Attribute("_" & c.Name)

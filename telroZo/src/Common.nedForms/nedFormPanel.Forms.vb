@@ -208,10 +208,10 @@ Namespace telroZo.Common.nedForms
             ' A label with an Event sends it when it is clicked (Target = the label).
             If TypeOf ctl Is Label AndAlso changeMsg <> "" Then AddHandler ctl.Click, Sub() Raise(changeMsg, ctl)
             ' With a Verify a list's (or table's) cells can be edited, and the list itself sends the Verify when an edit ends.
-            Dim lst = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
-            If lst IsNot Nothing AndAlso verifyMsg <> "" Then
-                lst.Editable = True
-                AddHandler lst.ItemEdited, Sub() _callback?.Invoke(lst, New oEventArgs(verifyMsg, lst, ctl.Name))
+            Dim edited = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
+            If edited IsNot Nothing AndAlso verifyMsg <> "" Then
+                edited.Editable = True
+                AddHandler edited.ItemEdited, Sub() _callback?.Invoke(edited, New oEventArgs(verifyMsg, edited, ctl.Name))
             End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then

@@ -1,34 +1,110 @@
 ''' <summary>The check of a front-end's start, shared by the GP and MD tests.</summary>
 Friend Module StartupCheck
 
-    ''' <summary>Starts the exe for practice 97 on a new database and checks that it opened the database and then kept waiting.</summary>
-    Friend Sub StartsAndWaitsAtTheLicenceCheck(exe As String, folder As String, switch As String)
+    ''' <summary>
+    ''' Starts the exe for practice 97 on a new database, as the README does, checks that it opened the database
+    ''' and stopped at the licence check, and answers it as a user on the test's X display (xdotool): OK on the
+    ''' warning and Mégsem on the settings dialog, which ends the program. On a <paramref name="firstRun"/> there
+    ''' is no configuration: the user closes the first-run warning, enters the database in the settings dialog
+    ''' (SQL Server, the folder and the name, Csatlakozás, OK), which writes the configuration, and the program
+    ''' goes on to the licence check; the next start reads that configuration.
+    ''' </summary>
+    Friend Sub StartsAndWaitsAtTheLicenceCheck(exe As String, folder As String, switch As String, Optional firstRun As Boolean = False)
         Dim dir = Path.Combine(Path.GetTempPath(), $"nucleus-start-{Guid.NewGuid():N}")
         Directory.CreateDirectory(dir)
         Dim appData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "telroZo", "Nucleus", folder)
         Directory.CreateDirectory(appData)
         Dim config = Path.Combine(appData, "97.config")
-        File.WriteAllText(config, $"<NucleusConfig><DBInst>{dir}|praxis</DBInst></NucleusConfig>")
-        Dim psi As New ProcessStartInfo("mono", $"""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)}"" /praxis=97 {switch}") With {.UseShellExecute = False}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        If firstRun Then File.Delete(config) Else File.WriteAllText(config, $"<NucleusConfig><DBInst>{dir}|praxis</DBInst></NucleusConfig>")
         Dim db = Path.Combine(dir, "praxis")
-        Using p = Process.Start(psi)
-            Try
-                Dim deadline = Date.Now.AddSeconds(40)
-                While Not File.Exists(db) AndAlso Date.Now < deadline AndAlso Not p.HasExited
-                    Threading.Thread.Sleep(200)
-                End While
-                Assert.True(File.Exists(db), "the program did not open its database")
-                Threading.Thread.Sleep(3000)
-                Assert.False(p.HasExited, "the program ended instead of waiting at the licence check")
-            Finally
-                If Not p.HasExited Then p.Kill()
-                File.Delete(config)
-            End Try
-        End Using
+        Try
+            For Each first In If(firstRun, {True, False}, {False})
+                Dim psi As New ProcessStartInfo("mono", $"""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)}"" /praxis=97 {switch}") With {.UseShellExecute = False}
+                psi.EnvironmentVariables("MONO_IOMAP") = "all"
+                Using p = Process.Start(psi)
+                    Try
+                        If first Then
+                            Warning(p)
+                            ' The dialog comes before the splash screen, as a window manager brings a clicked window.
+                            For Each w In WaitWindows(p, "sok$", 1)
+                                X("xdotool", "windowraise " & w)
+                            Next
+                            Dim shown = WaitWindows(p, "", 1).Length
+                            Click(p, "pusa:$", 200, 5)
+                            WaitWindows(p, "", shown + 1)
+                            Click(p, "pusa:$", 200, 60)
+                            Click(p, "szerver neve:$", 200, 5)
+                            X("xdotool", $"type --delay 20 ""{dir}""")
+                            Click(p, "zis  neve:$", 200, 5)
+                            X("xdotool", "type --delay 20 praxis")
+                            Click(p, "^Csatl.*hoz$", 20, 10)
+                            Warning(p)
+                            Click(p, "^OK$", 10, 10)
+                        End If
+                        Warning(p)
+                        Assert.True(File.Exists(db), "the program did not open its database")
+                        Click(p, "gsem$", 10, 10)
+                        Assert.True(p.WaitForExit(20000), "Mégsem on the licence's settings dialog did not end the program")
+                    Finally
+                        If Not p.HasExited Then p.Kill()
+                    End Try
+                End Using
+                If first Then Assert.Contains($"<DBInst>{dir}|praxis</DBInst>", File.ReadAllText(config))
+            Next
+        Finally
+            File.Delete(config)
+        End Try
         Dim app = NucleusApplication.NucleusApp
         Assert.True(app.DBConnect("4.0", db, ""), app.DBConnectError)
         Assert.NotNull(app.DBConn.RunSqlToTable("SELECT ConfigPar FROM Config"))
     End Sub
+
+    ''' <summary>Waits for a message box over the program's window (two OK buttons on screen) and answers it with Enter.</summary>
+    Private Sub Warning(p As Process)
+        WaitWindows(p, "^OK$", 2)
+        X("xdotool", "key Return")
+        Dim deadline = Date.Now.AddSeconds(20)
+        While XWindows("^OK$").Length > 1 AndAlso Date.Now < deadline
+            Threading.Thread.Sleep(100)
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' The visible windows whose name matches the pattern: under Mono every control is a window named by its
+    ''' text (xdotool reads the names as Latin-1, so the patterns use their ASCII letters).
+    ''' </summary>
+    Private Function XWindows(pattern As String) As String()
+        Return X("xdotool", $"search --onlyvisible --name ""{pattern}""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    ''' <summary>Waits until that many windows match while the program runs (40 s at most), and returns them.</summary>
+    Private Function WaitWindows(p As Process, pattern As String, count As Integer) As String()
+        Dim deadline = Date.Now.AddSeconds(40)
+        Dim found = XWindows(pattern)
+        While found.Length < count
+            Assert.False(p.HasExited, $"the program ended while waiting for {count} windows {pattern}")
+            Assert.True(Date.Now < deadline, $"no {count} windows named ""{pattern}"" on screen (a window that does not answer)")
+            Threading.Thread.Sleep(200)
+            found = XWindows(pattern)
+        End While
+        Return found
+    End Function
+
+    ''' <summary>Clicks at (dx, dy) from the top left corner of the first window that matches.</summary>
+    Private Sub Click(p As Process, pattern As String, dx As Integer, dy As Integer)
+        Dim info = X("xwininfo", "-id " & WaitWindows(p, pattern, 1).First())
+        Dim at = Function(corner As String) CInt(Text.RegularExpressions.Regex.Match(info, $"Absolute upper-left {corner}:\s+(-?\d+)").Groups(1).Value)
+        X("xdotool", $"mousemove --sync {at("X") + dx} {at("Y") + dy} click 1")
+    End Sub
+
+    ''' <summary>Runs an X tool on the test's display and returns what it wrote.</summary>
+    Private Function X(tool As String, args As String) As String
+        Dim psi As New ProcessStartInfo(tool, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return out
+        End Using
+    End Function
 
 End Module

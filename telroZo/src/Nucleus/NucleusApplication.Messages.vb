@@ -20,14 +20,32 @@ Namespace telroZo.Nucleus
             Return WebUtility.HtmlDecode(s).Trim(ControlChars.Cr, ControlChars.Lf)
         End Function
 
+        ''' <summary>
+        ''' The window that a message is shown over: the owner control's form. A form that is not a dialog
+        ''' yet (shown only to own the message, then hidden and opened as a dialog, as the settings dialogs'
+        ''' ShowDialogMsg does) is enabled when it comes back as a dialog: Mono's ShowDialog disables every
+        ''' form that was loaded before, the dialog itself too, and leaves it grey for good.
+        ''' </summary>
         Private Shared Function OwnerOf(owner As Object) As IWin32Window
             Dim c = TryCast(owner, Control)
             If c IsNot Nothing Then
                 If c.IsDisposed OrElse Not c.IsHandleCreated Then Return Nothing
-                Return If(CType(c.FindForm(), IWin32Window), c)
+                Dim f = c.FindForm()
+                If f IsNot Nothing AndAlso Not f.Modal Then
+                    RemoveHandler f.VisibleChanged, AddressOf EnableAsDialog
+                    AddHandler f.VisibleChanged, AddressOf EnableAsDialog
+                End If
+                Return If(CType(f, IWin32Window), c)
             End If
             Return TryCast(owner, IWin32Window)
         End Function
+
+        Private Shared Sub EnableAsDialog(sender As Object, e As EventArgs)
+            Dim f = CType(sender, Form)
+            If Not f.Visible OrElse Not f.Modal Then Return
+            RemoveHandler f.VisibleChanged, AddressOf EnableAsDialog
+            f.Enabled = True
+        End Sub
 
         Private Shared Function Box(owner As Object, msg As String, title As String, buttons As MessageBoxButtons, icon As MessageBoxIcon) As DialogResult
             Dim w = OwnerOf(owner)

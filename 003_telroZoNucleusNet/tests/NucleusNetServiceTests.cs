@@ -58,16 +58,33 @@ namespace NucleusNetService.Tests
     }
 
     [Fact]
-    public void EESZTTechnicalUserLogsInAtStart()
+    public void EESZTTechnicalUserLogsInAgainAndSendsTheInterfaceRows()
     {
-      using (var eeszt = new EESZTStandIn.EESZTServer(0, "TECHUSER", "Technikai felhasználó"))
+      // EESZT is down at the start (nothing answers at its address yet), so the first login fails.
+      int port = FreePort();
       using (var run = new ServiceRun($"('NucleusNETEnabled','true','LocalService',{FreePort()})", "('EESZTTechUser','active',NULL,NULL)",
-        "('TechUser','TECHUSER',NULL,NULL)", $"('EESZTURL','http://127.0.0.1:{eeszt.Port}/',NULL,NULL)"))
+        "('TechUser','TECHUSER',NULL,NULL)", $"('EESZTURL','http://127.0.0.1:{port}/',NULL,NULL)", "('Jaroka','true',NULL,NULL)"))
       {
+        // The outpatient system writes a care event and a document into the interface database EESZT on the practice's server.
+        run.Interface("CREATE TABLE Esemenyek (ID INT IDENTITY(1,1) PRIMARY KEY, RefID BIGINT NOT NULL, Praxis INT NULL, Szinkronizalva DATETIME NULL)");
+        run.Interface("CREATE TABLE Dokumentumok (ID INT IDENTITY(1,1) PRIMARY KEY, RefID BIGINT NOT NULL, Praxis INT NULL, ImgID BIGINT NOT NULL, Szinkronizalva DATETIME NULL)");
+        run.Interface("INSERT INTO Esemenyek (RefID, Praxis) VALUES (4711, 1)");
+        run.Interface("INSERT INTO Dokumentumok (RefID, Praxis, ImgID) VALUES (4712, 1, 88)");
         run.Start();
-        Assert.StartsWith("Technikai user bejelentkezve: ", run.WaitFor("Technikai user"));
+        Assert.StartsWith("Sikertelen technikai user (TECHUSER) bejelentkezés", run.WaitFor("technikai user ("));
         Assert.Equal("EESZT technikai user funkciók inicializálva.", run.WaitFor("EESZT technikai"));
-        run.Stop();
+        using (var eeszt = new EESZTStandIn.EESZTServer(port, "TECHUSER", "Technikai felhasználó"))
+        {
+          // The 3-minute tick queues the new rows, logs the technical user in again and sends the queue.
+          Assert.NotNull(run.WaitFor("Új interfész események"));
+          Assert.Equal("Technikai user bejelentkezve: TECHUSER - Technikai felhasználó", run.WaitFor("Technikai user bejelentkezve"));
+          Assert.NotNull(run.WaitFor("EESZT kommunikációs feldolgozó indítása"));
+          for (int i = 0; i < 100 && eeszt.Submissions.Count < 2; i++) System.Threading.Thread.Sleep(200);
+          run.Stop();
+          Assert.Equal(new[] { "KS 4711 0", "ES 4712 88" }, eeszt.Submissions.Select(t => $"{t.Attribute("Type").Value} {t.Attribute("RefID").Value} {t.Attribute("ImgID").Value}"));
+          Assert.Equal(0L, Convert.ToInt64(run.Scalar("SELECT COUNT(*) FROM EESZT.dbo.Esemenyek WHERE Szinkronizalva IS NULL")));
+          Assert.Equal(2L, Convert.ToInt64(run.Scalar("SELECT COUNT(*) FROM EESZTTasks WHERE Status=1")));
+        }
       }
     }
 
@@ -132,6 +149,7 @@ namespace NucleusNetService.Tests
       readonly string name = "test" + Guid.NewGuid().ToString("N").Substring(0, 8);
       readonly string folder, server;
       Process service;
+      System.Threading.Tasks.Task<string> reading;
 
       public ServiceRun(params string[] configRows)
       {
@@ -145,6 +163,13 @@ namespace NucleusNetService.Tests
       }
 
       public void Sql(string sql) => Db(db => Assert.True(db.RunSqlCmd(sql), db.LastError));
+
+      /// <summary>Runs SQL in the database EESZT of the practice's server, as the outpatient system writes its interface.</summary>
+      public void Interface(string sql)
+      {
+        using (var db = new telroZo.DBConn.DBClient(telroZo.Nucleus.Common.DBTypes.SqlServer, "System.Data.SqlClient", $"Data Source={server};Initial Catalog=EESZT"))
+          Assert.True(db.Open() && db.RunSqlCmd(sql), db.LastError);
+      }
       public object Scalar(string sql) { object v = null; Db(db => v = db.RunScalarQry(sql)); return v; }
 
       void Db(Action<telroZo.Nucleus.Common.DBConnection.NucleusDBConn> work)
@@ -166,11 +191,21 @@ namespace NucleusNetService.Tests
         service = Process.Start(psi);
       }
 
-      /// <summary>The first line of the console output that holds the text (Nothing at its end).</summary>
+      /// <summary>
+      /// The first line of the console output that holds the text (null at its end, or when none came in 4 minutes:
+      /// a tick of the EESZT timer comes every 3).
+      /// </summary>
       public string WaitFor(string text)
       {
+        DateTime until = DateTime.Now.AddMinutes(4);
         string line;
-        do { line = service.StandardOutput.ReadLine(); } while (line != null && !line.Contains(text));
+        do
+        {
+          reading = reading ?? service.StandardOutput.ReadLineAsync();
+          if (!reading.Wait(until > DateTime.Now ? until - DateTime.Now : TimeSpan.Zero)) return null;
+          line = reading.Result;
+          reading = null;
+        } while (line != null && !line.Contains(text));
         return line;
       }
 

@@ -33,7 +33,8 @@ Namespace SqlServerCe
     ''' <summary>
     ''' A connection to a database file. "Data Source=file" opens that file (SQL Server Compact);
     ''' "Data Source=server;Initial Catalog=database" opens the file database in the folder server,
-    ''' AttachDBFilename=file the given file. A missing file is made.
+    ''' AttachDBFilename=file the given file. A missing file is made. Another database of the same
+    ''' server (X.dbo.T) is the file X in the same folder (<see cref="Attach"/>).
     ''' </summary>
     Public Class CeConnection
         Inherits DbConnection
@@ -126,6 +127,23 @@ Namespace SqlServerCe
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then Inner.Dispose()
             MyBase.Dispose(disposing)
+        End Sub
+
+        ''' <summary>
+        ''' Attaches the database <paramref name="name"/> of the same server, the file of that name in this database's
+        ''' folder, under its name (SQLite's ATTACH), unless it is attached already or there is no such file.
+        ''' </summary>
+        Friend Sub Attach(name As String)
+            Dim f = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(FileName)), name)
+            Using cmd = Inner.CreateCommand()
+                cmd.CommandText = "SELECT COUNT(*) FROM pragma_database_list WHERE name=@n COLLATE NOCASE"
+                cmd.Parameters.AddWithValue("@n", name)
+                If CLng(cmd.ExecuteScalar()) > 0 OrElse Not File.Exists(f) Then Return
+                cmd.CommandText = $"ATTACH DATABASE @f AS ""{name}"""
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@f", f)
+                cmd.ExecuteNonQuery()
+            End Using
         End Sub
 
         ''' <summary>The datetime columns of each table (and view), for comparing date literals with them.</summary>

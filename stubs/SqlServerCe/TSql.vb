@@ -9,7 +9,7 @@ Namespace SqlServerCe
     ''' <summary>
     ''' The T-SQL to SQLite translation: string literals are set aside, the rest is rewritten with
     ''' a list of patterns (TOP, ISNULL, DATEADD units, CONVERT, + between strings, IDENTITY,
-    ''' filegroups, …), then the literals come back, date literals compared with datetime columns
+    ''' filegroups, …; another database's X.dbo.T is attached and read as X.T), then the literals come back, date literals compared with datetime columns
     ''' in the stored form (yyyy-MM-dd HH:mm:ss).
     ''' </summary>
     Friend Module TSql
@@ -88,6 +88,10 @@ Namespace SqlServerCe
                     lits.Add(If(m.Value.StartsWith("N", StringComparison.OrdinalIgnoreCase), m.Value.Substring(1), m.Value))
                     Return Mark & (lits.Count - 1).ToString() & Mark
                 End Function)
+            ' X.dbo.T is the table T of the database X on the same server: the file X beside this one.
+            For Each m As Match In Regex.Matches(s, "\b(\w+)\.dbo\.", Opt)
+                conn.Attach(m.Groups(1).Value)
+            Next
             For Each r In Rules
                 s = r.Item1.Replace(s, r.Item2)
             Next

@@ -4,7 +4,7 @@ Imports telroZo.Nucleus.Common.Net
 Imports Xunit
 
 ''' <summary>
-''' The Nucleus NET listener on a free port of this machine: the status request and its log entry,
+''' The Nucleus NET listener on a free port of this machine: the status request and each request's log entry,
 ''' an unknown path, stopping; with SSL and no certificate it refuses, or falls back to HTTP on port + 1.
 ''' </summary>
 Public Class NucleusNetTests
@@ -17,12 +17,14 @@ Public Class NucleusNetTests
         Return p
     End Function
 
+    ''' <summary>A GET as a client that closes its connection after the answer.</summary>
     Private Shared Function GetText(url As String, ByRef status As Integer) As String
         Try
-            Using wc As New WebClient With {.Encoding = Text.Encoding.UTF8}
-                Dim s = wc.DownloadString(url)
+            Dim req = CType(WebRequest.Create(url), HttpWebRequest)
+            req.KeepAlive = False
+            Using resp = req.GetResponse(), r As New IO.StreamReader(resp.GetResponseStream(), Text.Encoding.UTF8)
                 status = 200
-                Return s
+                Return r.ReadToEnd()
             End Using
         Catch ex As WebException When ex.Response IsNot Nothing
             status = CInt(CType(ex.Response, HttpWebResponse).StatusCode)
@@ -52,8 +54,9 @@ Public Class NucleusNetTests
             GetText($"http://127.0.0.1:{port}/valami", status)
             Assert.Equal(404, status)
 
+            ' Each request is logged with its line, though its answer and connection are closed before the log.
             Threading.SpinWait.SpinUntil(Function() logged.Count >= 2, 5000)
-            Assert.Equal("GET /status (127.0.0.1)", logged(0).Message)
+            Assert.Equal({"GET /status (127.0.0.1)", "GET /valami (127.0.0.1)"}, logged.Select(Function(e) e.Message))
             Assert.Equal("200 OK", logged(0).HTTPResponse)
             Assert.Equal("404 Not Found", logged(1).HTTPResponse)
 

@@ -162,8 +162,9 @@ Namespace telroZo.Nucleus.Common.Net
             ctx.Response.ContentLength64 = body.Length
             ctx.Response.OutputStream.Write(body, 0, body.Length)
             Dim status As String = ctx.Response.StatusCode.ToString & If(ctx.Response.StatusCode = 200, " OK", " Not Found")
+            Dim line As String = req.HttpMethod & " " & req.Url.PathAndQuery & " (" & req.RemoteEndPoint.Address.ToString & ")"
             ctx.Response.Close()
-            RaiseEvent Logging(Me, New NetEventArgs(req.HttpMethod & " " & req.Url.PathAndQuery & " (" & req.RemoteEndPoint.Address.ToString & ")", status))
+            RaiseEvent Logging(Me, New NetEventArgs(line, status))
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -62,7 +62,7 @@ Namespace telroZo.Nucleus.EESZT
         ''' <summary>SigningCert is a signing certificate rather than the RSA client key.</summary>
         Public ReadOnly Property UseSigningCert As Boolean
 
-        ''' <summary>The identifier of the logged-in EESZT user ("" before login).</summary>
+        ''' <summary>The identifier of the logged-in EESZT user, or of the user a login was last tried with ("" before any).</summary>
         Public Property SAMLUserID As String = ""
         ''' <summary>The name of the logged-in EESZT user.</summary>
         Public Property SAMLUserName As String = ""
@@ -129,10 +129,11 @@ Namespace telroZo.Nucleus.EESZT
         ''' <summary>
         ''' Logs <paramref name="user"/> in and keeps the SAML ticket (SAMLUserID, SAMLUserName,
         ''' expiry). False with the reason in <paramref name="err"/> when EESZT refuses it or does
-        ''' not answer.
+        ''' not answer; SAMLUserID then keeps the user tried, whom a renewal logs in again.
         ''' </summary>
         Public Function Login(user As String, <Out> ByRef err As String) As Boolean
             err = ""
+            SAMLUserID = user
             Dim url = BaseURL()
             If url = "" Then
                 err = "Az EESZT címe (EESZTURL) nincs beállítva."

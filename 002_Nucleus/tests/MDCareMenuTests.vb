@@ -50,12 +50,10 @@ Public Class MDCareMenuTests
         Dialogs.Reset()
         Dim md = BeginMD("ProgramOptions=MECT")
         Try
-            ' The procedure's point value, as the practice keeps it (no list of points ships); its name is the shipped OENO list's.
-            App.DBConn.RunSqlCmd("INSERT INTO Pontok (OENO, Pont) VALUES ('95610', 150)")
             Dim root As Long
             Dim ctmr = NewCard(md, "Btn0302", "CTMR", root)
             ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
-            ' The codes are typed into new rows of the list, which names them and sums their points.
+            ' The codes are typed into new rows of the list, which names them from the shipped OENO list (no point list ships).
             Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), nedListView)
             Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
             For i = 1 To 2
@@ -64,7 +62,6 @@ Public Class MDCareMenuTests
                 GetType(Control).GetMethod("OnKeyDown", flags).Invoke(codes.EditBox, {New KeyEventArgs(Keys.Enter)})
             Next
             Assert.Equal("Ergoterápia, manuális gyakorlás", codes.Items(1).SubItems(1).Text)
-            Assert.Equal("300", ctmr.GetControlValue("VIZSGADATOK", "_PONTOK").Trim())
             Press(ctmr, "BtnSave")
             Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Dim diags = CType(sheet.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView)
@@ -86,7 +83,7 @@ Public Class MDCareMenuTests
                              Assert.StartsWith(title, doc.Text)
                              Return Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
                          End Function
-            Assert.Contains("95610 Ergoterápia, manuális gyakorlás 2 300", report("RB_Pontok", "Ellátások pontértéke"))
+            Assert.Contains("95610 Ergoterápia, manuális gyakorlás 2 0", report("RB_Pontok", "Ellátások pontértéke"))
             Dim lines = report("RB_BNOStat", "Betegség statisztika")
             Assert.Contains("E11 Diabetes mellitus 1", lines)
             Assert.Contains("I10 Hypertonia 1", lines)

@@ -95,13 +95,16 @@ Public Class GPAdminCareTests
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        Dialogs.Answer(Sub(f)
-                           For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
-                               f.Controls(fld.Item1).Text = fld.Item2
-                           Next
-                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
-                       End Sub)
-        Press(sheet, "UjAkutGyszer")
+        Dim prescribe = Sub()
+                            Dialogs.Answer(Sub(f)
+                                               For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                                                   f.Controls(fld.Item1).Text = fld.Item2
+                                               Next
+                                               f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
+                                           End Sub)
+                            Press(sheet, "UjAkutGyszer")
+                        End Sub
+        prescribe()
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
         Assert.Contains("ALGOPYRIN", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
@@ -109,7 +112,8 @@ Public Class GPAdminCareTests
         Dim since = Date.Now
         Press(sheet, "PrintRcpt")
         PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "ALGOPYRIN 500 MG TABLETTA", "S.: 3x1")
-        ' The prescription is sent as an eRecept from the sheet's prescription buttons.
+        ' The printed prescription is issued; the next one written is sent as an eRecept from the sheet's prescription buttons.
+        prescribe()
         Using s = SignedIn(gp.MainMenu, MintaMaria)
             Press(sheet, "ESend")
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))

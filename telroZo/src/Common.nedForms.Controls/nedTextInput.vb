@@ -4,7 +4,7 @@ Namespace telroZo.Common.nedForms.Controls
 
     ''' <summary>
     ''' The text input of the forms: a TextBox that, for a date field, refuses a date earlier
-    ''' than <see cref="LowValue"/> when it is left.
+    ''' than <see cref="LowValue"/> when it is left, and with a <see cref="Mask"/> keeps a fixed form.
     ''' </summary>
     Partial Public Class nedTextInput
         Inherits TextBox
@@ -20,6 +20,55 @@ Namespace telroZo.Common.nedForms.Controls
                 Return Not If(Text, "").Any(Function(c) Char.IsLetterOrDigit(c))
             End Get
         End Property
+
+        Private _mask As System.ComponentModel.MaskedTextProvider
+
+        ''' <summary>The fixed form of the input (a MaskedTextBox mask such as "999/999"): its text always holds every position, blanks for the empty ones.</summary>
+        Public Property Mask As String
+            Get
+                Return _mask?.Mask
+            End Get
+            Set(value As String)
+                _mask = New System.ComponentModel.MaskedTextProvider(value, Globalization.CultureInfo.CurrentCulture) With {.PromptChar = " "c}
+                Text = _mask.ToString(True, True)
+            End Set
+        End Property
+
+        ''' <summary>With a <see cref="Mask"/> the text is put into its fixed form: each character in its place, one that does not fit is left out.</summary>
+        Protected Overrides Sub OnTextChanged(e As EventArgs)
+            If _mask IsNot Nothing Then
+                Dim pos = 0
+                _mask.Clear()
+                For Each c In Text
+                    If pos >= _mask.Length Then Exit For
+                    ' A sign in a literal's place stands for it (the culture's separator or another).
+                    If Not _mask.IsEditPosition(pos) AndAlso Not Char.IsLetterOrDigit(c) Then pos += 1 : Continue For
+                    pos = _mask.FindEditPositionFrom(pos, True)
+                    If pos < 0 Then Exit For
+                    If c = " "c OrElse _mask.Replace(c, pos) Then pos += 1
+                Next
+                If Text <> _mask.ToString(True, True) Then
+                    Dim at = SelectionStart
+                    Text = _mask.ToString(True, True)           ' its own change follows
+                    SelectionStart = at
+                    Return
+                End If
+            End If
+            MyBase.OnTextChanged(e)
+        End Sub
+
+        ''' <summary>With a <see cref="Mask"/> a typed character takes the place of the one at the caret, a backspace blanks the one before it.</summary>
+        Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
+            If _mask IsNot Nothing AndAlso (Not Char.IsControl(e.KeyChar) OrElse e.KeyChar = ChrW(8)) Then
+                e.Handled = True
+                Dim back = e.KeyChar = ChrW(8)
+                Dim pos = _mask.FindEditPositionFrom(If(back, SelectionStart - 1, SelectionStart), Not back)
+                If pos < 0 OrElse Not _mask.Replace(If(back, " "c, e.KeyChar), pos) Then Return
+                Text = _mask.ToString(True, True)
+                SelectionStart = If(back, pos, pos + 1)
+            End If
+            MyBase.OnKeyPress(e)
+        End Sub
 
         Protected Overrides Sub OnValidating(e As System.ComponentModel.CancelEventArgs)
             If (Modified OrElse ForceValidateOnLeave) AndAlso LowValue <> Date.MinValue Then

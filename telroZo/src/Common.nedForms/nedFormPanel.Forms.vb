@@ -68,7 +68,7 @@ Namespace telroZo.Common.nedForms
                 Dim a = Function(n As String) If(c.Attribute(n)?.Value, "")
                 Dim ctl = MakeControl(a("Type"), a("Name"), a("Items"), a("Columns"))
                 ' A Mask gives the input a fixed form ("000/000"): its text always holds every position, blanks for the empty ones.
-                If a("Mask") <> "" Then ctl = New MaskedTextBox With {.Name = a("Name"), .Width = 200, .Mask = a("Mask"), .PromptChar = " "c, .TextMaskFormat = MaskFormat.IncludePromptAndLiterals}
+                If a("Mask") <> "" Then CType(ctl, Controls.nedTextInput).Mask = a("Mask")
                 Dim x = If(a("X") = "", 4, CInt(a("X")))
                 Dim cy = If(a("Y") = "", y, CInt(a("Y")))
                 If a("Label") = "" Then

@@ -63,6 +63,15 @@ Public Class GPAdminCareTests
         Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
         Assert.Contains("VERNYOMAS=""130/85""", vitals)
         Assert.Contains($"BMI=""{bmi}""", vitals)
+        ' The status page ranks a height and an infant's weight (in grams) in the growth reference (CalcPE).
+        App.DBConn.RunSqlCmd("INSERT INTO PERCENTIL VALUES ('L', 'H', 0, 150, 155, 160, 165, 170, 175, 180)")
+        App.DBConn.RunSqlCmd("INSERT INTO PERCENTIL VALUES ('L', 'T', 0, 2, 2.5, 3, 3.5, 4, 4.5, 5)")
+        Press(sheet, "AddStat")
+        With CType(sheet.Controls.Find("ALAPSTATUSZ", True).Single(), nedFormPanel)
+            .SetControlValue("MAGASSAG", "172")
+            .SetControlValue("TSULY", "3250")
+            Assert.Equal({"75-90", "25-50"}, { .GetControlValue("PE_TH"), .GetControlValue("PE_TS")})
+        End With
         ' F3 on a measured value charts it over the visits; a diagnosis joins the chronic diseases.
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
         Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
@@ -95,13 +104,16 @@ Public Class GPAdminCareTests
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        Dialogs.Answer(Sub(f)
-                           For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
-                               f.Controls(fld.Item1).Text = fld.Item2
-                           Next
-                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
-                       End Sub)
-        Press(sheet, "UjAkutGyszer")
+        Dim prescribe = Sub()
+                            Dialogs.Answer(Sub(f)
+                                               For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                                                   f.Controls(fld.Item1).Text = fld.Item2
+                                               Next
+                                               f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
+                                           End Sub)
+                            Press(sheet, "UjAkutGyszer")
+                        End Sub
+        prescribe()
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
         Assert.Contains("ALGOPYRIN", App.DBConn.GetDataXML($"ID={rec}"))
         Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
@@ -109,11 +121,30 @@ Public Class GPAdminCareTests
         Dim since = Date.Now
         Press(sheet, "PrintRcpt")
         PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "ALGOPYRIN 500 MG TABLETTA", "S.: 3x1")
-        ' The prescription is sent as an eRecept from the sheet's prescription buttons.
+        ' The next prescription (a printed one is given out) is sent as an eRecept from the sheet's prescription buttons.
+        prescribe()
         Using s = SignedIn(gp.MainMenu, MintaMaria)
             Press(sheet, "ESend")
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
         End Using
+        ' A narcotic prescription from the sheet's templates (KBSZ_CHG): the series letter and the number after the last
+        ' complete its value code, and the letter brings the data of the last one of the series.
+        For Each drug In {"MORPHINUM", ""}
+            PickTemplate("Kábítószer rendelvény")
+            Press(sheet, "UjIrat")
+            Dim kr = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+            kr.Controls.Find("BETU", True).Single().Text = "A"
+            If drug = "" Then
+                Assert.Equal("MORPHINUM", kr.GetReportElement("KABSZER").Text)
+                Assert.EndsWith($"-A-{Today:yy}-02", kr.GetReportElement("ERT_KOD").Text)
+            Else
+                kr.Controls.Find("SSZ", True).Single().Text = "x"          ' not a number: counts as 0
+                Assert.EndsWith($"-A-{Today:yy}-01", kr.GetReportElement("ERT_KOD").Text)
+                kr.GetReportElement("KABSZER").Text = drug
+                SaveDocument(kr)
+            End If
+            kr.Close()
+        Next
         sheet.Close()
         card.Close()
     End Sub

@@ -93,8 +93,7 @@ Public Class GPAdminMasterCardTests
             Press(sheet, "BtnSave")
             Press(sheet, "BtnPrint")
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
-            Assert.Contains(c.Item3, PlainText(doc.Rtf))
-            Assert.Contains("Minta Mária", PlainText(doc.Rtf))
+            PrintedPdf(PrintOut(doc), c.Item3, "Minta Mária")
             doc.Close()
             sheet.Close()
         Next

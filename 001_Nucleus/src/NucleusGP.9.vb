@@ -34,7 +34,8 @@ Partial Public Class NucleusGP
             End If
 
             ' The document belongs to the examination sheet, which needs a record ID. An unsaved
-            ' sheet (RecordID 0) stops creation and returns Nothing.
+            ' sheet (RecordID 0) stops creation and returns Nothing. A card without a sheet gives
+            ' the document to its patient.
             If VizsglapNeeded And nForm IsNot Nothing Then
                 nPanel = nForm.FindPanel("BETEGFORGNAPLO")
                 If nPanel IsNot Nothing Then
@@ -45,6 +46,8 @@ Partial Public Class NucleusGP
                         NucleusApplication.ShowWarrning("Dokumentum írása", "A dokumentum készítése előtt a vizsgálati lapot el kell menteni!", nForm)
                         Exit Function
                     End If
+                Else
+                    Root = nForm.ExtraID
                 End If
             Else
                 Root = nForm.ExtraID

@@ -127,11 +127,11 @@ Public Class GPAdminCareTests
             Press(sheet, "ESend")
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
         End Using
-        ' A narcotic prescription from the sheet's templates (KBSZ_CHG): the series letter and the number after the last
+        ' A narcotic prescription from the master card's templates (KBSZ_CHG): the series letter and the number after the last
         ' complete its value code, and the letter brings the data of the last one of the series.
         For Each drug In {"MORPHINUM", ""}
             PickTemplate("Kábítószer rendelvény")
-            Press(sheet, "UjIrat")
+            Press(card, "UjIrat")
             Dim kr = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
             kr.Controls.Find("BETU", True).Single().Text = "A"
             If drug = "" Then

@@ -63,6 +63,15 @@ Public Class GPAdminCareTests
         Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
         Assert.Contains("VERNYOMAS=""130/85""", vitals)
         Assert.Contains($"BMI=""{bmi}""", vitals)
+        ' The status page ranks a height and an infant's weight (in grams) in the growth reference (CalcPE).
+        App.DBConn.RunSqlCmd("INSERT INTO PERCENTIL VALUES ('L', 'H', 0, 150, 155, 160, 165, 170, 175, 180)")
+        App.DBConn.RunSqlCmd("INSERT INTO PERCENTIL VALUES ('L', 'T', 0, 2, 2.5, 3, 3.5, 4, 4.5, 5)")
+        Press(sheet, "AddStat")
+        With CType(sheet.Controls.Find("ALAPSTATUSZ", True).Single(), nedFormPanel)
+            .SetControlValue("MAGASSAG", "172")
+            .SetControlValue("TSULY", "3250")
+            Assert.Equal({"75-90", "25-50"}, { .GetControlValue("PE_TH"), .GetControlValue("PE_TS")})
+        End With
         ' F3 on a measured value charts it over the visits; a diagnosis joins the chronic diseases.
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
         Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
@@ -118,6 +127,24 @@ Public Class GPAdminCareTests
             Press(sheet, "ESend")
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
         End Using
+        ' A narcotic prescription from the master card's templates (KBSZ_CHG): the series letter and the number after the last
+        ' complete its value code, and the letter brings the data of the last one of the series.
+        For Each drug In {"MORPHINUM", ""}
+            PickTemplate("Kábítószer rendelvény")
+            Press(card, "UjIrat")
+            Dim kr = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+            kr.Controls.Find("BETU", True).Single().Text = "A"
+            If drug = "" Then
+                Assert.Equal("MORPHINUM", kr.GetReportElement("KABSZER").Text)
+                Assert.EndsWith($"-A-{Today:yy}-02", kr.GetReportElement("ERT_KOD").Text)
+            Else
+                kr.Controls.Find("SSZ", True).Single().Text = "x"          ' not a number: counts as 0
+                Assert.EndsWith($"-A-{Today:yy}-01", kr.GetReportElement("ERT_KOD").Text)
+                kr.GetReportElement("KABSZER").Text = drug
+                SaveDocument(kr)
+            End If
+            kr.Close()
+        Next
         sheet.Close()
         card.Close()
     End Sub

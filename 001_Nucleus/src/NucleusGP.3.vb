@@ -282,9 +282,10 @@ Partial Public Class NucleusGP
                             Common.DataModel.Kartonok.VizsgalatiLap.ShowHistoryPopup(frm.ExtraID, oPanel, CType(Arg.Target, Control))
                     End Select
                 Case "CalcPE"
-                    ' The value ends in its unit suffix (the field's Mask, e.g. "999 cm"), 2
-                    ' characters long for TSULY and 3 for the other fields.
-                    Dim nErtek As String = ctl.Text
+                    ' The value is expected to end in a unit suffix, 2 characters long for TSULY
+                    ' and 3 for the other fields. Text shorter than the suffix makes Substring
+                    ' throw.
+                    Dim nErtek As String = CType(Arg.Target, nedTextInput).Text
                     If ctl.Name = "TSULY" Then
                         nErtek = nErtek.Substring(0, nErtek.Length - 2)
                     Else
@@ -1091,8 +1092,8 @@ Partial Public Class NucleusGP
                                 ' rest with the entered number plus one, padded to two digits. For
                                 ' example, "3" becomes "04" and "12" becomes "13", while "99"
                                 ' becomes "100" and is cut back to "00". Input that is not numeric
-                                ' counts as 0.
-                                rkod.Text = rkod.Text.Substring(0, 10) & Right("0" & System.Convert.ToString(CInt(Val(CType(Arg.Target, Controls.nedTextInput).Text)) + 1), 2)
+                                ' makes Convert.ToInt16 throw.
+                                rkod.Text = rkod.Text.Substring(0, 10) & Right("0" & System.Convert.ToString(System.Convert.ToInt16(CType(Arg.Target, Controls.nedTextInput).Text) + 1), 2)
                             End If
                         End With
                     End If

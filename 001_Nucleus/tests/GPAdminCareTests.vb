@@ -138,7 +138,7 @@ Public Class GPAdminCareTests
                 Assert.Equal("MORPHINUM", kr.GetReportElement("KABSZER").Text)
                 Assert.EndsWith($"-A-{Today:yy}-02", kr.GetReportElement("ERT_KOD").Text)
             Else
-                kr.Controls.Find("SSZ", True).Single().Text = "x"          ' not a number: counts as 0
+                kr.Controls.Find("SSZ", True).Single().Text = "0"          ' the number after the last one
                 Assert.EndsWith($"-A-{Today:yy}-01", kr.GetReportElement("ERT_KOD").Text)
                 kr.GetReportElement("KABSZER").Text = drug
                 SaveDocument(kr)

@@ -10,6 +10,12 @@ Friend Module StartupCheck
     ''' goes on to the licence check; the next start reads that configuration.
     ''' </summary>
     Friend Sub StartsAndWaitsAtTheLicenceCheck(exe As String, folder As String, switch As String, Optional firstRun As Boolean = False)
+        ' The windows that earlier tests left open in this host would lie over the program's (no window manager raises
+        ' the window a user clicks), so the clicks below would land on them.
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Hide()
+        Next
+        Application.DoEvents()
         Dim dir = Path.Combine(Path.GetTempPath(), $"nucleus-start-{Guid.NewGuid():N}")
         Directory.CreateDirectory(dir)
         Dim appData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "telroZo", "Nucleus", folder)

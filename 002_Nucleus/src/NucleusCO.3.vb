@@ -395,7 +395,7 @@ Partial Public Class NucleusCO
                         MsgBox("A gyógyszerelés módosítása előtt a vizsgálati lapot el kell menteni!", vbExclamation + vbOKOnly, "Gyógyszerek felírása")
                         Return
                     End If
-                    Dim grView As nedListView = panel.GetControl("_ALL_GYOGYSZEREK")
+                    Dim grView As nedListView = CType(panel.GetControl("_ALL_GYOGYSZEREK"), nedTableView)?.TableControl
                     If Not (grView Is Nothing) AndAlso grView.SelectedItems.Count > 0 Then
                         ' Max(Printed) is DBNull when no row for this record has a print time.
                         ' Such a prescription is edited in place, and only a printed one is copied

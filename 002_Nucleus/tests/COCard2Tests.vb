@@ -67,9 +67,19 @@ Public Class COCard2Tests
         Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
         Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
         CType(Field(iga, "_save"), ToolStripButton).PerformClick()
-        beu.Close() : iga.Close() : sheet.Close()
-        Dim docs = App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID")
-        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
+        beu.Close() : iga.Close()
+        Dim docs = Function() App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray()
+        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs())
+        ' Delete on the referral's row deletes it, once the user agrees.
+        Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
+        Dim row = list.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(c) c.Text.Contains("Kardiológia")))
+        Assert.True(row IsNot Nothing, String.Join(" / ", list.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))))
+        row.Selected = True
+        Dialogs.Answer(DialogResult.Yes)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
+        Assert.DoesNotContain(row, list.Items.Cast(Of ListViewItem))
+        Assert.Equal({"rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs())
+        sheet.Close()
     End Sub
 
     <Fact>
@@ -114,6 +124,20 @@ Public Class COCard2Tests
             App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'ALGOPYRIN 500 MG TABLETTA')")
             Dim sheet = NewSheet(co)
             SignIn(co.MainMenu)
+            ' A permanent drug not printed yet is not copied: it can still be changed.
+            Dialogs.Answer(Sub(f)
+                               Dim ttt = f.Controls.Find("TTT", True).Single()
+                               ttt.Text = "100000001"
+                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
+                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
+                               f.Controls.Find("DOZIS", True).Single().Text = "1x1"
+                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJALLGY")
+            Dim all = CType(sheet.Controls.Find("_ALL_GYOGYSZEREK", True).Single(), nedTableView).TableControl
+            all.Items(0).Selected = True
+            Press(sheet, "_COPYRCP")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A recept még nem volt nyomtatva"))
             Dialogs.Answer(Sub(f)
                                Dim ttt = f.Controls.Find("TTT", True).Single()
                                ttt.Text = "100000001"
@@ -246,6 +270,9 @@ Public Class COCard2Tests
         list.Items(1).Selected = True
         Run(popup, "Pick")
         Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
+        ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
+        Verify(sheet.FindPanel("VIZSGALATOK"), "TESTSULY", "72")
+        Assert.StartsWith(" 72", sheet.FindPanel("VIZSGALATOK").GetControlValue("TESTSULY"))
         sheet.Close()
 
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")

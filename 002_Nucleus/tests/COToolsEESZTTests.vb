@@ -64,6 +64,14 @@ Public Class COToolsEESZTTests
                 Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()
                 Assert.Contains("A vizsgálat: I. fokú", Box(doc).Text)
                 Assert.Contains("Gyár Kft.", Box(doc).Text)
+                If d.EndsWith("(B)") Then
+                    ' The opinion's panel opens the sleep apnoea survey of the employee.
+                    Press(doc, "Apnoe")
+                    Dim apnoe = Application.OpenForms.OfType(Of RTFDocument).Last()
+                    Assert.Contains("Alvási apnoe felmérése", Box(apnoe).Text)
+                    Assert.Contains("Kiss Éva", Box(apnoe).Text)
+                    apnoe.Close()
+                End If
                 doc.DocumentTitle = d
                 CType(Field(doc, "_save"), ToolStripButton).PerformClick()
                 doc.Close()

@@ -457,7 +457,7 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
-    Public Sub MD70_DataEntryAids_TheBMIIsComputedAndAHighBloodPressureMarked()
+    Public Sub MD70_DataEntryAids_TheBMIIsComputedAHighBloodPressureMarkedAndTheHearingAndAidsShown()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -480,6 +480,33 @@ Public Class MDAdminCardTests
             p.GetControl("LAZ").Text = "3"
             p.GetControl("LAZ").Text = "38" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "6"
             Assert.Equal(Drawing.Color.Red, p.GetControl("LAZ").BackColor)
+            ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
+            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            GetType(Control).GetMethod("OnValidated", nf).Invoke(p.GetControl("TESTSULY"), {EventArgs.Empty})
+            Assert.StartsWith(" 85", p.GetControlValue("TESTSULY"))
+            Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
+            ' The audiogram draws the threshold typed into its list; the certificate's dates follow its box.
+            Dim aud = CType(sheet.FindPanel("AUDIOMETR").GetControl("AUDADAT"), nedListView)
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(aud, {aud.Items(3), 1})
+            aud.EditBox.Text = "20"
+            GetType(nedListView).GetMethod("EndEdit", nf).Invoke(aud, {True})
+            Dim points = CType(Field(sheet.FindPanel("AUDIOMETR").GetControl("_AUDGRAF"), "_points"), List(Of Tuple(Of Double, Double?, Double?)))
+            Assert.Equal(7, points.Count)
+            Assert.Equal(20.0, points.Single(Function(t) t.Item1 = 1000).Item2.Value)
+            Dim iga = sheet.FindPanel("IGAZOLAS")
+            CType(iga.GetControl("IGA_TAVOL"), CheckBox).Checked = True
+            Assert.True(iga.GetControl("IGA_TOL").Enabled)
+            CType(iga.GetControl("IGA_TAVOL"), CheckBox).Checked = False
+            Assert.False(iga.GetControl("IGA_IG").Enabled)
+            ' A double click on a medical aid shows its data from the drug database.
+            App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'JÁRÓKERET ALUMÍNIUM')")
+            Dim gyse = CType(sheet.FindPanel("GYSE").GetControl("GYSELIST"), Controls.nedTableView).TableControl
+            Turn(gyse)
+            gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
+            GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+            Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+            Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(host.Items(0), ToolStripControlHost).Control.Controls(0).Text)
+            host.Close()
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -21,12 +21,14 @@ Namespace telroZo.Nucleus.Common
             Size = New Size(320, 240)
         End Sub
 
-        ''' <summary>Reads the list's rows and draws them.</summary>
+        ''' <summary>Reads the list's rows (a cell being typed into with what is typed, as its Verify sends it before the cell takes it) and draws them.</summary>
         Public Sub UpdateGraph(list As ListView)
             _points = New List(Of Tuple(Of Double, Double?, Double?))
+            Dim typed = TryCast(list, telroZo.Common.nedForms.nedListView)
             For Each item As ListViewItem In list.Items
-                Dim hz = Num(item, 0)
-                If hz.HasValue AndAlso hz.Value > 0 Then _points.Add(Tuple.Create(hz.Value, Num(item, 1), Num(item, 2)))
+                Dim cell = Function(i As Integer) If(typed IsNot Nothing AndAlso item Is typed.EditRow AndAlso i < list.Columns.Count, typed.GetColumnText(list.Columns(i).Text), If(i < item.SubItems.Count, item.SubItems(i).Text, ""))
+                Dim hz = Num(cell(0))
+                If hz.HasValue AndAlso hz.Value > 0 Then _points.Add(Tuple.Create(hz.Value, Num(cell(1)), Num(cell(2))))
             Next
             _points.Sort(Function(a, b) a.Item1.CompareTo(b.Item1))
             Invalidate()
@@ -82,10 +84,9 @@ Namespace telroZo.Nucleus.Common
             End Using
         End Sub
 
-        Private Shared Function Num(item As ListViewItem, index As Integer) As Double?
-            If index >= item.SubItems.Count Then Return Nothing
+        Private Shared Function Num(text As String) As Double?
             Dim v As Double
-            If Double.TryParse(item.SubItems(index).Text.Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture, v) Then Return v
+            If Double.TryParse(text.Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture, v) Then Return v
             Return Nothing
         End Function
 

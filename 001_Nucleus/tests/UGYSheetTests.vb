@@ -101,7 +101,7 @@ Public Class UGYSheetTests
     End Sub
 
     <Fact>
-    Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAndF1ListsTheReasonsOfCare()
+    Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAidsShownAndF1ListsTheReasonsOfCare()
         Dim ugy = Begin()
         Click(ugy.MainMenu, "Btn03")
         Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
@@ -117,6 +117,14 @@ Public Class UGYSheetTests
         Assert.Equal(Drawing.Color.White, v.GetControl("LAZ").BackColor)
         v.SetControlValue("LAZ", "39,4")
         Assert.Equal(Drawing.Color.Red, v.GetControl("LAZ").BackColor)
+        ' A double click on a medical aid shows its data from the drug database.
+        App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'JÁRÓKERET ALUMÍNIUM')")
+        Dim gyse = CType(f.FindPanel("GYSE").GetControl("GYSELIST"), Controls.nedTableView).TableControl
+        Turn(gyse)
+        gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
+        GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+        Assert.Contains("JÁRÓKERET ALUMÍNIUM", PopupControl().Controls(0).Text)
+        UGYSheetTests.Popup().Close()
         ' The post code brings its town from the shipped post code list.
         Dim cim = f.FindPanel("CIM")
         cim.SetControlValue("IR_SZAM", "6720")
@@ -178,7 +186,7 @@ Public Class UGYSheetTests
         ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("VERNYOMAS"), "VERNYOMAS"))
         Dim chart = CType(GetType(nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(PopupControl()), Double(,))
         Assert.Equal({150.0, 85.0, 130.0, 80.0}, {chart(0, 1), chart(0, 0), chart(1, 1), chart(1, 0)})
-        Popup().Close()
+        UGYSheetTests.Popup().Close()
     End Sub
 
     <Fact>

@@ -669,7 +669,7 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
-    Public Sub MD63_FeminaGynaecology_TheLastMenstruationReachesThePregnancyCare()
+    Public Sub MD63_FeminaGynaecology_TheLastMenstruationReachesThePregnancyCareAndGivesThePregnancysAge()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -686,6 +686,13 @@ Public Class MDAdminCardTests
             Assert.Equal(lmp, sheet.GetControlValue("TERHGOND", "UTMENS"))
             Assert.Equal(lmp, sheet.GetControlValue("ONKOCYT", "UTMENS"))
             Assert.Equal(lmp, App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='NgyStat'"))
+            ' The pregnancy's age and its expected delivery, by the menstruation and by the ultrasound, from the visit's day.
+            Dim uh = sheet.FindPanel("UHVIZSG")
+            For Each v In {("UTMENS", lmp), ("UHTERH", "6 hét 0 nap")}
+                uh.GetControl(v.Item1).Text = v.Item2
+                GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(uh.GetControl(v.Item1), {EventArgs.Empty})
+            Next
+            Assert.Equal({"05 hét 5 nap", Today.AddDays(240).ToString("yyyy.MM.dd"), Today.AddDays(238).ToString("yyyy.MM.dd")}, {uh.GetControlValue("SZTERH"), uh.GetControlValue("SZSZIDEJE"), uh.GetControlValue("UHSZIDEJE")})
         Finally
             CloseAll(md.MainMenu)
         End Try

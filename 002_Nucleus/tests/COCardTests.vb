@@ -77,7 +77,7 @@ Public Class COCardTests
     End Sub
 
     <Fact>
-    Public Sub CO02_NewFitnessExam_SavesTheOpinionAndRenewsTheMasterCard()
+    Public Sub CO02_NewFitnessExam_SavesTheOpinionWithItsLimitationAndRenewsTheMasterCard()
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
@@ -86,6 +86,13 @@ Public Class COCardTests
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "2 - Időszakos alkalmassági vizsgálat")
         card.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
         card.SetControlValue("ALK_VELEMENY", "NEXTDATE", "2030.06.30")
+        ' A driving-licence limitation typed as its code gets its text.
+        Dim korl = CType(card.FindPanel("VEN").GetControl("ALKKORL"), Controls.nedTableView).TableControl
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 0})
+        korl.EditBox.Text = "01"
+        GetType(nedListView).GetMethod("EndEdit", nf).Invoke(korl, {True})
+        Assert.Equal("01 - Látásjavítás és/vagy szemvédelem", korl.Items(0).Text)
         Press(card, "BtnSave")
         card.Close()
 

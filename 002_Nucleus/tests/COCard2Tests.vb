@@ -208,7 +208,7 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO37_EmployerMasterData_AWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
+    Public Sub CO37_EmployerMasterData_ASiteAWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim employer = COData.Employer(co, "Gyár Kft.")
@@ -222,6 +222,15 @@ Public Class COCard2Tests
         card.SetControlValue("MUNKAHELY_INFO", "NEV", "Szerelőcsarnok")
         Press(card, "_UJMK")
         card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Hegesztő")
+        ' A site: its typed post code brings its town.
+        Dim sites = CType(card.FindPanel("TELEPHELYEK").GetControl("Telephelyek"), nedListView)
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each c In {(0, "Szegedi telep"), (1, "6720")}
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(sites, {sites.Items(0), c.Item1})
+            sites.EditBox.Text = c.Item2
+            GetType(nedListView).GetMethod("EndEdit", nf).Invoke(sites, {True})
+        Next
+        Assert.Equal("Szeged", sites.Items(0).SubItems(2).Text)
         Press(card, "BtnSave")
         Dim workplaces = CType(card.Controls.Find("_MUNKAHELYEK", True).Single(), ListView)
         Assert.Equal({"Szerelőcsarnok"}, workplaces.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
@@ -232,6 +241,7 @@ Public Class COCard2Tests
         card.Close()
         Assert.Equal(employer, CLng(App.DBConn.RunScalarQry("SELECT Root FROM Data WHERE RecordType='Uzemegyseg'")))
         Assert.Equal("Hegesztő", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE RecordType='Munkakor' AND Root={employer}"))
+        Assert.Contains("TELEPH=""Szegedi telep""", App.DBConn.GetDataXML($"Root={employer} AND RecordType='Diviziok'"))
     End Sub
 
     <Fact>

@@ -102,19 +102,28 @@ Public Class COCardTests
     End Sub
 
     <Fact>
-    Public Sub CO03_NewExamSheet_IsLoggedWithItsNumberAndComplaints()
+    Public Sub CO03_NewExamSheet_IsLoggedWithItsNumberComplaintsAndProcedures()
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim card = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "5 - Ambuláns ellátás")
         card.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
+        ' A procedure typed as its OENO code gets its name.
+        App.DBConn.RunSqlCmd("INSERT INTO OENO (OENO_KOD, OENO_NEV) VALUES ('11040', 'Foglalkozás-egészségügyi vizsgálat')")
+        Dim oeno = CType(card.FindPanel("BEAVATKOZASOK").GetControl("OENOList"), nedListView)
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(oeno, {oeno.Items(0), 0})
+        oeno.EditBox.Text = "11040"
+        GetType(nedListView).GetMethod("EndEdit", nf).Invoke(oeno, {True})
+        Assert.Equal("Foglalkozás-egészségügyi vizsgálat", oeno.Items(0).SubItems(1).Text)
         Press(card, "BtnSave")
         card.Close()
 
         Dim sheet = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='VizsgalatiLap'"))
         Assert.Equal($"0{Today:MMdd}1001", App.DBConn.GetRecordKey(sheet))
         Assert.Contains("Hátfájás", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Panasz'"))
+        Assert.Contains("OENO_KOD=""11040""", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='OENO'"))
     End Sub
 
     <Fact>

@@ -427,8 +427,8 @@ Namespace telroZo.Nucleus
         ''' (the caller then recounts the points).
         ''' </summary>
         ''' <param name="NLV">The list (its EditBox, GetColumnText, SetColumnText).</param>
-        ''' <param name="e">The list's event (unused).</param>
-        Public Function ProcessListViewOENO(NLV As nedListView, e As nedEventArgs) As Boolean
+        ''' <param name="e">The list's event (unused; MD sends a nedEventArgs, CO the message's own).</param>
+        Public Function ProcessListViewOENO(NLV As nedListView, e As EventArgs) As Boolean
             If NLV Is Nothing Then Return False
             Dim lv As Object = NLV
             Dim box As Object = lv.EditBox

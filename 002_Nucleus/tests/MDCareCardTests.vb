@@ -5,15 +5,27 @@
 Public Class MDCareCardTests
 
     <Fact>
-    Public Sub MD01_OpenMasterCard_ShowsThePatientsData()
+    Public Sub MD01_OpenMasterCard_ShowsThePatientsDataAndStatuses()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            ' The statuses recorded at two earlier visits.
+            For Each rec In {("2026.01.10 09:00", "Ép"), ("2026.02.20 10:30", "Száraz")}
+                App.DBConn.DBClient.RunParametricSql("INSERT INTO XMLSD (PID, XTY, [REF], [KEY], [XML], RCR, RCH) VALUES (@PID, 'ST', 0, @KEY, @XML, @Now, @Now)",
+                                                     "@PID", root, "@KEY", rec.Item1, "@XML", $"<Record STATUS_BOR=""{rec.Item2}"" />", "@Now", Date.Now)
+            Next
             Dim card = CardFor(md, "Btn02", "Torzskarton")
             Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
             Assert.Equal("111 111 110", card.GetControlValue("SZEMADAT", "TAJSZAM"))
             Assert.Equal("00001", card.GetControlValue("REGISZTER", "REGISZTERSZAM"))
+            ' The card shows the latest status; its buttons page to the earlier one and back.
+            Dim st = Function() card.GetControlValue("ALAPSTATUSZ", "ALAPSTATUS_IDO") & " " & card.GetControlValue("ALAPSTATUSZ", "STATUS_BOR")
+            Assert.Equal("2026.02.20 10:30 Száraz", st())
+            Press(card, "_PREV")
+            Assert.Equal("2026.01.10 09:00 Ép", st())
+            Press(card, "_NEXT")
+            Assert.Equal("2026.02.20 10:30 Száraz", st())
         Finally
             CloseAll(md.MainMenu)
         End Try

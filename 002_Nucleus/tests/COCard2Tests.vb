@@ -67,23 +67,13 @@ Public Class COCard2Tests
         Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
         Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
         CType(Field(iga, "_save"), ToolStripButton).PerformClick()
-        beu.Close() : iga.Close()
-        Dim docs = Function() App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray()
-        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs())
-        ' Delete on the referral's row deletes it, once the user agrees.
-        Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
-        Dim row = list.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(c) c.Text.Contains("Kardiológia")))
-        Assert.True(row IsNot Nothing, String.Join(" / ", list.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))))
-        row.Selected = True
-        Dialogs.Answer(DialogResult.Yes)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
-        Assert.DoesNotContain(row, list.Items.Cast(Of ListViewItem))
-        Assert.Equal({"rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs())
-        sheet.Close()
+        beu.Close() : iga.Close() : sheet.Close()
+        Dim docs = App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID")
+        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
     End Sub
 
     <Fact>
-    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedAndReopened()
+    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedReopenedAndDeleted()
         Dialogs.Reset()
         Dim co = BeginCO()
         Using server = StandIn(COData.KissEva)
@@ -112,7 +102,17 @@ Public Class COCard2Tests
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
             Assert.Contains("Beutalva: 987654321 - Szűcs Kórház,  Bőrgyógyászat", Box(opened).Text, StringComparison.Ordinal)
-            opened.Close() : sheet.Close() : master.Close()
+            opened.Close()
+            ' Delete on a referral's row deletes it, once the user agrees.
+            Assert.Equal(1, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={list.Items(0).Text}")))
+            Dim deleted = list.Items(0).Text
+            list.SelectedItems.Clear()
+            list.Items(0).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
+            Assert.Equal({"987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={deleted}")))
+            sheet.Close() : master.Close()
         End Using
     End Sub
 
@@ -124,6 +124,19 @@ Public Class COCard2Tests
             App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'ALGOPYRIN 500 MG TABLETTA')")
             Dim sheet = NewSheet(co)
             SignIn(co.MainMenu)
+            Dialogs.Answer(Sub(f)
+                               Dim ttt = f.Controls.Find("TTT", True).Single()
+                               ttt.Text = "100000001"
+                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
+                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
+                               f.Controls.Find("DOZIS", True).Single().Text = "2x1"
+                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJAKUTGY")
+            Dim rx = App.DBConn.RunSqlToRow($"SELECT R.Type, D.XML FROM Receptek R INNER JOIN Data D ON D.ID=R.RecordID WHERE R.Parent={sheet.RecID}")
+            Assert.Equal("T", rx(0))
+            Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
+            Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
             ' A permanent drug not printed yet is not copied: it can still be changed.
             Dialogs.Answer(Sub(f)
                                Dim ttt = f.Controls.Find("TTT", True).Single()
@@ -138,19 +151,6 @@ Public Class COCard2Tests
             all.Items(0).Selected = True
             Press(sheet, "_COPYRCP")
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A recept még nem volt nyomtatva"))
-            Dialogs.Answer(Sub(f)
-                               Dim ttt = f.Controls.Find("TTT", True).Single()
-                               ttt.Text = "100000001"
-                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
-                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
-                               f.Controls.Find("DOZIS", True).Single().Text = "2x1"
-                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
-                           End Sub)
-            Press(sheet, "_UJAKUTGY")
-            Dim rx = App.DBConn.RunSqlToRow($"SELECT R.Type, D.XML FROM Receptek R INNER JOIN Data D ON D.ID=R.RecordID WHERE R.Parent={sheet.RecID}")
-            Assert.Equal("T", rx(0))
-            Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
-            Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
 
             Press(sheet, "_EESZTRCP")
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))

@@ -263,7 +263,7 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAndAMacroFillsTheComplaints()
+    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAMacroFillsTheComplaintsAndTheHearingAndAidsShow()
         Dialogs.Reset()
         Dim co = BeginCO()
         App.DBConn.RunSqlAddRecord("Makro", 2, "Hátfájás", 0, 0, "<Record MAKRO=""Deréktáji fájdalom, előrehajláskor erősödik."" />")
@@ -283,6 +283,20 @@ Public Class COCard2Tests
         ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
         Verify(sheet.FindPanel("VIZSGALATOK"), "TESTSULY", "72")
         Assert.StartsWith(" 72", sheet.FindPanel("VIZSGALATOK").GetControlValue("TESTSULY"))
+        ' The audiogram draws the threshold typed into its list; a double click on a medical aid shows its data.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim aud = CType(sheet.FindPanel("AUDIOMETR").GetControl("AUDADAT"), nedListView)
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(aud, {aud.Items(4), 2})
+        aud.EditBox.Text = "35"
+        GetType(nedListView).GetMethod("EndEdit", nf).Invoke(aud, {True})
+        Assert.Equal(35.0, CType(Field(sheet.FindPanel("AUDIOMETR").GetControl("_AUDGRAF"), "_points"), List(Of Tuple(Of Double, Double?, Double?))).Single(Function(t) t.Item1 = 2000).Item3.Value)
+        App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'JÁRÓKERET ALUMÍNIUM')")
+        Dim gyse = CType(sheet.FindPanel("GYSE").GetControl("GYSELIST"), nedTableView).TableControl
+        Turn(gyse)
+        gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
+        GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+        Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(OpenPopupHost().Items(0), ToolStripControlHost).Control.Controls(0).Text)
+        OpenPopupHost().Close()
         sheet.Close()
 
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
@@ -357,6 +371,11 @@ Public Class COCard2Tests
         Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
         master.Close()
     End Sub
+
+    ''' <summary>The program's popup.</summary>
+    Private Shared Function OpenPopupHost() As ToolStripDropDown
+        Return CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+    End Function
 
     ''' <summary>Double-clicks the row of a list.</summary>
     Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)

@@ -73,7 +73,7 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedAndReopened()
+    Public Sub CO33_ReferralManagement_TheSheetsReferralsAreSentAsEBeutaloListedReopenedAndDeleted()
         Dialogs.Reset()
         Dim co = BeginCO()
         Using server = StandIn(COData.KissEva)
@@ -102,7 +102,17 @@ Public Class COCard2Tests
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
             Assert.Contains("Beutalva: 987654321 - Szűcs Kórház,  Bőrgyógyászat", Box(opened).Text, StringComparison.Ordinal)
-            opened.Close() : sheet.Close() : master.Close()
+            opened.Close()
+            ' Delete on a referral's row deletes it, once the user agrees.
+            Assert.Equal(1, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={list.Items(0).Text}")))
+            Dim deleted = list.Items(0).Text
+            list.SelectedItems.Clear()
+            list.Items(0).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
+            Assert.Equal({"987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
+            Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={deleted}")))
+            sheet.Close() : master.Close()
         End Using
     End Sub
 
@@ -127,6 +137,20 @@ Public Class COCard2Tests
             Assert.Equal("T", rx(0))
             Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
             Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
+            ' A permanent drug not printed yet is not copied: it can still be changed.
+            Dialogs.Answer(Sub(f)
+                               Dim ttt = f.Controls.Find("TTT", True).Single()
+                               ttt.Text = "100000001"
+                               GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ttt, {EventArgs.Empty})
+                               f.Controls.Find("MENNYISEG", True).Single().Text = "1"
+                               f.Controls.Find("DOZIS", True).Single().Text = "1x1"
+                               f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Mentés").PerformClick()
+                           End Sub)
+            Press(sheet, "_UJALLGY")
+            Dim all = CType(sheet.Controls.Find("_ALL_GYOGYSZEREK", True).Single(), nedTableView).TableControl
+            all.Items(0).Selected = True
+            Press(sheet, "_COPYRCP")
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A recept még nem volt nyomtatva"))
 
             Press(sheet, "_EESZTRCP")
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RS" AndAlso x.ToString().Contains("ALGOPYRIN"))))
@@ -184,7 +208,7 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO37_EmployerMasterData_AWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
+    Public Sub CO37_EmployerMasterData_ASiteAWorkplaceAndAJobAreSavedAndListedOnTheEmployersCard()
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim employer = COData.Employer(co, "Gyár Kft.")
@@ -198,6 +222,15 @@ Public Class COCard2Tests
         card.SetControlValue("MUNKAHELY_INFO", "NEV", "Szerelőcsarnok")
         Press(card, "_UJMK")
         card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Hegesztő")
+        ' A site: its typed post code brings its town.
+        Dim sites = CType(card.FindPanel("TELEPHELYEK").GetControl("Telephelyek"), nedListView)
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each c In {(0, "Szegedi telep"), (1, "6720")}
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(sites, {sites.Items(0), c.Item1})
+            sites.EditBox.Text = c.Item2
+            GetType(nedListView).GetMethod("EndEdit", nf).Invoke(sites, {True})
+        Next
+        Assert.Equal("Szeged", sites.Items(0).SubItems(2).Text)
         Press(card, "BtnSave")
         Dim workplaces = CType(card.Controls.Find("_MUNKAHELYEK", True).Single(), ListView)
         Assert.Equal({"Szerelőcsarnok"}, workplaces.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
@@ -208,6 +241,7 @@ Public Class COCard2Tests
         card.Close()
         Assert.Equal(employer, CLng(App.DBConn.RunScalarQry("SELECT Root FROM Data WHERE RecordType='Uzemegyseg'")))
         Assert.Equal("Hegesztő", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE RecordType='Munkakor' AND Root={employer}"))
+        Assert.Contains("TELEPH=""Szegedi telep""", App.DBConn.GetDataXML($"Root={employer} AND RecordType='Diviziok'"))
     End Sub
 
     <Fact>
@@ -229,7 +263,7 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
-    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAndAMacroFillsTheComplaints()
+    Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAMacroFillsTheComplaintsAndTheHearingAndAidsShow()
         Dialogs.Reset()
         Dim co = BeginCO()
         App.DBConn.RunSqlAddRecord("Makro", 2, "Hátfájás", 0, 0, "<Record MAKRO=""Deréktáji fájdalom, előrehajláskor erősödik."" />")
@@ -246,6 +280,23 @@ Public Class COCard2Tests
         list.Items(1).Selected = True
         Run(popup, "Pick")
         Assert.Equal("Deréktáji fájdalom, előrehajláskor erősödik.", sheet.FindPanel("PANASZOK").GetControl("PANASZOK").Text.Trim())
+        ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
+        Verify(sheet.FindPanel("VIZSGALATOK"), "TESTSULY", "72")
+        Assert.StartsWith(" 72", sheet.FindPanel("VIZSGALATOK").GetControlValue("TESTSULY"))
+        ' The audiogram draws the threshold typed into its list; a double click on a medical aid shows its data.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim aud = CType(sheet.FindPanel("AUDIOMETR").GetControl("AUDADAT"), nedListView)
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(aud, {aud.Items(4), 2})
+        aud.EditBox.Text = "35"
+        GetType(nedListView).GetMethod("EndEdit", nf).Invoke(aud, {True})
+        Assert.Equal(35.0, CType(Field(sheet.FindPanel("AUDIOMETR").GetControl("_AUDGRAF"), "_points"), List(Of Tuple(Of Double, Double?, Double?))).Single(Function(t) t.Item1 = 2000).Item3.Value)
+        App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'JÁRÓKERET ALUMÍNIUM')")
+        Dim gyse = CType(sheet.FindPanel("GYSE").GetControl("GYSELIST"), nedTableView).TableControl
+        Turn(gyse)
+        gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
+        GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+        Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(OpenPopupHost().Items(0), ToolStripControlHost).Control.Controls(0).Text)
+        OpenPopupHost().Close()
         sheet.Close()
 
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
@@ -320,6 +371,11 @@ Public Class COCard2Tests
         Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
         master.Close()
     End Sub
+
+    ''' <summary>The program's popup.</summary>
+    Private Shared Function OpenPopupHost() As ToolStripDropDown
+        Return CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+    End Function
 
     ''' <summary>Double-clicks the row of a list.</summary>
     Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)

@@ -3,19 +3,33 @@ Friend Module StartupCheck
 
     ''' <summary>
     ''' Starts the exe for practice 97 on a new database, as the README does, checks that it opened the database
-    ''' and stopped at the licence check, and answers it as a user on the test's X display (xdotool): OK on the
+    ''' and stopped at the licence check, and answers it as a user on an X screen of its own (Xvfb, xdotool): OK on the
     ''' warning and Mégsem on the settings dialog, which ends the program. On a <paramref name="firstRun"/> there
     ''' is no configuration: the user closes the first-run warning, enters the database in the settings dialog
     ''' (SQL Server, the folder and the name, Csatlakozás, OK), which writes the configuration, and the program
     ''' goes on to the licence check; the next start reads that configuration.
     ''' </summary>
     Friend Sub StartsAndWaitsAtTheLicenceCheck(exe As String, folder As String, switch As String, Optional firstRun As Boolean = False)
-        ' The windows that earlier tests left open in this host would lie over the program's (no window manager raises
-        ' the window a user clicks), so the clicks below would land on them.
-        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-            f.Hide()
-        Next
-        Application.DoEvents()
+        ' The program gets an X screen of its own: the windows that earlier tests left open in this host would lie over
+        ' its windows (no window manager raises the window a user clicks), and the window counts below would take them in.
+        Dim screen = Enumerable.Range(150, 100).First(Function(n) Not File.Exists($"/tmp/.X{n}-lock"))
+        _display = ":" & screen
+        Dim xvfb = Process.Start(New ProcessStartInfo("Xvfb", $"{_display} -screen 0 1280x1024x24 -nolisten tcp") With {.UseShellExecute = False})
+        Dim ready = Date.Now.AddSeconds(20)
+        While Not File.Exists($"/tmp/.X11-unix/X{screen}") AndAlso Date.Now < ready
+            Threading.Thread.Sleep(100)
+        End While
+        Try
+            StartsAndAnswers(exe, folder, switch, firstRun)
+        Finally
+            xvfb.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>The X screen of the started program and of the X tools that answer it.</summary>
+    Private _display As String
+
+    Private Sub StartsAndAnswers(exe As String, folder As String, switch As String, firstRun As Boolean)
         Dim dir = Path.Combine(Path.GetTempPath(), $"nucleus-start-{Guid.NewGuid():N}")
         Directory.CreateDirectory(dir)
         Dim appData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "telroZo", "Nucleus", folder)
@@ -27,6 +41,7 @@ Friend Module StartupCheck
             For Each first In If(firstRun, {True, False}, {False})
                 Dim psi As New ProcessStartInfo("mono", $"""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)}"" /praxis=97 {switch}") With {.UseShellExecute = False}
                 psi.EnvironmentVariables("MONO_IOMAP") = "all"
+                psi.EnvironmentVariables("DISPLAY") = _display
                 Using p = Process.Start(psi)
                     Try
                         If first Then
@@ -103,9 +118,10 @@ Friend Module StartupCheck
         X("xdotool", $"mousemove --sync {at("X") + dx} {at("Y") + dy} click 1")
     End Sub
 
-    ''' <summary>Runs an X tool on the test's display and returns what it wrote.</summary>
+    ''' <summary>Runs an X tool on the program's X screen and returns what it wrote.</summary>
     Private Function X(tool As String, args As String) As String
         Dim psi As New ProcessStartInfo(tool, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        psi.EnvironmentVariables("DISPLAY") = _display
         Using p = Process.Start(psi)
             Dim out = p.StandardOutput.ReadToEnd()
             p.WaitForExit()

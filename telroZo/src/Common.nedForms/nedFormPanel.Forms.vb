@@ -90,7 +90,7 @@ Namespace telroZo.Common.nedForms
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
                 Wire(ctl, a("Event"), a("Verify"), a("From") & a("Target"), a("From") <> "", a("Edit"))
-                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Deleted"))
+                If TypeOf ctl Is nedListView Then WireList(CType(ctl, nedListView), a("Delete"), a("Deleted"))
                 ' A button group's buttons: <Button Name Label Event/> inside the control.
                 For Each b In c.Elements("Button")
                     Dim btn As New Button With {.Name = CStr(b.Attribute("Name")), .Text = CStr(b.Attribute("Label")), .AutoSize = True}
@@ -111,9 +111,6 @@ Namespace telroZo.Common.nedForms
                 If a("Mandatory").Equals("True", StringComparison.OrdinalIgnoreCase) Then _mandatory.Add(ctl.Name)
                 If a("Editable").Equals("True", StringComparison.OrdinalIgnoreCase) AndAlso ListOf(ctl.Name) IsNot Nothing Then CType(ListOf(ctl.Name), nedListView).Editable = True
                 KeepInputRow(ListOf(ctl.Name))
-                ' A list's Delete is the message the list itself sends when Delete is pressed on a row.
-                Dim delMsg = a("Delete")
-                If delMsg <> "" AndAlso TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.Delete AndAlso CType(ctl, ListView).SelectedItems.Count > 0 Then _callback?.Invoke(ctl, New oEventArgs(delMsg, ctl, ctl.Name))
                 If a("Source") <> "" AndAlso TypeOf ctl Is ComboBox Then sources.Add(New KeyValuePair(Of Control, String)(ctl, a("Source")))
                 bottom = Math.Max(bottom, ctl.Bottom)
                 right = Math.Max(right, ctl.Right)
@@ -187,10 +184,13 @@ Namespace telroZo.Common.nedForms
                                       End Sub
                 Return
             End If
-            ' A list with an Edit message takes typing into its cells and sends the message as the list when a cell's typing ends.
-            If TypeOf ctl Is nedListView AndAlso editMsg <> "" Then
-                CType(ctl, nedListView).Editable = True
-                AddHandler CType(ctl, nedListView).ItemEdited, Sub() _callback?.Invoke(ctl, New oEventArgs(editMsg, ctl, CStr(ctl.Tag)))
+            ' A list (or a table's list) with an Edit message, or else a Verify, takes typing into its cells and sends that
+            ' message as the list when a cell's typing ends.
+            Dim edited = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
+            Dim editedMsg = If(editMsg <> "", editMsg, verifyMsg)
+            If edited IsNot Nothing AndAlso editedMsg <> "" Then
+                edited.Editable = True
+                AddHandler edited.ItemEdited, Sub() _callback?.Invoke(edited, New oEventArgs(editedMsg, edited, CStr(ctl.Tag)))
             End If
             If TypeOf ctl Is Controls.nedTableView Then CType(ctl, Controls.nedTableView).Callback = _callback
             If TypeOf ctl Is WebBrowser Then
@@ -207,12 +207,6 @@ Namespace telroZo.Common.nedForms
             If TypeOf ctl Is ListView Then AddHandler ctl.KeyDown, Sub(s, e) If e.KeyCode = Keys.F3 Then Input_KeyDown(s, e)
             ' A label with an Event sends it when it is clicked (Target = the label).
             If TypeOf ctl Is Label AndAlso changeMsg <> "" Then AddHandler ctl.Click, Sub() Raise(changeMsg, ctl)
-            ' With a Verify a list's (or table's) cells can be edited, and the list itself sends the Verify when an edit ends.
-            Dim edited = If(TryCast(ctl, nedListView), TryCast(ctl, Controls.nedTableView)?.TableControl)
-            If edited IsNot Nothing AndAlso verifyMsg <> "" Then
-                edited.Editable = True
-                AddHandler edited.ItemEdited, Sub() _callback?.Invoke(edited, New oEventArgs(verifyMsg, edited, ctl.Name))
-            End If
             If TypeOf ctl Is Label OrElse TypeOf ctl Is ListView OrElse TypeOf ctl Is Controls.nedTableView Then Return
             If TypeOf ctl Is CheckBox Then
                 AddHandler CType(ctl, CheckBox).CheckedChanged, Sub() If Not _loading Then HasChanged = True
@@ -231,13 +225,15 @@ Namespace telroZo.Common.nedForms
         End Sub
 
         ''' <summary>
-        ''' A list with a Deleted message: the Delete key takes the chosen row out and sends it, with the list as sender
-        ''' (Source = its List or name).
+        ''' The Delete key on a list's chosen row: a Delete message is sent with the row still chosen (the handler takes it
+        ''' out), a Deleted message after the row is taken out; both with the list as sender.
         ''' </summary>
-        Private Sub WireList(lv As nedListView, deletedMsg As String)
-            If deletedMsg = "" Then Return
+        Private Sub WireList(lv As nedListView, deleteMsg As String, deletedMsg As String)
+            If deleteMsg = "" AndAlso deletedMsg = "" Then Return
             AddHandler lv.KeyDown, Sub(s, e)
-                                       If e.KeyCode <> Keys.Delete OrElse lv.SelectedItems.Count = 0 OrElse _readOnly Then Return
+                                       If e.KeyCode <> Keys.Delete OrElse lv.SelectedItems.Count = 0 Then Return
+                                       If deleteMsg <> "" Then _callback?.Invoke(lv, New oEventArgs(deleteMsg, lv, lv.Name))
+                                       If deletedMsg = "" OrElse _readOnly Then Return
                                        lv.Items.Remove(lv.SelectedItems(0))
                                        HasChanged = True
                                        _callback?.Invoke(lv, New oEventArgs(deletedMsg, lv, CStr(lv.Tag)))
@@ -399,8 +395,6 @@ Namespace telroZo.Common.nedForms
                 If ListOf(c.Name) IsNot Nothing Then
                     Dim list = rec.Elements("List").FirstOrDefault(Function(l) CStr(l.Attribute("Name")) = c.Name)
                     If list IsNot Nothing Then PopulateListview(c.Name, XmlFunctions.GetXMLAllListItems(New XElement("Record", list).ToString(), c.Name), Nothing)
-                    ' An editable list keeps an empty row at its end to type a new entry into.
-                    If list IsNot Nothing Then KeepInputRow(ListOf(c.Name))
                 Else
                     Dim a = rec.Attribute(c.Name)
                     Dim code = rec.Attribute("_" & c.Name)

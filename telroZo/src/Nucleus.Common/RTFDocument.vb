@@ -929,10 +929,17 @@ Namespace telroZo.Nucleus.Common
                                                     End Function)
             End Function
 
-            ''' <summary>True when <paramref name="asm"/> embeds a resource named <paramref name="name"/> or ending in "." and it (its full name in <paramref name="res"/>).</summary>
-            Friend Shared Function ResourceEndingIn(asm As Assembly, name As String, ByRef res As String) As Boolean
-                res = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase) OrElse n.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
-                Return res IsNot Nothing
+            ''' <summary>
+            ''' The program's embedded template whose resource name is <paramref name="name"/> or ends in "." and it, from
+            ''' the entry assembly or (under a test host, the entry being the host) the loaded one that embeds it;
+            ''' Nothing when none does.
+            ''' </summary>
+            Friend Shared Function EmbeddedTemplate(name As String) As StreamReader
+                For Each asm In {Assembly.GetEntryAssembly()}.Concat(AppDomain.CurrentDomain.GetAssemblies()).Where(Function(a) a IsNot Nothing AndAlso Not a.IsDynamic)
+                    Dim res = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase) OrElse n.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
+                    If res IsNot Nothing Then Return New StreamReader(asm.GetManifestResourceStream(res))
+                Next
+                Return Nothing
             End Function
 
             ''' <summary>
@@ -942,14 +949,11 @@ Namespace telroZo.Nucleus.Common
             ''' </summary>
             Public Sub ShowMergeDocument(name As String, template As StreamReader, title As String, data As DataSet, protect As Protection)
                 If template Is Nothing Then
-                    ' The program that embeds the template: the calling one where the entry assembly (a test host) lacks it.
-                    Dim res As String = Nothing
-                    Dim asm = {Assembly.GetEntryAssembly(), Assembly.GetCallingAssembly()}.FirstOrDefault(Function(a) a IsNot Nothing AndAlso ResourceEndingIn(a, name, res))
-                    If asm Is Nothing Then
+                    template = EmbeddedTemplate(name)
+                    If template Is Nothing Then
                         NucleusApplication.ShowError("Dokumentum", $"A(z) {name} sablon nem található!", Nothing)
                         Return
                     End If
-                    template = New StreamReader(asm.GetManifestResourceStream(res))
                 End If
                 Dim rtf As String
                 Using template

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 
 Namespace telroZo.Nucleus.Common
 
@@ -42,12 +41,10 @@ Namespace telroZo.Nucleus.Common
 
         Private Function ReadTemplate() As String
             If String.IsNullOrEmpty(TemplateName) Then Return ""
-            ' The program that embeds the template: the entry assembly, or (under a test host) the loaded one that does.
-            Dim res As String = Nothing
-            Dim asm = {Assembly.GetEntryAssembly()}.Concat(AppDomain.CurrentDomain.GetAssemblies()).FirstOrDefault(Function(a) a IsNot Nothing AndAlso Not a.IsDynamic AndAlso RTFDocument.ResourceEndingIn(a, TemplateName, res))
-            If asm Is Nothing Then Return ""
-            Using r As New StreamReader(asm.GetManifestResourceStream(res))
-                Return r.ReadToEnd()
+            Dim template = RTFDocument.EmbeddedTemplate(TemplateName)
+            If template Is Nothing Then Return ""
+            Using template
+                Return template.ReadToEnd()
             End Using
         End Function
 

@@ -89,6 +89,8 @@ Public Class GPCarePatientTests
         Assert.Equal("Teszt", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("Törzskarton_FI", App.DBConn.RunScalarQry($"SELECT Type FROM Kartonok WHERE Root={card.ExtraID}"))
         card.Close()
+        ' A card closed (new or reopened) checks no TAJ number the user did not type.
+        Assert.DoesNotContain(Dialogs.Messages, Function(m) m.Contains("TAJ"))
     End Sub
 
     <Fact>

@@ -213,6 +213,29 @@ Namespace telroZo.Common.nedForms
             Next
         End Sub
 
+        ''' <summary>
+        ''' The check of the closing window. Mono's checks every input, .NET's only the one being typed in: here too only
+        ''' a text input typed into since its last check (Modified) is checked, so no check runs on what the user did not type.
+        ''' </summary>
+        Public Overrides Function ValidateChildren() As Boolean
+            Dim untyped = Inputs(Me).Where(Function(c) c.CausesValidation AndAlso Not If(TryCast(c, TextBoxBase)?.Modified, False)).ToList()
+            untyped.ForEach(Sub(c) c.CausesValidation = False)
+            Try
+                Return MyBase.ValidateChildren()
+            Finally
+                untyped.ForEach(Sub(c) c.CausesValidation = True)
+            End Try
+        End Function
+
+        Private Shared Iterator Function Inputs(parent As Control) As IEnumerable(Of Control)
+            For Each c As Control In parent.Controls
+                Yield c
+                For Each inner In Inputs(c)
+                    Yield inner
+                Next
+            Next
+        End Function
+
         ''' <summary>Shows text as the tool tip of a control of the card.</summary>
         Public Sub SetToolTip(ctl As Control, text As String)
             If ctl IsNot Nothing Then _tips.SetToolTip(ctl, text)

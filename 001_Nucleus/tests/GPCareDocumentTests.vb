@@ -42,7 +42,12 @@ Public Class GPCareDocumentTests
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Contains("Név: Minta Mária", Text(report, "TEXT1"))
         Assert.Contains("TAJ szám: 111 111 110", Text(report, "TEXT1"))
-        PrintedPdf(PrintOut(report), "Név: Minta Mária", "TAJ szám: 111 111 110")
+        ' The user writes the certificate's long line; the page prints it whole (wrapped), the text page without a caption.
+        Dim page = CType(report.GetReportElement("TEXT1"), RichTextBox)
+        Dim line = "Igazolom, hogy nevezett 2024. március 4. és 2024. március 8. között, öt munkanapon át betegsége miatt háziorvosi kezelés alatt állt, otthonában feküdt, ezért ezen a héten nem járhatott munkába."
+        page.Select(page.Text.IndexOf("Igazolom, hogy nevezett ..."), "Igazolom, hogy nevezett ...".Length)
+        page.SelectedText = line
+        Assert.DoesNotContain("TEXT1", PrintedPdf(PrintOut(report), "Név: Minta Mária", "TAJ szám: 111 111 110", line))
         report.Close()
     End Sub
 
@@ -71,22 +76,24 @@ Public Class GPCareDocumentTests
     End Sub
 
     <Fact>
-    Public Sub GP09_DrugExportCertificate_ShowsTheTickedDrug()
+    Public Sub GP09_DrugExportCertificate_PrintsOnePerTickedDrug()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
         PickTemplate("Gyógyszer kiviteli igazolás")
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Dialogs.Answer(Sub(f)
                            Dim p = f.Controls.OfType(Of nedFormPanel)().Single()
+                           CType(p.GetControl("GYLIST"), ListView).Items(0).Checked = True
                            CType(p.GetControl("GYLIST"), ListView).Items(1).Checked = True
                            p.SetControlValue("IGSZAM", "AB123456")
                            ButtonOf(f, "OK").PerformClick()
                        End Sub)
         Click(gp.MainMenu, "Btn05")
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
-        Assert.Contains("Gyógyszer: BERODUAL INHALÁCIÓS OLDAT", Text(report, "TEXT"), StringComparison.Ordinal)
+        Assert.Contains("Gyógyszer: ALGOPYRIN 500 MG TABLETTA", Text(report, "TEXT"), StringComparison.Ordinal)
         Assert.Contains("Útlevél / igazolvány: AB123456", Text(report, "TEXT"))
         Assert.Contains("Név: Minta Mária", Text(report, "TEXT"))
+        PrintedPdf(PrintOut(report), "Gyógyszer: ALGOPYRIN 500 MG TABLETTA", "Gyógyszer: BERODUAL INHALÁCIÓS OLDAT")
         report.Close()
     End Sub
 
@@ -126,8 +133,8 @@ Public Class GPCareDocumentTests
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Dim list = Text(report, "ALL_GYOGYSZ")
         Assert.DoesNotContain("ALGOPYRIN", list)
-        Assert.Contains("BERODUAL INHALÁCIÓS OLDAT", list)
-        Assert.Contains("VÉRCUKORMÉRŐ TESZTCSÍK", list)
+        Assert.Contains("1. BERODUAL INHALÁCIÓS OLDAT - 2x2 puff", list)
+        Assert.Contains("VÉRCUKORMÉRŐ TESZTCSÍK - naponta 2", list)
         report.Close()
     End Sub
 

@@ -27,6 +27,7 @@ Namespace telroZo.Common.nedReports
         Private ReadOnly _layout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .ColumnCount = 2, .Padding = New Padding(8)}
         Private _loading As Boolean
         Private _printLines As Queue(Of String)
+        Private _printWrapped As Boolean
 
         ''' <summary>The report's template name (Resources ResourceName).</summary>
         Public Property ReportName As String = ""
@@ -119,7 +120,8 @@ Namespace telroZo.Common.nedReports
             If Not TypeOf ctl Is Button Then SetValue(ctl, If(el.Attribute("Value")?.Value, ""))
             AddHandler ctl.TextChanged, Sub() If Not _loading Then Changed = True
             _elements(name) = ctl
-            _labels(name) = If(TypeOf ctl Is Button, "", If(el.Attribute("Label")?.Value, name))
+            ' A text page has no caption but its Label.
+            _labels(name) = If(TypeOf ctl Is Button, "", If(el.Attribute("Label")?.Value, If(TypeOf ctl Is RichTextBox, "", name)))
             _layout.Controls.Add(New Label With {.Text = _labels(name), .AutoSize = True, .Anchor = AnchorStyles.Left})
             _layout.Controls.Add(ctl)
         End Sub
@@ -192,19 +194,29 @@ Namespace telroZo.Common.nedReports
             MyBase.OnFormClosing(e)
         End Sub
 
-        ''' <summary>Prints the title and the elements as "label: value" lines on the default printer.</summary>
+        ''' <summary>
+        ''' Prints on the default printer what the window shows: the title, the elements as "label: value" lines (a text
+        ''' page without a label as its text), then each page added (<see cref="AddNewEmptyPage"/>) on a new sheet.
+        ''' </summary>
         Private Sub PrintReport(sender As Object, e As EventArgs)
             Using pd As New PrintDocument
                 pd.DocumentName = Title
                 AddHandler pd.BeginPrint, Sub()
                                               _printLines = New Queue(Of String)
-                                              _printLines.Enqueue(Title)
-                                              _printLines.Enqueue("")
+                                              _printWrapped = False
+                                              Dim add = Sub(text As String)
+                                                            For Each line In text.Split(ControlChars.Lf)
+                                                                _printLines.Enqueue(line.TrimEnd(ControlChars.Cr))
+                                                            Next
+                                                        End Sub
+                                              add(Title & vbLf)
                                               For Each kv In _elements
                                                   If TypeOf kv.Value Is Button Then Continue For
-                                                  For Each line In $"{_labels(kv.Key)}: {GetValue(kv.Value)}".Split(ControlChars.Lf)
-                                                      _printLines.Enqueue(line.TrimEnd(ControlChars.Cr))
-                                                  Next
+                                                  add(If(_labels(kv.Key) = "", "", _labels(kv.Key) & ": ") & GetValue(kv.Value))
+                                              Next
+                                              For Each page In _pages.Where(Function(p) Not _elements.ContainsValue(p))
+                                                  _printLines.Enqueue(Nothing)          ' a new sheet
+                                                  add(page.Text)
                                               Next
                                           End Sub
                 AddHandler pd.PrintPage, AddressOf PrintPage
@@ -212,15 +224,44 @@ Namespace telroZo.Common.nedReports
             End Using
         End Sub
 
+        ''' <summary>
+        ''' Prints the lines that fit on the sheet, in points (Mono's printer draws in points whatever the unit; the margins are
+        ''' hundredths of an inch), a line wider than the sheet broken between its words; Nothing starts a new sheet.
+        ''' </summary>
         Private Sub PrintPage(sender As Object, e As PrintPageEventArgs)
-            Dim y As Single = e.MarginBounds.Top
-            Dim h = Font.GetHeight(e.Graphics)
-            While _printLines.Count > 0 AndAlso y + h <= e.MarginBounds.Bottom
-                e.Graphics.DrawString(_printLines.Dequeue(), Font, Brushes.Black, e.MarginBounds.Left, y)
+            e.Graphics.PageUnit = GraphicsUnit.Point
+            Dim m = RectangleF.FromLTRB(e.MarginBounds.Left * 0.72F, e.MarginBounds.Top * 0.72F, e.MarginBounds.Right * 0.72F, e.MarginBounds.Bottom * 0.72F)
+            If Not _printWrapped Then _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) Wrap(e.Graphics, l, m.Width)))
+            _printWrapped = True
+            Dim y = m.Top, h = Font.GetHeight(e.Graphics)
+            While _printLines.Count > 0
+                If _printLines.Peek() Is Nothing Then
+                    If y > m.Top Then Exit While
+                    _printLines.Dequeue()
+                    Continue While
+                End If
+                If y + h > m.Bottom Then Exit While
+                e.Graphics.DrawString(_printLines.Dequeue(), Font, Brushes.Black, m.Left, y)
                 y += h
             End While
             e.HasMorePages = _printLines.Count > 0
         End Sub
+
+        ''' <summary>The line in pieces no wider than the width, broken between words.</summary>
+        Private Function Wrap(g As Graphics, line As String, width As Single) As IEnumerable(Of String)
+            If line Is Nothing Then Return {line}
+            Dim pieces As New List(Of String), piece = ""
+            For Each word In line.Split(" "c)
+                If piece <> "" AndAlso g.MeasureString(piece & " " & word, Font).Width > width Then
+                    pieces.Add(piece)
+                    piece = word
+                Else
+                    piece = If(piece = "", word, piece & " " & word)
+                End If
+            Next
+            pieces.Add(piece)
+            Return pieces
+        End Function
 
     End Class
 

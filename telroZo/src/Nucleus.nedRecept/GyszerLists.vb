@@ -88,27 +88,19 @@ Namespace telroZo.Nucleus.nedRecept
         End Function
 
         ''' <summary>
-        ''' The drug list of the combined certificate (drugs and aids in one table): rows
-        ''' <paramref name="fromRow"/> to <paramref name="toRow"/> as an RTF table, one cell per column.
+        ''' The drug list of the combined certificate (drugs and aids in one table): rows <paramref name="fromRow"/> to
+        ''' <paramref name="toRow"/>, numbered, each with its filled cells but the record's ID (the last column); with
+        ''' <paramref name="fejlec"/> a heading line first.
         ''' </summary>
         Public Shared Function CreateAllGyIgazolRTF2(list As DataTable, fromRow As Integer, toRow As Integer, fejlec As Boolean) As String
-            Dim sb As New StringBuilder(RtfHead)
-            If fejlec Then sb.Append(RtfText("Állandóan szedett gyógyszerek és segédeszközök:")).Append("\par ")
-            If list IsNot Nothing AndAlso list.Columns.Count > 0 Then
-                Dim cols = list.Columns.Count, w = 9600 \ cols
+            Dim lines As New List(Of String)
+            If fejlec Then lines.Add("Állandóan szedett gyógyszerek és segédeszközök:")
+            If list IsNot Nothing Then
                 For i = Math.Max(0, fromRow) To Math.Min(toRow, list.Rows.Count - 1)
-                    sb.Append("\trowd\trgaph60")
-                    For c = 1 To cols
-                        sb.Append("\cellx").Append(c * w)
-                    Next
-                    For c = 0 To cols - 1
-                        Dim v = list.Rows(i)(c)
-                        sb.Append("\intbl ").Append(RtfText(If(IsDBNull(v), "", CStr(v)))).Append("\cell ")
-                    Next
-                    sb.Append("\row ")
+                    lines.Add($"{i + 1}. {RowLine(list.Rows(i), 0, list.Columns.Count - 1)}")
                 Next
             End If
-            Return sb.Append("}").ToString()
+            Return Write(Nothing, lines)
         End Function
 
     End Class

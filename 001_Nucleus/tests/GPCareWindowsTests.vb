@@ -30,6 +30,31 @@ Public Class GPCareWindowsTests
         Dim gp = BeginGP()
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
         NewPatient(gp, "Teszt", "Tamás", "1990.02.02", "1 - Férfi", "333 333 330").Close()
+        ' This week's visits: influenza (J1010) and a tumour (C5040) taken into care and among the chronic diseases, and a cold (J0690).
+        For Each v In {New String() {"Minta", "J1010", "Influenza", "C5040", "Emlődaganat"}, New String() {"Teszt", "J0690", "Akut felső légúti fertőzés"}}
+            Dialogs.Answer(Sub(f)
+                               f.Controls.OfType(Of TextBox)().First().Text = v(0)
+                               f.DialogResult = DialogResult.OK
+                           End Sub)
+            Click(gp.MainMenu, "Btn03")
+            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+            sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+            For i = 1 To v.Length - 1 Step 2
+                sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS").Items.Add(New ListViewItem({"", v(i + 1), v(i)})).Selected = True
+            Next
+            If v.Length > 3 Then
+                Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?
+                Press(sheet, "KronikusFelv")
+                Dialogs.Answer(Sub(f)
+                                   f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("GOND_KOD", "1")
+                                   PressCaption(f, "OK")
+                               End Sub)
+                Press(sheet, "GondozasbaVetel")
+            End If
+            Press(sheet, "BtnSave")
+            sheet.Close()
+        Next
+        Dim thursday = Today.AddDays(3 - (CInt(Today.DayOfWeek) + 6) Mod 7)      ' the ISO week's Thursday: its year and week
         Dim nurse = SheetFor(gp, "NEWNN", "NOVERNAPLO")                ' a nurse diary entry for the monthly nurse report
         nurse.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "4")
         Press(nurse, "BtnSave")
@@ -53,6 +78,9 @@ Public Class GPCareWindowsTests
                            report(f, "RB_ANAPLO", {"ANAPL_EV", Today.Year.ToString(), "ANAPL_HO", Today.ToString("MM")})
                            report(f, "RB_SZURELO", {"SZ_EV", "2000", "SZ_HO", "2"})
                            report(f, "RB_OltasIgeny", {"OLIG_EV", "2020", "OLIG_NEV", "1"})
+                           report(f, "RB_InfluHeti", {"INFL_EV", thursday.Year.ToString(), "INFL_HET", ((thursday.DayOfYear - 1) \ 7 + 1).ToString("00")})
+                           report(f, "RB_Daganat", {})
+                           report(f, "RB_InfluInf", {})
                            f.Close()
                        End Sub)
         Click(gp.MainMenu, "Btn0104")
@@ -62,6 +90,9 @@ Public Class GPCareWindowsTests
         Assert.Contains("Ellátott betegek száma: 1", docs(1))        ' ALAP1
         Assert.Matches("Teszt Tamás \(1990\.02\.02\)\s*10 éves", docs(2))   ' R4C1: due ten years on
         Assert.Contains("Orvos: Dr. Teszt Elek", docs(3))             ' Oltig.tx
+        Assert.Matches("Összesen:\s+2\s+2\s+1\s", docs(4))            ' visits, acute respiratory (J00-J22), influenza-like (J10-J11)
+        Assert.Matches("C50\s.*\s1\s+0\s+1\s+0\s", docs(5))           ' C5040 counted in C50: a woman, 65 or over
+        Assert.Matches("Rosszindulatú daganatok \(C00-C97\)\s+0\s+1\s+1\s", docs(6))   ' under 65, 65 and over, together
     End Sub
 
     <Fact>

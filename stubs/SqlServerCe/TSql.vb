@@ -97,6 +97,14 @@ Namespace SqlServerCe
             For Each r In Rules
                 s = r.Item1.Replace(s, r.Item2)
             Next
+            ' A LIKE with a character class ([CD]) matches as SQL Server's: SQLite's LIKE has no classes, its GLOB has.
+            s = Regex.Replace(s, "\bLIKE(\s+" & Mark & "(\d+)" & Mark & ")",
+                Function(m)
+                    Dim n = CInt(m.Groups(2).Value)
+                    If Not lits(n).Contains("[") Then Return m.Value
+                    lits(n) = LikeToGlob(lits(n))
+                    Return "GLOB" & m.Groups(1).Value
+                End Function, Opt)
             If Regex.IsMatch(s, "^\s*(CREATE\s+TABLE|ALTER\s+TABLE)", Opt) Then s = TranslateDDL(s)
             s = Concatenation(s)
             s = TopToLimit(s)
@@ -121,6 +129,38 @@ Namespace SqlServerCe
                     End If
                     Return lit
                 End Function)
+        End Function
+
+        ''' <summary>
+        ''' A LIKE pattern as a GLOB pattern: % and _ become * and ?, a class [..] stays, and a letter, in a class or not,
+        ''' matches either case, as SQL Server's LIKE matches it.
+        ''' </summary>
+        Private Function LikeToGlob(pattern As String) As String
+            Dim sb As New StringBuilder
+            Dim i = 0
+            While i < pattern.Length
+                Dim c = pattern(i)
+                Dim close = If(c = "["c, pattern.IndexOf("]"c, i + 1), -1)
+                If close > 0 Then
+                    Dim body = pattern.Substring(i + 1, close - i - 1)
+                    Dim neg = If(body.StartsWith("^"), "^", "")
+                    body = body.Substring(neg.Length)
+                    sb.Append("[").Append(neg).Append(body.ToLowerInvariant()).Append(body.ToUpperInvariant()).Append("]")
+                    i = close + 1
+                    Continue While
+                End If
+                If c = "%"c Then
+                    sb.Append("*")
+                ElseIf c = "_"c Then
+                    sb.Append("?")
+                ElseIf Char.ToLowerInvariant(c) <> Char.ToUpperInvariant(c) Then
+                    sb.Append("[").Append(Char.ToLowerInvariant(c)).Append(Char.ToUpperInvariant(c)).Append("]")
+                Else
+                    sb.Append(c)
+                End If
+                i += 1
+            End While
+            Return sb.ToString()
         End Function
 
         ''' <summary>CREATE TABLE / ALTER TABLE ADD: IDENTITY columns, text columns compared without case, several columns added at once.</summary>

@@ -33,6 +33,9 @@ Partial Public Class NucleusGP
 				' document is not open.
 				Dim recsend As RTFDocument = NucleusApp.FormMgr.FindForm(FormManager.FormTypes.RTFDoc, CLng(e.RefId.ToString))
 				If recsend IsNot Nothing Then EPUv2IdoSearch.UpdtBeuID(EESZT, recsend.RefObject, recsend.EID)
+			Case "DS", "DR", "DC"
+				' The eDocument window waits disabled for its request: it shows the new state and is enabled again.
+				CType(NucleusApp.AppForms.EDocuments, TreeNaplo)?.ReloadData()
 			Case "PO", "PB", "PA", "PK", "PR"
 				Dim FN As String = "", FP As String = ""
 				Dim frm As nedForm

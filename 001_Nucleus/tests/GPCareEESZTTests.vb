@@ -146,7 +146,7 @@ Public Class GPCareEESZTTests
     End Sub
 
     <Fact>
-    Public Sub GP17_EDocumentManager_ListsAndSendsTheSchoolCertificates()
+    Public Sub GP17_EDocumentManager_ListsAndSendsTheSchoolCertificatesOneAfterTheOther()
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
@@ -167,11 +167,14 @@ Public Class GPCareEESZTTests
             Dim manager = CType(App.AppForms.EDocuments, TreeNaplo)
             Assert.Equal(2, manager.Tree.Items.Count)
             Assert.All(manager.Tree.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal("Nincs beküldve", i.SubItems(5).Text))
-            manager.Tree.Items(0).Selected = True
-            Dialogs.Answer(DialogResult.Yes)
-            ButtonOf(manager, "Dokumentum beküldése").PerformClick()
-            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "DS")))
-            Assert.Contains("Iskolai igazolás", s.Submissions.Single(Function(x) x.@Type = "DS").ToString())
+            ' The two sent one after the other: after each the window works again and shows it sent.
+            For Each n In {1, 2}
+                manager.Tree.Items.Cast(Of ListViewItem)().First(Function(i) i.SubItems(5).Text = "Nincs beküldve").Selected = True
+                Dialogs.Answer(DialogResult.Yes)
+                ButtonOf(manager, "Dokumentum beküldése").PerformClick()
+                Assert.True(Dialogs.WaitFor(Function() manager.Enabled AndAlso manager.Tree.Items.Cast(Of ListViewItem)().Count(Function(i) i.SubItems(5).Text = "Beküldve") = n))
+            Next
+            Assert.Equal(2, s.Submissions.Where(Function(x) x.@Type = "DS" AndAlso x.ToString().Contains("Iskolai igazolás")).Count())
             manager.Close()
         End Using
     End Sub

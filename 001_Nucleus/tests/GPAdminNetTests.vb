@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 
 ''' <summary>
 ''' GP job 32 behind the licence gate: the Nucleus NET server's status window and the web consulting
-''' room's logins.
+''' room's logins and drug requests.
 ''' </summary>
 Public Class GPAdminNetTests
 
@@ -51,6 +51,17 @@ Public Class GPAdminNetTests
             wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234")
             Dim refused = Assert.Throws(Of WebException)(Sub() wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=rossz"))
             Assert.Equal(HttpStatusCode.Unauthorized, CType(refused.Response, HttpWebResponse).StatusCode)
+            ' The patient asks for a permanent drug of the visit: closing the newest exam sheet offers the request, taken onto the sheet.
+            Dim sheet = SheetFor(gp, "Btn03")
+            sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+            Press(sheet, "BtnSave")
+            Dim drug = App.DBConn.RunSqlAddRecord("Recept", 1, "200000011", sheet.ExtraID, sheet.RecID, "<Record GYOGYSZER_NEV=""ALGOPYRIN 500 MG TABLETTA"" />")
+            App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({drug}, {sheet.ExtraID}, {sheet.RecID}, 'A', 0)")
+            Assert.Equal("OK 1", wc.UploadString(room.Url & "igeny", $"login=111111110&jelszo=1234&recordid={drug}"))
+            Dialogs.Answer(DialogResult.Yes)  ' take the patient's drugs?
+            sheet.Close()
+            Assert.Contains(Dialogs.Messages, Function(m) m.Contains("beállította gyógyszerigényét"))
+            Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE RecordID={drug} AND Parent={sheet.RecID}")))
         End Using
     End Sub
 

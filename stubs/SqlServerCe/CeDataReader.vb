@@ -8,15 +8,17 @@ Imports Mono.Data.Sqlite
 Namespace SqlServerCe
 
     ''' <summary>
-    ''' Reads SQLite's results as SQL Server returns them: a computed column (COUNT, MAX, a
-    ''' number) holding an integer that fits is an Integer, one holding a date in the stored form
-    ''' (GETDATE, DATEADD, MAX of a date) a Date. Table columns keep their declared types.
+    ''' Reads SQLite's results as SQL Server returns them: a computed column (COUNT, a number)
+    ''' holding an integer that fits is an Integer, but the greatest or least of a column (MAX, MIN),
+    ''' which is the column's own type (the schema's keys: BIGINT); one holding a date in the stored
+    ''' form (GETDATE, DATEADD, MAX of a date) a Date. Table columns keep their declared types.
     ''' </summary>
     Public Class CeDataReader
         Inherits DbDataReader
 
         Private ReadOnly _r As SqliteDataReader
         Private Shared ReadOnly ReStoredDate As New Regex("^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d(\.\d{1,7})?$")
+        Private Shared ReadOnly ReMaxMin As New Regex("^\s*(MAX|MIN)\s*\(", RegexOptions.IgnoreCase)
 
         Friend Sub New(r As SqliteDataReader)
             _r = r
@@ -26,10 +28,14 @@ Namespace SqlServerCe
             Return String.IsNullOrEmpty(_r.GetDataTypeName(i))
         End Function
 
+        Private Function ComputedInteger(i As Integer) As Boolean
+            Return Computed(i) AndAlso Not ReMaxMin.IsMatch(_r.GetName(i))
+        End Function
+
         Public Overrides Function GetValue(ordinal As Integer) As Object
             Dim v = _r.GetValue(ordinal)
             If Computed(ordinal) Then
-                If TypeOf v Is Long AndAlso CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue Then Return CInt(v)
+                If TypeOf v Is Long AndAlso ComputedInteger(ordinal) AndAlso CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue Then Return CInt(v)
                 If TypeOf v Is String AndAlso ReStoredDate.IsMatch(CStr(v)) Then
                     Dim d = TSql.ParseDate(v)
                     If d.HasValue Then Return d.Value
@@ -48,7 +54,7 @@ Namespace SqlServerCe
 
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
             Dim t = _r.GetFieldType(ordinal)
-            If Computed(ordinal) AndAlso t Is GetType(Long) Then Return GetType(Integer)
+            If ComputedInteger(ordinal) AndAlso t Is GetType(Long) Then Return GetType(Integer)
             Return t
         End Function
 

@@ -23,7 +23,8 @@ Namespace telroZo.Common.nedForms
     ''' <see cref="EventTypes"/> name) with the form's <see cref="RecID"/> to the callback, any other
     ''' Event as a message (oEventArgs) with the button's Source and Key attributes; turning
     ''' to a page sends SwitchTab for each of its panels (sender = the panel); one with
-    ''' Report="name" (and Version) sends "UjReport" (Source the report, Key its version).
+    ''' Report="name" (and Version) sends "UjReport" (Source the report, Key its version). The
+    ''' closed window sends DocClose with Refer "2", as the program's handler reads it.
     ''' </summary>
     Partial Public Class nedForm
         Inherits Form
@@ -122,7 +123,7 @@ Namespace telroZo.Common.nedForms
             RootPanel = If(def.Attribute("RootPanel")?.Value, If(Panels.Count > 0, CType(Panels(0), nedFormPanel).Name, ""))
             Controls.Add(_pages)
             Controls.Add(_bar)
-            AddHandler FormClosed, Sub() _callback?.Invoke(Me, New nedEventArgs(EventTypes.DocClose, Me.RecID))
+            AddHandler FormClosed, Sub() _callback?.Invoke(Me, New nedEventArgs(EventTypes.DocClose, Me.RecID) With {.Refer = "2"})
             ' Each panel of the page the user turns to is announced (SwitchTab), so that the program prepares its tables.
             AddHandler _pages.SelectedIndexChanged, Sub()
                                                         If CurrentPage Is Nothing Then Return

@@ -61,7 +61,7 @@ Public Class GPAdminCareTests
         Press(sheet, "BtnSave")
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap' AND Root={card.ExtraID}"))
         Dim vitals = App.DBConn.GetDataXML($"Root={rec} AND RecordType='Vizsgalat'")
-        Assert.Contains("VERNYOMAS=""130/85""", vitals)
+        Assert.Contains("VERNYOMAS=""130/85  Hgmm""", vitals)
         Assert.Contains($"BMI=""{bmi}""", vitals)
         ' The status page ranks a height and an infant's weight (in grams) in the growth reference (CalcPE).
         App.DBConn.RunSqlCmd("INSERT INTO PERCENTIL VALUES ('L', 'H', 0, 150, 155, 160, 165, 170, 175, 180)")
@@ -72,16 +72,27 @@ Public Class GPAdminCareTests
             .SetControlValue("TSULY", "3250")
             Assert.Equal({"75-90", "25-50"}, { .GetControlValue("PE_TH"), .GetControlValue("PE_TS")})
         End With
-        ' F3 on a measured value charts it over the visits; a diagnosis joins the chronic diseases.
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet.FindPanel("VIZSGALATOK").GetControl("BMI"), {New KeyEventArgs(Keys.F3)})
+        ' F3 on a measured value charts it over the visits (the weight of this sheet and of the next); a diagnosis joins the chronic diseases.
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Dialogs.Answer(DialogResult.No)       ' today's sheet again? No: a new one
+        Click(gp.MainMenu, "Btn03")
+        Dim sheet2 = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        sheet2.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        sheet2.SetControlValue("VIZSGALATOK", "TESTSULY", "74")
+        Press(sheet2, "BtnSave")
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet2.FindPanel("VIZSGALATOK").GetControl("TESTSULY"), {New KeyEventArgs(Keys.F3)})
         Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-        Assert.IsType(Of telroZo.Common.nedForms.nedChart)(CType(host.Items(0), ToolStripControlHost).Control)
+        Dim chart = CType(CType(host.Items(0), ToolStripControlHost).Control, telroZo.Common.nedForms.nedChart)
+        Dim points = CType(GetType(telroZo.Common.nedForms.nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(chart), Double(,))
+        Assert.Equal({72.0, 74.0}, {points(0, 0), points(1, 0)}.OrderBy(Function(v) v))
         host.Close()
+        sheet2.Close()
         Dim diag = sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS")
         diag.Items.Add(New ListViewItem({"", "Magasvérnyomás-betegség", "I1090"})).Selected = True
         Dialogs.Answer(DialogResult.Yes)      ' among the chronic diseases?
         Press(sheet, "KronikusFelv")
         Assert.Equal("I1090", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
+        Assert.Equal("I1090", CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), nedTableView).TableControl.Items(0).Text)
         ' The diagnosis is taken into care: the care saved with the sheet is the one the reports read.
         Dialogs.Answer(Sub(f)
                            f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("GOND_KOD", "1")
@@ -92,6 +103,14 @@ Public Class GPAdminCareTests
         Dim care = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Gondozasok'"), "Gondozások")
         Assert.Equal({"1", "I1090"}, {CStr(care.Rows(0)("GOND_KOD")), CStr(care.Rows(0)("BNO"))})
         sheet.Close()
+        ' The card's allergies: a new one ("Új") is stored with the card.
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("ALLERG", "Parlagfű")
+                           PressCaption(f, "OK")
+                       End Sub)
+        TableTool(card.FindPanel("ALLERGIAK").GetControl("_ALT_ALLERGIAK"), "Új")
+        Press(card, "BtnSave")
+        Assert.Contains("Parlagfű", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='AL'")))
         card.Close()
     End Sub
 

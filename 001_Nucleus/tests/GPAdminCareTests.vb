@@ -2,7 +2,7 @@ Imports telroZo.Common.nedForms.Controls
 
 ''' <summary>
 ''' GP jobs 40, 42 and 44 behind the licence gate: the visit sheet's clinical work, vaccinations on
-''' the master card, sick leave.
+''' the master card and the visit sheet, sick leave.
 ''' </summary>
 Public Class GPAdminCareTests
 
@@ -10,7 +10,7 @@ Public Class GPAdminCareTests
     Public Sub GP42_Vaccination_RecordedAndDeletedOnTheMasterCard()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim card = NewPatient(gp, "Minta", "Mária", Today.AddYears(-8).ToString("yyyy.MM.dd"), "2 - Nő", "111 111 110")
         Dialogs.Answer(Sub(f)
                            With f.Controls.OfType(Of nedFormPanel)().Single()
                                .SetControlValue("DATUM", "2024.10.01")
@@ -31,10 +31,22 @@ Public Class GPAdminCareTests
         Assert.Equal(0L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Assert.Equal(0, list.TableControl.Items.Count)
         card.Close()
-        ' A saved visit sheet prints the vaccination notice for the patient.
+        ' The visit sheet's vaccination page lists the schedule's vaccinations due (missed) for the child; the one chosen is given
+        ' with the saved sheet, which prints the vaccination notice for the patient.
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           Dim page = f.Controls.OfType(Of nedFormPanel)().Single()
+                           Dim due = CType(page.GetControl("_OLTASOK"), ListView).Items.Cast(Of ListViewItem)()
+                           listed = due.Select(Function(i) $"{i.SubItems(0).Text} {i.SubItems(2).Text} {i.SubItems(3).Text}").ToArray()
+                           due.First(Function(i) i.SubItems(2).Text = "MMR").Selected = True
+                           Press(page, "OltBead")
+                       End Sub)
+        TableTool(sheet.FindPanel("OLTASOK").GetControl("OLTASOK"), "Időszakos oltások")
+        Assert.Contains("15 hónapos MMR Elmaradt", listed)
         Press(sheet, "BtnSave")
+        Assert.Contains("MMR", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Press(sheet, "PrintOltErt")
         Dim notice = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains("Minta Mária", PlainText(notice.Rtf))

@@ -184,6 +184,8 @@ Partial Public Class NucleusGP
                         MsgBox("A dokumentum készítése előtt a vizsgálati lapot el kell menteni!", MsgBoxStyle.Exclamation, "Dokumentum készítés")
                         Exit Function
                     End If
+                Else
+                    Root = nForm.ExtraID
                 End If
             Else
                 Root = nForm.ExtraID

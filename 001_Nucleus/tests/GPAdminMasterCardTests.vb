@@ -1,8 +1,8 @@
 Imports telroZo.Common.nedForms.Controls
 
 ''' <summary>
-''' GP jobs 38, 39 and 46 behind the licence gate: the master card's own work (the patient
-''' deregistered from it), saving a changed card, and printing it.
+''' GP jobs 38, 39, 43 and 46 behind the licence gate: the master card's own work (the patient
+''' deregistered from it, its documents and referral), saving a changed card, and printing it.
 ''' </summary>
 Public Class GPAdminMasterCardTests
 
@@ -70,6 +70,13 @@ Public Class GPAdminMasterCardTests
         Dialogs.TypeIn("Laborlelet")
         Press(card, "DokScanIn")
         Assert.Contains("Laborlelet", App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
+        ' A referral written from the card (Beutaló) belongs to its patient.
+        PickTemplate("Beut")
+        Press(card, "BeutaloIras")
+        Dim referral = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Equal(root, referral.RootID)
+        Assert.Contains("Név: Minta Mária", PlainText(referral.Rtf))
+        referral.Close()
         card.Close()
     End Sub
 

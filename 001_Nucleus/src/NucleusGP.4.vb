@@ -392,6 +392,35 @@ Partial Public Class NucleusGP
         End If
     End Sub
 
+    ''' <summary>
+    ''' Takes over an eProfile entry (the take-over's answer) for the patient of its TAJ, where the card's own entry
+    ''' of its kind lands: a chronic or past disease into DIAG, a vaccination into the vaccinations, an allergy into
+    ''' the open card's list (saved with the card); the open card shows it.
+    ''' </summary>
+    Private Sub EESZTProfilAtvetel(it As XElement)
+        Dim root As Long = Person.GetID(it.@TAJ)
+        Dim tForm As nedForm = NucleusApp.FormMgr.FindForm(FormManager.FormTypes.Torzskarton, GetTorzsKartonIDbyRoot(root))
+        Dim tk As Kartonok.Torzskarton = If(tForm Is Nothing, Nothing, TryCast(tForm.Content, Kartonok.Torzskarton))
+        Select Case it.@Kategoria
+            Case "Krónikus betegség", "Korábbi betegség"
+                Dim tip As String = If(it.@Kategoria = "Krónikus betegség", "K", "A")
+                If Not Diag.IsExists(root, tip, it.@Kod) Then
+                    Call New Diag(tip, it.@Kod) With {.BNONev = it.@Nev, .Felfedezve = Today.ToString("yyyy.MM.dd")}.Save(root, 0L)
+                End If
+                tk?.LoadDiags(Nothing, Nothing)
+            Case "Oltás"
+                Call New OltasRec("", it.@Nev, "", Today, "", "").Save(root, 0)
+                tk?.LoadOltasok(Nothing)
+            Case "Allergia", "Gyógyszerallergia"
+                If tk Is Nothing Then Exit Select
+                Dim lst = If(it.@Kategoria = "Allergia", tk.Allergiak, tk.GyAllergiak)
+                Dim ar As New AllergRec(If(it.@Kategoria = "Allergia", "A", "G"), it.@Nev, "", "", "")
+                ar.SetTempID(lst.Table.TempID)
+                lst.Records.Add(ar)
+                lst.Table.RefreshTable()
+        End Select
+    End Sub
+
     Private Sub EESZTStartDelProfilAdat(eid As String, ver As Long, ctl As Control)
         If IsEESZTOK(True) Then
             If NucleusApplication.ShowYesNoQuestion("eProfil bejegyzés törlése", "Biztos, hogy törli ezt az eProfil bejegyzést az EESZT-ből (a saját rendszert a törlés nem érinti)?", Nothing) Then

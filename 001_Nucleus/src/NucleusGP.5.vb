@@ -33,6 +33,9 @@ Partial Public Class NucleusGP
 				' document is not open.
 				Dim recsend As RTFDocument = NucleusApp.FormMgr.FindForm(FormManager.FormTypes.RTFDoc, CLng(e.RefId.ToString))
 				If recsend IsNot Nothing Then EPUv2IdoSearch.UpdtBeuID(EESZT, recsend.RefObject, recsend.EID)
+			Case "PS"
+				' An eProfile entry taken over lands where the card's own entry of its kind lands.
+				If e.Result = 1 Then EESZTProfilAtvetel(e.Answer.Element("Item"))
 			Case "PO", "PB", "PA", "PK", "PR"
 				Dim FN As String = "", FP As String = ""
 				Dim frm As nedForm

@@ -9,7 +9,7 @@ Public Class GPCard3EESZTTests
 
     ''' <summary>The stand-in knowing the doctor and the patient (who closed the eProfile by DÖR) with two profile entries.</summary>
     Private Shared Function Server() As EESZTStandIn.EESZTServer
-        Return StandIn(MintaMaria & ";DOR", "PROFIL;111 111 110;Kategoria=Allergia;Nev=Penicillin", "PROFIL;111 111 110;Kategoria=Krónikus betegség;Nev=Asztma")
+        Return StandIn(MintaMaria & ";DOR", "PROFIL;111 111 110;Kategoria=Allergia;Nev=Penicillin", "PROFIL;111 111 110;Kategoria=Krónikus betegség;Kod=J4590;Nev=Asztma")
     End Function
 
     <Fact>
@@ -36,12 +36,15 @@ Public Class GPCard3EESZTTests
             Dim asked = s.Submissions.Single(Function(q) q.@Type = "PG")
             Assert.Equal({"111 111 110", "true"}, {asked.@TAJ, asked.@BreakGlass})
             Assert.Contains("Penicillin", page.DocumentText)
-            ' One entry taken over and one deleted through their links on the page.
-            Dim take = FollowProfileLink(page, "Penicillin", "get"), delete = FollowProfileLink(page, "Asztma", "del")
+            ' One entry taken over, onto the card's chronic diseases, and one deleted through their links on the page.
+            Dim take = FollowProfileLink(page, "Asztma", "get"), delete = FollowProfileLink(page, "Penicillin", "del")
+            Dim kron = CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), Controls.nedTableView).TableControl
+            Assert.True(Dialogs.WaitFor(Function() kron.Items.Count = 1))
+            Assert.Equal({"J4590", "Asztma"}, {kron.Items(0).SubItems(0).Text, kron.Items(0).SubItems(1).Text})
+            Assert.Equal("J4590", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
             Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
             Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
             Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
-            Assert.Contains("Penicillin", page.DocumentText)
             card.Close()
         End Using
     End Sub

@@ -167,6 +167,7 @@ Namespace telroZo.Nucleus.EESZT
                                      Try
                                          Dim ans = Query(taskType, "EID", eid, "ID", id, "TAJ", taj, "BreakGlass", If(breakglass, "true", Nothing), "Record", rec)
                                          args.Result = 1
+                                         args.Answer = ans
                                          sentEid = If(CStr(ans.Element("EID")), eid)
                                          args.Message = If(CStr(ans.Element("Message")), If(sentEid, ""))
                                          html = AnswerHtml(taskType, ans)

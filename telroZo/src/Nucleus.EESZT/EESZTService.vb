@@ -23,6 +23,8 @@ Namespace telroZo.Nucleus.EESZT
         Public Property Flag As Long
         ''' <summary>The EESZT identifier or the error message.</summary>
         Public Property Message As String = ""
+        ''' <summary>The answer of a query that StartAsyncTask ran (Nothing when it failed, and for a queued task).</summary>
+        Public Property Answer As XElement
     End Class
 
     ''' <summary>

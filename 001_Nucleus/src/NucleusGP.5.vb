@@ -36,6 +36,9 @@ Partial Public Class NucleusGP
 			Case "DS", "DR", "DC"
 				' The eDocument window waits disabled for its request: it shows the new state and is enabled again.
 				CType(NucleusApp.AppForms.EDocuments, TreeNaplo)?.ReloadData()
+			Case "PS"
+				' An eProfile entry taken over lands where the card's own entry of its kind lands.
+				If e.Result = 1 Then EESZTProfilAtvetel(e.Answer.Element("Item"))
 			Case "PO", "PB", "PA", "PK", "PR"
 				Dim FN As String = "", FP As String = ""
 				Dim frm As nedForm

@@ -42,6 +42,8 @@ Public Class BeallitasokUGY
 
     Private Sub ShowUsers()
         Users.Items.Clear()
+        ' The first start (and a failed connection) opens the dialog before any database is connected.
+        If NucleusApplication.NucleusApp.DBConn Is Nothing Then Return
         Users.Items.AddRange(NucleusApplication.NucleusApp.DBConn.RunSqlToList("SELECT RecordKey FROM Data WHERE (RecordType='Orvos' AND Version=2) OR RecordType='Nover' ORDER BY RecordKey").ToArray())
     End Sub
 

@@ -56,7 +56,7 @@ Friend Module StartupCheck
                             Click(p, "pusa:$", 200, 60)
                             Click(p, "szerver neve:$", 200, 5)
                             X("xdotool", $"type --delay 20 ""{dir}""")
-                            Click(p, "zis  neve:$", 200, 5)
+                            Click(p, "zis +neve:$", 200, 5)
                             X("xdotool", "type --delay 20 praxis")
                             Click(p, "^Csatl.*hoz$", 20, 10)
                             Warning(p)
@@ -80,9 +80,10 @@ Friend Module StartupCheck
         Assert.NotNull(app.DBConn.RunSqlToTable("SELECT ConfigPar FROM Config"))
     End Sub
 
-    ''' <summary>Waits for a message box over the program's window (two OK buttons on screen) and answers it with Enter.</summary>
+    ''' <summary>Waits for a message box over the program's window (two OK buttons on screen), no unexpected error ("Váratlan hiba"), and answers it with Enter.</summary>
     Private Sub Warning(p As Process)
         WaitWindows(p, "^OK$", 2)
+        Assert.Empty(XWindows("ratlan hiba$"))
         X("xdotool", "key Return")
         Dim deadline = Date.Now.AddSeconds(20)
         While XWindows("^OK$").Length > 1 AndAlso Date.Now < deadline

@@ -210,7 +210,9 @@ Partial Public Class NucleusUGY
 
                 Case "RegiVizsglapok"
                     frm = CType(pnl.FindForm, nedForms.nedForm)
-                    ShowHistoryPopup(frm.ExtraID, pnl, CType(ea.Target, Control))
+                    ' The sheets are the patient's (Kartonok.ExtraID, the TAJ's Root), found as the earlier visits are; the form's ExtraID is the sheet.
+                    Dim patient = NucleusApp.DBConn.DBClient.RunParametricScalar("SELECT ROOT FROM TAJ WHERE TAJ=@TAJ", "@TAJ", frm.FindPanel("SZEMADATOK").GetControlValue("TAJSZAM"))
+                    ShowHistoryPopup(CLng(patient), pnl, CType(ea.Target, Control))
                     Exit Select
 
                 Case "ComboBoxPopulate"

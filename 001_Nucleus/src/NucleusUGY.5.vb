@@ -142,6 +142,8 @@ Partial Public Class NucleusUGY
                 ' The content starts with ID 0. SaveForm passes it the real ID through UpdateId.
                 Dim VL As New VizsgalatiLap(0, ID)
                 Form.Content = VL
+                ' A sheet begun from the patient's sheet ID ("Új vizsgálat a betegnek") takes over the patient's data written on it.
+                If ID > 0 Then CopyBetegAdatok(CLng(NucleusApp.DBConn.DBClient.RunParametricScalar("SELECT ID FROM Data WHERE Root=@Root AND RecordType='SzemAdatok'", "@Root", ID)), Form.FindPanel("SZEMADATOK"))
 
                 PipaP = Form.FindPanel("GYOGYSZERELES")
                 VL.LoadAkutGyogyszerLista(PipaP.GetControl("_AKT_GYOGYSZ", False))
@@ -319,8 +321,8 @@ Partial Public Class NucleusUGY
             ' The root panel is saved first because its record ID becomes the root and parent for
             ' all other panels.
             JdRecID = NucleusApp.SavePanelToDB(FOPanel, 0, 0)
-            ' A new log row is the root of its sheet, as the earlier sheets' list joins it (ShowHistoryPopup).
-            If FOPanel.RecordRoot = 0 AndAlso JdRecID > 0 AndAlso Data.Recouple(JdRecID, JdRecID, 0) Then FOPanel.RecordRoot = JdRecID
+            ' A new log row is the root of its sheet (also one begun from an earlier sheet), as the earlier sheets' list joins it (ShowHistoryPopup).
+            If FOPanel.RecordRoot <> JdRecID AndAlso JdRecID > 0 AndAlso Data.Recouple(JdRecID, JdRecID, 0) Then FOPanel.RecordRoot = JdRecID
             If Todate IsNot Nothing Then
                 ' A back-dated save moves the creation time to 08:00 of Todate. A save for today
                 ' keeps the real time.

@@ -17,19 +17,26 @@ Partial Public Class NucleusUGY
 
     ''' <summary>
     ''' Shows a popup of a patient's earlier visit-sheet values for one field. The appearances list
-    ''' is a special case, where the popup shows whole visit sheets as RTF.
+    ''' and a button (the earlier sheets) are special cases, where the popup shows whole visit sheets as RTF.
     ''' </summary>
     Private Sub ShowHistoryPopup(Root As Long, tPanel As nedFormPanel, Target As Control)
-        If Target.Name = "_MEGJELENESEK" Then
+        If Target.Name = "_MEGJELENESEK" OrElse TypeOf Target Is ButtonBase Then
             Dim vSelID As Long
-            ' The first column of the selected row must parse as a Long record ID, otherwise no
-            ' popup is shown.
-            If Not Long.TryParse(TryCast(Target, nedListView).SelectedItems(0).SubItems(0).Text, vSelID) Then Return
             Dim DT As DataTable
-            DT = (NucleusApp.DBConn.RunSqlToTable("SELECT K.RecordID,D1.RecordKey,D2.XML,D1.Created FROM Kartonok K " &
-                                                  "INNER JOIN Data D1 ON K.RecordID=D1.ID " &
-                                                  "LEFT OUTER JOIN Data D2 ON D1.ID=D2.Root AND D2.RecordType='Diagnozis'" &
-                                                  String.Format(" WHERE K.Type='VizsgalatiLap' AND K.RecordID={0} ORDER BY D1.Created Desc", vSelID)))
+            If TypeOf Target Is ButtonBase Then
+                ' The button (Korábbi vizsgálati lapok) shows the patient's other sheets.
+                DT = NucleusApp.DBConn.DBClient.RunSqlToTable("SELECT K.RecordID,D1.RecordKey,D2.XML,D1.Created FROM Kartonok K INNER JOIN Data D1 ON K.RecordID=D1.ID " &
+                                                              "LEFT OUTER JOIN Data D2 ON D1.ID=D2.Root AND D2.RecordType='Diagnozis' WHERE K.Type='VizsgalatiLap' AND K.EXTRAID=@Root AND K.RecordID<>@Rec ORDER BY D1.Created Desc",
+                                                              "@Root", Root, "@Rec", tPanel.RecordID)
+            Else
+                ' The first column of the selected row must parse as a Long record ID, otherwise no
+                ' popup is shown.
+                If Not Long.TryParse(TryCast(Target, nedListView).SelectedItems(0).SubItems(0).Text, vSelID) Then Return
+                DT = (NucleusApp.DBConn.RunSqlToTable("SELECT K.RecordID,D1.RecordKey,D2.XML,D1.Created FROM Kartonok K " &
+                                                      "INNER JOIN Data D1 ON K.RecordID=D1.ID " &
+                                                      "LEFT OUTER JOIN Data D2 ON D1.ID=D2.Root AND D2.RecordType='Diagnozis'" &
+                                                      String.Format(" WHERE K.Type='VizsgalatiLap' AND K.RecordID={0} ORDER BY D1.Created Desc", vSelID)))
+            End If
             If DT Is Nothing Then Return
             Dim IX As Integer
             IX = 0

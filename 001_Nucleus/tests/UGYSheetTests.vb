@@ -40,6 +40,7 @@ Public Class UGYSheetTests
         Dim ugy = Begin()
         Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
         f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        f.FindPanel("CIM").SetControlValue("HELYSEG", "Szeged")
         Press(f, "BtnSave")
 
         Dim sheet = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap'"))
@@ -55,6 +56,13 @@ Public Class UGYSheetTests
         Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK").TrimEnd())
         Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
+
+        ' "Új vizsgálat a betegnek" begins the patient's next sheet with the patient's data, and it is saved for the patient.
+        Press(again, "_UJVIZSG")
+        Dim [next] = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Assert.Equal({"111 111 110", "Minta", "Mária", "1950.01.01", "Szeged"}, {"TAJSZAM", "CSALADI_NEV", "KERESZTNEV", "SZUL_IDO"}.Select(Function(c) [next].GetControlValue("SZEMADATOK", c)).Concat({[next].GetControlValue("CIM", "HELYSEG")}))
+        Press([next], "BtnSave")
+        Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE ExtraID={patient}")))
     End Sub
 
     <Fact>
@@ -186,6 +194,12 @@ Public Class UGYSheetTests
         ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("VERNYOMAS"), "VERNYOMAS"))
         Dim chart = CType(GetType(nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(PopupControl()), Double(,))
         Assert.Equal({150.0, 85.0, 130.0, 80.0}, {chart(0, 1), chart(0, 0), chart(1, 1), chart(1, 0)})
+        UGYSheetTests.Popup().Close()
+
+        ' Korábbi vizsgálati lapok shows the patient's earlier sheets whole, the newest first.
+        Press(f, "_REGIVIZSG")
+        Assert.Equal(2, PopupControl().Controls.OfType(Of ListBox)().Single().Items.Count)
+        Assert.Contains("130/080", PopupControl().Controls.OfType(Of RichTextBox)().Single().Text)
         UGYSheetTests.Popup().Close()
     End Sub
 

@@ -111,8 +111,7 @@ Public Class UGYSheetTests
     <Fact>
     Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAidsShownAndF1ListsTheReasonsOfCare()
         Dim ugy = Begin()
-        Click(ugy.MainMenu, "Btn03")
-        Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
         Dim v = f.FindPanel("VIZSGALATOK")
         v.SetControlValue("MAGASSAG", "180")
         v.SetControlValue("TESTSULY", "81")
@@ -147,6 +146,20 @@ Public Class UGYSheetTests
         list.Items(1).Selected = True
         Run(popup, "Pick")
         Assert.Equal("2", p.GetComboValue("ELL_OK"))
+
+        ' F2 on a referral's institution code lists the institutions the update site ships; the pick fills the code and the name.
+        TakeOverUpdates("Nucleus.UGY.update.xml")
+        Press(f, "BtnSave")
+        Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))
+        Press(f, "_UJIRAT")
+        Dim r = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportPanel()
+        ugy.CallBack(r, New oEventArgs("F2Pressed", r.GetControl("KGY_KOD"), "KGY_KOD"))
+        Dim finder = PopupControl()
+        Dim found = finder.Controls.OfType(Of ListView)().Single()
+        Assert.Contains("Semmelweis Egyetem", found.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+        found.Items(0).Selected = True
+        Run(finder, "Pick")
+        Assert.Equal({"010000011", "Semmelweis Egyetem, Kardiológia"}, {r.GetControlValue("KGY_KOD"), r.GetControlValue("KGY_NEV")})
     End Sub
 
     ''' <summary>The program's popup (a list, a chart, a field's history).</summary>

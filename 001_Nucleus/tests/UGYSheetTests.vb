@@ -267,13 +267,33 @@ Public Class UGYSheetTests
         Assert.Contains("Algopyrin 500 mg tabletta", xml)
         Assert.Contains("1-0-1", xml)
         Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
-        Dim table = f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
-        Assert.Equal(1, CType(table, telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Count)
+        Dim table = CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView)
+        Assert.Equal(1, table.TableControl.Items.Count)
+        ' A second drug, not printed yet, is deleted ("Recept törlése").
+        Drug("223456789", "Rubophen 500 mg tabletta")
+        Prescribe(f, "223456789")
+        table.TableControl.Items(1).Selected = True
+        Dialogs.Answer(DialogResult.Yes)
+        Press(f, "_DELRCP")
+        Assert.Equal({CStr(rcp(0))}, App.DBConn.RunSqlToList($"SELECT RecordID FROM Receptek WHERE Parent={f.RecID}"))
+        Assert.Equal(1, table.TableControl.Items.Count)
         ' Printing issues it: it is printed today.
         Dim since = Date.Now
         Press(f, "_PRINTRCP")
         Assert.Equal(Today, CDate(App.DBConn.RunScalarQry($"SELECT Printed FROM Receptek WHERE Parent={f.RecID}")).Date)
         PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Algopyrin 500 mg tabletta", "S.: 1-0-1")
+
+        ' The patient's next sheet lists the drugs of the earlier one (Korábbi gyógyszerfelírások).
+        Dim [next] = SavedSheet(ugy)
+        Dim earlier As String() = Nothing
+        Dialogs.Answer(Sub(w)
+                           earlier = w.Controls.Find("_KOR_GYOGYSZEREK", True).OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).ToArray()
+                           w.Close()
+                       End Sub)
+        Dim nextTable = [next].FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
+        Turn(nextTable)
+        TableTool(nextTable, "Korábbi gyógyszerfelírások")
+        Assert.Equal({"Algopyrin 500 mg tabletta"}, earlier)
     End Sub
 
     ''' <summary>Chooses a template in the template list.</summary>

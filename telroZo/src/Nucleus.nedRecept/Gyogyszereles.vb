@@ -8,8 +8,9 @@ Namespace telroZo.Nucleus.nedRecept
     ''' The medication bookkeeping of the prescriptions: the Receptek rows that tie a prescription
     ''' record to the sheets it is written on (Type "A" permanent with FromID/ToID the sheets its
     ''' therapy runs from/to, "T" acute, "F" a permanent drug
-    ''' prescribed on a sheet; Status 0 open, bit 1 printed, bit 2 reported; Nap the days
-    ''' supplied), the eRecept sends (EESZTTasks "RS") and the supply dates in Gyogyszereles
+    ''' prescribed on a sheet; Status 0 open, bit 1 prescribed (the on-call service writes it
+    ''' with the prescription, printing sets it), bit 2 reported; Printed the print or send; Nap
+    ''' the days supplied), the eRecept sends (EESZTTasks "RS") and the supply dates in Gyogyszereles
     ''' (ELLATVA, yyyy.MM.dd, the day the patient has the drug until).
     ''' </summary>
     Partial Public Class Gyogyszereles
@@ -29,7 +30,7 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>The prescription record was printed or sent as eRecept on any sheet.</summary>
         Public Shared Function HasPrintedOrSent(id As Long) As Boolean
-            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND (Printed IS NOT NULL OR Status>0)", "@ID", id) > 0 OrElse
+            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND Printed IS NOT NULL", "@ID", id) > 0 OrElse
                    Count("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='RS' AND RefID IN (SELECT ID FROM Receptek WHERE RecordID=@ID)", "@ID", id) > 0
         End Function
 
@@ -43,7 +44,7 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>The prescription record was printed or sent from sheet <paramref name="parent"/>.</summary>
         Public Shared Function HasPrintedOrSent(id As Long, parent As Long) As Boolean
-            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND (Printed IS NOT NULL OR Status>0)", "@ID", id, "@P", parent) > 0 OrElse
+            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Printed IS NOT NULL", "@ID", id, "@P", parent) > 0 OrElse
                    Count("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='RS' AND RefID IN (SELECT ID FROM Receptek WHERE RecordID=@ID AND Parent=@P)", "@ID", id, "@P", parent) > 0
         End Function
 
@@ -118,8 +119,8 @@ Namespace telroZo.Nucleus.nedRecept
             Dim c = Db()
             If c Is Nothing Then Return Today
             Dim ttt = NucleusApplication.NucleusApp.DBConn.GetRecordKey(id)
-            Dim nap = c.RunParametricScalar("SELECT SUM(Nap) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type<>'A' AND Printed IS NULL AND Status=0", "@ID", id, "@P", parent)
-            c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Printed IS NULL AND Status=0 AND (Type<>'A' OR FromID<>@P OR FromID IS NULL)", "@ID", id, "@P", parent)
+            Dim nap = c.RunParametricScalar("SELECT SUM(Nap) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type<>'A' AND Printed IS NULL AND Status>=0", "@ID", id, "@P", parent)
+            c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Printed IS NULL AND Status>=0 AND (Type<>'A' OR FromID<>@P OR FromID IS NULL)", "@ID", id, "@P", parent)
             c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type='A' AND FromID=@P AND Printed IS NULL AND Status=0 AND (SELECT COUNT(*) FROM Receptek X WHERE X.RecordID=@ID)>1", "@ID", id, "@P", parent)
             Dim ell = ReadEllatva(root, ttt)
             If ell <> Date.MinValue AndAlso nap IsNot Nothing AndAlso Not IsDBNull(nap) AndAlso CInt(nap) > 0 Then

@@ -49,7 +49,7 @@ Namespace telroZo.Nucleus
         ''' permanent, "T" acute). Prescriptions written on the sheet <paramref name="parent"/>
         ''' are left out unless <paramref name="det"/> is set.
         ''' </summary>
-        ''' <param name="root">The patient's root ID.</param>
+        ''' <param name="root">The patient's root ID (on call: a sheet of the patient).</param>
         ''' <param name="parent">The sheet (Data ID) the list is opened from.</param>
         ''' <param name="all">False: one row per drug, its latest prescription; True: every prescription.</param>
         ''' <param name="antib">True: only antibiotics (ATC J01, from the drug table or the record's ATC).</param>
@@ -59,9 +59,11 @@ Namespace telroZo.Nucleus
             If DBConn Is Nothing Then Return items.ToArray()
             ' The supply table (Gyogyszereles) belongs to the GP database only.
             Dim ellatva = If(DBConn.IsTableExists("Gyogyszereles"), "(SELECT MAX(ELLATVA) FROM Gyogyszereles E WHERE E.Root=R.Root AND E.OEP_TTT=D.RecordKey)", "NULL")
+            ' The on-call service writes a prescription under its sheet, whose Kartonok.ExtraID is the patient: the patient's are those of all the patient's sheets.
+            Dim roots = If(FrontEnd = FE.UGY, "R.Root IN (SELECT K2.RecordID FROM Kartonok K1 INNER JOIN Kartonok K2 ON K2.ExtraID=K1.ExtraID WHERE K1.RecordID=@Root)", "R.Root=@Root")
             Dim recs = DBConn.DBClient.RunSqlToTable(
                 "SELECT D.ID, D.RecordKey, D.XML, D.Created, R.Printed, R.Type, R.Parent, (SELECT MAX(OEP_ATC) FROM GYOGYSZ G WHERE G.OEP_TTT=D.RecordKey) AS OEP_ATC, " &
-                ellatva & " AS ELLATVA FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE R.Root=@Root ORDER BY D.Created DESC, D.ID DESC", "@Root", root)
+                ellatva & " AS ELLATVA FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE " & roots & " ORDER BY D.Created DESC, D.ID DESC", "@Root", root)
             If recs Is Nothing Then Return items.ToArray()
             Dim seen As New HashSet(Of String)
             For Each r As DataRow In recs.Rows

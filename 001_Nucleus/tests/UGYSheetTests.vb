@@ -313,6 +313,9 @@ Public Class UGYSheetTests
         Dim p = rep.GetReportPanel()
         p.SetControlValue("TOV_OK", "Kórházi felvétel")
         p.SetControlValue("KGY_NEV", "Szent János Kórház")
+        p.SetControlValue("BNO", "J1890")
+        ' The printed referral holds what is typed into it.
+        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890")
         SaveDocument(rep)
         Dim doc = App.DBConn.RunSqlToRow($"SELECT ID, Description, FormDataRecID FROM Dokumentumok WHERE Parent={f.RecID}")
         Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
@@ -325,6 +328,7 @@ Public Class UGYSheetTests
         Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
         Dim list = CType(again.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        Assert.Equal({"Kórházi felvétel", "Szent János Kórház"}, {list.TableControl.Items(0).SubItems(2).Text, list.TableControl.Items(0).SubItems(3).Text})
 
         ' Its buttons open it and, once the user agrees, delete it with its records.
         list.TableControl.Items(0).Selected = True

@@ -323,6 +323,18 @@ Namespace telroZo.Common.nedForms
                 (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox OrElse TypeOf c Is CheckBox OrElse TypeOf c Is ListView OrElse TypeOf c Is Controls.nedTableView))
         End Function
 
+        ''' <summary>The filled inputs but lists as "caption: value" lines (a ticked box: its text), in the panel's order.</summary>
+        Public Function GetFilledLines() As List(Of String)
+            Dim lines As New List(Of String)
+            Dim cap As Label = Nothing
+            For Each c In ValueControls().Where(Function(v) ListOf(v.Name) Is Nothing)
+                Dim value = GetControlValue(c.Name).Trim()
+                If value = "" OrElse value = "False" Then Continue For
+                lines.Add(If(TypeOf c Is CheckBox, c.Text, $"{If(_captions.TryGetValue(c.Name, cap), cap.Text, c.Name)}: {value}"))
+            Next
+            Return lines
+        End Function
+
         ''' <summary>True when nothing is entered: every saved input is empty, unticked or a list without rows.</summary>
         Public ReadOnly Property IsEmpty As Boolean
             Get

@@ -192,7 +192,7 @@ Namespace telroZo.Common.nedReports
             MyBase.OnFormClosing(e)
         End Sub
 
-        ''' <summary>Prints the title and the elements as "label: value" lines on the default printer.</summary>
+        ''' <summary>Prints the title, what is typed into the panel and the elements as "label: value" lines on the default printer.</summary>
         Private Sub PrintReport(sender As Object, e As EventArgs)
             Using pd As New PrintDocument
                 pd.DocumentName = Title
@@ -200,6 +200,8 @@ Namespace telroZo.Common.nedReports
                                               _printLines = New Queue(Of String)
                                               _printLines.Enqueue(Title)
                                               _printLines.Enqueue("")
+                                              ' A referral's reason, institution and diagnosis are typed into its panel.
+                                              If _panel IsNot Nothing Then _panel.GetFilledLines().ForEach(AddressOf _printLines.Enqueue)
                                               For Each kv In _elements
                                                   If TypeOf kv.Value Is Button Then Continue For
                                                   For Each line In $"{_labels(kv.Key)}: {GetValue(kv.Value)}".Split(ControlChars.Lf)

@@ -46,13 +46,16 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' The referrals of the sheet into the table (Nothing: the one shown before): its documents
-        ''' whose form data key starts with "Tovabbkuld"; the EESZT mark follows the eBeutaló task ("BS").
+        ''' whose form data key starts with "Tovabbkuld", with their day, reason and institution; the
+        ''' EESZT mark follows the eBeutaló task ("BS").
         ''' </summary>
         Public Sub LoadTovkuldLista(table As nedTableView)
             Dim list As New List(Of RecordView)
-            Dim ids = If(ID > 0, KartonData.Db.RunSqlToList("SELECT D1.ID FROM Dokumentumok D1 INNER JOIN Data D2 ON D1.FormDataRecID=D2.ID WHERE D2.RecordKey LIKE 'Tovabbkuld%' AND D1.Parent=@Parent ORDER BY D2.Created", "@Parent", ID), New List(Of String))
-            For Each s In ids
-                Dim rec As New TovkuldesRec With {.ID = CLng(s)}
+            Dim rows = If(ID > 0, KartonData.Db.RunSqlToTable("SELECT D1.ID, D1.Created, D2.XML FROM Dokumentumok D1 INNER JOIN Data D2 ON D1.FormDataRecID=D2.ID WHERE D2.RecordKey LIKE 'Tovabbkuld%' AND D1.Parent=@Parent ORDER BY D2.Created", "@Parent", ID), Nothing)
+            For Each r As DataRow In If(rows?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
+                Dim x = KartonData.Txt(r("XML"))
+                Dim rec As New TovkuldesRec With {.ID = CLng(r("ID")), .Datum = New FieldView(r("Created")),
+                    .Ok = New FieldView(XmlFunctions.GetXMLAttribute(x, "TOV_OK")), .Intezmeny = New FieldView(XmlFunctions.GetXMLAttribute(x, "KGY_NEV"))}
                 KartonData.SetMark(rec, KartonData.EESZTMark("BS", rec.ID, "", "+"))
                 list.Add(rec)
             Next

@@ -41,6 +41,8 @@ Partial Public Class NucleusUGY
                         ' codes.
                         doktList.Insert(0, "Minden dokumentum")
                         Dim dokt = DirectCast(nfp.GetControl("_DOKUMENTUMOK", False), nedTableView)
+                        ' A file dropped on the list goes into the archive (AddArchiveFile).
+                        dokt.AllowDrop = True
                         DirectCast(dokt, nedTableView).ShowToolBar("eHr dokumentumok", "Dok. típus:", True, "Dok.lista frissítése", doktList.ToArray, Nothing)
                     Case "GYOGYSZERELES"
                         Dim akt_gyogysz = DirectCast(nfp.GetControl("_AKT_GYOGYSZ", False), nedTableView)

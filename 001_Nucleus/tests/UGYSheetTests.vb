@@ -366,11 +366,17 @@ Public Class UGYSheetTests
         Dim table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
         Dim file = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
         IO.File.WriteAllText(file, "%PDF-1.4 lelet")
-        ugy.CallBack(table, New nedEventArgs(EventTypes.AddArchiveFile, 0) With {.Refer = file})
+        Turn(table)
+        Assert.True(table.AllowDrop)
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(table.TableControl, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
         Dim archived = App.DBConn.RunSqlToRow($"SELECT Description, ArchiveFile, ID FROM Dokumentumok WHERE Root={f.RecID} AND Parent={f.RecID}")
         Assert.Equal("lelet", CStr(archived(0)))
         Assert.True(IO.File.Exists(IO.Path.Combine(App.ArchiveFolder, CStr(archived(1)))))
         Assert.Equal({CStr(archived(2))}, table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        ' So does a scanned one ("Szkennelés").
+        Dialogs.Answer(Sub(d) PickFile(d, file))
+        Dialogs.TypeIn("Röntgen lelet")
+        Press(f, "_DOKSCAN")
 
         ' A certificate written on the sheet is listed with it, opens and is deleted.
         Dialogs.Answer(Sub(w) ChooseTemplate(w, "OrvosiIgazolas"))
@@ -382,12 +388,12 @@ Public Class UGYSheetTests
         ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
         f = Application.OpenForms.OfType(Of nedForm)().Single()
         table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
-        Assert.Equal(2, table.TableControl.Items.Count)
+        Assert.Equal({"Röntgen lelet", "lelet"}, table.TableControl.Items.Cast(Of ListViewItem)().Skip(1).Select(Function(i) i.SubItems(3).Text))
         table.TableControl.Items(0).Selected = True
         Press(f, "_DOKOPEN")
         Assert.Contains("Igazolom, hogy Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
         Press(f, "_DOKDELETE")
-        Assert.Equal(CLng(archived(2)), CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Dokumentumok WHERE Parent={f.RecID}")))
+        Assert.Equal({"lelet", "Röntgen lelet"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Parent={f.RecID} ORDER BY ID"))
     End Sub
 
 End Class

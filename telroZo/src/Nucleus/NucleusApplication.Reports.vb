@@ -376,7 +376,8 @@ Namespace telroZo.Nucleus
         ''' Stores a scanned page in the patient's archive. The scanner is stood in for by its
         ''' output: the image or PDF file chosen; then the document type (Lists 'Dok.típusok') and
         ''' title are asked, the file is archived (AddFileToArchive) for the panel's patient
-        ''' (RecordRoot) and the window's document list is reloaded. False when cancelled.
+        ''' (RecordRoot) under its card (RecordParent, the sheet whose documents it lists) and the
+        ''' window's document list is reloaded. False when cancelled.
         ''' </summary>
         Public Function ScanDocument(panel As Control) As Boolean
             If DBConn Is Nothing OrElse panel Is Nothing Then Return False
@@ -394,8 +395,8 @@ Namespace telroZo.Nucleus
             End If
             Dim title = New TextBoxDlg With {.StartPosition = FormStartPosition.CenterScreen}.ShowDialog("Dokumentum megnevezése", "A dokumentum megnevezése:", "", Path.GetFileNameWithoutExtension(file))
             If String.IsNullOrEmpty(title) Then Return False
-            Dim root = Lng(CallByName(panel, "RecordRoot", CallType.Get))
-            If AddFileToArchive(root, 0, file, docType, title, Today.ToString("yyyy.MM.dd"), 0) <= 0 Then
+            Dim root = Lng(CallByName(panel, "RecordRoot", CallType.Get)), parent = Lng(CallByName(panel, "RecordParent", CallType.Get))
+            If AddFileToArchive(root, parent, file, docType, title, Today.ToString("yyyy.MM.dd"), 0) <= 0 Then
                 ShowError("Dokumentum beolvasása", "A dokumentum archiválása nem sikerült!")
                 Return False
             End If

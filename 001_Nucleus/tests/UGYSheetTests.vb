@@ -40,6 +40,7 @@ Public Class UGYSheetTests
         Dim ugy = Begin()
         Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
         f.FindPanel("PANASZOK").SetControlValue("PANASZOK", "Magas láz két napja")
+        f.FindPanel("CIM").SetControlValue("HELYSEG", "Szeged")
         Press(f, "BtnSave")
 
         Dim sheet = CLng(App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap'"))
@@ -55,6 +56,13 @@ Public Class UGYSheetTests
         Assert.Equal("Magas láz két napja", again.GetControlValue("PANASZOK", "PANASZOK").TrimEnd())
         Assert.Equal(App.DBConn.GetRecordKey(sheet), again.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
         Assert.Equal("12345", again.GetControlValue("BETEGFORGNAPLO", "ORVKOD"))
+
+        ' "Új vizsgálat a betegnek" begins the patient's next sheet with the patient's data, and it is saved for the patient.
+        Press(again, "_UJVIZSG")
+        Dim [next] = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.Text = "Új vizsgálat")
+        Assert.Equal({"111 111 110", "Minta", "Mária", "1950.01.01", "Szeged"}, {"TAJSZAM", "CSALADI_NEV", "KERESZTNEV", "SZUL_IDO"}.Select(Function(c) [next].GetControlValue("SZEMADATOK", c)).Concat({[next].GetControlValue("CIM", "HELYSEG")}))
+        Press([next], "BtnSave")
+        Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Kartonok WHERE ExtraID={patient}")))
     End Sub
 
     <Fact>
@@ -103,8 +111,7 @@ Public Class UGYSheetTests
     <Fact>
     Public Sub UGY03_DataEntryAids_VitalSignsAreCheckedAidsShownAndF1ListsTheReasonsOfCare()
         Dim ugy = Begin()
-        Click(ugy.MainMenu, "Btn03")
-        Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim f = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
         Dim v = f.FindPanel("VIZSGALATOK")
         v.SetControlValue("MAGASSAG", "180")
         v.SetControlValue("TESTSULY", "81")
@@ -139,6 +146,20 @@ Public Class UGYSheetTests
         list.Items(1).Selected = True
         Run(popup, "Pick")
         Assert.Equal("2", p.GetComboValue("ELL_OK"))
+
+        ' F2 on a referral's institution code lists the institutions the update site ships; the pick fills the code and the name.
+        TakeOverUpdates("Nucleus.UGY.update.xml")
+        Press(f, "BtnSave")
+        Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))
+        Press(f, "_UJIRAT")
+        Dim r = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportPanel()
+        ugy.CallBack(r, New oEventArgs("F2Pressed", r.GetControl("KGY_KOD"), "KGY_KOD"))
+        Dim finder = PopupControl()
+        Dim found = finder.Controls.OfType(Of ListView)().Single()
+        Assert.Contains("Semmelweis Egyetem", found.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+        found.Items(0).Selected = True
+        Run(finder, "Pick")
+        Assert.Equal({"010000011", "Semmelweis Egyetem, Kardiológia"}, {r.GetControlValue("KGY_KOD"), r.GetControlValue("KGY_NEV")})
     End Sub
 
     ''' <summary>The program's popup (a list, a chart, a field's history).</summary>
@@ -186,6 +207,12 @@ Public Class UGYSheetTests
         ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("VERNYOMAS"), "VERNYOMAS"))
         Dim chart = CType(GetType(nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(PopupControl()), Double(,))
         Assert.Equal({150.0, 85.0, 130.0, 80.0}, {chart(0, 1), chart(0, 0), chart(1, 1), chart(1, 0)})
+        UGYSheetTests.Popup().Close()
+
+        ' Korábbi vizsgálati lapok shows the patient's earlier sheets whole, the newest first.
+        Press(f, "_REGIVIZSG")
+        Assert.Equal(2, PopupControl().Controls.OfType(Of ListBox)().Single().Items.Count)
+        Assert.Contains("130/080", PopupControl().Controls.OfType(Of RichTextBox)().Single().Text)
         UGYSheetTests.Popup().Close()
     End Sub
 
@@ -240,13 +267,33 @@ Public Class UGYSheetTests
         Assert.Contains("Algopyrin 500 mg tabletta", xml)
         Assert.Contains("1-0-1", xml)
         Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
-        Dim table = f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
-        Assert.Equal(1, CType(table, telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Count)
+        Dim table = CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView)
+        Assert.Equal(1, table.TableControl.Items.Count)
+        ' A second drug, not printed yet, is deleted ("Recept törlése").
+        Drug("223456789", "Rubophen 500 mg tabletta")
+        Prescribe(f, "223456789")
+        table.TableControl.Items(1).Selected = True
+        Dialogs.Answer(DialogResult.Yes)
+        Press(f, "_DELRCP")
+        Assert.Equal({CStr(rcp(0))}, App.DBConn.RunSqlToList($"SELECT RecordID FROM Receptek WHERE Parent={f.RecID}"))
+        Assert.Equal(1, table.TableControl.Items.Count)
         ' Printing issues it: it is printed today.
         Dim since = Date.Now
         Press(f, "_PRINTRCP")
         Assert.Equal(Today, CDate(App.DBConn.RunScalarQry($"SELECT Printed FROM Receptek WHERE Parent={f.RecID}")).Date)
         PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Algopyrin 500 mg tabletta", "S.: 1-0-1")
+
+        ' The patient's next sheet lists the drugs of the earlier one (Korábbi gyógyszerfelírások).
+        Dim [next] = SavedSheet(ugy)
+        Dim earlier As String() = Nothing
+        Dialogs.Answer(Sub(w)
+                           earlier = w.Controls.Find("_KOR_GYOGYSZEREK", True).OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).ToArray()
+                           w.Close()
+                       End Sub)
+        Dim nextTable = [next].FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ")
+        Turn(nextTable)
+        TableTool(nextTable, "Korábbi gyógyszerfelírások")
+        Assert.Equal({"Algopyrin 500 mg tabletta"}, earlier)
     End Sub
 
     ''' <summary>Chooses a template in the template list.</summary>
@@ -266,6 +313,9 @@ Public Class UGYSheetTests
         Dim p = rep.GetReportPanel()
         p.SetControlValue("TOV_OK", "Kórházi felvétel")
         p.SetControlValue("KGY_NEV", "Szent János Kórház")
+        p.SetControlValue("BNO", "J1890")
+        ' The printed referral holds what is typed into it.
+        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890")
         SaveDocument(rep)
         Dim doc = App.DBConn.RunSqlToRow($"SELECT ID, Description, FormDataRecID FROM Dokumentumok WHERE Parent={f.RecID}")
         Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
@@ -278,6 +328,7 @@ Public Class UGYSheetTests
         Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
         Dim list = CType(again.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        Assert.Equal({"Kórházi felvétel", "Szent János Kórház"}, {list.TableControl.Items(0).SubItems(2).Text, list.TableControl.Items(0).SubItems(3).Text})
 
         ' Its buttons open it and, once the user agrees, delete it with its records.
         list.TableControl.Items(0).Selected = True
@@ -315,11 +366,17 @@ Public Class UGYSheetTests
         Dim table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
         Dim file = IO.Path.Combine(App.AppDataFolder, "lelet.pdf")
         IO.File.WriteAllText(file, "%PDF-1.4 lelet")
-        ugy.CallBack(table, New nedEventArgs(EventTypes.AddArchiveFile, 0) With {.Refer = file})
+        Turn(table)
+        Assert.True(table.AllowDrop)
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(table.TableControl, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
         Dim archived = App.DBConn.RunSqlToRow($"SELECT Description, ArchiveFile, ID FROM Dokumentumok WHERE Root={f.RecID} AND Parent={f.RecID}")
         Assert.Equal("lelet", CStr(archived(0)))
         Assert.True(IO.File.Exists(IO.Path.Combine(App.ArchiveFolder, CStr(archived(1)))))
         Assert.Equal({CStr(archived(2))}, table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        ' So does a scanned one ("Szkennelés").
+        Dialogs.Answer(Sub(d) PickFile(d, file))
+        Dialogs.TypeIn("Röntgen lelet")
+        Press(f, "_DOKSCAN")
 
         ' A certificate written on the sheet is listed with it, opens and is deleted.
         Dialogs.Answer(Sub(w) ChooseTemplate(w, "OrvosiIgazolas"))
@@ -331,12 +388,12 @@ Public Class UGYSheetTests
         ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
         f = Application.OpenForms.OfType(Of nedForm)().Single()
         table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
-        Assert.Equal(2, table.TableControl.Items.Count)
+        Assert.Equal({"Röntgen lelet", "lelet"}, table.TableControl.Items.Cast(Of ListViewItem)().Skip(1).Select(Function(i) i.SubItems(3).Text))
         table.TableControl.Items(0).Selected = True
         Press(f, "_DOKOPEN")
         Assert.Contains("Igazolom, hogy Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
         Press(f, "_DOKDELETE")
-        Assert.Equal(CLng(archived(2)), CLng(App.DBConn.RunScalarQry($"SELECT ID FROM Dokumentumok WHERE Parent={f.RecID}")))
+        Assert.Equal({"lelet", "Röntgen lelet"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Parent={f.RecID} ORDER BY ID"))
     End Sub
 
 End Class

@@ -195,8 +195,8 @@ Namespace telroZo.Common.nedReports
         End Sub
 
         ''' <summary>
-        ''' Prints on the default printer what the window shows: the title, the elements as "label: value" lines (a text
-        ''' page without a label as its text), then each page added (<see cref="AddNewEmptyPage"/>) on a new sheet.
+        ''' Prints on the default printer what the window shows: the title, what is typed into the panel, the elements as
+        ''' "label: value" lines (a text page without a label as its text), then each page added (<see cref="AddNewEmptyPage"/>) on a new sheet.
         ''' </summary>
         Private Sub PrintReport(sender As Object, e As EventArgs)
             Using pd As New PrintDocument
@@ -210,6 +210,8 @@ Namespace telroZo.Common.nedReports
                                                             Next
                                                         End Sub
                                               add(Title & vbLf)
+                                              ' A referral's reason, institution and diagnosis are typed into its panel.
+                                              If _panel IsNot Nothing Then _panel.GetFilledLines().ForEach(AddressOf _printLines.Enqueue)
                                               For Each kv In _elements
                                                   If TypeOf kv.Value Is Button Then Continue For
                                                   add(If(_labels(kv.Key) = "", "", _labels(kv.Key) & ": ") & GetValue(kv.Value))

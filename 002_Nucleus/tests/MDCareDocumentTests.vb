@@ -69,7 +69,7 @@ Public Class MDCareDocumentTests
     End Sub
 
     <Fact>
-    Public Sub MD12_DrugExportCertificate_IsWrittenForTheChosenDrug()
+    Public Sub MD12_DrugExportCertificate_IsWrittenForThePatientsChosenDrug()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -88,6 +88,7 @@ Public Class MDCareDocumentTests
             Click(md.MainMenu, "Btn05")
             Dim report = App.FormMgr.Forms.OfType(Of nedReportForm)().Single(Function(r) r.ReportName = "GyKivIg")
             Dim text = report.GetReportElement("TEXT").Text
+            Assert.Contains("Név: Minta Mária  Születési idő: 1950.01.01  TAJ szám: 111 111 110", text)
             Assert.Contains("Igazolás száma: IG-2024/7", text)
             Assert.Contains("Gyógyszer: Algopyrin 500 mg tabletta", text, StringComparison.Ordinal)
             Assert.Contains("Adagolás: 2x1", text)

@@ -46,7 +46,7 @@ Public Class MDCareMenuTests
     End Sub
 
     <Fact>
-    Public Sub MD15_Statistics_CountsTheImagingPointsAndTheDiagnosesOfAWorkplace()
+    Public Sub MD15_Statistics_CountsTheImagingPointsAndTheDiagnosesOfAWorkplaceAndTheScreenings()
         Dialogs.Reset()
         Dim md = BeginMD("ProgramOptions=MECT")
         Try
@@ -56,11 +56,13 @@ Public Class MDCareMenuTests
             ' The codes are typed into new rows of the list, which names them from the shipped OENO list (no point list ships).
             Dim codes = CType(ctmr.FindPanel("VIZSGADATOK").GetControl("OENOList"), nedListView)
             Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-            For i = 1 To 2
-                GetType(Control).GetMethod("OnMouseUp", flags).Invoke(codes, {New MouseEventArgs(MouseButtons.Left, 1, 5, codes.Height - 5, 0)})
-                codes.EditBox.Text = "95610"
-                GetType(Control).GetMethod("OnKeyDown", flags).Invoke(codes.EditBox, {New KeyEventArgs(Keys.Enter)})
-            Next
+            Dim typeRow = Sub(list As nedListView, code As String)
+                              GetType(Control).GetMethod("OnMouseUp", flags).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
+                              list.EditBox.Text = code
+                              GetType(Control).GetMethod("OnKeyDown", flags).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
+                          End Sub
+            typeRow(codes, "95610")
+            typeRow(codes, "95610")
             Assert.Equal("Ergoterápia, manuális gyakorlás", codes.Items(1).SubItems(1).Text)
             Press(ctmr, "BtnSave")
             Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
@@ -71,10 +73,15 @@ Public Class MDCareMenuTests
             Dim master = CardFor(md, "Btn02", "Torzskarton")
             master.SetControlValue("MUNKAHELY", "MUNKAHELY", "Gyár Kft.")
             Press(master, "BtnSave")
+            ' A complex screening whose summary names a diagnosis, typed as a code into a new row.
+            Dim screening = CardFor(md, "Btn0304", "SZURES1")
+            typeRow(CType(screening.FindPanel("SUMMARY").GetControl("SUMMDIAG"), nedListView), "E669")
+            Press(screening, "BtnSave")
             Dim report = Function(choice As String, title As String)
                              Dialogs.Answer(Sub(f)
                                                 Find(Of RadioButton)(f, choice).Checked = True
                                                 Find(Of TextBox)(f, "MH_BNO").Text = "Gyár Kft."
+                                                Find(Of TextBox)(f, "DATUMOK").Text = Today.ToString("yyyyMMdd")
                                                 Find(Of Button)(f, "OK_Button").PerformClick()
                                                 f.Close()
                                             End Sub)
@@ -87,6 +94,9 @@ Public Class MDCareMenuTests
             Dim lines = report("RB_BNOStat", "Betegség statisztika")
             Assert.Contains("E11 Diabetes mellitus 1", lines)
             Assert.Contains("I10 Hypertonia 1", lines)
+            lines = report("RB_SzurStat", "Szűrés statisztika")
+            Assert.Contains("E6690 Obésité, sans précision 1", lines)
+            Assert.Contains("Összes elvégzett szűrések száma: 1", lines)
         Finally
             CloseAll(md.MainMenu)
         End Try

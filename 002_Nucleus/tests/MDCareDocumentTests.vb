@@ -8,7 +8,7 @@ Imports telroZo.Common.nedReports
 Public Class MDCareDocumentTests
 
     ''' <summary>Answers the template list: the template of that title, or the extra button of that text.</summary>
-    Private Shared Sub Template(title As String)
+    Friend Shared Sub Template(title As String)
         Dialogs.Answer(Sub(f)
                            Dim list = All(f).OfType(Of ListView)().Single()
                            Dim item = list.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(i) i.Text = title)

@@ -94,14 +94,20 @@ Public Class MDCareEESZTTests
     End Sub
 
     <Fact>
-    Public Sub MD23_EDocumentManager_ListsTheCertificatesAndSendsOne()
+    Public Sub MD23_EDocumentManager_ListsTheCertificatesAndSendsOneWithItsText()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
             Using server = StandIn(MintaMaria)
-                Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-                For Each d In {"Iskolai igazolás (torna)", "Iskolai igazolás (tábor)"}
-                    App.DBConn.RunParametricSql("INSERT INTO Dokumentumok (Root, Parent, ReportName, DocType, Description, Status, Created, LastUpdated) VALUES (@R, 0, 'rtf_Iga', 'Igazolás', @D, 0, @T, @T)", "@R", root, "@D", d, "@T", Date.Now)
+                Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+                ' Two school certificates written from the template list and saved.
+                For i = 1 To 2
+                    MDCareDocumentTests.Template("Iga")
+                    Choose("Minta")
+                    Click(md.MainMenu, "Btn05")
+                    Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                    SaveDocument(doc)
+                    doc.Close()
                 Next
                 SignIn(md.MainMenu)
                 Click(md.MainMenu, "Btn0501")
@@ -112,6 +118,9 @@ Public Class MDCareEESZTTests
                 Dialogs.Answer(DialogResult.Yes)
                 Press(docs, "BtnAdd")
                 Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "DS")))
+                Using text As New RichTextBox With {.Rtf = server.Submissions.Single(Function(x) x.@Type = "DS").Element("Record").Element("Document").@text}
+                    Assert.Contains("Igazolom, hogy Minta Mária", text.Text)
+                End Using
                 ' The window shows the sent state and works again.
                 Assert.True(Dialogs.WaitFor(Function() docs.Enabled AndAlso docs.Tree.Items.Cast(Of ListViewItem)().Count(Function(i) i.SubItems(5).Text = "Beküldve") = 1))
             End Using

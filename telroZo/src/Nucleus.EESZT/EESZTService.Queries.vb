@@ -157,7 +157,7 @@ Namespace telroZo.Nucleus.EESZT
             Dim db = NucleusApplication.NucleusApp.DBConn
             Dim root = If(taskType = "PG", db.DBClient.RunParametricScalar("SELECT Root FROM Data WHERE ID=@ID", "@ID", id), Nothing)
             Dim taj = If(root Is Nothing OrElse IsDBNull(root), If({"KC", "EC", "RC"}.Contains(taskType), Person.GetTAJ(id), Nothing), Person.GetTAJ(CLng(root)))
-            Dim rec = If(taskType = "DS", TaskRecord(taskType, id, 0), Nothing)
+            Dim rec = If(taskType = "DS", TaskRecord(taskType, id, id), Nothing)
             ' BG and EG name their record by the target (id being the version).
             Dim refId = If(TypeOf target Is Long OrElse TypeOf target Is Integer, CLng(target), id)
             Dim w As New BackgroundWorker

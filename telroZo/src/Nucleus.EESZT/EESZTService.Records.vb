@@ -10,7 +10,8 @@ Namespace telroZo.Nucleus.EESZT
         ''' What a task submits: the record it belongs to as a Record element (its row's columns
         ''' and its XML's attributes and elements) with the patient's TAJ, and its image (the
         ''' stored document: the structured EESZTDoc record <paramref name="imgId"/>, else the
-        ''' archived document of that Dokumentumok ID) as a Document element. The record is
+        ''' document of that Dokumentumok ID with its report's values, an RTF document's "text")
+        ''' as a Document element; a DS sends its document as its image. The record is
         ''' the XMLSD row of PA, PO, SZ, the DIAG row of PB, PK, the Receptek row of RS (with its
         ''' drug's data), the Dokumentumok row of DS and BS (a referral is a stored document) and
         ''' the Data row otherwise.
@@ -37,12 +38,13 @@ Namespace telroZo.Nucleus.EESZT
             If imgId > 0 Then
                 Dim doc As New XElement("Document")
                 Dim x = db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID AND RecordType='EESZTDoc'", "@ID", imgId)
-                Dim d = If(x Is Nothing, db.DBClient.RunSqlToRow("SELECT Description, DocType, ArchiveFile FROM Dokumentumok WHERE ID=@ID", "@ID", imgId), Nothing)
+                Dim d = If(x Is Nothing, db.DBClient.RunSqlToRow("SELECT Description, DocType, ArchiveFile, ReportRecordID FROM Dokumentumok WHERE ID=@ID", "@ID", imgId), Nothing)
                 If x IsNot Nothing Then AddXml(doc, Convert.ToString(x))
                 If d IsNot Nothing Then
                     For i = 0 To 2
                         If Not IsDBNull(d(i)) Then doc.SetAttributeValue({"Description", "DocType", "ArchiveFile"}(i), If(i = 2, IO.Path.GetFileName(CStr(d(i))), CStr(d(i))))
                     Next
+                    If Not IsDBNull(d(3)) Then AddXml(doc, Convert.ToString(db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID", "@ID", d(3))))
                 End If
                 rec.Add(doc)
             End If

@@ -31,9 +31,11 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim source = OtherDatabase()
         Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-        App.DBConn.RunSqlAddRecord("Recept", 1, "123456789", root, root, "2|x|2|1x1|1|I10|60")
+        App.DBConn.RunSqlAddRecord("Recept", 1, "100000011", root, root, "2|x|2|1x1|1|I10|40")
         Dim md = BeginMD()
         Try
+            ' The drug as the drug database's update brings it (20 tablets a pack).
+            App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_KSZ, ADAG_MENNY) VALUES ('100000011', 'ALGOPYRIN 500 MG TABLETTA', '20x', 20)")
             Dim log = RunImport(md, "DATAIMP", source)
             Assert.Contains("Minta Mária (111111110): átvéve.", log)
             Dim newRoot = DataModel.Person.GetID("111111110")
@@ -42,6 +44,8 @@ Public Class MDAdminTests
             Assert.Contains("DOZIS=""1x1""", recept)
             Assert.Contains("JOGCIM=""ALT""", recept)
             Assert.Contains("BETEG_NEV=""Minta Mária""", recept)
+            Assert.Contains("GYOGYSZER_NEV=""ALGOPYRIN 500 MG TABLETTA""", recept)
+            Assert.Contains("NAPI_MENNY=""1""", recept)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -145,19 +145,33 @@ Public Class MDAdminTests
     End Sub
 
     <Fact>
-    Public Sub MD43_DORStatement_OpensTheStatementSignedByTheDoctor()
+    Public Sub MD43_DORStatement_NamesThePatientAndTheDoctor()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Click(md.MainMenu, "TDBtn2")
-            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-            Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            ' Opened by the override of the master card's eProfile box, which asks for the statement.
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Dialogs.Answer(Sub(f) ButtonOf(f, "DÖR nyilatkozat").PerformClick())
+            CType(master.FindPanel("EPROFIL").GetControl("BREAKGL"), CheckBox).Checked = True
+            ' Written from an exam sheet's Új irat.
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
+            Press(sheet, "BtnSave")
+            Dialogs.Answer(Sub(f)
+                               Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                               tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_dornyil")
+                               PressCaption(f, "Kiválaszt")
+                           End Sub)
+            Press(sheet, "_UJIRAT")
+            Dim docs = Application.OpenForms.OfType(Of RTFDocument)().ToList()
+            Assert.Equal(2, docs.Count)
+            For Each doc In docs
                 Dim text = Box(doc).Text
                 Assert.Contains("Nyilatkozat a DÖR rendelkezések felülbírálásáról", text)
+                Assert.Contains("Páciens neve: Minta Mária", text)
+                Assert.Contains("TAJ száma: 111 111 110", text)
                 Assert.Contains("Orvos: Dr. Teszt Elek, pecsétszám: 12345", text)
-            Finally
-                doc.Close()
-            End Try
+            Next
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -46,9 +46,10 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' A new, editable RTF document of the template (Resources 'nedReport', an "rtf_…" name)
         ''' for the patient root and the owner record parent, not yet shown, titled as the template list
-        ''' names it when no title is given. The doctor's text
-        ''' fields ORVOS_NEV and PECSETSZAM are filled from <paramref name="orvos"/>; the others are
-        ''' left to the caller. Nothing, after a message, when the template is missing.
+        ''' names it when no title is given. The patient's text fields are filled as
+        ''' <see cref="CollectFormData"/> gives them for <paramref name="root"/>, the doctor's ORV_NEVE
+        ''' and ORV_BELYEG from <paramref name="orvos"/>; the others are left to the caller. Nothing,
+        ''' after a message, when the template is missing.
         ''' </summary>
         ''' <param name="printPreview">Handed to the window (which prints without a preview).</param>
         Public Function LaunchRTFDoc(name As String, version As Integer, root As Long, parent As Long, orvos As Orvos, title As String, printPreview As Boolean) As RTFDocument
@@ -57,9 +58,10 @@ Namespace telroZo.Nucleus
             Dim doc As New RTFDocument(GUI.DPIScale, printPreview, True, ExtCallBackHandler) With {
                 .DocName = name, .DocVersion = version, .RootID = root, .ParentID = parent, .NewParentID = parent}
             doc.LoadTemplate(If(title, ResourceList.TemplateTitle(name, template)), template)
+            If root > 0 Then doc.PopulateTextFields(CollectFormData(Nothing, doc.GetTextFields(), doc.Title, 0, root, parent, Nothing))
             If orvos IsNot Nothing Then
-                doc.SetTextField("ORVOS_NEV", $"{orvos.Titulus} {orvos.Nev}".Trim())
-                doc.SetTextField("PECSETSZAM", orvos.PecsetSzam)
+                doc.SetTextField("ORV_NEVE", $"{orvos.Titulus} {orvos.Nev}".Trim())
+                doc.SetTextField("ORV_BELYEG", orvos.PecsetSzam)
             End If
             doc.SetReadonly(False)
             Return doc

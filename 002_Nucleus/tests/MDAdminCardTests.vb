@@ -168,11 +168,12 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
                 Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
                 Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE Parent={sheet.RecID} AND Printed IS NOT NULL")))
-                ' A prescription written after them is printed.
+                ' A prescription written after them is printed, the address's two lines one under the other.
                 Prescription(sheet, "Nurofen 400 mg tabletta")
+                App.DBConn.RunSqlAddRecord("Lakcim", 1, "Állandó lakcím", root, root, "<Record IR_SZAM=""6720"" HELYSEG=""Szeged"" CIMSOR1=""Kárász u. 5."" />")
                 Dim since = Date.Now
                 Press(sheet, "_RCPTPRINT")
-                PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Nurofen 400 mg tabletta")
+                PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110 Lakcím: 6720 Szeged Kárász u. 5. Szül.: 1950.01.01 Jogcím:", "Nurofen 400 mg tabletta")
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -123,7 +123,8 @@ Namespace telroZo.Nucleus.nedRecept
         Private Sub DrawLines(g As Graphics, b As Rectangle, lines As IEnumerable(Of String))
             Using f As New Font("Arial", 10, If(_Bold, FontStyle.Bold, FontStyle.Regular))
                 Dim y = b.Top
-                For Each l In lines
+                ' A value of more lines (the address) takes a line each.
+                For Each l In lines.SelectMany(Function(x) If(x, "").Split({vbCrLf, vbLf}, StringSplitOptions.None))
                     g.DrawString(l, f, Brushes.Black, b.Left, y)
                     y += f.Height + 2
                 Next

@@ -473,19 +473,28 @@ Public Class MDAdminCardTests
                 p.GetControl("VERNYOMAS").Text = t
             Next
             Assert.Equal(Drawing.Color.Yellow, p.GetControl("VERNYOMAS").BackColor)
-            p.GetControl("VERNYOMAS").Text = "118/76"
-            Assert.Equal(Drawing.Color.White, p.GetControl("VERNYOMAS").BackColor)
+            ' A slash typed after a two-digit value goes past the form's slash: "95/60" stays as typed.
+            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim bp = CType(p.GetControl("VERNYOMAS"), TextBox)
+            bp.Text = ""
+            bp.SelectionStart = 0
+            For Each c In "95/60"
+                GetType(Control).GetMethod("OnKeyPress", nf).Invoke(bp, {New KeyPressEventArgs(c)})
+            Next
+            Assert.Equal("95/60", bp.Text.Replace(" ", ""))
+            Assert.Equal(Drawing.Color.White, bp.BackColor)
             p.GetControl("PULZUS").Text = "5"
             p.GetControl("PULZUS").Text = "55"
             Assert.Equal(Drawing.Color.Red, p.GetControl("PULZUS").BackColor)
+            Dim sep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             p.GetControl("LAZ").Text = "3"
-            p.GetControl("LAZ").Text = "38" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "6"
+            p.GetControl("LAZ").Text = "38" & sep & "6"
             Assert.Equal(Drawing.Color.Red, p.GetControl("LAZ").BackColor)
-            ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
-            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            ' The weight keeps its decimals as typed and its fixed form as it is left: a gap after the first digits goes to the front.
+            p.GetControl("TESTSULY").Text = "63" & sep & "5"
             GetType(Control).GetMethod("OnValidated", nf).Invoke(p.GetControl("TESTSULY"), {EventArgs.Empty})
-            Assert.StartsWith(" 85", p.GetControlValue("TESTSULY"))
-            Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
+            Assert.Equal(" 63" & sep & "5", p.GetControlValue("TESTSULY"))
+            Assert.Equal((63.5 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
             ' The audiogram draws the threshold typed into its list; the certificate's dates follow its box.
             Dim aud = CType(sheet.FindPanel("AUDIOMETR").GetControl("AUDADAT"), nedListView)
             GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(aud, {aud.Items(3), 1})

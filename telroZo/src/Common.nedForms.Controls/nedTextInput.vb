@@ -34,7 +34,7 @@ Namespace telroZo.Common.nedForms.Controls
             End Set
         End Property
 
-        ''' <summary>With a <see cref="Mask"/> the text is put into its fixed form: each character in its place, one that does not fit is left out.</summary>
+        ''' <summary>With a <see cref="Mask"/> the text is put into its fixed form: each character in its place, a sign moving past its literal, one that does not fit is left out.</summary>
         Protected Overrides Sub OnTextChanged(e As EventArgs)
             If _mask IsNot Nothing Then
                 Dim pos = 0
@@ -45,7 +45,12 @@ Namespace telroZo.Common.nedForms.Controls
                     If Not _mask.IsEditPosition(pos) AndAlso Not Char.IsLetterOrDigit(c) Then pos += 1 : Continue For
                     pos = _mask.FindEditPositionFrom(pos, True)
                     If pos < 0 Then Exit For
-                    If c = " "c OrElse _mask.Replace(c, pos) Then pos += 1
+                    If c = " "c OrElse _mask.Replace(c, pos) Then
+                        pos += 1
+                    ElseIf Not Char.IsLetterOrDigit(c) AndAlso _mask.FindNonEditPositionFrom(pos, True) >= 0 Then
+                        ' A sign typed where an optional place was left empty moves past the next literal, as a masked box's does.
+                        pos = _mask.FindNonEditPositionFrom(pos, True) + 1
+                    End If
                 Next
                 If Text <> _mask.ToString(True, True) Then
                     Dim at = SelectionStart
@@ -63,7 +68,11 @@ Namespace telroZo.Common.nedForms.Controls
                 e.Handled = True
                 Dim back = e.KeyChar = ChrW(8)
                 Dim pos = _mask.FindEditPositionFrom(If(back, SelectionStart - 1, SelectionStart), Not back)
-                If pos < 0 OrElse Not _mask.Replace(If(back, " "c, e.KeyChar), pos) Then Return
+                If pos < 0 OrElse Not _mask.Replace(If(back, " "c, e.KeyChar), pos) Then
+                    ' A sign that no place takes moves the caret past the next literal ("95/" goes on after the slash).
+                    If Not back AndAlso Not Char.IsLetterOrDigit(e.KeyChar) AndAlso _mask.FindNonEditPositionFrom(SelectionStart, True) >= 0 Then SelectionStart = _mask.FindNonEditPositionFrom(SelectionStart, True) + 1
+                    Return
+                End If
                 Text = _mask.ToString(True, True)
                 SelectionStart = If(back, pos, pos + 1)
             End If

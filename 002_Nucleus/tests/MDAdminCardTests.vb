@@ -538,6 +538,12 @@ Public Class MDAdminCardTests
             Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
             ' 76 years: 4 points, BMI 31.1: 3 points, a woman's waist of 100 cm: 4 points.
             Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) report.GetReportElement(n).Text))
+            Assert.Equal("Minta Mária", report.GetReportElement("BETEG").Text.Trim())
+            ' The answers ticked give the total: 4 + 3 + 4 + 2 + 1 + 0 + 5 + 3.
+            For Each tick In {"P4-2", "P5-1", "P6-0", "P7-5", "P8-3"}
+                ClickOn(report.GetReportElement(tick))
+            Next
+            Assert.Equal("22", report.GetReportElement("PTOSSZ").Text)
             SaveDocument(report)
             Dim rep = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND Parent={sheet.RecID} AND ReportName='FINDRISC2'")
             Assert.Contains("PT2=""3""", App.DBConn.GetDataXML($"ID={rep}"))

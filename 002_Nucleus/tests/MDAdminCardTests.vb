@@ -168,11 +168,12 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() rids.All(Function(r) EESZTService.EESZTTask("RS", r, True))))
                 Assert.Equal({"Algopyrin 500 mg tabletta", "Rubophen 500 mg tabletta"}, s.Submissions.Where(Function(t) t.@Type = "RS").Select(Function(t) t.Element("Record").Element("Recept").@GYOGYSZER_NEV))
                 Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE Parent={sheet.RecID} AND Printed IS NOT NULL")))
-                ' A prescription written after them is printed.
+                ' A prescription written after them is printed, the address's two lines one under the other.
                 Prescription(sheet, "Nurofen 400 mg tabletta")
+                App.DBConn.RunSqlAddRecord("Lakcim", 1, "Állandó lakcím", root, root, "<Record IR_SZAM=""6720"" HELYSEG=""Szeged"" CIMSOR1=""Kárász u. 5."" />")
                 Dim since = Date.Now
                 Press(sheet, "_RCPTPRINT")
-                PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110", "Nurofen 400 mg tabletta")
+                PrintedPdf(since, "Név: Minta Mária TAJ: 111 111 110 Lakcím: 6720 Szeged Kárász u. 5. Szül.: 1950.01.01 Jogcím:", "Nurofen 400 mg tabletta")
             End Using
         Finally
             CloseAll(md.MainMenu)
@@ -472,19 +473,28 @@ Public Class MDAdminCardTests
                 p.GetControl("VERNYOMAS").Text = t
             Next
             Assert.Equal(Drawing.Color.Yellow, p.GetControl("VERNYOMAS").BackColor)
-            p.GetControl("VERNYOMAS").Text = "118/76"
-            Assert.Equal(Drawing.Color.White, p.GetControl("VERNYOMAS").BackColor)
+            ' A slash typed after a two-digit value goes past the form's slash: "95/60" stays as typed.
+            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim bp = CType(p.GetControl("VERNYOMAS"), TextBox)
+            bp.Text = ""
+            bp.SelectionStart = 0
+            For Each c In "95/60"
+                GetType(Control).GetMethod("OnKeyPress", nf).Invoke(bp, {New KeyPressEventArgs(c)})
+            Next
+            Assert.Equal("95/60", bp.Text.Replace(" ", ""))
+            Assert.Equal(Drawing.Color.White, bp.BackColor)
             p.GetControl("PULZUS").Text = "5"
             p.GetControl("PULZUS").Text = "55"
             Assert.Equal(Drawing.Color.Red, p.GetControl("PULZUS").BackColor)
+            Dim sep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             p.GetControl("LAZ").Text = "3"
-            p.GetControl("LAZ").Text = "38" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "6"
+            p.GetControl("LAZ").Text = "38" & sep & "6"
             Assert.Equal(Drawing.Color.Red, p.GetControl("LAZ").BackColor)
-            ' The weight keeps its fixed form as it is left: a gap after the first digits goes to the front.
-            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            ' The weight keeps its decimals as typed and its fixed form as it is left: a gap after the first digits goes to the front.
+            p.GetControl("TESTSULY").Text = "63" & sep & "5"
             GetType(Control).GetMethod("OnValidated", nf).Invoke(p.GetControl("TESTSULY"), {EventArgs.Empty})
-            Assert.StartsWith(" 85", p.GetControlValue("TESTSULY"))
-            Assert.Equal((85 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
+            Assert.Equal(" 63" & sep & "5", p.GetControlValue("TESTSULY"))
+            Assert.Equal((63.5 / 1.7 / 1.7).ToString("0.0"), p.GetControlValue("BMI"))
             ' The audiogram draws the threshold typed into its list; the certificate's dates follow its box.
             Dim aud = CType(sheet.FindPanel("AUDIOMETR").GetControl("AUDADAT"), nedListView)
             GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(aud, {aud.Items(3), 1})
@@ -528,6 +538,12 @@ Public Class MDAdminCardTests
             Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
             ' 76 years: 4 points, BMI 31.1: 3 points, a woman's waist of 100 cm: 4 points.
             Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) report.GetReportElement(n).Text))
+            Assert.Equal("Minta Mária", report.GetReportElement("BETEG").Text.Trim())
+            ' The answers ticked give the total: 4 + 3 + 4 + 2 + 1 + 0 + 5 + 3.
+            For Each tick In {"P4-2", "P5-1", "P6-0", "P7-5", "P8-3"}
+                ClickOn(report.GetReportElement(tick))
+            Next
+            Assert.Equal("22", report.GetReportElement("PTOSSZ").Text)
             SaveDocument(report)
             Dim rep = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND Parent={sheet.RecID} AND ReportName='FINDRISC2'")
             Assert.Contains("PT2=""3""", App.DBConn.GetDataXML($"ID={rep}"))

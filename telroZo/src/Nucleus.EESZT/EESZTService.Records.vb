@@ -12,8 +12,8 @@ Namespace telroZo.Nucleus.EESZT
         ''' stored document: the structured EESZTDoc record <paramref name="imgId"/>, else the
         ''' archived document of that Dokumentumok ID) as a Document element. The record is
         ''' the XMLSD row of PA, PO, SZ, the DIAG row of PB, PK, the Receptek row of RS (with its
-        ''' drug's data), the Dokumentumok row of DS and BS (a referral is a stored document) and
-        ''' the Data row otherwise.
+        ''' drug's data), the Dokumentumok row of DS, BS and XS (a referral and a structured
+        ''' document are stored documents) and the Data row otherwise.
         ''' </summary>
         Friend Shared Function TaskRecord(taskType As String, refId As Long, imgId As Long) As XElement
             Dim db = NucleusApplication.NucleusApp.DBConn
@@ -58,7 +58,7 @@ Namespace telroZo.Nucleus.EESZT
                 Case "PA", "PO", "SZ" : Return {"XMLSD", "XID", "PID"}
                 Case "PB", "PK" : Return {"DIAG", "DID", "PID"}
                 Case "RS" : Return {"Receptek", "ID", "Root"}
-                Case "DS", "BS" : Return {"Dokumentumok", "ID", "Root"}
+                Case "DS", "BS", "XS" : Return {"Dokumentumok", "ID", "Root"}
                 Case Else : Return {"Data", "ID", "Root"}
             End Select
         End Function

@@ -4,17 +4,19 @@ Namespace telroZo.Nucleus.EESZT
 
     ''' <summary>
     ''' The structured EESZT submissions made from the practice's records: each is the record's
-    ''' data with the sender (institution, unit) and the patient, stored as a Data record of type
-    ''' 'EESZTDoc' (Parent = the source record) whose ID is the image the queued task sends.
+    ''' data (a stored document's: its text's Data record) with the sender (institution, unit) and
+    ''' the patient, stored as a Data record of type 'EESZTDoc' (Parent = the source record or
+    ''' document) whose ID is the image the queued task sends.
     ''' </summary>
     Public NotInheritable Class StructuredDocs
 
         Private Sub New()
         End Sub
 
-        ''' <summary>Builds and stores the submission <paramref name="docType"/> of Data record <paramref name="id"/>; its ID, 0 when the record is missing.</summary>
-        Private Shared Function Create(app As NucleusApplication, docType As String, id As Long, unitID As String, ParamArray extra() As XElement) As Long
-            Dim src = app.DBConn.DBClient.RunSqlToRow("SELECT Root, XML FROM Data WHERE ID=@ID", "@ID", Math.Abs(id))
+        ''' <summary>Builds and stores the submission <paramref name="docType"/> of Data record (with <paramref name="document"/>: of Dokumentumok row) <paramref name="id"/>; its ID, 0 when the record is missing.</summary>
+        Private Shared Function Create(app As NucleusApplication, docType As String, id As Long, unitID As String, document As Boolean, ParamArray extra() As XElement) As Long
+            Dim src = app.DBConn.DBClient.RunSqlToRow(If(document, "SELECT D.Root, D.XML FROM Dokumentumok K INNER JOIN Data D ON D.ID=K.ReportRecordID WHERE K.ID=@ID",
+                                                                   "SELECT Root, XML FROM Data WHERE ID=@ID"), "@ID", Math.Abs(id))
             If src Is Nothing Then Return 0
             Dim root = If(IsDBNull(src(0)), 0L, CLng(src(0)))
             Dim p = Person.GetPerson(root, True)
@@ -35,32 +37,32 @@ Namespace telroZo.Nucleus.EESZT
 
         ''' <summary>The structured laboratory referral of document record <paramref name="id"/>.</summary>
         Public Shared Function CreateAltLabBeu(app As NucleusApplication, id As Long, Optional unitID As String = Nothing) As Long
-            Return Create(app, "AltLabBeu", id, unitID)
+            Return Create(app, "AltLabBeu", id, unitID, True)
         End Function
 
-        ''' <summary>The CoVid statistical sheet of record <paramref name="id"/> with the case's diagnosis.</summary>
+        ''' <summary>The CoVid statistical sheet of document record <paramref name="id"/> with the case's diagnosis.</summary>
         Public Shared Function CreateCoVidStatXml(app As NucleusApplication, unitID As String, id As Long, diag As String) As Long
-            Return Create(app, "CoVidStat", id, unitID, New XElement("Diagnozis", If(diag, "")))
+            Return Create(app, "CoVidStat", id, unitID, True, New XElement("Diagnozis", If(diag, "")))
         End Function
 
         ''' <summary>The CoVid referral to the ambulance service (OMSZ) of record <paramref name="id"/>.</summary>
         Public Shared Function CreateCoVidOMSZBeu(app As NucleusApplication, id As Long, unitID As String) As Long
-            Return Create(app, "CoVidOMSZBeu", id, unitID)
+            Return Create(app, "CoVidOMSZBeu", id, unitID, False)
         End Function
 
-        ''' <summary>The medical fitness opinion (GyJav) of document record <paramref name="id"/>.</summary>
+        ''' <summary>The specialist's drug proposal (GyJav) of document record <paramref name="id"/>.</summary>
         Public Shared Function CreateGyJavXml(app As NucleusApplication, id As Long) As Long
-            Return Create(app, "GyJav", id, Nothing)
+            Return Create(app, "GyJav", id, Nothing, True)
         End Function
 
         ''' <summary>The medical-aid proposal (GySEJav) of document record <paramref name="id"/>.</summary>
         Public Shared Function CreateGySEJavXml(app As NucleusApplication, id As Long) As Long
-            Return Create(app, "GySEJav", id, Nothing)
+            Return Create(app, "GySEJav", id, Nothing, True)
         End Function
 
         ''' <summary>The pregnancy-care alert (TerhRiz) of document record <paramref name="id"/>.</summary>
         Public Shared Function CreateTerhRizXml(app As NucleusApplication, id As Long) As Long
-            Return Create(app, "TerhRiz", id, Nothing)
+            Return Create(app, "TerhRiz", id, Nothing, True)
         End Function
 
         ''' <summary>

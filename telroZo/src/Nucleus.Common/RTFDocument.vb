@@ -143,7 +143,10 @@ Namespace telroZo.Nucleus.Common
                 _tools.Items.Add(_eeszt)
                 AddHandler _box.TextChanged, Sub()
                                                  _HasChanged = True
-                                                 If Not _rendering Then _boxEdited = True
+                                                 If Not _rendering Then
+                                                     _boxEdited = True
+                                                     TakeTypedField()
+                                                 End If
                                              End Sub
                 AddHandler _box.KeyDown, AddressOf Box_KeyDown
                 AddHandler _box.MouseUp, AddressOf Box_MouseUp
@@ -502,6 +505,39 @@ Namespace telroZo.Nucleus.Common
                     _fieldSpans.Add(Tuple.Create(m.Groups(1).Value, idx, v.Length))
                     pos = idx + v.Length
                 Next
+                _shownText = text
+            End Sub
+
+            Private _shownText As String = ""
+
+            ''' <summary>
+            ''' Text typed where a field's value stands (a fixed-width field's blank) becomes the
+            ''' field's value, without its leading and trailing spaces; the fields after it move with
+            ''' the text. A change running over a field's edge leaves that field where it can't be found.
+            ''' </summary>
+            Private Sub TakeTypedField()
+                Dim was = _shownText, now = _box.Text
+                _shownText = now
+                Dim pre = 0, suf = 0
+                While pre < was.Length AndAlso pre < now.Length AndAlso was(pre) = now(pre)
+                    pre += 1
+                End While
+                While suf < was.Length - pre AndAlso suf < now.Length - pre AndAlso was(was.Length - 1 - suf) = now(now.Length - 1 - suf)
+                    suf += 1
+                End While
+                Dim wasEnd = was.Length - suf, delta = now.Length - was.Length, taken = False
+                For i = _fieldSpans.Count - 1 To 0 Step -1
+                    Dim s = _fieldSpans(i), e = s.Item2 + s.Item3
+                    If Not taken AndAlso s.Item2 <= pre AndAlso wasEnd <= e Then
+                        _fieldSpans(i) = Tuple.Create(s.Item1, s.Item2, s.Item3 + delta)
+                        _fieldValues(s.Item1) = now.Substring(s.Item2, s.Item3 + delta).Trim()
+                        taken = True
+                    ElseIf s.Item2 >= wasEnd Then
+                        _fieldSpans(i) = Tuple.Create(s.Item1, s.Item2 + delta, s.Item3)
+                    ElseIf e > pre Then
+                        _fieldSpans.RemoveAt(i)
+                    End If
+                Next
             End Sub
 
             ''' <summary>Plain text as RTF text: backslashes and braces escaped, line breaks as \par, other than ASCII as \u.</summary>
@@ -687,12 +723,19 @@ Namespace telroZo.Nucleus.Common
                 menu.Show(_box, CaretPoint())
             End Sub
 
-            ''' <summary>Shows a control (a list, a search box) in a popup at the caret; it closes on leaving it when autoClose is set, and when the control is disposed.</summary>
+            Private _popup As ToolStripDropDown
+
+            ''' <summary>
+            ''' Shows a control (a list, a search box) in a popup at the caret, closing the popup shown
+            ''' before; it closes on leaving it when autoClose is set, and when the control is disposed.
+            ''' </summary>
             Public Sub ShowPopup(content As Control, autoClose As Boolean)
                 If content Is Nothing Then Return
+                If _popup IsNot Nothing AndAlso Not _popup.IsDisposed Then _popup.Close()
                 Dim dd As New ToolStripDropDown With {.AutoClose = autoClose, .Padding = Padding.Empty}
                 dd.Items.Add(New ToolStripControlHost(content) With {.AutoSize = False, .Size = content.Size, .Margin = Padding.Empty, .Padding = Padding.Empty})
                 AddHandler content.Disposed, Sub() dd.Close()
+                _popup = dd
                 dd.Show(_box, CaretPoint())
                 content.Focus()
             End Sub
@@ -709,12 +752,15 @@ Namespace telroZo.Nucleus.Common
                 End If
             End Sub
 
-            ' A right click on a text field asks the program for its popup (ContextPopup, Refer = the field).
+            ' A right click on a text field asks the program for its popup (ContextPopup, as MD reads
+            ' it) and for its menu (MenuRequest, as GP reads it), Refer = the field.
             Private Sub Box_MouseUp(sender As Object, e As MouseEventArgs)
                 If e.Button <> MouseButtons.Right Then Return
                 _box.Select(_box.GetCharIndexFromPosition(e.Location), 0)
                 Dim f = SelectedFieldName
-                If f <> "" Then _callBack?.Invoke(Me, New nedEventArgs(EventTypes.ContextPopup, RecordID, Me) With {.Refer = f})
+                If f = "" Then Return
+                _callBack?.Invoke(Me, New nedEventArgs(EventTypes.ContextPopup, RecordID, Me) With {.Refer = f})
+                _callBack?.Invoke(Me, New nedEventArgs(EventTypes.MenuRequest, RecordID, Me) With {.Refer = f})
             End Sub
 
 #End Region

@@ -102,21 +102,6 @@ Friend Module BehindTheGate
     End Function
 
     ''' <summary>
-    ''' The start's steps when the update site answers (its stand-in on the site's address): the drug database
-    ''' (PUPHA) and the institutions (INT) that the front-end's update file offers are taken over by DBUpdater.
-    ''' </summary>
-    Friend Sub TakeOverUpdates(updateFile As String)
-        Using site As New WebSite.WebSite(18080, Path.Combine(AppContext.BaseDirectory, "site"))
-            Dim url = Global.Nucleus.My.Resources.Resources.WebResources & "Update/" & updateFile
-            Dim version = GetType(Global.Nucleus.NucleusGP).Assembly.GetName().Version.ToString()
-            Dim pupha = AutoUpdate.CheckForPUPHAUpdate(url, "PUPHADB", App.PuphaDBDate, version)
-            If pupha <> "" Then App.PuphaDBDate = New DBUpdater().ShowDialog(pupha)
-            Dim int = AutoUpdate.CheckForINTUpdate(url, "INTDB", App.DBConn.GetConfig("GYFINT"), version)
-            If int <> "" Then Call New DBUpdater().ShowDialog("INT", int)
-        End Using
-    End Sub
-
-    ''' <summary>
     ''' A patient of the practice registered through GP's own new-patient job (Btn0401): personal
     ''' data (sex "1 - Férfi"/"2 - Nő") and address filled, saved; returns the master card it opens.
     ''' </summary>

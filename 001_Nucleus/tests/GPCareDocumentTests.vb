@@ -160,6 +160,18 @@ Public Class GPCareDocumentTests
     End Sub
 
     <Fact>
+    Public Sub GP09_FiveYearStatus_AStatusFieldOffersTheValuesOfItsList()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Begin(gp)
+        PickTemplate("5EvesStat")
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Click(gp.MainMenu, "Btn05")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Equal({"Eltérés, fül-orr-gégészeti vizsgálat javasolt", "Ép"}, RightClick(doc, "Hallás:").Items.Cast(Of String)())
+        doc.Close()
+    End Sub
+
+    <Fact>
     Public Sub GP09_DorStatement_NamesTheDoctor()
         Dialogs.Reset()
         Dim gp = BeginGP()

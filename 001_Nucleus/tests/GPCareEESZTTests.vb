@@ -2,8 +2,8 @@ Imports telroZo.Nucleus.EESZT
 
 ''' <summary>
 ''' GP's EESZT jobs behind the licence gate, against the EESZT stand-in: the doctor's sign-in and
-''' the look-ups (eKatalógus/eHR documents, eBeutaló, group eRecept send) and the NEAK social
-''' declaration and contract search (GP jobs 19 and 21).
+''' the look-ups (eKatalógus/eHR documents, eBeutaló, group eRecept send), the NEAK social
+''' declaration and contract search and the laboratory eBeutaló (GP jobs 19, 21 and 43).
 ''' </summary>
 Public Class GPCareEESZTTests
 
@@ -101,6 +101,30 @@ Public Class GPCareEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RS")
             Assert.Contains("BERODUAL INHALÁCIÓS OLDAT", sent.ToString())
             Assert.Contains("111 111 110", sent.ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP43_LabReferral_TheSavedReferralReachesEESZTAsAnEBeutalo()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
+            Dim sheet = SheetFor(gp, "Btn03")
+            Press(sheet, "BtnSave")
+            PickTemplate("LBeut")
+            Press(sheet, "UjIrat")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+            ' The tests of a laboratory template go under the requested tests.
+            Box(doc).Select(Box(doc).Text.IndexOf("Kért vizsgálatok:") + 18, 0)
+            doc.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = "Vizsgálatkérő sablonok").DropDownItems(0).PerformClick()
+            SaveDocument(doc)
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "BS")))
+            Dim sent = s.Submissions.Single(Function(x) x.@Type = "BS").Element("Record")
+            Assert.Equal({"111 111 110", "Minta Mária"}, {sent.@TAJ, sent.Descendants("Beteg").Single().@Nev})
+            Assert.Contains("kreatinin, GOT", sent.Element("Document").ToString())
+            doc.Close()
+            sheet.Close()
         End Using
     End Sub
 

@@ -6,7 +6,8 @@ Imports System.Reflection
 ''' start (MainMenu_FormLoaded holds the licence check), the doctor logged in as the login form
 ''' logs a user in, calls of the controllers' own members, clicks on the menu, the steps on
 ''' windows that every front-end's tests take (controls found, buttons pressed, cards, documents,
-''' the settings dialog) and the EESZT stand-in with the doctor signed in.
+''' the settings dialog, a document's field popup), the update site's databases taken over and the
+''' EESZT stand-in with the doctor signed in.
 ''' </summary>
 Friend Module Gate
 
@@ -206,6 +207,14 @@ Friend Module Gate
         Return Find(Of RichTextBox)(doc, "RTB")
     End Function
 
+    ''' <summary>Right-clicks the document's text field that follows <paramref name="label"/>, as a user does; the list of the popup it opens.</summary>
+    Friend Function RightClick(doc As RTFDocument, label As String) As ListBox
+        Dim b = Box(doc), p = b.GetPositionFromCharIndex(b.Text.IndexOf(label, StringComparison.Ordinal) + label.Length + 1)
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b, {New MouseEventArgs(MouseButtons.Right, 1, p.X + 2, p.Y + 2, 0)})
+        Dim popup = CType(GetType(RTFDocument).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(doc), ToolStripDropDown)
+        Return All(CType(popup.Items(0), ToolStripControlHost).Control).OfType(Of ListBox)().Single()
+    End Function
+
     ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>
     Friend Function OpenPopup() As nedPopup
         Dim host = CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
@@ -223,6 +232,21 @@ Friend Module Gate
         w.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Nyomtatás").PerformClick()
         Return since
     End Function
+
+    ''' <summary>
+    ''' The start's steps when the update site answers (its stand-in on the site's address): the drug database
+    ''' (PUPHA) and the institutions (INT) that the front-end's update file offers are taken over by DBUpdater.
+    ''' </summary>
+    Friend Sub TakeOverUpdates(updateFile As String)
+        Using site As New WebSite.WebSite(18080, Path.Combine(AppContext.BaseDirectory, "site"))
+            Dim url = Global.Nucleus.My.Resources.Resources.WebResources & "Update/" & updateFile
+            Dim version = GetType(Global.Nucleus.My.Resources.Resources).Assembly.GetName().Version.ToString()
+            Dim pupha = AutoUpdate.CheckForPUPHAUpdate(url, "PUPHADB", App.PuphaDBDate, version)
+            If pupha <> "" Then App.PuphaDBDate = New DBUpdater().ShowDialog(pupha)
+            Dim int = AutoUpdate.CheckForINTUpdate(url, "INTDB", App.DBConn.GetConfig("GYFINT"), version)
+            If int <> "" Then Call New DBUpdater().ShowDialog("INT", int)
+        End Using
+    End Sub
 
     ''' <summary>The patient whom the EESZT stand-in knows in the GP, on-call and MD tests (TAJ;name;birth).</summary>
     Friend Const MintaMaria As String = "111 111 110;Minta Mária;1950.01.01"

@@ -388,6 +388,36 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
+    Public Sub MD48_DrugProposal_OffersTheProductsOfItsATCAndReachesEESZT()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            TakeOverUpdates("Nucleus.MD.update.xml")                  ' the drug database the update site ships
+            Using s = SignedIn(md.MainMenu, MintaMaria)
+                Dim root As Long
+                Dim sheet = NewSheet(md, root)
+                Press(sheet, "BtnSave")
+                PickTemplate("gyjav")
+                Press(sheet, "_UJIRAT")
+                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                ' The ATC code typed into its field; the product's field offers that code's products.
+                Box(doc).Select(Box(doc).Text.IndexOf("ATC-kód:") + 10, 0)
+                Box(doc).SelectedText = "R03AL01"
+                Dim products = RightClick(doc, "Termék:")
+                Assert.Equal({"BERODUAL N INHALÁCIÓS AEROSZOL"}, products.Items.Cast(Of String)())
+                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(products, {EventArgs.Empty})
+                SaveDocument(doc)
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "XS")))
+                Dim sent = s.Submissions.Single(Function(t) t.@Type = "XS").Element("Record")
+                Assert.Equal({"111 111 110", "Minta Mária"}, {sent.@TAJ, sent.Descendants("Beteg").Single().@Nev})
+                Assert.Contains("BERODUAL N INHAL", sent.Element("Document").ToString())
+            End Using
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD59_MasterCardUpkeep_MarksTheDeceasedPatientPassive()
         Dialogs.Reset()
         Dim md = BeginMD()

@@ -85,7 +85,8 @@ Namespace telroZo.Common.nedForms
                 If a("Width") <> "" Then ctl.Width = CInt(a("Width"))
                 If a("Height") <> "" Then ctl.Height = CInt(a("Height"))
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
-                ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
+                ' A label's Tag is the program's own (a TAJ label's one-shot flag: Nothing, or False until it is clicked).
+                If Not TypeOf ctl Is Label Then ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
                 If a("Value") <> "" Then ctl.Text = a("Value")
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)
@@ -259,7 +260,7 @@ Namespace telroZo.Common.nedForms
         End Sub
 
         Private Sub Raise(message As String, ctl As Control)
-            _callback?.Invoke(Me, New oEventArgs(message, ctl, CStr(ctl.Tag)))
+            _callback?.Invoke(Me, New oEventArgs(message, ctl, If(TryCast(ctl.Tag, String), ctl.Name)))
         End Sub
 
         ''' <summary>When True, the values can't be changed (text is read-only, other inputs are disabled).</summary>

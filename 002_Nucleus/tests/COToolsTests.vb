@@ -83,16 +83,24 @@ Public Class COToolsTests
         Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
         ' The checks log in as the doctor with the password typed.
         Assert.Equal({"OBVN-12345USER", "titok"}, {console.User, console.Pwd})
-        ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK.
+        ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK and the answer shown on it; a sheet opened later shows it too.
         Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"222 222 220;Z;1"})
             App.DBConn.SetConfig("OjoteURL", neak.Url)
-            COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-            Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
-            Dim label = sheet.FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
-            Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
-            ClickOn(label)
-            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM TAJ WHERE Valid=1 AND LastChecked IS NOT NULL")) = 1))
-            sheet.Close()
+            Dim employer = COData.Employer(co, "Gyár Kft.")
+            COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+            COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+            For Each e In {("Kiss", "Kiss Éva", "Biztosítási jogviszony rendben"), ("Nagy", "Nagy Ilona", "Nincs érvényes biztosítási jogviszony!")}
+                Dim sheet = COData.OpenFor(co, "Btn0306", e.Item1, e.Item2)
+                Dim label = sheet.FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+                Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
+                ClickOn(label)
+                Assert.True(Dialogs.WaitFor(Function() label.Text = e.Item3))
+                sheet.Close()
+            Next
+            Assert.Equal(1L, CLng(App.DBConn.RunScalarQry("SELECT Valid FROM TAJ WHERE TAJ='222 222 220'")))
+            Dim again = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
+            Assert.Equal("Biztosítási jogviszony rendben", again.FindPanel("GYOGYSZERELES").GetControl("_TAJELL").Text)
+            again.Close()
         End Using
         Click(co.MainMenu, "TAJELL_OFF")
         Assert.True(console.Suspended)

@@ -279,14 +279,26 @@ Public Class MDCareMenuTests
             Assert.Equal({"OBVN-12345USER", "titok"}, {App.DBConn.GetConfig("OjoteUSR"), App.DBConn.GetConfig("OjotePWD")})
             Dim console = CType(App.AppForms.TAJKonzol, TAJCheckConsole)
             Assert.NotNull(console)
-            ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK with the doctor's login.
+            ' The exam sheet's unchecked TAJ, clicked, is checked at NEAK with the doctor's login and the answer shown on it.
             Using neak As New NEAKService.NEAKService(0, "OBVN-12345USER", "titok", {"111 111 110;Z;1"})
                 App.DBConn.SetConfig("OjoteURL", neak.Url)
                 Dim root As Long
                 Dim label = NewCard(md, "Btn0301", "VizsgalatiLap", root).FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
                 Assert.Equal("A TAJ ellenőrzés nem sikerült", label.Text)
                 ClickOn(label)
-                Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM TAJ WHERE Valid=1 AND LastChecked IS NOT NULL")) = 1))
+                Assert.True(Dialogs.WaitFor(Function() label.Text = "Biztosítási jogviszony rendben"))
+                Assert.Equal(1L, CLng(App.DBConn.RunScalarQry("SELECT Valid FROM TAJ WHERE TAJ='111 111 110'")))
+                ' A CT/MR card of a patient without entitlement: the financing's label (nothing checked yet) takes a
+                ' click, the card's TAJ label checks.
+                Patient("Teszt", "Elek", "1960.02.02", "1 - Férfi", "222 222 220")
+                Choose("Teszt")
+                Click(md.MainMenu, "Btn0302")
+                Dim ctmr = Card("CTMR")
+                ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
+                ClickOn(ctmr.FindPanel("OEPFINA").GetControl("_TAJELL"))
+                label = ctmr.FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+                ClickOn(label)
+                Assert.True(Dialogs.WaitFor(Function() label.Text = "Nincs érvényes biztosítási jogviszony!"))
             End Using
             Click(md.MainMenu, "TAJELL_OFF")
             Assert.True(console.Suspended)

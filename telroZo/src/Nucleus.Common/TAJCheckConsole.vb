@@ -137,12 +137,7 @@ Namespace telroZo.Nucleus.Common
         ''' (the "_TAJELL" label of its BETEGFORGNAPLO or OEPFINA panel).
         ''' </summary>
         Public Shared Sub TAJCheckCallBack(sender As Object, e As EventArgs)
-            Dim f = TryCast(sender, Form)
-            Dim a = TryCast(e, TAJCheckEventArgs)
-            If f Is Nothing OrElse a Is Nothing OrElse f.IsDisposed Then Return
-            Dim v = ValidOf(a.Result)
-            SetTAJCheckRes(f, "BETEGFORGNAPLO", v)
-            SetTAJCheckRes(f, "OEPFINA", v)
+            ShowOnCards(sender, e, "BETEGFORGNAPLO", "OEPFINA")
         End Sub
 
         ''' <summary>
@@ -150,10 +145,33 @@ Namespace telroZo.Nucleus.Common
         ''' GYOGYSZERELES panel.
         ''' </summary>
         Public Shared Sub TAJCheckCallBackGY(sender As Object, e As EventArgs)
+            ShowOnCards(sender, e, "GYOGYSZERELES")
+        End Sub
+
+        ''' <summary>
+        ''' Shows an answer on the panels of the window that asked. A check queued without a window
+        ''' (a card's "_TAJELL" label, clicked, sets its Tag True and queues one) is shown on the
+        ''' labels so marked of the open cards of its TAJ.
+        ''' </summary>
+        Private Shared Sub ShowOnCards(sender As Object, e As EventArgs, ParamArray panelNames() As String)
             Dim f = TryCast(sender, Form)
             Dim a = TryCast(e, TAJCheckEventArgs)
-            If f Is Nothing OrElse a Is Nothing OrElse f.IsDisposed Then Return
-            SetTAJCheckRes(f, "GYOGYSZERELES", ValidOf(a.Result))
+            If a Is Nothing OrElse (f IsNot Nothing AndAlso f.IsDisposed) Then Return
+            Dim v = ValidOf(a.Result)
+            If f IsNot Nothing Then
+                For Each p In panelNames
+                    SetTAJCheckRes(f, p, v)
+                Next
+                Return
+            End If
+            Dim taj = If(a.Result?.TAJ, "").Replace(" ", "")
+            For Each card In Application.OpenForms.OfType(Of Global.telroZo.Common.nedForms.nedForm)().ToList()
+                Dim k = TryCast(card.Content, Kartonok.IKarton)
+                If k Is Nothing OrElse If(k.PersonalData.TAJ, "").Replace(" ", "") <> taj Then Continue For
+                For Each l In card.Controls.Find("_TAJELL", True)
+                    If TypeOf l.Tag Is Boolean AndAlso CBool(l.Tag) Then SetTAJLabel(l, v)
+                Next
+            Next
         End Sub
 
         ''' <summary>
@@ -164,16 +182,20 @@ Namespace telroZo.Nucleus.Common
             If form Is Nothing Then Return
             For Each p In form.Controls.Find(panelName, True)
                 For Each l In p.Controls.Find("_TAJELL", True)
-                    Select Case valid
-                        Case 1 : l.Text = "Biztosítási jogviszony rendben" : l.ForeColor = Color.DarkGreen
-                        Case 0 : l.Text = "Nincs érvényes biztosítási jogviszony!" : l.ForeColor = Color.Red
-                        Case Else : l.Text = "A TAJ ellenőrzés nem sikerült" : l.ForeColor = Color.DarkOrange
-                    End Select
-                    ' Not checked: a click on the label (its DoTAJELL) queues the check once; an answer needs none.
-                    l.Tag = If(valid = 1 OrElse valid = 0, Nothing, CObj(False))
-                    l.Visible = True
+                    SetTAJLabel(l, valid)
                 Next
             Next
+        End Sub
+
+        Private Shared Sub SetTAJLabel(l As Control, valid As Long)
+            Select Case valid
+                Case 1 : l.Text = "Biztosítási jogviszony rendben" : l.ForeColor = Color.DarkGreen
+                Case 0 : l.Text = "Nincs érvényes biztosítási jogviszony!" : l.ForeColor = Color.Red
+                Case Else : l.Text = "A TAJ ellenőrzés nem sikerült" : l.ForeColor = Color.DarkOrange
+            End Select
+            ' Not checked: a click on the label (its DoTAJELL) queues the check once; an answer needs none.
+            l.Tag = If(valid = 1 OrElse valid = 0, Nothing, CObj(False))
+            l.Visible = True
         End Sub
 
         ''' <summary>
@@ -181,7 +203,7 @@ Namespace telroZo.Nucleus.Common
         ''' "_TAJELL" label of the card's panel <paramref name="panelName"/>.
         ''' </summary>
         Public Shared Sub ShowTAJStatus(taj As String, form As Form, panelName As String)
-            Dim v = NucleusApplication.NucleusApp.DBConn?.DBClient.RunParametricScalar("SELECT TOP(1) Valid FROM TAJ WHERE TAJ=@TAJ AND LastChecked IS NOT NULL ORDER BY LastChecked DESC", "@TAJ", If(taj, ""))
+            Dim v = NucleusApplication.NucleusApp.DBConn?.DBClient.RunParametricScalar("SELECT TOP(1) Valid FROM TAJ WHERE REPLACE(TAJ,' ','')=@TAJ AND LastChecked IS NOT NULL ORDER BY LastChecked DESC", "@TAJ", If(taj, "").Replace(" ", ""))
             SetTAJCheckRes(form, panelName, If(v Is Nothing OrElse IsDBNull(v), -1L, CLng(v)))
         End Sub
 

@@ -1,14 +1,14 @@
 ''' <summary>
 ''' GP job 26 behind the licence gate: the entitlement (TAJ) check of a saved visit sheet, held back
 ''' while the checks are suspended, run against the NEAK stand-in once they go on, shown on the sheet
-''' and in the TAJ console.
+''' and in the TAJ console; and the patient's life path asked from the stand-in.
 ''' </summary>
 Public Class GPAdminTAJTests
 
     <Fact>
     Public Sub GP26_TAJCheck_SuspendedThenResumed_ShowsTheEntitlement()
         Dialogs.Reset()
-        Using neak As New NEAKService.NEAKService(0, "OJOTE", "titok", {"111 111 110;Z;1"})
+        Using neak As New NEAKService.NEAKService(0, "OJOTE", "titok", {"111 111 110;Z;1;2015.03.01-2023.12.31 Munkaviszony;2024.01.01- Nyugellátás"})
             Dim gp = BeginGP($"OjoteURL={neak.Url}", "OjoteUSR=OJOTE", "OjotePWD=titok")
             Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Click(gp.MainMenu, "TAJELL_OFF")
@@ -30,6 +30,16 @@ Public Class GPAdminTAJTests
             Assert.Contains(lines, Function(l) l.SubItems(1).Text = "111 111 110" AndAlso l.SubItems(2).Text = "Z")
             konzol.Hide()
             sheet.Close()
+
+            ' The life path asked from NEAK (the master card's "Életút") lists the insurance periods of its table.
+            Press(card, "BetegEletut")
+            Dim eletut = Application.OpenForms.OfType(Of EletutForm)().Single()
+            eletut.Controls.OfType(Of Button)().Single().PerformClick()
+            Dim rows = eletut.Controls.OfType(Of ListView)().Single().Items
+            Assert.True(Dialogs.WaitFor(Function() rows.Count = 2))
+            Assert.Equal({"OEP Ellatas 2024.01.01  Nyugellátás", "OEP Ellatas 2015.03.01 2023.12.31 Munkaviszony"},
+                         rows.Cast(Of ListViewItem)().Select(Function(r) String.Join(" ", r.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(5).Select(Function(s) s.Text))))
+            eletut.Close()
             card.Close()
         End Using
     End Sub

@@ -1,4 +1,4 @@
-' Stand-in for the NEAK TAJ entitlement web service (OJOTE): answers TAJ checks from a small table of known TAJ numbers.
+' Stand-in for the NEAK TAJ entitlement web service (OJOTE): answers TAJ checks and life-path requests from a small table of known TAJ numbers.
 Imports System.Net
 
 Namespace NEAKService
@@ -10,9 +10,13 @@ Namespace NEAKService
     ''' (a TAJ missing from the table gets Jogviszony "0", no entitlement), and
     ''' &lt;SorkivKeres&gt;&lt;Felhasznalo/&gt;&lt;Jelszo/&gt;&lt;TranKod/&gt;&lt;/SorkivKeres&gt; (the out-of-turn referral
     ''' right of the patient of an earlier check) by &lt;SorkivValasz&gt;&lt;HibaKod/&gt;&lt;Kozlemeny/&gt;&lt;Jogosult/&gt;&lt;/SorkivValasz&gt;
-    ''' (HibaKod "1" for a transaction code it never gave). A wrong user or password gets HTTP 401 and a
+    ''' (HibaKod "1" for a transaction code it never gave), and
+    ''' &lt;EletutKeres&gt;&lt;Felhasznalo/&gt;&lt;Jelszo/&gt;&lt;TAJ/&gt;&lt;/EletutKeres&gt; (the life path) by
+    ''' &lt;EletutValasz&gt;&lt;TranKod/&gt;&lt;HibaKod&gt;0&lt;/HibaKod&gt;&lt;Kozlemeny/&gt;&lt;Ellatas kezdete vege ellatas_neve/&gt;…&lt;/EletutValasz&gt;,
+    ''' an Ellatas for each insurance period of the TAJ. A wrong user or password gets HTTP 401 and a
     ''' malformed request HTTP 400, both with &lt;Hiba&gt;&lt;Kozlemeny/&gt;&lt;/Hiba&gt;.
-    ''' The table has a line per TAJ: "TAJ;Jogviszony[;Sorkiv]", e.g. "111 111 110;Z;1" (Sorkiv 1 = entitled);
+    ''' The table has a line per TAJ: "TAJ;Jogviszony[;Sorkiv[;period…]]", e.g. "111 111 110;Z;1" (Sorkiv 1 = entitled);
+    ''' a period is "start-end name" ("2020.01.01-2023.12.31 Munkaviszony", no end while it lasts);
     ''' blank lines and lines starting with # are skipped.
     ''' </summary>
     Public Class NEAKService
@@ -42,7 +46,7 @@ Namespace NEAKService
             For Each line In tableLines
                 Dim f = line.Split(";"c)
                 If line.Trim() = "" OrElse line.TrimStart().StartsWith("#") OrElse f.Length < 2 Then Continue For
-                _Table(Digits(f(0))) = {f(1).Trim(), If(f.Length > 2, f(2).Trim(), "0")}
+                _Table(Digits(f(0))) = {f(1).Trim(), If(f.Length > 2, f(2).Trim(), "0")}.Concat(f.Skip(3)).ToArray()
             Next
             _Server = New LoopbackHttpServer(port, AddressOf Answer)
             Me.Port = _Server.Port
@@ -85,6 +89,15 @@ Namespace NEAKService
                         Dim row As String() = Nothing
                         Dim jog = If(_Table.TryGetValue(taj, row), row(1), "0")
                         Return <SorkivValasz><HibaKod>0</HibaKod><Kozlemeny></Kozlemeny><Jogosult><%= jog %></Jogosult></SorkivValasz>
+                    Case "EletutKeres"
+                        ' Each insurance period of the TAJ ("start-end name") is an Ellatas.
+                        Dim row As String() = Nothing
+                        Dim known = _Table.TryGetValue(Digits(If(req.<TAJ>.Value, "")), row)
+                        _Counter += 1
+                        Return <EletutValasz><TranKod><%= _Counter %></TranKod><HibaKod>0</HibaKod><Kozlemeny><%= If(known, "", "A TAJ számhoz nem tartozik jogviszony.") %></Kozlemeny>
+                                   <%= From p In If(known, row.Skip(2), {}) Let f = p.Trim().Split({" "c}, 2) Let d = f(0).Split("-"c)
+                                       Select <Ellatas kezdete=<%= d(0) %> vege=<%= d.ElementAtOrDefault(1) %> ellatas_neve=<%= f.ElementAtOrDefault(1) %>/> %>
+                               </EletutValasz>
                 End Select
             End SyncLock
             status = 400

@@ -77,7 +77,8 @@ Namespace telroZo.Nucleus.Common
                 Return
             End If
             Dim url = NucleusApplication.NucleusApp.DBConn.GetConfig(TAJInfo.AddressConfig)
-            Dim req As New XElement("EletutKeres", New XElement("Felhasznalo", _Console.User), New XElement("Jelszo", _Console.Pwd),
+            Dim login = _Console.OjoteLogin()
+            Dim req As New XElement("EletutKeres", New XElement("Felhasznalo", login.Item1), New XElement("Jelszo", login.Item2),
                                     New XElement("TAJ", Person.GetTAJ(ExtraID).Replace(" ", "")))
             _Ask.Enabled = False
             _Status.Text = "Lekérdezés folyamatban..."

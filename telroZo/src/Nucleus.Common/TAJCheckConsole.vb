@@ -80,6 +80,13 @@ Namespace telroZo.Nucleus.Common
             Me.Pwd = If(pwd, "")
         End Sub
 
+        ''' <summary>The OJOTE login of the console's requests: its own, else Config OjoteUSR and OjotePWD.</summary>
+        Public Function OjoteLogin() As Tuple(Of String, String)
+            If User <> "" Then Return Tuple.Create(User, Pwd)
+            Dim db = NucleusApplication.NucleusApp.DBConn
+            Return Tuple.Create(db.GetConfig("OjoteUSR"), db.GetConfig("OjotePWD"))
+        End Function
+
         ''' <summary>Stops (True) or restarts (False) sending checks.</summary>
         Public Sub SuspendTAJCheck(suspend As Boolean)
             Suspended = suspend
@@ -259,8 +266,9 @@ Namespace telroZo.Nucleus.Common
                 Finish(New TAJInfoRes(taj, CInt(row(2))) With {.TranKod = "X", .HibaKod = "0", .Jogviszony = CStr(known), .Kozlemeny = "Már volt az adott napon ellenőrizve."})
                 Return
             End If
-            Dim login = If(IsDBNull(row(3)), If(User <> "", User, db.GetConfig("OjoteUSR")), CStr(row(3)))
-            Dim secret = If(IsDBNull(row(4)), If(User <> "", Pwd, db.GetConfig("OjotePWD")), CStr(row(4)))
+            Dim own = OjoteLogin()
+            Dim login = If(IsDBNull(row(3)), own.Item1, CStr(row(3)))
+            Dim secret = If(IsDBNull(row(4)), own.Item2, CStr(row(4)))
             _Worker.RunWorkerAsync(New TAJCheckTask(taj, CInt(row(2)), login, secret))
         End Sub
 

@@ -135,7 +135,7 @@ Public Class COCardTests
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(sheet, "BtnSave")
         Press(sheet, "BtnPrint")
-        Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg", "Vizsgálati Lap", "Panaszok: Hátfájás"))
+        Assert.Contains("Hátfájás", COData.Printed("Vizsgálati Lap", "Szöveg", "Vizsgálati Lap", "Név: Kiss Éva", "TAJ szám: 222 222 220", "Panaszok: Hátfájás"))
         sheet.Close()
 
         Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
@@ -150,7 +150,7 @@ Public Class COCardTests
         Dialogs.Answer(Sub(d) Press(d, "OPT2"))
         Press(alk, "BtnPrint")
         App.GlobalOptions.PrintAlkVizsg = False
-        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Gyár Kft.", "NEM ALKALMAS", "Szédülés")
+        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Név: Kiss Éva", "TAJ szám: 222 222 220", "Gyár Kft.", "NEM ALKALMAS", "Szédülés")
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)

@@ -29,6 +29,14 @@ namespace NucleusNetService.Tests
         Assert.Equal("Az HTTP(S) portfigyelés sikeresen elindult.", run.WaitFor("portfigyelés"));
         using (var client = new WebClient())
           Assert.Contains("Nucleus NET", client.DownloadString($"http://127.0.0.1:{port}/status"));
+        // A client that closes before reading the answer is logged with its request line.
+        using (var early = new System.Net.Sockets.TcpClient("127.0.0.1", port))
+        {
+          byte[] ask = System.Text.Encoding.ASCII.GetBytes("GET /status?korai HTTP/1.1\r\nHost: 127.0.0.1\r\n\r\n");
+          early.GetStream().Write(ask, 0, ask.Length);
+        }
+        Assert.Contains("GET /status (127.0.0.1)", run.WaitFor("HTTP(S):"));
+        Assert.Contains("GET /status?korai (127.0.0.1)", run.WaitFor("HTTP(S):"));
         string log = run.Stop();
         Assert.Contains("Az adatbázis csatlakozás rendben...", log);
         Assert.Contains("GET /status", log);

@@ -144,6 +144,8 @@ Namespace telroZo.Nucleus.Common.Net
         ''' <summary>Answers one request: the status text for GET / and GET /status, 404 otherwise.</summary>
         Private Sub Answer(ctx As HttpListenerContext)
             Dim req As HttpListenerRequest = ctx.Request
+            ' The request line is read before the answer goes out: a client that closes early leaves no remote end.
+            Dim line As String = req.HttpMethod & " " & req.Url.PathAndQuery & " (" & req.RemoteEndPoint.Address.ToString & ")"
             Dim path As String = req.Url.AbsolutePath.Trim("/"c).ToLowerInvariant
             Dim text As String
             If req.HttpMethod = "GET" AndAlso (path = "" OrElse path = "status") Then
@@ -162,7 +164,6 @@ Namespace telroZo.Nucleus.Common.Net
             ctx.Response.ContentLength64 = body.Length
             ctx.Response.OutputStream.Write(body, 0, body.Length)
             Dim status As String = ctx.Response.StatusCode.ToString & If(ctx.Response.StatusCode = 200, " OK", " Not Found")
-            Dim line As String = req.HttpMethod & " " & req.Url.PathAndQuery & " (" & req.RemoteEndPoint.Address.ToString & ")"
             ctx.Response.Close()
             RaiseEvent Logging(Me, New NetEventArgs(line, status))
         End Sub

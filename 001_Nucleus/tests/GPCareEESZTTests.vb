@@ -162,6 +162,8 @@ Public Class GPCareEESZTTests
             SaveDocument(doc)
             doc.Close()
         Next
+        ' Each is one document, the PDF made of it for EESZT its stored file.
+        Assert.Equal({2L, 2L}, App.DBConn.DBClient.RunSqlToRow($"SELECT COUNT(*), COUNT(ArchiveFile) FROM Dokumentumok WHERE Root={root}").Select(Function(v) CLng(v)))
         Using s = SignedIn(gp.MainMenu, MintaMaria, Entries)
             Click(gp.MainMenu, "Btn0501")
             Dim manager = CType(App.AppForms.EDocuments, TreeNaplo)

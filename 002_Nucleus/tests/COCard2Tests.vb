@@ -37,6 +37,7 @@ Public Class COCard2Tests
         Press(master, "_DOKOPEN")
         Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
         Assert.Contains("Igazolom, hogy Kiss Éva megjelent, ő és ű.", Box(opened).Text, StringComparison.Ordinal)
+        CType(Field(opened, "_save"), ToolStripButton).PerformClick()       ' saved again: still one document, with its PDF for EESZT
         opened.Close()
         table.TableControl.Items(0).Selected = True
         Press(master, "_DOKDEL")

@@ -1072,8 +1072,8 @@ Namespace telroZo.Nucleus.Common
             ''' <summary>
             ''' Writes the document's text as a PDF (A4 or A5) into the temporary folder and returns
             ''' its path ("" on failure). With <paramref name="archive"/> the PDF goes into the
-            ''' patient's archive instead and the program is told (its front-end's event, Id = the new
-            ''' document) so that it can send it to EESZT.
+            ''' patient's archive instead (a stored document's own file, else a new document) and the
+            ''' program is told (its front-end's event, Id = that document) so that it can send it to EESZT.
             ''' </summary>
             Public Function CreatePDF(archive As Boolean) As String
                 Dim safe = String.Join("_", If(DocumentTitle = "", Title, DocumentTitle).Split(Path.GetInvalidFileNameChars()))
@@ -1085,7 +1085,7 @@ Namespace telroZo.Nucleus.Common
                     Return ""
                 End Try
                 If Not archive Then Return file
-                Dim id = NucleusApplication.NucleusApp.AddFileToArchive(RootID, ParentID, file, If(DocumentType = "", "Egyéb dokumentum", DocumentType), If(DocumentTitle = "", Title, DocumentTitle), Today.ToString("yyyy.MM.dd"), 0)
+                Dim id = NucleusApplication.NucleusApp.AddFileToArchive(RootID, ParentID, file, If(DocumentType = "", "Egyéb dokumentum", DocumentType), If(DocumentTitle = "", Title, DocumentTitle), Today.ToString("yyyy.MM.dd"), 0, RecordID)
                 IO.File.Delete(file)
                 If id <= 0 Then Return ""
                 _callBack?.Invoke(Me, New nedEventArgs(ArchivedEvent(), id, Me))

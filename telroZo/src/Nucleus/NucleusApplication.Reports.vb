@@ -221,15 +221,7 @@ Namespace telroZo.Nucleus
             Dim row = c.RunSqlToRow("SELECT ReportRecordID, FormDataRecID, ArchiveFile FROM Dokumentumok WHERE ID=@ID", "@ID", id)
             If row Is Nothing Then Return False
             If Lng(row(0)) > 0 Then c.RunParametricSql("DELETE FROM Data WHERE ID IN (@Rep, @Form) AND RecordType IN ('Report','FormData')", "@Rep", Lng(row(0)), "@Form", Lng(row(1)))
-            Dim file = Str(row(2))
-            If file <> "" Then
-                If String.IsNullOrEmpty(ArchiveFolder) Then SetArchiveFile()
-                Try
-                    IO.File.Delete($"{ArchiveFolder}\{file}")
-                Catch ex As Exception
-                    AddLogEntry(2, $"Az archív fájl nem törölhető ({file}): {ex.Message}")
-                End Try
-            End If
+            DeleteArchived(Str(row(2)))
             If DBConn.IsTableExists("EETD") Then c.RunParametricSql("DELETE FROM EETD WHERE ETY='EG' AND REF=@ID", "@ID", id)
             c.RunParametricSql("DELETE FROM Dokumentumok WHERE ID=@ID", "@ID", id)
             If TypeOf tv Is Control Then RefreshDokumentumList(CType(tv, Control).FindForm())

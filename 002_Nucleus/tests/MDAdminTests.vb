@@ -34,8 +34,7 @@ Public Class MDAdminTests
         App.DBConn.RunSqlAddRecord("Recept", 1, "100000011", root, root, "2|x|2|1x1|1|I10|40")
         Dim md = BeginMD()
         Try
-            ' The drug as the drug database's update brings it (20 tablets a pack).
-            App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV, OEP_KSZ, ADAG_MENNY) VALUES ('100000011', 'ALGOPYRIN 500 MG TABLETTA', '20x', 20)")
+            TakeOverUpdates("Nucleus.MD.update.xml")                  ' the drug database the update site ships
             Dim log = RunImport(md, "DATAIMP", source)
             Assert.Contains("Minta Mária (111111110): átvéve.", log)
             Dim newRoot = DataModel.Person.GetID("111111110")

@@ -219,7 +219,7 @@ Namespace telroZo.Common.nedForms
         ''' a text input typed into since its last check (Modified) is checked, so no check runs on what the user did not type.
         ''' </summary>
         Public Overrides Function ValidateChildren() As Boolean
-            Dim untyped = Inputs(Me).Where(Function(c) c.CausesValidation AndAlso Not If(TryCast(c, TextBoxBase)?.Modified, False)).ToList()
+            Dim untyped = AllControls(Me).Where(Function(c) c.CausesValidation AndAlso Not If(TryCast(c, TextBoxBase)?.Modified, False)).ToList()
             untyped.ForEach(Sub(c) c.CausesValidation = False)
             Try
                 Return MyBase.ValidateChildren()
@@ -228,10 +228,11 @@ Namespace telroZo.Common.nedForms
             End Try
         End Function
 
-        Private Shared Iterator Function Inputs(parent As Control) As IEnumerable(Of Control)
+        ''' <summary>Every control of a parent, however deep.</summary>
+        Friend Shared Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)
             For Each c As Control In parent.Controls
                 Yield c
-                For Each inner In Inputs(c)
+                For Each inner In AllControls(c)
                     Yield inner
                 Next
             Next

@@ -304,19 +304,11 @@ Namespace telroZo.Nucleus
                 Dim t = src.Text.Trim()
                 isOn = t <> "" AndAlso Not t.StartsWith("Nem", StringComparison.OrdinalIgnoreCase)
             End If
-            For Each c In AllControls(panel)
+            For Each c In nedForms.nedForm.AllControls(panel)
                 If c IsNot src AndAlso c.Name.StartsWith(prefix, StringComparison.OrdinalIgnoreCase) Then c.Enabled = isOn
             Next
         End Sub
 
-        Private Shared Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)
-            For Each c As Control In parent.Controls
-                Yield c
-                For Each cc In AllControls(c)
-                    Yield cc
-                Next
-            Next
-        End Function
 
 #End Region
 

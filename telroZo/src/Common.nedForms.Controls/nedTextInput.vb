@@ -47,9 +47,10 @@ Namespace telroZo.Common.nedForms.Controls
                     If pos < 0 Then Exit For
                     If c = " "c OrElse _mask.Replace(c, pos) Then
                         pos += 1
-                    ElseIf Not Char.IsLetterOrDigit(c) AndAlso _mask.FindNonEditPositionFrom(pos, True) >= 0 Then
+                    ElseIf Not Char.IsLetterOrDigit(c) Then
                         ' A sign typed where an optional place was left empty moves past the next literal, as a masked box's does.
-                        pos = _mask.FindNonEditPositionFrom(pos, True) + 1
+                        Dim literal = _mask.FindNonEditPositionFrom(pos, True)
+                        If literal >= 0 Then pos = literal + 1
                     End If
                 Next
                 If Text <> _mask.ToString(True, True) Then
@@ -70,7 +71,8 @@ Namespace telroZo.Common.nedForms.Controls
                 Dim pos = _mask.FindEditPositionFrom(If(back, SelectionStart - 1, SelectionStart), Not back)
                 If pos < 0 OrElse Not _mask.Replace(If(back, " "c, e.KeyChar), pos) Then
                     ' A sign that no place takes moves the caret past the next literal ("95/" goes on after the slash).
-                    If Not back AndAlso Not Char.IsLetterOrDigit(e.KeyChar) AndAlso _mask.FindNonEditPositionFrom(SelectionStart, True) >= 0 Then SelectionStart = _mask.FindNonEditPositionFrom(SelectionStart, True) + 1
+                    Dim literal = If(back OrElse Char.IsLetterOrDigit(e.KeyChar), -1, _mask.FindNonEditPositionFrom(SelectionStart, True))
+                    If literal >= 0 Then SelectionStart = literal + 1
                     Return
                 End If
                 Text = _mask.ToString(True, True)

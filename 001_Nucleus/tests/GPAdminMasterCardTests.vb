@@ -85,6 +85,12 @@ Public Class GPAdminMasterCardTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        ' The workplace saved on the card is printed with its address.
+        card.SetControlValue("MUNKAHELY", "MUNKAHELY", "Zöldség Kft.")
+        card.SetControlValue("MUNKAHELY", "IR_SZAM", "1011")
+        card.SetControlValue("MUNKAHELY", "HELYSEG", "Budapest")
+        card.SetControlValue("MUNKAHELY", "CIMSOR1", "Fő utca 1.")
+        Press(card, "BtnSave")
         Dim before = Directory.GetFiles(Path.GetTempPath(), "*.rtf")
         Dialogs.Answer(DialogResult.OK)       ' what to print: the ticked parts
         Press(card, "BtnPrint")
@@ -92,6 +98,7 @@ Public Class GPAdminMasterCardTests
         Dim text = PlainText(File.ReadAllText(printed))
         Assert.Contains("Minta Mária", text)
         Assert.Contains("111 111 110", text)
+        Assert.Matches("Munkahely neve:\s*Zöldség Kft\.\s*Címe:\s*1011 Budapest, Fő utca 1\.", text)
         card.Close()
         ' A visit sheet prints as the outpatient sheet (VLAP1), a nurse diary entry as the care sheet (VLAP2).
         For Each c In {("Btn03", "BETEGFORGNAPLO", "Ambuláns lap"), ("NEWNN", "NOVERNAPLO", "Ápolási ellátási lap")}

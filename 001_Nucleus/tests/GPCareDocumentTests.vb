@@ -142,6 +142,7 @@ Public Class GPCareDocumentTests
     Public Sub GP09_Referral_FromTheSavedVisitSheet_NamesThePatient()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
+        TakeOverUpdates("Nucleus.GP.update.xml")                      ' the institutions the update site ships
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Click(gp.MainMenu, "Btn03")
         Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last()
@@ -162,7 +163,25 @@ Public Class GPCareDocumentTests
         Dim order = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Equal("Szent Imre Kórház", order.GetReportElement("HOVA").Text)
         order.Close()
-        doc.Close()
+        ' GP 43: two referrals written on the sheet are stored as "Beutaló" under their institutions and listed on the sheet.
+        For Each r In {("010000011", "I4800", "4"), ("010000028", "H2500", "2")}
+            If doc Is Nothing Then
+                PickTemplate("Beut")
+                Press(sheet, "BeutaloIras")
+                doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+            End If
+            doc.GetReportPanel().SetComboValue("TOV_OK", r.Item3)
+            doc.GetReportPanel().SetControlValue("KGY_KOD", r.Item1)
+            doc.GetReportPanel().SetControlValue("BNO", r.Item2)
+            SaveDocument(doc)
+            doc.Close()
+            doc = Nothing
+        Next
+        Assert.Equal({"Kardiológia", "Szemészet"}, App.DBConn.RunSqlToList("SELECT Description FROM Dokumentumok WHERE DocType='Beutaló' ORDER BY ID"))
+        Dim list = CType(sheet.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
+        Assert.Equal({"Dátum", "Továbbküldés oka", "Intézmény", "EESZT"}, list.Columns.Cast(Of ColumnHeader)().Select(Function(c) c.Text))
+        Assert.Equal({"4 - Konzílium|Semmelweis Egyetem,  Kardiológia", "2 - Képalkotó diagnosztika|Semmelweis Egyetem,  Szemészet"},
+                     list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text & "|" & i.SubItems(2).Text))
         sheet.Close()
     End Sub
 

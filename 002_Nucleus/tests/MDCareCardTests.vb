@@ -51,6 +51,8 @@ Public Class MDCareCardTests
             Dim master = MDCarePatients.Card("Torzskarton")
             Assert.Equal("Kovács", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
             Assert.Equal("Szeged", master.GetControlValue("LAKCIM", "HELYSEG"))
+            Press(master, "BtnPrint")
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), $"Regiszterszám: 00001 Bejelentkezés: {Today:yyyy.MM.dd} Név: Kovács Anna")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -110,11 +112,15 @@ Public Class MDCareCardTests
             Dim root As Long
             Dim card = NewCard(md, "Btn0302", "CTMR", root)
             Assert.Equal("00001", card.GetControlValue("ELLATASNAPLO", "REGISZTERSZAM"))
-            card.FindPanel("VIZSGADATOK").SetControlValue("VIZSGALAT", "Koponya CT")
+            For Each v In {("VIZSGALAT", "Koponya CT"), ("VIZSGDAT", "2026.03.02"), ("VIZSGTIME", "10:15"), ("LELET", "Kóros eltérés nem látható"), ("CTMRLELET", "Dr. Kép Elek")}
+                card.FindPanel("VIZSGADATOK").SetControlValue(v.Item1, v.Item2)
+            Next
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='CTMR'")))
             Assert.Equal("001000001", card.GetControlValue("ELLATASNAPLO", "NAPLOSORSZAM"))
             Assert.Contains("VIZSGALAT=""Koponya CT""", App.DBConn.GetDataXML(card.RecID, "CTMRVizsg"))
+            Press(card, "BtnPrint")
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Vizsgálat: Koponya CT", "2026.03.02 10:15", "Lelet Kóros eltérés nem látható", "orvos: Dr. Kép Elek")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -128,9 +134,13 @@ Public Class MDCareCardTests
             Dim root As Long
             Dim card = NewCard(md, "Btn0303", "ELLATAS1", root)
             card.FindPanel("ELLATASNAPLO").SetControlValue("ELLATAS", "Infúziós kezelés")
+            CType(card.FindPanel("DIAGNOZIS").GetControl("DIAGNOZIS"), ListView).Items.Add(New ListViewItem({"", "Hypertonia", "I10"}))
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='ELLATAS1'")))
             Assert.Contains("ELLATAS=""Infúziós kezelés""", App.DBConn.GetDataXML($"ID={card.RecID}"))
+            Dialogs.Answer(Sub(f) Press(f, "OPT1"))                  ' the chart (Kórlap)
+            Press(card, "BtnPrint")
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Hypertonia I10", "Infúziós kezelés", "Orvos: 12345 - Dr. Teszt Elek")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -143,15 +153,18 @@ Public Class MDCareCardTests
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0304", "SZURES1", root)
-            card.FindPanel("SUMMARY").SetControlValue("VELEMENY", "Eltérés nem látható")
+            card.FindPanel("SZURNAPLO").SetControlValue("SZURDAT", "2026.03.02")
+            card.FindPanel("SZURNAPLO").SetControlValue("SZURTIME", "09:30")
+            card.FindPanel("SUMMARY").SetControlValue("SUMMARY", "Eltérés nem látható")
+            card.FindPanel("SUMMARY").SetControlValue("VELEMENYEZO", "Dr. Tóth Éva")
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
             Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
             Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
             Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone
             Press(card, "BtnPrint")
-            Assert.Contains("002000001", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
-            Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám: 002000001",
+                       "Összegzés: Eltérés nem látható", "orvos: Dr. Tóth Éva")
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -171,6 +184,8 @@ Public Class MDCareCardTests
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='PATO1'")))
             Assert.Contains("KENETSZ=""K-17""", App.DBConn.GetDataXML(card.RecID, "CytVizsg"))
             Assert.Contains("Negativ kenet", App.DBConn.GetDataXML(card.RecID, "cytores.tx"))
+            Press(card, "BtnPrint")
+            Assert.DoesNotContain("rtf1", PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Név: Minta Mária", "Kenetszám: K-17", "Negativ kenet"))
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -184,12 +199,14 @@ Public Class MDCareCardTests
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0321", "FIZIO1", root)
+            card.FindPanel("VIZSGALATOK").SetControlValue("TERAP", "Gyógy Tornász")
             card.FindPanel("KEZELESEK").SetControlValue("KEZELESSZAM", "10")
+            card.FindPanel("KEZELESEK").SetControlValue("KEZELESEK", "Gerinctorna")
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='FIZIO1'")))
             Assert.Contains("KEZELESSZAM=""10""", App.DBConn.GetDataXML(card.RecID, "Kezelesek"))
             Press(card, "BtnPrint")
-            Assert.Contains("Kezelések száma: 10", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Terapeuta: Gyógy Tornász Kezelések száma: 10", "Gerinctorna")
         Finally
             CloseAll(md.MainMenu)
         End Try

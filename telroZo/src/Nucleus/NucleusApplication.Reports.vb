@@ -495,14 +495,21 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' The cytology finding of a case window: no template, each field of the sheet's records on
-        ''' a line of its own ("NAME: value").
+        ''' The cytology finding of a case window: no template; the patient, the filled inputs of the
+        ''' window's record panels ("caption: value") and the finding saved from its document editor
+        ''' (the TXControl's record, RTF).
         ''' </summary>
         Public Function PrinCytoLelet(form As Form, eesztOK As Boolean, eesztForced As Boolean, callBack As EventHandler) As RTFDocument
             If DBConn Is Nothing Then Return Nothing
-            Dim values = SheetValues(Lng(CallByName(form, "RecID", CallType.Get)), Nothing)
-            Dim doc As New RTFDocument(GUI.DPIScale, False, True, callBack) With {.DocName = "CYTLELET", .RootID = Lng(CallByName(form, "ExtraID", CallType.Get))}
-            doc.LoadContent("Citológiai lelet", "", String.Join(vbLf, values.Select(Function(kv) kv.Key & ": " & kv.Value)))
+            Dim recID = Lng(CallByName(form, "RecID", CallType.Get)), root = Lng(CallByName(form, "ExtraID", CallType.Get))
+            Dim lines As New List(Of String)
+            Dim p = Person.GetPerson(root, True)
+            If p IsNot Nothing Then lines.Add($"Név: {p.Nev}    Születési idő: {If(p.SzulDatum = Nothing, "", p.SzulDatum.ToString("yyyy.MM.dd"))}    TAJ: {p.TAJ}")
+            lines.AddRange(CType(form, Global.telroZo.Common.nedForms.nedForm).Panels.OfType(Of Global.telroZo.Common.nedForms.nedFormPanel)().Where(Function(pn) pn.RecordType <> "").SelectMany(Function(pn) pn.GetFilledLines()))
+            Dim tx = form.Controls.Find("LELET", True).OfType(Of TXControl)().FirstOrDefault()
+            Dim lelet = If(tx Is Nothing, "", XmlAttr(If(DBConn.GetDataXML(recID, tx.TemplateName), ""), "text"))
+            Dim doc As New RTFDocument(GUI.DPIScale, False, True, callBack) With {.DocName = "CYTLELET", .RootID = root}
+            doc.LoadContent("Citológiai lelet", String.Join(vbLf, lines), lelet)
             doc.Show()
             Return doc
         End Function
@@ -555,16 +562,24 @@ Namespace telroZo.Nucleus
             Return doc
         End Function
 
-        ''' <summary>The attributes of the record and its panels' records (of the kinds given, when given); the first value of a name wins.</summary>
+        ''' <summary>
+        ''' The attributes and lists (an item a line) of the record, its panels' records (of the kinds given, when given:
+        ''' a kind is the start of a RecordType, "CTMR" of "CTMRVizsg") and the record it hangs on (a master card's
+        ''' register record); the first value of a name wins, the record hung on comes last.
+        ''' </summary>
         Private Function SheetValues(recID As Long, kinds As List(Of String)) As Dictionary(Of String, String)
             Dim values As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-            Dim t = DBConn.DBClient.RunSqlToTable("SELECT ID, RecordType, XML FROM Data WHERE ID=@ID OR Parent=@ID ORDER BY ID", "@ID", recID)
+            Dim t = DBConn.DBClient.RunSqlToTable("SELECT ID, RecordType, XML FROM Data WHERE ID=@ID OR Parent=@ID OR ID=(SELECT Parent FROM Data WHERE ID=@ID) ORDER BY CASE WHEN ID=@ID OR Parent=@ID THEN 0 ELSE 1 END, ID", "@ID", recID)
             If t Is Nothing Then Return values
             For Each r As DataRow In t.Rows
-                If kinds IsNot Nothing AndAlso Lng(r("ID")) <> recID AndAlso Not kinds.Contains(Str(r("RecordType"))) Then Continue For
+                If kinds IsNot Nothing AndAlso Lng(r("ID")) <> recID AndAlso Not kinds.Any(Function(k) Str(r("RecordType")).StartsWith(k, StringComparison.OrdinalIgnoreCase)) Then Continue For
                 Try
-                    For Each a In XElement.Parse(Str(r("XML"))).Attributes()
+                    Dim x = XElement.Parse(Str(r("XML")))
+                    For Each a In x.Attributes()
                         If Not values.ContainsKey(a.Name.LocalName) Then values(a.Name.LocalName) = a.Value
+                    Next
+                    For Each l In x.Elements("List").Where(Function(e) Not values.ContainsKey(CStr(e.Attribute("Name"))))
+                        values(CStr(l.Attribute("Name"))) = String.Join(vbLf, l.Elements("ListItem").Select(Function(i) String.Join(" ", i.Attributes().Select(Function(a) a.Value).Where(Function(v) v <> ""))))
                     Next
                 Catch ex As Exception
                 End Try

@@ -189,7 +189,7 @@ Partial Public Class NucleusUGY
             If ReportForm.GetPanelName.StartsWith("Tovabbkuld") Then
                 ' An open examination sheet, found by ParentID, reloads its referral list so the
                 ' new document shows.
-                Dim Form As nedForm = CType(NucleusApp.FormMgr.FindForm(FormManager.FormTypes.Report, ReportForm.ParentID), nedForm)
+                Dim Form As nedForm = CType(NucleusApp.FormMgr.FindForm(FormManager.FormTypes.VizsgalatiLap, ReportForm.ParentID), nedForm)
                 If Form IsNot Nothing Then
                     DirectCast(Form.Content, VizsgalatiLap).LoadTovkuldLista(Nothing)
                 End If

@@ -209,10 +209,15 @@ Friend Module Gate
 
     ''' <summary>Right-clicks the document's text field that follows <paramref name="label"/>, as a user does; the list of the popup it opens.</summary>
     Friend Function RightClick(doc As RTFDocument, label As String) As ListBox
+        Return RightClick(Of ListBox)(doc, label)
+    End Function
+
+    ''' <summary>Right-clicks the document's text field that follows <paramref name="label"/>; the list (a finder's ListView) of the popup it opens.</summary>
+    Friend Function RightClick(Of T As Control)(doc As RTFDocument, label As String) As T
         Dim b = Box(doc), p = b.GetPositionFromCharIndex(b.Text.IndexOf(label, StringComparison.Ordinal) + label.Length + 1)
         GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b, {New MouseEventArgs(MouseButtons.Right, 1, p.X + 2, p.Y + 2, 0)})
         Dim popup = CType(GetType(RTFDocument).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(doc), ToolStripDropDown)
-        Return All(CType(popup.Items(0), ToolStripControlHost).Control).OfType(Of ListBox)().Single()
+        Return All(CType(popup.Items(0), ToolStripControlHost).Control).OfType(Of T)().Single()
     End Function
 
     ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>

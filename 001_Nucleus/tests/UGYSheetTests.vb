@@ -321,21 +321,18 @@ Public Class UGYSheetTests
         Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
         Assert.Contains("Szent János Kórház", App.DBConn.GetDataXML("ID=" & CLng(doc(2))))
 
-        ' The sheet opened again lists the referral.
+        ' The open sheet lists the referral saved from it.
         rep.Close()
-        f.Close()
-        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
-        Dim again = Application.OpenForms.OfType(Of nedForm)().Single()
-        Dim list = CType(again.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
+        Dim list = CType(f.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         Assert.Equal({"Kórházi felvétel", "Szent János Kórház"}, {list.TableControl.Items(0).SubItems(2).Text, list.TableControl.Items(0).SubItems(3).Text})
 
         ' Its buttons open it and, once the user agrees, delete it with its records.
         list.TableControl.Items(0).Selected = True
-        Press(again, "_TOVKNYIT")
+        Press(f, "_TOVKNYIT")
         Assert.Contains("Beteg: Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
         Dialogs.Answer(DialogResult.Yes)
-        Press(again, "_TOVKTORL")
+        Press(f, "_TOVKTORL")
         Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={doc(0)}")))
         Assert.Null(App.DBConn.RunScalarQry($"SELECT ID FROM Data WHERE ID={doc(2)}"))
         Assert.Empty(list.TableControl.Items)

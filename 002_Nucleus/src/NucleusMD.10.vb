@@ -255,6 +255,7 @@ Partial Public Class NucleusMD
                     sForm.Text = BETAD
 
                     TAJCheckConsole.ShowTAJStatus(_TAJ, sForm, "GYOGYSZERELES")
+                    TAJCheckConsole.ShowTAJStatus(_TAJ, sForm, "OEPFINA")
 
                     sControl = sForm.FindPanel("GYOGYSZERELES")
                     If Not sControl Is Nothing Then

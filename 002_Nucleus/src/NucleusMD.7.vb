@@ -188,14 +188,12 @@ Partial Public Class NucleusMD
                                     Dim patName As String = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT RecordKey FROM Data WHERE Root={0} AND RecordType='SzemAdatok'", RootID))
                                     Dim tajNo As String = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT TAJ FROM TAJ WHERE Root={0}", RootID))
                                     Dim TAJValid = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT VALID FROM TAJ WHERE Root={0}", RootID))
-                                    ' Three cases are kept apart here. No TAJ row gives Nothing
-                                    ' and hides _TAJELL. A row with a NULL VALID gives DBNull and
-                                    ' leaves the panel untouched. Any other value is passed to
+                                    ' No TAJ row gives Nothing and hides _TAJELL. A row with a NULL
+                                    ' VALID (never checked) shows the label as not checked, so that
+                                    ' its click starts the check. Any other value is passed to
                                     ' SetTAJCheckRes.
                                     If TAJValid IsNot Nothing Then
-                                        If Not IsDBNull(TAJValid) Then
-                                            TAJCheckConsole.SetTAJCheckRes(nForm, "OEPFINA", TAJValid)
-                                        End If
+                                        TAJCheckConsole.SetTAJCheckRes(nForm, "OEPFINA", If(IsDBNull(TAJValid), -1, TAJValid))
                                     Else
                                         pPanel = nForm.FindPanel("OEPFINA")
                                         If pPanel IsNot Nothing Then

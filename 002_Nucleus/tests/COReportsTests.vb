@@ -20,8 +20,21 @@ Public Class COReportsTests
         ' No OENO codes of the CT/MR report (INDEX 31) ship, none being at hand from a public source: the test enters one.
         App.DBConn.RunSqlCmd("INSERT INTO OENO (OENO_KOD, OENO_NEV, [INDEX], JEL) VALUES ('34000', 'CT vizsgálat', '31', '')")
         Patient("Kiss", "Anna", "1960.01.01", "2 - Nő", "111 111 110")
-        Dim eu = Patient("Müller", "Hans", "1970.05.06", "1 - Férfi", "000 000 000")
-        App.DBConn.RunSqlAddRecord("EUCard", 1, "DE: 123456789", eu, eu, "<Record EUTAJ=""123456789"" CSALADI_NEV=""Müller"" KERESZTNEV=""Hans"" COUNTRYCODE=""DE"" BIZTOSITO=""AOK - AOK Bayern"" KARTYASZAM=""80276001"" KARTYA_LEJARAT=""31.12.2030"" />")
+        Patient("Müller", "Hans", "1970.05.06", "1 - Férfi", "000 000 000")
+        ' The EU insured's card is recorded from his master card's e-card button, its country chosen from those offered.
+        Choose("Müller")
+        Click(md.MainMenu, "Btn02")
+        Dialogs.Answer(Sub(f)
+                           Dim grid = f.Controls.OfType(Of TableLayoutPanel)().Single()
+                           For Each b In grid.Controls.OfType(Of TextBox)().Zip({"123456789", "Müller", "Hans", "AOK", "AOK Bayern", "80276001"}, Function(x, v) (x, v))
+                               b.x.Text = b.v
+                           Next
+                           Dim country = grid.Controls.OfType(Of ComboBox)().Single()
+                           country.SelectedItem = country.Items.Cast(Of String)().Single(Function(c) c.StartsWith("DE - "))
+                           CType(f.AcceptButton, Button).PerformClick()
+                       End Sub)
+        Press(Card("Torzskarton"), "_ECARDBUTTON")
+        Card("Torzskarton").Close()
         ' Each exam is recorded on the CT card, NEAK financed: the EU insured's in category 0E.
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For Each p In {("Kiss", "1"), ("Müller", "0E")}
@@ -68,8 +81,8 @@ Public Class COReportsTests
         Assert.Equal({"Kiss Anna (1960.01.01)|111111110", "Müller Hans (1970.05.06)|123456789"}, shown.OrderBy(Function(s) s))
         Dim ct = IO.File.ReadAllLines(ctFile, Text.Encoding.GetEncoding(852))
         Assert.Equal(2, ct.Count(Function(l) l.Contains("34000")))
-        Assert.Contains(ct, Function(l) l.Contains("E34000") AndAlso l.Contains("123456789"))
-        Assert.Contains("EUCARD", IO.File.ReadAllLines(euFile, Text.Encoding.GetEncoding(852)).Single())
+        Assert.Contains(ct, Function(l) l.Contains("E34000") AndAlso l.Contains("123456789") AndAlso l.Contains("DEU"))
+        Assert.Matches("EUCARD.*123456789.*Müller.*DE", IO.File.ReadAllLines(euFile, Text.Encoding.GetEncoding(852)).Single())
         ' Each report's cover sheet is shown to be printed.
         Dim covers = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().ToDictionary(Function(f) f.Title, Function(f) f.GetReportElement("TEXT1").Text)
         Assert.Contains("Teszt Háziorvosi Praxis", covers("Kisérőjegyzék"))

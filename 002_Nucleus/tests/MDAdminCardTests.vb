@@ -406,12 +406,29 @@ Public Class MDAdminCardTests
                 Box(doc).SelectedText = "R03AL01"
                 Dim products = RightClick(doc, "Termék:")
                 Assert.Equal({"BERODUAL N INHALÁCIÓS AEROSZOL"}, products.Items.Cast(Of String)())
-                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(products, {EventArgs.Empty})
+                Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                GetType(Control).GetMethod("OnDoubleClick", flags).Invoke(products, {EventArgs.Empty})
+                ' The EÜ point's field offers the product's indication points; the one picked is written into it.
+                Dim points = RightClick(Of ListView)(doc, "EÜ pont:")
+                Assert.Equal({"EÜ70 4.", "EÜ90 3."}, points.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+                points.Items(1).Selected = True
+                GetType(ListView).GetMethod("OnItemActivate", flags).Invoke(points, {EventArgs.Empty})
+                Assert.Equal("EÜ90 3.", doc.GetTextField("EUP1").Trim())
                 SaveDocument(doc)
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "XS")))
                 Dim sent = s.Submissions.Single(Function(t) t.@Type = "XS").Element("Record")
                 Assert.Equal({"111 111 110", "Minta Mária"}, {sent.@TAJ, sent.Descendants("Beteg").Single().@Nev})
                 Assert.Contains("BERODUAL N INHAL", sent.Element("Document").ToString())
+                ' The medical-aid proposal's ISO finder lists the aids by code; the one picked gives the ISO code and the aid.
+                PickTemplate("gysejav")
+                Press(sheet, "_UJIRAT")
+                Dim aid = Application.OpenForms.OfType(Of RTFDocument)().Single(Function(d) d.DocName = "rtf_gysejav")
+                Dim aids = RightClick(Of ListView)(aid, "ISO-kód:")
+                aids.Parent.Controls.OfType(Of TextBox)().Single().Text = "12030"
+                Assert.Equal({"120303", "120306"}, aids.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+                aids.Items(1).Selected = True
+                GetType(ListView).GetMethod("OnItemActivate", flags).Invoke(aids, {EventArgs.Empty})
+                Assert.Equal({"120306", "KÖNYÖKMANKÓ, ÁLLÍTHATÓ MAGASSÁGÚ"}, {aid.GetTextField("ISO").Trim(), aid.GetTextField("ISONEV").Trim()})
             End Using
         Finally
             CloseAll(md.MainMenu)

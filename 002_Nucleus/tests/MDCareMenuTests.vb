@@ -298,15 +298,15 @@ Public Class MDCareMenuTests
                 ClickOn(label)
                 Assert.True(Dialogs.WaitFor(Function() label.Text = "Biztosítási jogviszony rendben"))
                 Assert.Equal(1L, CLng(App.DBConn.RunScalarQry("SELECT Valid FROM TAJ WHERE TAJ='111 111 110'")))
-                ' A CT/MR card of a patient without entitlement: the financing's label (nothing checked yet) takes a
-                ' click, the card's TAJ label checks.
+                ' A CT/MR card of a patient without entitlement shows the NEAK financing box (the login is the practice's);
+                ' ticked, the financing's label (nothing checked yet) checks when clicked.
                 Patient("Teszt", "Elek", "1960.02.02", "1 - Férfi", "222 222 220")
                 Choose("Teszt")
                 Click(md.MainMenu, "Btn0302")
                 Dim ctmr = Card("CTMR")
+                Assert.True(ctmr.FindPanel("ELLATASNAPLO").GetControl("OEPFIN").Visible)
                 ctmr.SetControlValue("ELLATASNAPLO", "OEPFIN", "True")
-                ClickOn(ctmr.FindPanel("OEPFINA").GetControl("_TAJELL"))
-                label = ctmr.FindPanel("GYOGYSZERELES").GetControl("_TAJELL")
+                label = ctmr.FindPanel("OEPFINA").GetControl("_TAJELL")
                 ClickOn(label)
                 Assert.True(Dialogs.WaitFor(Function() label.Text = "Nincs érvényes biztosítási jogviszony!"))
             End Using

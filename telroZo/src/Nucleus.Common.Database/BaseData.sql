@@ -14676,6 +14676,18 @@ INSERT INTO BNO (BNO, NEV, JEL, FCS, ACS) VALUES
 ('Z9980', N'Dépendance envers d''autres machines et appareils auxiliaires', '', 'Z00-Z99', 'Z99'),
 ('Z9990', N'Dépendance envers une machine et un appareil auxiliaire, sans précision', '', 'Z00-Z99', 'Z99')
 GO
+-- EUCARD_OKOD: the countries whose European health insurance cards the NEAK reports take (the EU's, Iceland's,
+-- Liechtenstein's, Norway's, Switzerland's and the United Kingdom's), the card's two-letter country code to the
+-- three-letter code of ISO 3166-1.
+INSERT INTO Lists (Name, ListType, Code, Value) VALUES
+('EUCARD_OKOD', 'Code', 'AT', 'AUT'), ('EUCARD_OKOD', 'Code', 'BE', 'BEL'), ('EUCARD_OKOD', 'Code', 'BG', 'BGR'), ('EUCARD_OKOD', 'Code', 'CH', 'CHE'), ('EUCARD_OKOD', 'Code', 'CY', 'CYP'),
+('EUCARD_OKOD', 'Code', 'CZ', 'CZE'), ('EUCARD_OKOD', 'Code', 'DE', 'DEU'), ('EUCARD_OKOD', 'Code', 'DK', 'DNK'), ('EUCARD_OKOD', 'Code', 'EE', 'EST'), ('EUCARD_OKOD', 'Code', 'ES', 'ESP'),
+('EUCARD_OKOD', 'Code', 'FI', 'FIN'), ('EUCARD_OKOD', 'Code', 'FR', 'FRA'), ('EUCARD_OKOD', 'Code', 'GB', 'GBR'), ('EUCARD_OKOD', 'Code', 'GR', 'GRC'), ('EUCARD_OKOD', 'Code', 'HR', 'HRV'),
+('EUCARD_OKOD', 'Code', 'IE', 'IRL'), ('EUCARD_OKOD', 'Code', 'IS', 'ISL'), ('EUCARD_OKOD', 'Code', 'IT', 'ITA'), ('EUCARD_OKOD', 'Code', 'LI', 'LIE'), ('EUCARD_OKOD', 'Code', 'LT', 'LTU'),
+('EUCARD_OKOD', 'Code', 'LU', 'LUX'), ('EUCARD_OKOD', 'Code', 'LV', 'LVA'), ('EUCARD_OKOD', 'Code', 'MT', 'MLT'), ('EUCARD_OKOD', 'Code', 'NL', 'NLD'), ('EUCARD_OKOD', 'Code', 'NO', 'NOR'),
+('EUCARD_OKOD', 'Code', 'PL', 'POL'), ('EUCARD_OKOD', 'Code', 'PT', 'PRT'), ('EUCARD_OKOD', 'Code', 'RO', 'ROU'), ('EUCARD_OKOD', 'Code', 'SE', 'SWE'), ('EUCARD_OKOD', 'Code', 'SI', 'SVN'),
+('EUCARD_OKOD', 'Code', 'SK', 'SVK')
+GO
 -- IRSZAMJEGYZEK: a sample of the Hungarian post codes (post code → town), no registry serves the list.
 INSERT INTO IRSZAMJEGYZEK (IRSZAM, HELYSEG) VALUES
 ('1011', N'Budapest'), ('1051', N'Budapest'), ('1111', N'Budapest'), ('2000', N'Szentendre'), ('2800', N'Tatabánya'),

@@ -12,7 +12,8 @@ Namespace telroZo.Nucleus.Common
     ''' statements that bring the database to version x (separated by lines holding only GO,
     ''' "--" lines are comments); every block above the database's Config "DBVersion" runs in its
     ''' own transaction and then sets DBVersion to x. ShowDialog(file) and ShowDialog("INT", file)
-    ''' take the drug database (GYOGYSZ, ATC; Config "PUPHA_Dátum") or the institution table
+    ''' take the drug database (GYOGYSZ, ATC, the subsidies PUPHAX_TERMEK, PUPHAX_TAMALAP and PUPHAX_KATEGTAM where the
+    ''' front-end's upgrade made them; Config "PUPHA_Dátum") or the institution table
     ''' (INTEZMENYEK; Config "GYFINT") from a SQL Server Compact file (a path or an address).
     ''' </summary>
     Public Class DBUpdater
@@ -103,7 +104,7 @@ Namespace telroZo.Nucleus.Common
 
         ''' <summary>Takes the drug database from the file; returns its date (Config "PUPHA_Dátum"), "" on failure.</summary>
         Public Overloads Function ShowDialog(file As String) As String
-            Return Import(file, {"GYOGYSZ", "ATC"}, "PUPHA_Dátum")
+            Return Import(file, {"GYOGYSZ", "ATC", "PUPHAX_TERMEK", "PUPHAX_TAMALAP", "PUPHAX_KATEGTAM"}, "PUPHA_Dátum")
         End Function
 
         ''' <summary>
@@ -142,6 +143,8 @@ Namespace telroZo.Nucleus.Common
                         n += 1
                         Progress($"{t} frissítése ...", n, tables.Length + 1)
                         Dim cols = target.RunSqlToList("SELECT COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME=@T", "@T", t)
+                        ' A table the front-end's upgrades never made (CO has no PUPHAX tables) is left out.
+                        If cols.Count = 0 Then Continue For
                         Dim rows = src.RunSqlToTable("SELECT * FROM " & t)
                         If Not target.RunSqlCmd("DELETE FROM " & t) Then
                             target.RollbackTransaction()

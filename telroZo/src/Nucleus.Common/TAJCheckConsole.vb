@@ -231,9 +231,9 @@ Namespace telroZo.Nucleus.Common
                 ' MD and CO check with their doctor's login, whose password they read as OJOTE_<stamp number>.
                 Dim stamp = NucleusApplication.NucleusApp.LoggedInUser?.OrvosInfo?.PecsetSzam
                 If Not String.IsNullOrEmpty(stamp) Then db.SetConfig($"OJOTE_{stamp}", pwd)
-                ' The practice worked in has its OJOTE login so (OJOTE_<practice>): MD shows its cards' NEAK financing and lists it in the NEAK reports.
+                ' The practice worked in (0 too) has its OJOTE login so (OJOTE_<practice>): MD shows its cards' NEAK financing and lists it in the NEAK reports.
                 Dim praxis = NucleusApplication.NucleusApp.LoggedInUser?.Praxis
-                If praxis > 0 Then db.SetConfig($"OJOTE_{praxis}", pwd)
+                If praxis IsNot Nothing Then db.SetConfig($"OJOTE_{praxis}", pwd)
             End If
             Return db.GetConfig("OjoteUSR") <> "" AndAlso db.GetConfig("OjotePWD") <> ""
         End Function

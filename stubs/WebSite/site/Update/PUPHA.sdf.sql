@@ -1,5 +1,6 @@
--- The drug database (PUPHA) that DBUpdater takes over: tables GYOGYSZ and ATC, and its date (Config PUPHA_Dátum,
--- the Version of PUPHADB in the update files). Drugs are added as INSERT statements.
+-- The drug database (PUPHA) that DBUpdater takes over: tables GYOGYSZ and ATC, the products' subsidies PUPHAX_TERMEK,
+-- PUPHAX_TAMALAP and PUPHAX_KATEGTAM, and its date (Config PUPHA_Dátum, the Version of PUPHADB in the update files).
+-- Drugs are added as INSERT statements.
 CREATE TABLE Config (ConfigPar NVARCHAR(100) NOT NULL, ConfigString NVARCHAR(MAX) NULL)
 GO
 INSERT INTO Config (ConfigPar, ConfigString) VALUES ('PUPHA_Dátum', '20250101')
@@ -7,6 +8,14 @@ GO
 CREATE TABLE GYOGYSZ (OEP_TTT NVARCHAR(9) NOT NULL, OEP_NEV NVARCHAR(255) NULL, OEP_KSZ NVARCHAR(255) NULL, OEP_ATC NVARCHAR(10) NULL, ADAG_MENNY INT NULL, OEP_KGY NCHAR(1) NULL)
 GO
 CREATE TABLE ATC (ATCKOD NVARCHAR(10) NOT NULL, ATCNEV NVARCHAR(255) NULL)
+GO
+CREATE TABLE PUPHAX_TERMEK (ID_TERMEK BIGINT NOT NULL PRIMARY KEY, ERV_KEZD DATETIME NOT NULL, ERV_VEGE DATETIME NOT NULL, TTT NVARCHAR(9) NOT NULL,
+    NEV NVARCHAR(255) NOT NULL, KISZNEV NVARCHAR(255) NULL, ISO NVARCHAR(15) NULL, HELYETTESITH TINYINT NULL, EGYEDI TINYINT NULL, OLDALISAG TINYINT NULL)
+GO
+CREATE TABLE PUPHAX_TAMALAP (ID_TAMALAP BIGINT NOT NULL PRIMARY KEY, TERMEK_ID BIGINT NOT NULL, ERV_KEZD DATETIME NOT NULL, ERV_VEGE DATETIME NOT NULL, BESOROLAS INT NULL)
+GO
+CREATE TABLE PUPHAX_KATEGTAM (ID_KATEGTAM BIGINT NOT NULL PRIMARY KEY, TAMALAP_ID BIGINT NOT NULL, KATEGORIA NVARCHAR(1) NOT NULL, MIN_ELETKOR TINYINT NULL,
+    MAX_ELETKOR TINYINT NULL, NEM TINYINT NULL, KIHI NVARCHAR(10) NULL, FELME NVARCHAR(10) NULL)
 GO
 -- A sample of the drug database: real products with their ATC codes; the TTT codes (OEP_TTT) are the sample's own
 -- numbers, as NEAK's list is served by no registry.
@@ -24,3 +33,20 @@ INSERT INTO ATC (ATCKOD, ATCNEV) VALUES
 ('N02BB02', N'metamizol-nátrium'), ('N02BE01', N'paracetamol'), ('A03AD02', N'drotaverin'),
 ('R03AL01', N'fenoterol és ipratropium-bromid'), ('A02BC02', N'pantoprazol'), ('B01AC06', N'acetilszalicilsav'),
 ('C09AA05', N'ramipril')
+GO
+-- The subsidies of a few of the sample's drugs, with their EÜ indication points (KIHI), and a few medical aids with
+-- their ISO codes (the ISO 9999 classes of the aids); the points, categories and the aids' TTT codes are the sample's
+-- own, as NEAK's list is served by no registry.
+INSERT INTO PUPHAX_TERMEK (ID_TERMEK, ERV_KEZD, ERV_VEGE, TTT, NEV, KISZNEV, ISO) VALUES
+(1, '2025-01-01', '2099-12-31', '100000059', N'BERODUAL N INHALÁCIÓS AEROSZOL', N'1x10 ml (200 adag)', NULL),
+(2, '2025-01-01', '2099-12-31', '100000066', N'CONTROLOC 40 MG GYOMORNEDV-ELLENÁLLÓ TABLETTA', N'28x', NULL),
+(3, '2025-01-01', '2099-12-31', '100000080', N'TRITACE 5 MG TABLETTA', N'28x', NULL),
+(4, '2025-01-01', '2099-12-31', '200000017', N'SÉTABOT, ÁLLÍTHATÓ MAGASSÁGÚ', N'1x', '120303'),
+(5, '2025-01-01', '2099-12-31', '200000024', N'KÖNYÖKMANKÓ, ÁLLÍTHATÓ MAGASSÁGÚ', N'1x', '120306'),
+(6, '2025-01-01', '2099-12-31', '200000031', N'JÁRÓKERET, KEREKES', N'1x', '120606')
+GO
+INSERT INTO PUPHAX_TAMALAP (ID_TAMALAP, TERMEK_ID, ERV_KEZD, ERV_VEGE, BESOROLAS) VALUES
+(1, 1, '2025-01-01', '2099-12-31', 1), (2, 2, '2025-01-01', '2099-12-31', 1), (3, 3, '2025-01-01', '2099-12-31', 1)
+GO
+INSERT INTO PUPHAX_KATEGTAM (ID_KATEGTAM, TAMALAP_ID, KATEGORIA, KIHI) VALUES
+(1, 1, 'K', N'EÜ90 3.'), (2, 1, 'E', N'EÜ70 4.'), (3, 2, 'E', N'EÜ70 5.'), (4, 3, 'E', N'EÜ50 1.')

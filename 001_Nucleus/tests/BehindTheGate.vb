@@ -20,6 +20,7 @@ Friend Module BehindTheGate
     ''' <summary>The GP front-end behind the gate; <paramref name="settings"/> stores the practice's settings before the start.</summary>
     Friend Function BeginGP(settings As Action) As Global.Nucleus.NucleusGP
         NewPractice(NucleusApplication.FE.GP, "GP")
+        App.ProgramOptions = ""
         settings()
         Program.GP = New Global.Nucleus.NucleusGP
         Dim gp = Program.GP

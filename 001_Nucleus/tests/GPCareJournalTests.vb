@@ -104,12 +104,18 @@ Public Class GPCareJournalTests
     <Fact>
     Public Sub GP16_CoVidFollowUp_ListsTheCasesAndWritesAStatusSheet()
         Dialogs.Reset()
-        Dim gp = BeginGP()
-        ' Two CoVid cases as the CoVid dialog records them (EVNT group CV, type B).
+        Dim gp = BeginGP(Sub() App.ProgramOptions = "C")             ' the licence's option C: the CoVid functions
+        ' Two CoVid cases recorded on the patients' visit sheets ("CoVid (gyanú)").
         For Each p In {("Minta", "Mária", "111 111 110", "U0710"), ("Teszt", "Tamás", "333 333 330", "U0720")}
-            Dim root = NewPatient(gp, p.Item1, p.Item2, "1950.01.01", "2 - Nő", p.Item3).ExtraID
-            Application.OpenForms.OfType(Of nedForm)().Last().Close()
-            telroZo.Nucleus.Common.DataModel.EllEvent.SaveNewEvent(App.DBConn.DBClient, root, "CV", "B", Today, 0, "0", p.Item4, 1)
+            Dim card = NewPatient(gp, p.Item1, p.Item2, "1950.01.01", "2 - Nő", p.Item3)
+            Press(card, "UjVizsgalat")
+            Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last()
+            Press(sheet, "CoVidKat")
+            sheet.SetControlValue("CoVidRec", "DATUM", Today.ToString("yyyy.MM.dd"))
+            sheet.FindPanel("CoVidRec").SetComboValue("BNO", p.Item4)
+            Press(sheet, "BtnSave")
+            sheet.Close()
+            card.Close()
         Next
         Click(gp.MainMenu, "Btn0310")
         Dim journal = CType(App.AppForms.CoVidGond, Naplo)

@@ -27,17 +27,21 @@ Public Class GPCareSheetTests
         Dim root As Long
         Dim sheet = StartSheet("Btn0304", "SZURNAPLO", root)
         Assert.Equal("00001", sheet.GetControlValue("SZURNAPLO", "REGISZTERSZAM"))
-        sheet.SetControlValue("SZURNAPLO", "SZURDAT", Today.ToString("yyyy.MM.dd"))
+        Dim day = Today.AddDays(-20).ToString("yyyy.MM.dd")             ' a screening written down later
+        sheet.SetControlValue("SZURNAPLO", "SZURDAT", day)
         sheet.SetControlValue("SZURNAPLO", "SZURTIME", "10:00")
-        sheet.FindPanel("SZURESEK_LAP").AddRowToListview("SZURES", {"01", "Vérnyomásmérés"})
-        sheet.FindPanel("SZURESEK_LAP").AddRowToListview("SZURES", {"02", "Vércukor"})
+        ' The periodic screenings offered for the patient's age and sex (SZURESEK); two are picked.
+        TableTool(sheet.FindPanel("SZURES_LISTA").GetControl("SZURES"), "Időszakos szűrések")
+        Dim offer = OpenPopup().Controls.OfType(Of ListView)().Single()
+        Assert.Equal({"[080] Vérnyomásmérés", "[090] Vércukor meghatározása", "[100] Koleszterinszint meghatározása"}, offer.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        offer.Items(0).Checked = True
+        offer.Items(1).Checked = True
+        Run(OpenPopup(), "Pick")
         Press(sheet, "BtnSave")
-        Assert.Equal(Today.ToString("yyyy.MM.dd"), XmlFunctions.GetXMLAttribute(CardXml(root, "SZURES1"), "SZURDAT"))
-        Dim tests = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"RecordType='Szuresek' AND Root=(SELECT RecordID FROM Kartonok WHERE Type='SZURES1')"), "SZURES")
-        Assert.Equal({"01", "02"}, tests.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("S_KOD"))))
+        Assert.Equal(day, XmlFunctions.GetXMLAttribute(CardXml(root, "SZURES1"), "SZURDAT"))
         Press(sheet, "BtnPrint")                                      ' the screening sheet (PKSZ)
         Dim printed = Application.OpenForms.OfType(Of RTFDocument)().Last()
-        Assert.Contains($"napja: {Today:yyyy.MM.dd} 10:00", PlainText(printed.Rtf))
+        Assert.Contains($"napja: {day} 10:00", PlainText(printed.Rtf))
         printed.Close()
         ' The ticked questionnaires open for the patient (OpenPKForms).
         Dim before = Application.OpenForms.OfType(Of RTFDocument)().Count()
@@ -53,6 +57,13 @@ Public Class GPCareSheetTests
             form.Close()
         Next
         sheet.Close()
+        ' The master card lists the screenings on the screening's day.
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
+        Click(Global.Nucleus.Program.GP.MainMenu, "Btn02")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        Dim done = card.FindPanel("SZURESEK").FindListView("_SZURESEK").Items.Cast(Of ListViewItem)()
+        Assert.Equal({$"{day} 080 - Vérnyomásmérés", $"{day} 090 - Vércukor meghatározása"}, done.Select(Function(i) $"{i.Text} {i.SubItems(1).Text}"))
+        card.Close()
     End Sub
 
     <Fact>
@@ -78,6 +89,17 @@ Public Class GPCareSheetTests
         Dim xml = CardXml(root, "ERendelés")
         Assert.Equal("Telefonon kérte a vérnyomásgyógyszerét.", XmlFunctions.GetXMLAttribute(xml, "_EREND_FELJEGYZ"))
         Assert.Equal("Recept kérés", App.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE RecordType='ERendeles'"))
+        Press(sheet, "BtnPrint")                                      ' the note as a document (ERendeles)
+        Dim doc = Application.OpenForms.OfType(Of nedReportForm)().Last()
+        PrintedPdf(PrintOut(doc), "Recept kérés", "Telefonon kérte a vérnyomásgyógyszerét.")
+        doc.Close()
+        sheet.Close()
+        ' The same day the menu item offers today's note again: Yes reopens it.
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
+        Dialogs.Answer(DialogResult.Yes)
+        Click(Global.Nucleus.Program.GP.MainMenu, "Btn0308")
+        sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "ERENDELES")
+        Assert.Equal("Telefonon kérte a vérnyomásgyógyszerét.", sheet.FindPanel("ERENDELES").GetControl("EREND_FELJEGYZ").Text.TrimEnd())
         sheet.Close()
     End Sub
 
@@ -85,11 +107,11 @@ Public Class GPCareSheetTests
     Public Sub GP07_NurseDiary_SavesTheEntryAndPrintsTheDiary()
         Dim root As Long
         Dim sheet = StartSheet("NEWNN", "NOVERNAPLO", root)
-        sheet.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "4")
+        sheet.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "K")
         sheet.SetControlValue("NOVERNAPLO", "ELL_OK", "RR 130/80")
         sheet.SetControlValue("NOVERNAPLO", "IDOTART", "10")
         Press(sheet, "BtnSave")
-        Assert.Equal("4 - Vérnyomásmérés", XmlFunctions.GetXMLAttribute(CardXml(root, "Nővérnapló"), "ELL_TIP"))
+        Assert.Equal("K - Kezelés (kötözés, injekció, vérvétel)", XmlFunctions.GetXMLAttribute(CardXml(root, "Nővérnapló"), "ELL_TIP"))
         ' The diary of the entries from the period the user picks.
         Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)
         Press(sheet, "_BT1")
@@ -98,6 +120,37 @@ Public Class GPCareSheetTests
         PrintedPdf(PrintOut(report), "RR 130/80")
         report.Close()
         sheet.Close()
+        ' A second entry, written down later for the first of the month ("Utólagos rögzítés").
+        Dim gp = Global.Nucleus.Program.GP
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
+        Dialogs.Answer(DialogResult.No)                               ' not today's entry: a new one
+        Click(gp.MainMenu, "NEWNN")
+        sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "NOVERNAPLO" AndAlso f.RecID = 0)
+        sheet.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "A")
+        Dim first = Today.AddDays(1 - Today.Day).ToString("yyyy.MM.dd")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("DATUM", first)
+                           PressCaption(f, "OK")
+                       End Sub)
+        Press(sheet, "_BT2")
+        Assert.Equal(Today.AddDays(1 - Today.Day).ToString("yyyyMMdd"), App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE RecordID={sheet.RecID}"))
+        sheet.Close()
+        ' The month's nurse report counts the entries by their types' letters.
+        Dim monthly = ""
+        Dialogs.Answer(Sub(f)
+                           CType(f.Controls.Find("RB_ANAPLO", True).Single(), RadioButton).Checked = True
+                           f.Controls.Find("ANAPL_EV", True).Single().Text = Today.Year.ToString()
+                           f.Controls.Find("ANAPL_HO", True).Single().Text = Today.ToString("MM")
+                           CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
+                           Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+                           monthly = PlainText(doc.Rtf)
+                           doc.Close()
+                           f.Close()
+                       End Sub)
+        Click(gp.MainMenu, "Btn0104")
+        Assert.Contains("A típusú ellátások: 1", monthly)
+        Assert.Contains("K típusú ellátások: 1", monthly)
+        Assert.Contains("Ellátások összesen: 2", monthly)
     End Sub
 
 End Class

@@ -56,7 +56,7 @@ Public Class GPCareWindowsTests
         Next
         Dim thursday = Today.AddDays(3 - (CInt(Today.DayOfWeek) + 6) Mod 7)      ' the ISO week's Thursday: its year and week
         Dim nurse = SheetFor(gp, "NEWNN", "NOVERNAPLO")                ' a nurse diary entry for the monthly nurse report
-        nurse.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "4")
+        nurse.FindPanel("NOVERNAPLO").SetComboValue("ELL_TIP", "K")
         Press(nurse, "BtnSave")
         nurse.Close()
         Dim window As Form = Nothing

@@ -110,6 +110,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Next
             BeadottOltasok.Table?.RefreshTable()
             SaveStatusLap()
+            SaveCoVidRec()
         End Sub
 
     End Class

@@ -115,6 +115,29 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             p.HasChanged = False
         End Sub
 
+        ''' <summary>
+        ''' Writes the CoVid panel (CoVidRec, "CoVid (gyanú)"), when changed, as the patient's CoVid case: the panel
+        ''' as the case's data sheet (XMLSD row 'CV'), its 'A' event and the case, a 'B' event of the sheet (KEY),
+        ''' beginning on its DATUM, its diagnosis (CMT) the panel's BNO; a changed saved panel updates the data sheet.
+        ''' </summary>
+        Private Sub SaveCoVidRec()
+            Dim p = Form?.FindPanel("CoVidRec")
+            If p Is Nothing OrElse p.IsDisposed OrElse Not p.HasChanged Then Return
+            Dim xml = p.CreateXML()
+            If p.RecordID > 0 Then
+                KartonData.Db.RunParametricSql("UPDATE XMLSD SET [XML]=@XML, RCH=@Now WHERE XID=@XID", "@XML", xml, "@Now", Date.Now, "@XID", p.RecordID)
+            Else
+                Dim day As Date
+                If Not Date.TryParse(p.GetControlValue("DATUM"), day) Then day = Date.Today
+                Dim prx = NucleusApplication.NucleusApp.LoggedInUser.Praxis
+                p.RecordID = KartonData.Db.RunSqlCmdID("INSERT INTO XMLSD (PID, XTY, [REF], [KEY], [XML], RCR, RCH) VALUES (@PID, 'CV', @REF, @KEY, @XML, @Now, @Now)",
+                                                       "@PID", Root, "@REF", ID, "@KEY", day.ToString("yyyy.MM.dd"), "@XML", xml, "@Now", Date.Now)
+                Dim sheet = EllEvent.SaveNewEvent(KartonData.Db, Root, "CV", "A", day, p.RecordID, ID.ToString(), "", prx)
+                EllEvent.SaveNewEvent(KartonData.Db, Root, "CV", "B", day, sheet, ID.ToString(), p.GetComboValue("BNO"), prx)
+            End If
+            p.HasChanged = False
+        End Sub
+
     End Class
 
 End Namespace

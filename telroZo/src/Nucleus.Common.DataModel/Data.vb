@@ -66,7 +66,8 @@ Namespace telroZo.Nucleus.Common.DataModel
         End Function
 
         ''' <summary>
-        ''' Sets the creation time of the record ("yyyy.MM.dd HH:mm", a date, or any date text);
+        ''' Sets the creation time of the record and of the records under it (Root = the record: a
+        ''' sheet's panels, e.g. a screening's tests) ("yyyy.MM.dd HH:mm", a date, or any date text);
         ''' False when it is not a date.
         ''' </summary>
         Public Shared Function UpdateCrea(id As Long, created As Object) As Boolean
@@ -77,7 +78,7 @@ Namespace telroZo.Nucleus.Common.DataModel
                    Not Date.TryParse(CStr(created), d) Then
                 Return False
             End If
-            Return Client.RunParametricCount("UPDATE Data SET Created=@Created WHERE ID=@ID", "@Created", d, "@ID", id) > 0
+            Return Client.RunParametricCount("UPDATE Data SET Created=@Created WHERE ID=@ID OR Root=@ID", "@Created", d, "@ID", id) > 0
         End Function
 
         ''' <summary>Moves the record with that ID under another root and parent (e.g. an EU card saved before its patient).</summary>

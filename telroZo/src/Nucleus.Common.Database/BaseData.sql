@@ -14692,3 +14692,12 @@ INSERT INTO OENO (OENO_KOD, OENO_NEV, [INDEX], JEL) VALUES
 ('95620', N'Ergoterápia, kreatív terápia', NULL, ''), ('95630', N'Ergoterápia, konstruktív terápia – műhelygyakorlat', NULL, ''),
 ('95640', N'Ergoterápia, önellátó funkciók begyakorlása', NULL, ''), ('95650', N'Ergoterápia, írás tanítása', NULL, '')
 GO
+-- SZURESEK: a sample of the screenings offered by age and sex (F2 on a screening list); the codes are the sample's own
+-- (three characters, as the screening lists compare them) beside the infants' codes 010-070 that GP's sheet writes itself;
+-- no registry serves the list. KORTOL-KORIG in years (IDEGYS 'E'), ISM_EV the years between two screenings, NEM 1 man, 2 woman.
+INSERT INTO SZURESEK (S_KOD, S_NEV, S_TIP, ISM_EV, NEM, IDEGYS, KORTOL, KORIG) VALUES
+('080', N'Vérnyomásmérés', NULL, 1, NULL, 'E', 18, 150), ('090', N'Vércukor meghatározása', NULL, 3, NULL, 'E', 40, 150),
+('100', N'Koleszterinszint meghatározása', NULL, 5, NULL, 'E', 40, 150), ('110', N'Emlőszűrés (mammográfia)', NULL, 2, '2', 'E', 45, 65),
+('120', N'Méhnyakszűrés (citológia)', NULL, 3, '2', 'E', 25, 65), ('130', N'Vastagbélszűrés (széklet vérvizsgálat)', NULL, 2, NULL, 'E', 50, 70),
+('140', N'Prosztataszűrés (PSA)', NULL, 2, '1', 'E', 50, 150)
+GO

@@ -1,4 +1,5 @@
 Imports telroZo.Common.nedForms.Controls
+Imports telroZo.Nucleus.Common.DataModel
 
 ''' <summary>
 ''' GP jobs 40, 42 and 44 behind the licence gate: the visit sheet's clinical work, vaccinations on
@@ -35,18 +36,27 @@ Public Class GPAdminCareTests
         ' with the saved sheet, which prints the vaccination notice for the patient.
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
-        Dim listed As String() = Nothing
-        Dialogs.Answer(Sub(f)
-                           Dim page = f.Controls.OfType(Of nedFormPanel)().Single()
-                           Dim due = CType(page.GetControl("_OLTASOK"), ListView).Items.Cast(Of ListViewItem)()
-                           listed = due.Select(Function(i) $"{i.SubItems(0).Text} {i.SubItems(2).Text} {i.SubItems(3).Text}").ToArray()
-                           due.First(Function(i) i.SubItems(2).Text = "MMR").Selected = True
-                           Press(page, "OltBead")
-                       End Sub)
-        TableTool(sheet.FindPanel("OLTASOK").GetControl("OLTASOK"), "Időszakos oltások")
-        Assert.Contains("15 hónapos MMR Elmaradt", listed)
+        Dim schedule = Function(give As String) As String()
+                           Dim listed As String() = Nothing
+                           Dialogs.Answer(Sub(f)
+                                              Dim page = f.Controls.OfType(Of nedFormPanel)().Single()
+                                              Dim due = CType(page.GetControl("_OLTASOK"), ListView).Items.Cast(Of ListViewItem)()
+                                              listed = due.Select(Function(i) $"{i.SubItems(0).Text} {i.SubItems(2).Text} {i.SubItems(3).Text}").ToArray()
+                                              If give = "" Then f.Close() : Return
+                                              due.First(Function(i) i.SubItems(2).Text = give).Selected = True
+                                              Press(page, "OltBead")
+                                          End Sub)
+                           TableTool(sheet.FindPanel("OLTASOK").GetControl("OLTASOK"), "Időszakos oltások")
+                           Return listed
+                       End Function
+        Assert.Contains("15 hónapos MMR Elmaradt", schedule("MMR"))
         Press(sheet, "BtnSave")
         Assert.Contains("MMR", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
+        ' The sheet's table shows it in its columns, and the schedule shows it given.
+        Dim given = CType(sheet.FindPanel("OLTASOK").GetControl("OLTASOK"), nedTableView).TableControl
+        Assert.Equal({"Dátum", "Oltóanyag"}, {given.Columns(0).Text, given.Columns(1).Text})
+        Assert.Equal({Today.ToString("yyyy.MM.dd"), "MMR"}, {given.Items(0).SubItems(0).Text, given.Items(0).SubItems(1).Text})
+        Assert.Contains("15 hónapos MMR Beadva", schedule(""))
         Press(sheet, "PrintOltErt")
         Dim notice = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains("Minta Mária", PlainText(notice.Rtf))
@@ -123,7 +133,25 @@ Public Class GPAdminCareTests
         TableTool(card.FindPanel("ALLERGIAK").GetControl("_ALT_ALLERGIAK"), "Új")
         Press(card, "BtnSave")
         Assert.Contains("Parlagfű", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='AL'")))
+        ' The sheet's anamnesis names the card's allergy and vaccination.
+        Dialogs.Answer(Sub(f)
+                           With f.Controls.OfType(Of nedFormPanel)().Single()
+                               .SetControlValue("DATUM", "2024.10.01")
+                               .SetControlValue("Oltóanyag", "Influvac Tetra")
+                               .SetControlValue("OLT_A_SZ", "X1234")
+                           End With
+                           PressCaption(f, "OK")
+                       End Sub)
+        Press(card, "UjOltas")
         card.Close()
+        Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+        Dialogs.Answer(DialogResult.Yes)      ' today's sheet again
+        Click(gp.MainMenu, "Btn03")
+        sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        Press(sheet, "ShowAnam")
+        Dim anamn = CType(CType(sheet.Content, Kartonok.VizsgalatiLap).AnamnPanel.GetControl("EPROFIL"), WebBrowser)
+        Assert.True(Dialogs.WaitFor(Function() {"Parlagfű", "2024.10.01 Influvac Tetra X1234"}.All(Function(t) Net.WebUtility.HtmlDecode(anamn.DocumentText).Contains(t))))
+        sheet.Close()
     End Sub
 
     <Fact>

@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Net.Sockets
+Imports telroZo.Common.nedForms.Controls
 
 ''' <summary>
 ''' GP job 32 behind the licence gate: the Nucleus NET server's status window and the web consulting
@@ -51,17 +52,36 @@ Public Class GPAdminNetTests
             wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234")
             Dim refused = Assert.Throws(Of WebException)(Sub() wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=rossz"))
             Assert.Equal(HttpStatusCode.Unauthorized, CType(refused.Response, HttpWebResponse).StatusCode)
-            ' The patient asks for a permanent drug of the visit: closing the newest exam sheet offers the request, taken onto the sheet.
+            ' The patient asks for her two permanent drugs: closing the newest exam sheet offers the request; taken, they are the
+            ' sheet's prescriptions, listed and printed from it.
             Dim sheet = SheetFor(gp, "Btn03")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")
-            Dim drug = App.DBConn.RunSqlAddRecord("Recept", 1, "200000011", sheet.ExtraID, sheet.RecID, "<Record GYOGYSZER_NEV=""ALGOPYRIN 500 MG TABLETTA"" />")
-            App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({drug}, {sheet.ExtraID}, {sheet.RecID}, 'A', 0)")
-            Assert.Equal("OK 1", wc.UploadString(room.Url & "igeny", $"login=111111110&jelszo=1234&recordid={drug}"))
+            For Each drug In {("100000011", "ALGOPYRIN 500 MG TABLETTA"), ("200000011", "NO-SPA 40 MG TABLETTA")}
+                Dialogs.Answer(Sub(f)
+                                   For Each fld In {("TTT", drug.Item1), ("GYOGYSZER_NEV", drug.Item2), ("MENNYISEG", "1 doboz"), ("DOZIS", "1x1")}
+                                       f.Controls(fld.Item1).Text = fld.Item2
+                                   Next
+                                   f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
+                               End Sub)
+                Press(sheet, "UjAllGyszer")
+            Next
+            Dim ids = wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234").Split(ChrW(10)).Select(Function(l) "&recordid=" & l.Split(";"c)(0))
+            Assert.Equal("OK 2", wc.UploadString(room.Url & "igeny", "login=111111110&jelszo=1234" & String.Concat(ids)))
             Dialogs.Answer(DialogResult.Yes)  ' take the patient's drugs?
             sheet.Close()
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("beállította gyógyszerigényét"))
-            Assert.Equal(2, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Receptek WHERE RecordID={drug} AND Parent={sheet.RecID}")))
+            Dialogs.Answer(DialogResult.OK)   ' the patient search: the patient
+            Dialogs.Answer(DialogResult.Yes)  ' today's sheet again
+            Click(gp.MainMenu, "Btn03")
+            sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+            Dim felirt = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
+            Assert.Equal({"ALGOPYRIN 500 MG TABLETTA", "NO-SPA 40 MG TABLETTA"}, felirt.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(t) t))
+            Dim since = Date.Now
+            Press(sheet, "PrintRcpt")
+            PrintedPdf(since, "Minta Mária", "ALGOPYRIN 500 MG TABLETTA")
+            PrintedPdf(since, "Minta Mária", "NO-SPA 40 MG TABLETTA")
+            sheet.Close()
         End Using
     End Sub
 

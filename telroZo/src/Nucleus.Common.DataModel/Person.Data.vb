@@ -264,7 +264,8 @@ Namespace telroZo.Nucleus.Common.DataModel
 
         ''' <summary>
         ''' The allergies of the 'Allergiak' record, general (ALT_ALLERGIAK) then drug allergies
-        ''' (GYOGYSZ_ALLERGIAK): each item's first non-empty value.
+        ''' (GYOGYSZ_ALLERGIAK): each item's first non-empty value; then the allergens of the XMLSD
+        ''' rows 'AL' (where GP keeps them), general (KEY "A") before drug allergies ("G").
         ''' </summary>
         Public Shared Function GetAllergiakList(root As Long) As List(Of String)
             Dim x = NucleusApplication.NucleusApp.DBConn?.GetDataXML(root, "Allergiak")
@@ -275,6 +276,8 @@ Namespace telroZo.Nucleus.Common.DataModel
                     If v IsNot Nothing Then list.Add(v)
                 Next
             Next
+            Dim al = Client?.RunSqlToList("SELECT [XML] FROM XMLSD WHERE PID=@Root AND XTY='AL' ORDER BY [KEY], XID", "@Root", root)
+            If al IsNot Nothing Then list.AddRange(al.Select(Function(a) GetXMLAttribute(a, "ALLERGEN")).Where(Function(s) s <> ""))
             Return list
         End Function
 

@@ -187,8 +187,8 @@ Namespace telroZo.Nucleus.Common.DataModel
             blokk("Krónikus betegségek", GetKronbetegsList(root, 2))
             blokk("Allergiák", GetAllergiakList(root))
             blokk("Állandó gyógyszerek", NucleusApplication.CreateAllGyogyszerList(root, True).Rows.Cast(Of DataRow)().Select(Function(r) $"{r("Gyógyszer")} {r("Adagolás")}"))
-            Dim oltasok = GetXMLAllListItems(NucleusApplication.NucleusApp.DBConn?.GetDataXML(root, "Oltasok"), "OLTASOK")
-            blokk("Oltások", oltasok.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CStr(o)).Where(Function(s) s <> ""))))
+            Dim oltasok = NucleusApplication.CreateOltasokList(root)
+            blokk("Oltások", oltasok.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray.Skip(1).Select(Function(o) CStr(o)).Where(Function(s) s <> ""))))
             h.Append("</body></html>")
             Return h.ToString()
         End Function

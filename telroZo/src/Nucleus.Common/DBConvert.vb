@@ -8,8 +8,8 @@ Namespace telroZo.Nucleus.Common
     ''' kind (Data rows) into the rows that the current code reads, and removes each old record
     ''' once its rows are written (in one transaction per record):
     ''' 1 'Oltasok' (list OLTASOK) → XMLSD 'OL' rows; 2 'Allergiak' (lists ALT_ALLERGIAK,
-    ''' GYOGYSZ_ALLERGIAK) → XMLSD 'AL' rows (KEY the group "A"/"G", XML &lt;Record CSOP ALLERG
-    ''' ALLREAKC MEGJEGYZ/&gt;); 3 'KronBetegs'/'KorBetegs' (KRON_/KOR_BETEGSEGEK) → DIAG 'K'/'A';
+    ''' GYOGYSZ_ALLERGIAK) → XMLSD 'AL' rows (KEY the group "A"/"G", XML &lt;Record ALLERGEN
+    ''' REAKCIO MEGJEGYZES/&gt;, as the card writes them); 3 'KronBetegs'/'KorBetegs' (KRON_/KOR_BETEGSEGEK) → DIAG 'K'/'A';
     ''' 4 'Alapstat' → XMLSD 'ST' rows (KEY the status time); 5 'Munkahely' → XMLSD 'MH' rows
     ''' (KEY the workplace's number); 6 'Gondozasok' (list Gondozasok) → DIAG 'G' (CMT
     ''' "type|start|end").
@@ -163,8 +163,8 @@ Namespace telroZo.Nucleus.Common
                         For Each it As DataRow In XmlFunctions.GetXMLAllListItems(xml, lst(0)).Rows
                             Dim allergen = Item(it, lst(1))
                             If allergen = "" Then Continue For
-                            Dim rec As New XElement("Record", New XAttribute("CSOP", lst(2)), New XAttribute("ALLERG", allergen),
-                                                    New XAttribute("ALLREAKC", ""), New XAttribute("MEGJEGYZ", ""))
+                            Dim rec As New XElement("Record", New XAttribute("ALLERGEN", allergen),
+                                                    New XAttribute("REAKCIO", ""), New XAttribute("MEGJEGYZES", ""))
                             ok = ok AndAlso AddXmlsd(root, "AL", 0, lst(2), rec, ToDate("", r("Created")))
                         Next
                     Next

@@ -28,7 +28,7 @@ Namespace telroZo.Nucleus.EESZT
                 Return False
             End If
             Dim rows = db.DBClient.RunSqlToTable("SELECT R.ID, R.RecordID, D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID " &
-                                                 "WHERE R.Parent=@P AND R.Type<>'A' AND R.Printed IS NULL AND R.Status>=0 ORDER BY R.ID", "@P", sheet)
+                                                 "WHERE R.Parent=@P AND (R.Type<>'A' OR R.Status<>0) AND R.Printed IS NULL AND R.Status>=0 ORDER BY R.ID", "@P", sheet)
             If rows Is Nothing OrElse rows.Rows.Count = 0 Then
                 NucleusApplication.ShowInfo(Title, "Ezen a lapon nincs kiadásra váró recept.", form)
                 Return False
@@ -50,7 +50,7 @@ Namespace telroZo.Nucleus.EESZT
                 If send AndAlso Not EESZTService.QueueTask("RS", rid, user.Praxis) Then EESZTService.ReStartFailedTask("RS", rid)
                 db.RunParametricSql("UPDATE Receptek SET Printed=@Now, Status=@St WHERE ID=@ID", "@Now", most, "@St", status, "@ID", rid)
                 ' The therapy row of a permanent drug shows the day it was last prescribed.
-                db.RunParametricSql("UPDATE Receptek SET Printed=@Now WHERE RecordID=@ID AND Type='A' AND ToID IS NULL", "@Now", most, "@ID", id)
+                db.RunParametricSql("UPDATE Receptek SET Printed=@Now WHERE RecordID=@ID AND Type='A' AND Status=0 AND ToID IS NULL", "@Now", most, "@ID", id)
             Next
             If send Then eeszt?.ProcessTasks()
             Return True

@@ -15,9 +15,9 @@ Namespace telroZo.Nucleus.nedRecept
             Return If(Date.TryParse(CStr(v), d), d.ToString("yyyy.MM.dd"), "")
         End Function
 
-        ''' <summary>The prescription record is written on sheet <paramref name="parent"/> (a Receptek row other than its therapy row).</summary>
+        ''' <summary>The prescription record is written on sheet <paramref name="parent"/> (a Receptek row other than its therapy row, type "A" with Status 0).</summary>
         Private Shared Function WrittenOn(id As Long, parent As Long) As Boolean
-            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type<>'A'", "@ID", id, "@P", parent) > 0
+            Return Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND (Type<>'A' OR Status<>0)", "@ID", id, "@P", parent) > 0
         End Function
 
         ''' <summary>
@@ -30,12 +30,12 @@ Namespace telroZo.Nucleus.nedRecept
         Public Shared Sub SetFelirValue(rec As GyogyszerRec, parent As Long)
             Dim c = Db()
             If rec Is Nothing OrElse c Is Nothing Then Return
-            Dim here = c.RunSqlToRow("SELECT COUNT(*), MAX(Printed) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type<>'A'", "@ID", rec.ID, "@P", parent)
+            Dim here = c.RunSqlToRow("SELECT COUNT(*), MAX(Printed) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND (Type<>'A' OR Status<>0)", "@ID", rec.ID, "@P", parent)
             If here IsNot Nothing AndAlso CInt(here(0)) > 0 Then
                 Dim d = DayText(here(1))
                 rec.Feliras.Value = If(d = "", "+", d)
             Else
-                rec.Feliras.Value = DayText(c.RunParametricScalar("SELECT MAX(Printed) FROM Receptek WHERE RecordID=@ID AND Type<>'A'", "@ID", rec.ID))
+                rec.Feliras.Value = DayText(c.RunParametricScalar("SELECT MAX(Printed) FROM Receptek WHERE RecordID=@ID AND (Type<>'A' OR Status<>0)", "@ID", rec.ID))
             End If
             Dim st = c.RunParametricScalar("SELECT Status FROM EESZTTasks WHERE TaskType='RS' AND RefID IN (SELECT ID FROM Receptek WHERE RecordID=@ID AND Parent=@P) ORDER BY ID DESC",
                                            "@ID", rec.ID, "@P", parent)
@@ -46,7 +46,7 @@ Namespace telroZo.Nucleus.nedRecept
         ''' <summary>
         ''' A click in the "Felírás" column of a drug list on a sheet. The plain click
         ''' (<paramref name="alt"/> False) toggles the drug: not written on the sheet → it is
-        ''' written (a Receptek row "F" for a permanent, "T" for an acute drug, supply moved on),
+        ''' written (a Receptek row "A" with Status 1 for a permanent, "T" for an acute drug, supply moved on),
         ''' after asking when the patient is still supplied with it; written and not printed →
         ''' taken off again (a prescription made on this sheet alone is removed by deleting it).
         ''' The other click (<paramref name="alt"/> True) only writes it, without the question.
@@ -67,7 +67,7 @@ Namespace telroZo.Nucleus.nedRecept
                 If Not alt Then NucleusApplication.ShowInfo(Title, "A recept erről a lapról már ki lett nyomtatva vagy be lett küldve eReceptként.", frm)
             ElseIf WrittenOn(rec.ID, sheet) Then
                 If alt Then Return
-                If Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND NOT (Parent=@P AND Type<>'A')", "@ID", rec.ID, "@P", sheet) = 0 Then
+                If Count("SELECT COUNT(*) FROM Receptek WHERE RecordID=@ID AND NOT (Parent=@P AND (Type<>'A' OR Status<>0))", "@ID", rec.ID, "@P", sheet) = 0 Then
                     NucleusApplication.ShowInfo(Title, "A recept ezen a lapon készült; a felírást a recept törlésével lehet visszavonni.", frm)
                     Return
                 End If
@@ -78,7 +78,7 @@ Namespace telroZo.Nucleus.nedRecept
                 Dim nev = If(r.GYOGYSZER_NEV <> "", r.GYOGYSZER_NEV, r.MAGISZT_NEV)
                 If Not alt AndAlso ell > Today AndAlso
                    Not NucleusApplication.ShowYesNoQuestion(Title, $"A beteg {ell:yyyy.MM.dd}-ig el van látva ezzel a gyógyszerrel ({nev}). Felírja mégis?", frm) Then Return
-                UjGyogyszFelir(True, rec.ID, root, sheet, If(rec.Allando, "F", "T"), r.TTT, ell, r.ELLATOTT_NAPOK, r.AR50K)
+                UjGyogyszFelir(True, rec.ID, root, sheet, If(rec.Allando, "A", "T"), r.TTT, ell, r.ELLATOTT_NAPOK, r.AR50K)
             End If
             SetFelirValue(rec, sheet)
             table.RefreshTableRow(rec)

@@ -6,9 +6,9 @@ Namespace telroZo.Nucleus.nedRecept
 
     ''' <summary>
     ''' The medication bookkeeping of the prescriptions: the Receptek rows that tie a prescription
-    ''' record to the sheets it is written on (Type "A" permanent with FromID/ToID the sheets its
-    ''' therapy runs from/to, "T" acute, "F" a permanent drug
-    ''' prescribed on a sheet; Status 0 open, bit 1 prescribed (the on-call service writes it
+    ''' record to the sheets it is written on (Type "A" with Status 0 the permanent therapy, FromID/ToID
+    ''' the sheets it runs from/to; "T" acute; "A" with Status 1 a permanent drug marked for printing
+    ''' on a sheet, as a web-room request taken onto it is; Status 0 open, bit 1 prescribed (the on-call service writes it
     ''' with the prescription, printing sets it), bit 2 reported; Printed the print or send; Nap
     ''' the days supplied), the eRecept sends (EESZTTasks "RS") and the supply dates in Gyogyszereles
     ''' (ELLATVA, yyyy.MM.dd, the day the patient has the drug until).
@@ -84,15 +84,15 @@ Namespace telroZo.Nucleus.nedRecept
 
         ''' <summary>
         ''' Writes prescription <paramref name="id"/> on sheet <paramref name="parent"/>: a Receptek
-        ''' row of type <paramref name="tipus"/> with the days it supplies, and (with
+        ''' row of type <paramref name="tipus"/> (a permanent drug's "A" with Status 1) with the days it supplies, and (with
         ''' <paramref name="ellatas"/>) the patient's supply of <paramref name="ttt"/> moved from
         ''' <paramref name="ettol"/> by <paramref name="napok"/> days. Returns the row's ID (0 on error).
         ''' </summary>
         Public Shared Function UjGyogyszFelir(ellatas As Boolean, id As Long, root As Long, parent As Long, tipus As String, ttt As String, ettol As Date, napok As Integer, ar50k As Boolean) As Long
             Dim c = Db()
             If c Is Nothing Then Return 0
-            Dim rid = c.RunSqlCmdID("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status, FromID, Nap) VALUES (@ID, @Root, @Parent, @Type, 0, @Parent, @Nap)",
-                                    "@ID", id, "@Root", root, "@Parent", parent, "@Type", If(tipus, "T"), "@Nap", napok)
+            Dim rid = c.RunSqlCmdID("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status, FromID, Nap) VALUES (@ID, @Root, @Parent, @Type, @St, @Parent, @Nap)",
+                                    "@ID", id, "@Root", root, "@Parent", parent, "@Type", If(tipus, "T"), "@St", If(tipus = "A", 1, 0), "@Nap", napok)
             If ellatas AndAlso napok > 0 Then WriteEllatva(root, ttt, If(ettol < Today, Today, ettol).AddDays(napok))
             Return rid
         End Function
@@ -119,8 +119,8 @@ Namespace telroZo.Nucleus.nedRecept
             Dim c = Db()
             If c Is Nothing Then Return Today
             Dim ttt = NucleusApplication.NucleusApp.DBConn.GetRecordKey(id)
-            Dim nap = c.RunParametricScalar("SELECT SUM(Nap) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type<>'A' AND Printed IS NULL AND Status>=0", "@ID", id, "@P", parent)
-            c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Printed IS NULL AND Status>=0 AND (Type<>'A' OR FromID<>@P OR FromID IS NULL)", "@ID", id, "@P", parent)
+            Dim nap = c.RunParametricScalar("SELECT SUM(Nap) FROM Receptek WHERE RecordID=@ID AND Parent=@P AND (Type<>'A' OR Status<>0) AND Printed IS NULL AND Status>=0", "@ID", id, "@P", parent)
+            c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Printed IS NULL AND Status>=0 AND (Type<>'A' OR Status<>0 OR FromID<>@P OR FromID IS NULL)", "@ID", id, "@P", parent)
             c.RunParametricSql("DELETE FROM Receptek WHERE RecordID=@ID AND Parent=@P AND Type='A' AND FromID=@P AND Printed IS NULL AND Status=0 AND (SELECT COUNT(*) FROM Receptek X WHERE X.RecordID=@ID)>1", "@ID", id, "@P", parent)
             Dim ell = ReadEllatva(root, ttt)
             If ell <> Date.MinValue AndAlso nap IsNot Nothing AndAlso Not IsDBNull(nap) AndAlso CInt(nap) > 0 Then

@@ -24,7 +24,7 @@ Namespace telroZo.Nucleus.nedRecept
                 line($"Lakcím: {p.Lakcim}")
             End If
             sb.Append("\par ")
-            Dim rows = app.DBConn.DBClient.RunSqlToTable("SELECT D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE R.Parent=@P AND R.Type<>'A' ORDER BY R.ID", "@P", parent)
+            Dim rows = app.DBConn.DBClient.RunSqlToTable("SELECT D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE R.Parent=@P AND (R.Type<>'A' OR R.Status<>0) ORDER BY R.ID", "@P", parent)
             If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
                 line("A felírt gyógyszer(ek):")
                 For Each r As DataRow In rows.Rows

@@ -32,7 +32,7 @@ Namespace telroZo.Nucleus.nedRecept
         ''' <summary>The issued prescriptions of patient <paramref name="root"/>.</summary>
         Public Sub New(root As Long)
             MyBase.New("Gyógyszer felírás történet", "Újranyomtatás")
-            Fill("R.Root=@R AND R.Type<>'A' AND R.Printed IS NOT NULL", "@R", root)
+            Fill("R.Root=@R AND (R.Type<>'A' OR R.Status<>0) AND R.Printed IS NOT NULL", "@R", root)
         End Sub
 
         Protected Overrides Sub DoAction(items As List(Of ListViewItem))

@@ -226,7 +226,7 @@ Namespace telroZo.Nucleus
         ''' (ONEV), 3 Állapot: "Beadva" when given, "Esedékes" when the person's age is in the
         ''' range now (KORTOL..KORIG, or KORTOL when KORIG is empty), "Elmaradt" when the range has
         ''' passed, "" when it is still ahead. The n-th dose of a vaccine in the schedule counts as
-        ''' given when the person has at least n given vaccinations ('Oltasok' records) whose
+        ''' given when the person has at least n given vaccinations (CreateOltasokList) whose
         ''' Oltóanyag starts with the vaccine's name. Rows due or missed carry the name as Tag (they
         ''' can be recorded as given).
         ''' </summary>

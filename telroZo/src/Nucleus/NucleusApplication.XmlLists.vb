@@ -13,8 +13,9 @@ Namespace telroZo.Nucleus
 
         ''' <summary>
         ''' The patient's vaccinations for the "_OLTASOK" list: one row per item of the OLTASOK
-        ''' lists of the patient's 'Oltasok' records, with the columns ID (the Data record holding
-        ''' the item), Dátum, Oltóanyag, OLT_A_SZ, Megjegyzés. Empty when there are none.
+        ''' lists of the patient's 'Oltasok' records (MD, CO, on call), then one per XMLSD row 'OL'
+        ''' (where GP keeps them), with the columns ID (the Data record holding the item; the XID),
+        ''' Dátum, Oltóanyag, OLT_A_SZ, Megjegyzés. Empty when there are none.
         ''' </summary>
         ''' <param name="rootID">The patient's root ID.</param>
         Public Shared Function CreateOltasokList(rootID As Long) As DataTable
@@ -23,11 +24,17 @@ Namespace telroZo.Nucleus
                 dt.Columns.Add(c, GetType(String))
             Next
             Dim recs = NucleusApp.DBConn?.DBClient.RunSqlToTable("SELECT ID, XML, LargeXml FROM Data WHERE Root=@Root AND RecordType='Oltasok' ORDER BY ID", "@Root", rootID)
-            If recs Is Nothing Then Return dt
-            For Each rec As DataRow In recs.Rows
+            If NucleusApp.DBConn Is Nothing Then Return dt
+            For Each rec As DataRow In If(recs?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
                 For Each it As DataRow In XmlFunctions.GetXMLAllListItems(RecordXml(rec), "OLTASOK").Rows
                     dt.Rows.Add(CStr(rec("ID")), Col(it, "DATUM"), Col(it, "Oltóanyag"), Col(it, "OLT_A_SZ"), Col(it, "Megjegyzés"))
                 Next
+            Next
+            Dim ol = NucleusApp.DBConn.DBClient.RunSqlToTable("SELECT XID, [XML] FROM XMLSD WHERE PID=@Root AND XTY='OL' ORDER BY XID", "@Root", rootID)
+            For Each rec As DataRow In If(ol?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
+                Dim x = If(IsDBNull(rec("XML")), "", CStr(rec("XML")))
+                dt.Rows.Add(CStr(rec("XID")), XmlFunctions.GetXMLAttribute(x, "DATUM"), XmlFunctions.GetXMLAttribute(x, "Oltóanyag"),
+                            XmlFunctions.GetXMLAttribute(x, "OLT_A_SZ"), XmlFunctions.GetXMLAttribute(x, "Megjegyzés"))
             Next
             Return dt
         End Function

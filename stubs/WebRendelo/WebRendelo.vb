@@ -1,6 +1,7 @@
 ' Stand-in for the web consulting room (Web Rendelő, Config WebRendeloNev): patients log in with the logins that the
 ' practice gives them (Data 'WebLogin') and ask for their permanent drugs, which wait in the practice's database as
-' prescriptions without a sheet (Receptek Parent -1) until the doctor takes them over on the next exam sheet.
+' prescriptions without a sheet (Receptek Parent -1) until the doctor takes them over on the next exam sheet, where they
+' are the sheet's permanent drugs marked for printing (type A, Status 1), as GP marks one itself.
 Imports System.Data.Common
 Imports System.IO
 Imports System.Net
@@ -11,7 +12,7 @@ Namespace WebRendelo
     ''' The consulting room on 127.0.0.1 over the practice's database file (through the database stand-in). Every call
     ''' carries login and jelszo (the query or a posted form): the Data row 'WebLogin' whose RecordKey is the login and
     ''' XML the password names the patient (its Root); a wrong pair gets 401. GET gyogyszerek answers the patient's
-    ''' permanent drugs (Receptek type A on a sheet), one a line "RecordID;name"; POST igeny with recordid (repeated)
+    ''' permanent drugs (Receptek type A, Status 0, not stopped: GP's list), one a line "RecordID;name"; POST igeny with recordid (repeated)
     ''' asks for those of them: each becomes a Receptek row type A, status 1, Parent -1, and the answer is "OK" and
     ''' their number. Other paths get 404.
     ''' </summary>
@@ -51,7 +52,7 @@ Namespace WebRendelo
                     Return "Hibás azonosító vagy jelszó."
                 End If
                 Dim drugs As New Dictionary(Of Long, String)
-                Using cmd = Command(c, "SELECT DISTINCT R.RecordID, D.RecordKey FROM Receptek R LEFT JOIN Data D ON D.ID=R.RecordID WHERE R.Root=@R AND R.Type='A' AND R.Parent>0 ORDER BY D.RecordKey", "@R", root)
+                Using cmd = Command(c, "SELECT DISTINCT R.RecordID, D.RecordKey FROM Receptek R LEFT JOIN Data D ON D.ID=R.RecordID WHERE R.Root=@R AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL ORDER BY D.RecordKey", "@R", root)
                     Using rd = cmd.ExecuteReader()
                         While rd.Read()
                             drugs(Convert.ToInt64(rd(0))) = If(IsDBNull(rd(1)), "", CStr(rd(1)))

@@ -20,7 +20,7 @@ Namespace telroZo.Nucleus.solveLin
         Public Sub New(eeszt As telroZo.Nucleus.EESZT.EESZTService)
             MyBase.New("eRecept csoportos beküldése", "Beküldés")
             Me.EESZT = eeszt
-            Fill("(R.Type<>'A' OR R.Status<>0) AND R.Parent>0 AND R.Printed IS NULL AND D.Created>=@From AND NOT EXISTS (SELECT 1 FROM EESZTTasks T WHERE T.TaskType='RS' AND T.RefID=R.ID AND T.Status=1)", "@From", Today.AddDays(-30))
+            Fill("(R.Type<>'A' OR R.Status<>0) AND R.Parent>=0 AND R.Printed IS NULL AND D.Created>=@From AND NOT EXISTS (SELECT 1 FROM EESZTTasks T WHERE T.TaskType='RS' AND T.RefID=R.ID AND T.Status=1)", "@From", Today.AddDays(-30))
             AddHandler List.DoubleClick, Sub() If List.SelectedItems.Count > 0 Then RaiseEvent RcptClicked(List.SelectedItems(0), EventArgs.Empty)
         End Sub
 

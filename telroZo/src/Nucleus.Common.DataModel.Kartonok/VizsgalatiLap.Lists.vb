@@ -39,7 +39,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             AllGyogyszerek.Show(recs, table)
         End Sub
 
-        ''' <summary>The acute prescriptions written on the sheet (Receptek rows with it as Parent, not type 'A') into the table (Nothing: the one shown before).</summary>
+        ''' <summary>The acute prescriptions written on the sheet (Receptek rows with it as Parent but its therapy rows, type 'A' with Status 0) into the table (Nothing: the one shown before).</summary>
         Public Sub LoadAkutGyogyszerLista(table As nedTableView)
             AkutGyogyszerek.Show(KartonData.Gyogyszerek("R.Parent=@Parent AND (R.Type<>'A' OR R.Status<>0)", "@Parent", ID), table)
         End Sub

@@ -1,4 +1,5 @@
 Imports Nucleus
+Imports telroZo.Common.nedForms.Controls
 
 ''' <summary>
 ''' GP job 25 behind the licence gate: a master card leaves one practice in a file and comes into another.
@@ -9,7 +10,14 @@ Public Class GPAdminCardTests
     Public Sub GP25_CardExportAndImport_MovesThePatient()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Press(card, "UjVizsgalat")              ' a visit
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        sheet.FindPanel("ORVOSIVELEMENY").AddRowToListview("DIAGNOZIS", {"", "Magas vérnyomás", "I10H0", ""})
+        Press(sheet, "BtnSave")
+        sheet.Close()
+        card.Close()
         Dim pid = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
         Dim folder = Path.Combine(App.AppDataFolder, "export")
         Directory.CreateDirectory(folder)
@@ -19,13 +27,21 @@ Public Class GPAdminCardTests
         Dialogs.Answer(DialogResult.Yes)    ' deregister the patient
         Click(gp.MainMenu, "TKEXP")
         Assert.Contains("KIJELENT_IDO", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE ID={pid}")))
-        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={pid}")))
+        Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={pid} AND Type LIKE 'Törzskart%'")))
+        ' The patient let go opens again (the closed card), its visits list showing the visit.
+        Dialogs.Answer(DialogResult.OK)     ' the patient search: the patient
+        Click(gp.MainMenu, "Btn02")
+        card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
+        Assert.StartsWith(Today.ToString("yyyy.MM.dd"), visit.SubItems(0).Text)
+        Assert.Equal({"0 - Betegség", "I10H0 - Magas vérnyomás"}, {visit.SubItems(2).Text, visit.SubItems(3).Text})
+        card.Close()
 
         gp = BeginGP()          ' the other practice
         gp.OpenFileDialog.FileName = Path.Combine(folder, "111 111 110.exp")
         Dialogs.Answer(Sub(f) PressCaption(f, "Open"))
         Click(gp.MainMenu, "TKIMP")
-        Dim card = Application.OpenForms.OfType(Of nedForm)().Single()
+        card = Application.OpenForms.OfType(Of nedForm)().Single()
         Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Dim root = App.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='111 111 110'")
         Assert.Equal(card.ExtraID, CLng(root))

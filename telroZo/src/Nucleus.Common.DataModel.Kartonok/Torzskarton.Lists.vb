@@ -85,15 +85,22 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' The attendances into the table (Nothing: the one shown before): the patient's exam
-        ''' sheets (ID the sheet), newest first; <paramref name="osszes"/> False keeps those of the
+        ''' sheets (ID the sheet), newest first, each with its time, log number, reason of care and
+        ''' first diagnosis; <paramref name="osszes"/> False keeps those of the
         ''' last year. The EESZT mark follows the eKatalógus entry ("KS").
         ''' </summary>
         Public Sub LoadMegjelenesek(table As nedTableView, Optional osszes As Boolean = False)
             Dim list As New List(Of RecordView)
-            Dim ids = KartonData.Db.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Root=@Root AND Type='VizsgalatiLap'" & If(osszes, "", " AND DateOpen>=@From") & " ORDER BY DateOpen DESC, RecordID DESC",
+            Dim dt = KartonData.Db.RunSqlToTable("SELECT K.RecordID, D1.Created, D1.RecordKey, D1.XML AS XML1, D2.XML AS XML2 FROM Kartonok K LEFT JOIN Data D1 ON D1.ID=K.RecordID" &
+                                                 " LEFT JOIN Data D2 ON D2.Root=K.RecordID AND D2.RecordType='Diagnozis' WHERE K.Root=@Root AND K.Type='VizsgalatiLap'" &
+                                                 If(osszes, "", " AND K.DateOpen>=@From") & " ORDER BY K.DateOpen DESC, K.RecordID DESC",
                                                  "@Root", Root, "@From", Today.AddYears(-1).ToString("yyyyMMdd"))
-            For Each s In ids
-                Dim rec As New MegjelenesRec With {.ID = CLng(s)}
+            For Each r As DataRow In If(dt?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
+                Dim rec As New MegjelenesRec With {.ID = CLng(r("RecordID"))}
+                If Not IsDBNull(r("Created")) Then rec.Idopont.Value = CDate(r("Created")).ToString("yyyy.MM.dd HH:mm")
+                rec.Naplosorszam.Value = KartonData.Txt(r("RecordKey"))
+                rec.EllatasOka.Value = XmlFunctions.GetXMLAttribute(KartonData.Txt(r("XML1")), "ELL_OK")
+                If Not IsDBNull(r("XML2")) Then rec.Diagnozis.Value = XmlFunctions.GetXMLListFirstItemFormatted(CStr(r("XML2")), "DIAGNOZIS", "{0} - {1}", "BNO", "BNO_NEV")
                 KartonData.SetMark(rec, KartonData.EESZTMark("KS", rec.ID, "", "+"))
                 list.Add(rec)
             Next

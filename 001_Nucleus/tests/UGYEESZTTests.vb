@@ -79,6 +79,14 @@ Public Class UGYEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "RT").ToString()
             Assert.Contains("Pozitív", sent)
             Assert.Contains("111 111 110", sent)
+            ' GP, started on the same database, names the on-call patient in its rapid-test window.
+            App.FrontEnd = NucleusApplication.FE.GP
+            Dim gp As New Global.Nucleus.NucleusGP
+            ShowMenu(gp.MainMenu, Handler(gp, "CallBack"))
+            Click(gp.MainMenu, "Btn0309")
+            Dim listed = CType(App.AppForms.Indikatorok, Form).Controls.OfType(Of ListView)().Single().Items(0)
+            Assert.Equal({"Minta Mária", "111 111 110", "Pozitív"}, {listed.SubItems(1).Text, listed.SubItems(2).Text, listed.SubItems(3).Text})
+            CType(App.AppForms.Indikatorok, Form).Close()
         End Using
     End Sub
 

@@ -4,7 +4,8 @@ Namespace telroZo.Nucleus.EESZT
 
     ''' <summary>
     ''' GP "Gyorstesztek" (AppForms.Indikatorok): the rapid antigen tests the practice recorded
-    ''' (Data 'RAT' records that JarvCheck writes: DATUM, EREDMENY, TAJ, PRAXIS; Root the patient)
+    ''' (Data 'RAT' records that JarvCheck writes: DATUM, EREDMENY, TAJ, PRAXIS; Root the patient's
+    ''' TAJ row root: GP's patient, whose personal data lie under it, or on call the sheet's personal data)
     ''' with their EESZT state, read from the task queue (EESZTTasks 'RT' of the record): not
     ''' queued, waiting, sent (with the EESZT ID) or failed (with the message). Newest first; the
     ''' failed sends of the selected tests can be queued again (EESZTService.ReStartFailedTask),
@@ -37,7 +38,7 @@ Namespace telroZo.Nucleus.EESZT
         ''' <summary>Reads the tests and their EESZT state into the list.</summary>
         Private Sub FillList()
             Dim rows = NucleusApplication.NucleusApp.DBConn.DBClient.RunSqlToTable(
-                "SELECT D.ID, D.XML, P.XML, T.Status, T.EID, T.Message FROM Data D LEFT JOIN Data P ON P.Root=D.Root AND P.RecordType='SzemAdatok' " &
+                "SELECT D.ID, D.XML, P.XML, T.Status, T.EID, T.Message FROM Data D LEFT JOIN Data P ON (P.Root=D.Root OR P.ID=D.Root) AND P.RecordType='SzemAdatok' " &
                 "LEFT JOIN EESZTTasks T ON T.RefID=D.ID AND T.TaskType='RT' WHERE D.RecordType='RAT' ORDER BY D.RecordKey DESC, D.ID DESC")
             _List.BeginUpdate()
             _List.Items.Clear()

@@ -37,7 +37,11 @@ Namespace Mono.WebKit
 
     ''' <summary>
     ''' Passes the control's calls to an <see cref="Engine"/>: a method or property by its name and
-    ''' parameters, the adding or removing of an event's handler to the engine's handlers.
+    ''' parameters, the adding or removing of an event's handler to the engine's handlers. It is a
+    ''' proxy of a plain MarshalByRefObject (the casts are answered by CanCastTo): Mono calls a
+    ''' context-bound proxy's methods on the object itself where it takes the call as made in the
+    ''' object's context, as it does for the control's finalizer (Shutdown) after Environment.Exit,
+    ''' and an interface's method has no body there.
     ''' </summary>
     Friend Class EngineProxy
         Inherits RealProxy
@@ -46,7 +50,7 @@ Namespace Mono.WebKit
         Private ReadOnly _engine As New Engine
 
         Public Sub New()
-            MyBase.New(GetType(WebBrowser))
+            MyBase.New(GetType(MarshalByRefObject))
         End Sub
 
         Public Property TypeName As String Implements IRemotingTypeInfo.TypeName

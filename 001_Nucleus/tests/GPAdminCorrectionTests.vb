@@ -12,8 +12,12 @@ Public Class GPAdminCorrectionTests
         Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
         Dim root = card.ExtraID
         card.Close()
-        ' Deregistered (moved to another practice) and not yet reported.
-        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET Status=10, DateClose='{Today:yyyyMMdd}' WHERE Root={root}")
+        ' Let go by the card export (moved to another practice) and not yet reported.
+        gp.FolderBrowserDialog.SelectedPath = App.AppDataFolder
+        Dialogs.Answer(DialogResult.OK)     ' the patient search: the patient
+        Dialogs.Answer(DialogResult.OK)     ' the folder
+        Dialogs.Answer(DialogResult.Yes)    ' deregister the patient
+        Click(gp.MainMenu, "TKEXP")
         InSettings(gp.MainMenu, Sub(f)
                                     Dialogs.Answer(Sub(k) PressCaption(k, "Téves kijelentés visszavonása (még nem lejelentett)"))
                                     Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient

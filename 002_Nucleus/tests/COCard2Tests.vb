@@ -137,7 +137,10 @@ Public Class COCard2Tests
             Dim rx = App.DBConn.RunSqlToRow($"SELECT R.Type, D.XML FROM Receptek R INNER JOIN Data D ON D.ID=R.RecordID WHERE R.Parent={sheet.RecID}")
             Assert.Equal("T", rx(0))
             Assert.Contains("ALGOPYRIN 500 MG TABLETTA", CStr(rx(1)))
-            Assert.Single(CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).Rows)
+            Dim akut = CType(sheet.Controls.Find("_AKT_GYOGYSZ", True).Single(), nedTableView).TableControl
+            Assert.Equal({"ALGOPYRIN 500 MG TABLETTA", "1", "2x1"}, akut.Items.Cast(Of ListViewItem).Single().SubItems.Cast(Of ListViewItem.ListViewSubItem).Skip(2).Take(3).Select(Function(c) c.Text).ToArray())
+            Press(sheet, "BtnPrint")                                    ' the sheet's therapy lists the prescription
+            COData.Printed("Vizsgálati Lap", "Szöveg", "ALGOPYRIN 500 MG TABLETTA (1): 2x1")
             ' A permanent drug not printed yet is not copied: it can still be changed.
             Dialogs.Answer(Sub(f)
                                Dim ttt = f.Controls.Find("TTT", True).Single()

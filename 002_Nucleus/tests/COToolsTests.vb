@@ -142,6 +142,10 @@ Public Class COToolsTests
         Dim root = DataModel.Person.GetID("333333330")
         Assert.Equal("Raktáros", App.DBConn.GetRecordKey(root, "Beosztas"))
         Assert.Equal(employer, CLng(App.DBConn.RunScalarQry($"SELECT ExtraID FROM Kartonok WHERE Root={root}")))
+        ' The imported employee's card shows the row's personal data.
+        Dim card = COData.OpenFor(co, "Btn02", "Nagy", "Törzskarton")
+        Assert.Equal({"Nagy", "1985.03.03", "2 - Nő", "333 333 330"}, {"CSALADI_NEV", "SZUL_IDO", "NEM", "TAJSZAM"}.Select(Function(c) card.GetControlValue("SZEMADAT", c)).ToArray())
+        card.Close()
     End Sub
 
     <Fact>
@@ -157,6 +161,12 @@ Public Class COToolsTests
         Assert.Equal("laborlelet", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={root}")))
         Assert.True(File.Exists(Path.Combine(folder, "Beolvasva", "222222220_laborlelet.pdf")))
         Assert.True(File.Exists(Path.Combine(folder, "ismeretlen.pdf")))
+        ' The card's document list shows the scan's day, type and description.
+        Dim card = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        Dim docs = CType(card.Controls.Find("_DOKUMENTUMOK", True).Single(), Controls.nedTableView).TableControl
+        Assert.Equal("laborlelet", docs.Items.Cast(Of ListViewItem).Single().SubItems(2).Text)
+        Assert.Equal(Today.ToString("yyyy.MM.dd"), docs.Items(0).Text)
+        card.Close()
     End Sub
 
 End Class

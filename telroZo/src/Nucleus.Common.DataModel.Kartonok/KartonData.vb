@@ -82,7 +82,8 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Dim allando = Txt(r("Type")) = "A"
                 Dim d = If(IsDBNull(r("Printed")), r("Created"), r("Printed"))
                 Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd"))),
-                    .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "GYOGYSZER_NEV"))}
+                    .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "GYOGYSZER_NEV")),
+                    .Mennyiseg = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "MENNYISEG")), .Adagolas = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "DOZIS"))}
                 SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref")))
                 list.Add(rec)
             Next

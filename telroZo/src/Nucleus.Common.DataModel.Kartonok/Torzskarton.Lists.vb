@@ -136,6 +136,38 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Gondozasok.Show(list, table)
         End Sub
 
+        ''' <summary>
+        ''' Saves the cares of the card's table (a row typed in is a new care, a shown one is rewritten,
+        ''' one taken off the table deleted) as DIAG rows of kind 'G', the comment "kind|start|end".
+        ''' </summary>
+        Private Sub SaveGondozasok()
+            If Gondozasok.Table Is Nothing Then Return
+            Dim db = KartonData.Db
+            Dim lv = Gondozasok.Table.TableControl
+            Dim cell = Function(it As ListViewItem, col As String) As String
+                           Dim i = lv.ColumnIndexOf(col)
+                           Return If(i >= 0 AndAlso i < it.SubItems.Count, it.SubItems(i).Text.Trim(), "")
+                       End Function
+            Dim kept As New List(Of Long)
+            For Each it As ListViewItem In lv.Items
+                If cell(it, "Gondozas") = "" AndAlso cell(it, "BNO") = "" Then Continue For
+                Dim d As New Diag("G", cell(it, "BNO")) With {.BNONev = cell(it, "BNO_NEV"), .Felfedezve = cell(it, "Kezdete"),
+                    .Megjegyzes = $"{cell(it, "Gondozas")}|{cell(it, "Kezdete")}|{cell(it, "Vege")}"}
+                Dim rec = TryCast(it.Tag, GondozasRec)
+                If rec IsNot Nothing AndAlso rec.ID > 0 Then
+                    db.RunParametricSql("UPDATE DIAG SET BNO=@BNO, BNT=@BNT, DTM=@DTM, CMT=@CMT, RCH=@Now WHERE DID=@DID",
+                                        "@BNO", d.BNO, "@BNT", d.BNONev, "@DTM", d.Felfedezve, "@CMT", d.Megjegyzes, "@Now", Date.Now, "@DID", rec.ID)
+                    kept.Add(rec.ID)
+                ElseIf d.Save(Root, 0) Then
+                    kept.Add(d.ID)
+                End If
+            Next
+            For Each x In db.RunSqlToList("SELECT DID FROM DIAG WHERE PID=@PID AND DGT='G'", "@PID", Root).Select(Function(v) CLng(v)).Where(Function(v) Not kept.Contains(v))
+                db.RunParametricSql("DELETE FROM DIAG WHERE DID=@DID", "@DID", x)
+            Next
+            LoadGondozasok(Nothing)
+        End Sub
+
         ''' <summary>The patient's permanent medication into the table (Nothing: the one shown before).</summary>
         Public Sub LoadAllGyogyszerLista(table As nedTableView)
             AllGyogyszerek.Show(KartonData.Gyogyszerek("R.Root=@Root AND R.Type='A' AND R.Status=0 AND R.ToID IS NULL", "@Root", Root), table)
@@ -174,6 +206,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Next
                 lst.Table.RefreshTable()
             Next
+            SaveGondozasok()
             SaveMunkahely()
         End Sub
 

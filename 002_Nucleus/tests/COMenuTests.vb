@@ -38,8 +38,22 @@ Public Class COMenuTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim employer = COData.Employer(co, "Gyár Kft.")
-        For Each p In {(COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Magasvérnyomás"), (COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Cukorbetegség")}
-            App.DBConn.RunSqlCmd($"INSERT INTO DIAG (PID,DGT,REF,BNO,BNT,DTM,CMT,RCR,RCH) VALUES ({p.Item1},'G',0,'I10','','2024.01.01','{p.Item2}|2024.01.01|',{"'20240101'"},{"'20240101'"})")
+        COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        ' Each is taken into care on the master card: a row typed into its care table (the BNO gets its name), saved with the card.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each p In {("Kiss", "Magasvérnyomás", "I1000"), ("Nagy", "Cukorbetegség", "E1190")}
+            Dim master = COData.OpenFor(co, "Btn02", p.Item1, "Törzskarton")
+            Dim gond = CType(master.FindPanel("GONDOZASOK").GetControl("Gondozasok"), Controls.nedTableView).TableControl
+            Dim row = gond.AddEmptyRow()                                 ' as a click below the rows
+            For Each c In {(0, p.Item2), (1, "2024.01.01"), (3, p.Item3)}
+                GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(gond, {row, c.Item1})
+                gond.EditBox.Text = c.Item2
+                GetType(nedListView).GetMethod("EndEdit", nf).Invoke(gond, {True})
+            Next
+            Assert.NotEmpty(row.SubItems(4).Text)
+            Press(master, "BtnSave")
+            master.Close()
         Next
         Click(co.MainMenu, "Btn0309")
         Dim naplo = CType(App.AppForms.Gondozasok, Naplo)

@@ -116,11 +116,18 @@ Public Class COMenuTests
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
         App.DBConn.RunSqlCmd($"UPDATE Kartonok SET DateClose='20240101' WHERE Root=(SELECT Root FROM TAJ WHERE TAJ='333 333 330')")
+        Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")      ' a fitness opinion with its reason
+        alk.SetControlValue("VIZSGALATOK", "VERNYOMAS", "120/80")
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
+        alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
+        Press(alk, "BtnSave")
+        alk.Close()
         Dim file = Path.Combine(App.AppDataFolder, "Export.rtf")
         Dim listed As String() = Nothing
         Dialogs.Answer(Sub(f)
                            Find(Of ComboBox)(f, "Munkaltatok").SelectedIndex = 0
                            Find(Of CheckBox)(f, "CB_Aktualis").Checked = True
+                           Find(Of DateTimePicker)(f, "DTTo").Value = Today          ' the exams up to today
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            Find(Of Button)(f, "B_Mindenki").PerformClick()
@@ -133,6 +140,8 @@ Public Class COMenuTests
         Assert.Contains("Gyár Kft.", text)
         Assert.Contains("Kiss", text)
         Assert.DoesNotContain("Nagy", text)
+        Assert.Contains("NEM ALKALMASSzédülés", text)                ' the opinion's reason as plain text
+        Assert.DoesNotContain("rtf1", text)
         Assert.Contains("NucleusMD: A dokumentum elkészült", Dialogs.Messages)
     End Sub
 

@@ -10,27 +10,60 @@ Public Class COMenuTests
         App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({id},{root},'{type}','{If(day, Today.ToString("yyyyMMdd"))}',0,0)")
     End Sub
 
-    <Fact>
-    Public Sub CO06_Statistics_CountsTheYearsCareByType()
-        Dialogs.Reset()
-        Dim co = BeginCO()
-        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        ' The statistics offer the years 2019-2023.
-        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230301")
-        Sheet(root, "Alkalmassagi", "2 - Időszakos alkalmassági vizsgálat", "20230302")
-        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230303")
+    ''' <summary>Runs a count of the statistics window (its option, the year 2023 where it asks one) and returns the lines of the document it opens.</summary>
+    Private Shared Function Count(co As Global.Nucleus.NucleusCO, radio As String, title As String) As List(Of String)
         Dialogs.Answer(Sub(f)
-                           Find(Of RadioButton)(f, "RB_ELLATASOK").Checked = True
-                           Find(Of ComboBox)(f, "CB_ELLATASOK_EV").SelectedItem = "2023"
+                           Find(Of RadioButton)(f, radio).Checked = True
+                           For Each cb In All(f).OfType(Of ComboBox)().Where(Function(c) c.Enabled AndAlso c.Items.Contains("2023"))
+                               cb.SelectedItem = "2023"
+                           Next
                            Find(Of Button)(f, "OK_Button").PerformClick()
                            f.Close()
                        End Sub)
         Click(co.MainMenu, "Btn0104")
-        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith("Ellátások száma"))
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith(title))
         Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
+        Return lines
+    End Function
+
+    <Fact>
+    Public Sub CO06_Statistics_CountsTheYearsCareByType()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        ' The employer's branch is chosen in the TEÁOR search (F1) of its new card.
+        Dialogs.Answer(Sub(f) Press(f, "B_UjMunkaltato"))
+        Click(co.MainMenu, "Btn05")
+        Dim card = OpenCard("Munkáltató")
+        card.SetControlValue("MUNKALTATO", "NEV", "Gyár Kft.")
+        Dialogs.Answer(Sub(d)
+                           All(d).OfType(Of TextBox)().First().Text = "Fémmegmunkálás"
+                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
+                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                       End Sub)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
+        Press(card, "BtnSave")
+        card.Close()
+        ' The job's physical load and class are chosen on each master card.
+        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C"),
+                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A")}
+            Dim master = COData.OpenFor(co, "Btn02", p.Item2, "Törzskarton")
+            master.SetControlValue("BEOSZTAS", "FIZTERH", p.Item3)
+            master.SetControlValue("BEOSZTAS", "FOGL_E_OSZT", p.Item4)
+            Press(master, "BtnSave")
+            master.Close()
+        Next
+        Dim root = DataModel.Person.GetID("222222220")
+        ' The statistics offer the years 2019-2023.
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230301")
+        Sheet(root, "Alkalmassagi", "2 - Időszakos alkalmassági vizsgálat", "20230302")
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230303")
+        Dim lines = Count(co, "RB_ELLATASOK", "Ellátások száma")
         Assert.Contains(lines, Function(l) l.StartsWith("5 - Ambuláns ellátás") AndAlso l.EndsWith(" 2"))
         Assert.Contains(lines, Function(l) l.StartsWith("2 - Időszakos alkalmassági vizsgálat") AndAlso l.EndsWith(" 1"))
+        Assert.Contains("0 Gyár Kft. 0 0 1 1", Count(co, "RB_LETSZAM_FIZTERH", "Dolgozók fizikai terhelés"))       ' A B C D
+        Assert.Contains("0 Gyár Kft. 1 0 1 0", Count(co, "RB_LETSZAM_NAP", "Dolgozói létszám a"))
+        Assert.Contains("C Feldolgozóipar 2", Count(co, "RB_LETSZAM_TEAOR", "Dolgozói létszám nemzetgazdasági"))
     End Sub
 
     <Fact>

@@ -64,6 +64,16 @@ Public Class COMenuTests
         Assert.Contains("0 Gyár Kft. 0 0 1 1", Count(co, "RB_LETSZAM_FIZTERH", "Dolgozók fizikai terhelés"))       ' A B C D
         Assert.Contains("0 Gyár Kft. 1 0 1 0", Count(co, "RB_LETSZAM_NAP", "Dolgozói létszám a"))
         Assert.Contains("C Feldolgozóipar 2", Count(co, "RB_LETSZAM_TEAOR", "Dolgozói létszám nemzetgazdasági"))
+        ' A driving-licence opinion written on a fitness exam (Új irat), as if in 2023, counts among the fitness results.
+        Dim kiss = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
+        Press(kiss, "BtnSave")
+        PickTemplate("Gépjárművezetői alkalmassági vélemény")
+        Press(kiss, "_UJIRAT")
+        Dim opinion = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+        All(opinion).OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+        opinion.Close() : kiss.Close()
+        App.DBConn.RunSqlCmd("UPDATE Dokumentumok SET LastUpdated='2023.05.05 10:00' WHERE ReportName='JogsiAlkVel'")
+        Assert.Contains("ALKALMAS 1", Count(co, "RB_ALK", "Ellátások száma"))
     End Sub
 
     <Fact>

@@ -10,27 +10,70 @@ Public Class COMenuTests
         App.DBConn.RunSqlCmd($"INSERT INTO Kartonok (RecordID,Root,Type,DateOpen,ExtraID,Status) VALUES ({id},{root},'{type}','{If(day, Today.ToString("yyyyMMdd"))}',0,0)")
     End Sub
 
-    <Fact>
-    Public Sub CO06_Statistics_CountsTheYearsCareByType()
-        Dialogs.Reset()
-        Dim co = BeginCO()
-        Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        ' The statistics offer the years 2019-2023.
-        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230301")
-        Sheet(root, "Alkalmassagi", "2 - Időszakos alkalmassági vizsgálat", "20230302")
-        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230303")
+    ''' <summary>Runs a count of the statistics window (its option, the year 2023 where it asks one) and returns the lines of the document it opens.</summary>
+    Private Shared Function Count(co As Global.Nucleus.NucleusCO, radio As String, title As String) As List(Of String)
         Dialogs.Answer(Sub(f)
-                           Find(Of RadioButton)(f, "RB_ELLATASOK").Checked = True
-                           Find(Of ComboBox)(f, "CB_ELLATASOK_EV").SelectedItem = "2023"
+                           Find(Of RadioButton)(f, radio).Checked = True
+                           For Each cb In All(f).OfType(Of ComboBox)().Where(Function(c) c.Enabled AndAlso c.Items.Contains("2023"))
+                               cb.SelectedItem = "2023"
+                           Next
                            Find(Of Button)(f, "OK_Button").PerformClick()
                            f.Close()
                        End Sub)
         Click(co.MainMenu, "Btn0104")
-        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith("Ellátások száma"))
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith(title))
         Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
+        Return lines
+    End Function
+
+    <Fact>
+    Public Sub CO06_Statistics_CountsTheYearsCareByType()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        ' The employer's branch is chosen in the TEÁOR search (F1) of its new card.
+        Dialogs.Answer(Sub(f) Press(f, "B_UjMunkaltato"))
+        Click(co.MainMenu, "Btn05")
+        Dim card = OpenCard("Munkáltató")
+        card.SetControlValue("MUNKALTATO", "NEV", "Gyár Kft.")
+        Dialogs.Answer(Sub(d)
+                           All(d).OfType(Of TextBox)().First().Text = "Fémmegmunkálás"
+                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
+                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                       End Sub)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
+        Press(card, "BtnSave")
+        card.Close()
+        ' The job's physical load and class are chosen on each master card.
+        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C"),
+                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A")}
+            Dim master = COData.OpenFor(co, "Btn02", p.Item2, "Törzskarton")
+            master.SetControlValue("BEOSZTAS", "FIZTERH", p.Item3)
+            master.SetControlValue("BEOSZTAS", "FOGL_E_OSZT", p.Item4)
+            Press(master, "BtnSave")
+            master.Close()
+        Next
+        Dim root = DataModel.Person.GetID("222222220")
+        ' The statistics offer the years 2019-2023.
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230301")
+        Sheet(root, "Alkalmassagi", "2 - Időszakos alkalmassági vizsgálat", "20230302")
+        Sheet(root, "VizsgalatiLap", "5 - Ambuláns ellátás", "20230303")
+        Dim lines = Count(co, "RB_ELLATASOK", "Ellátások száma")
         Assert.Contains(lines, Function(l) l.StartsWith("5 - Ambuláns ellátás") AndAlso l.EndsWith(" 2"))
         Assert.Contains(lines, Function(l) l.StartsWith("2 - Időszakos alkalmassági vizsgálat") AndAlso l.EndsWith(" 1"))
+        Assert.Contains("0 Gyár Kft. 0 0 1 1", Count(co, "RB_LETSZAM_FIZTERH", "Dolgozók fizikai terhelés"))       ' A B C D
+        Assert.Contains("0 Gyár Kft. 1 0 1 0", Count(co, "RB_LETSZAM_NAP", "Dolgozói létszám a"))
+        Assert.Contains("C Feldolgozóipar 2", Count(co, "RB_LETSZAM_TEAOR", "Dolgozói létszám nemzetgazdasági"))
+        ' A driving-licence opinion written on a fitness exam (Új irat), as if in 2023, counts among the fitness results.
+        Dim kiss = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
+        Press(kiss, "BtnSave")
+        PickTemplate("Gépjárművezetői alkalmassági vélemény")
+        Press(kiss, "_UJIRAT")
+        Dim opinion = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+        All(opinion).OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
+        opinion.Close() : kiss.Close()
+        App.DBConn.RunSqlCmd("UPDATE Dokumentumok SET LastUpdated='2023.05.05 10:00' WHERE ReportName='JogsiAlkVel'")
+        Assert.Contains("ALKALMAS 1", Count(co, "RB_ALK", "Ellátások száma"))
     End Sub
 
     <Fact>
@@ -38,8 +81,22 @@ Public Class COMenuTests
         Dialogs.Reset()
         Dim co = BeginCO()
         Dim employer = COData.Employer(co, "Gyár Kft.")
-        For Each p In {(COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Magasvérnyomás"), (COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Cukorbetegség")}
-            App.DBConn.RunSqlCmd($"INSERT INTO DIAG (PID,DGT,REF,BNO,BNT,DTM,CMT,RCR,RCH) VALUES ({p.Item1},'G',0,'I10','','2024.01.01','{p.Item2}|2024.01.01|',{"'20240101'"},{"'20240101'"})")
+        COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        ' Each is taken into care on the master card: a row typed into its care table (the BNO gets its name), saved with the card.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each p In {("Kiss", "Magasvérnyomás", "I1000"), ("Nagy", "Cukorbetegség", "E1190")}
+            Dim master = COData.OpenFor(co, "Btn02", p.Item1, "Törzskarton")
+            Dim gond = CType(master.FindPanel("GONDOZASOK").GetControl("Gondozasok"), Controls.nedTableView).TableControl
+            Dim row = gond.AddEmptyRow()                                 ' as a click below the rows
+            For Each c In {(0, p.Item2), (1, "2024.01.01"), (3, p.Item3)}
+                GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(gond, {row, c.Item1})
+                gond.EditBox.Text = c.Item2
+                GetType(nedListView).GetMethod("EndEdit", nf).Invoke(gond, {True})
+            Next
+            Assert.NotEmpty(row.SubItems(4).Text)
+            Press(master, "BtnSave")
+            master.Close()
         Next
         Click(co.MainMenu, "Btn0309")
         Dim naplo = CType(App.AppForms.Gondozasok, Naplo)
@@ -102,11 +159,18 @@ Public Class COMenuTests
         COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
         App.DBConn.RunSqlCmd($"UPDATE Kartonok SET DateClose='20240101' WHERE Root=(SELECT Root FROM TAJ WHERE TAJ='333 333 330')")
+        Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")      ' a fitness opinion with its reason
+        alk.SetControlValue("VIZSGALATOK", "VERNYOMAS", "120/80")
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "NEM ALKALMAS")
+        alk.SetControlValue("ALK_VELEMENY", "INDOK", "Szédülés")
+        Press(alk, "BtnSave")
+        alk.Close()
         Dim file = Path.Combine(App.AppDataFolder, "Export.rtf")
         Dim listed As String() = Nothing
         Dialogs.Answer(Sub(f)
                            Find(Of ComboBox)(f, "Munkaltatok").SelectedIndex = 0
                            Find(Of CheckBox)(f, "CB_Aktualis").Checked = True
+                           Find(Of DateTimePicker)(f, "DTTo").Value = Today          ' the exams up to today
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            Find(Of Button)(f, "B_Mindenki").PerformClick()
@@ -119,6 +183,8 @@ Public Class COMenuTests
         Assert.Contains("Gyár Kft.", text)
         Assert.Contains("Kiss", text)
         Assert.DoesNotContain("Nagy", text)
+        Assert.Contains("NEM ALKALMASSzédülés", text)                ' the opinion's reason as plain text
+        Assert.DoesNotContain("rtf1", text)
         Assert.Contains("NucleusMD: A dokumentum elkészült", Dialogs.Messages)
     End Sub
 

@@ -17,6 +17,7 @@ Public Class GPCard3NEAKTests
     ''' <summary>The text of the document window that the print opened, whose print button prints the <paramref name="texts"/>.</summary>
     Private Shared Function Printed(ParamArray texts() As String) As String
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+        Assert.Contains("\b ", doc.Rtf)                             ' shown as written (the bold title), not all in the box's font
         Dim text = doc.Text & ": " & PlainText(doc.Rtf)
         PrintedPdf(PrintOut(doc), texts)
         doc.Close()

@@ -125,6 +125,9 @@ Namespace telroZo.Nucleus.Common
                 Try
                     _box = New RichTextBox With {.Dock = DockStyle.Fill, .ReadOnly = True, .BackColor = Color.White, .Name = "RTB"}
                     If useDefaultFont AndAlso NucleusApplication.NucleusApp.GUI.RTFDocDefaultFont IsNot Nothing Then _box.Font = NucleusApplication.NucleusApp.GUI.RTFDocDefaultFont
+                    ' Mono gives a box filled before it has its window the box's own font throughout once the window is
+                    ' made, and its layout then fails ("Item has already been added"): the window is made before the text.
+                    Dim window = _box.Handle
                 Catch ex As Exception
                     NucleusApplication.NucleusApp.AddLogEntry(2, "A dokumentum szerkesztője nem hozható létre: " & ex.Message)
                     Return

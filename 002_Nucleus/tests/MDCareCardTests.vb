@@ -36,6 +36,9 @@ Public Class MDCareCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
+            ' A search before the patient is registered.
+            Dialogs.Answer(DialogResult.Cancel)
+            Click(md.MainMenu, "Btn02")
             Click(md.MainMenu, "Btn04")
             Dim card = MDCarePatients.Card("UjSajatBeteg")
             For Each v In {("CSALADI_NEV", "Kovács"), ("KERESZTNEV", "Anna"), ("SZUL_IDO", "1980.05.06"), ("NEM", "2 - Nő"), ("TAJSZAM", "111 111 110")}
@@ -51,6 +54,11 @@ Public Class MDCareCardTests
             Dim master = MDCarePatients.Card("Torzskarton")
             Assert.Equal("Kovács", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
             Assert.Equal("Szeged", master.GetControlValue("LAKCIM", "HELYSEG"))
+            ' The next search finds the new patient at once.
+            master.Close()
+            Choose("Kovács")
+            Click(md.MainMenu, "Btn02")
+            Assert.Equal(root, MDCarePatients.Card("Torzskarton").ExtraID)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -21,7 +21,6 @@ Friend Module MDCarePatients
                            $"<Record CSALADI_NEV=""{familyName}"" KERESZTNEV=""{givenName}"" SZUL_IDO=""{birth}"" NEM=""{sex}"" TAJSZAM=""{taj}"" />")
         db.RunSqlCmd($"INSERT INTO Kartonok (RecordID, Root, Type, DateOpen, ExtraID) VALUES ({card}, {root}, 'Törzskarton_{If(sex.StartsWith("1"), "FI", "NO")}', '{Today:yyyyMMdd}', 0)")
         db.RunSqlCmd($"INSERT INTO TAJ (Root, TAJ) VALUES ({root}, '{taj}')")
-        CType(App.AppForms.BetegKereso, telroZo.Nucleus.Common.Betegkereso).ResetLists()
         Return root
     End Function
 

@@ -4,8 +4,8 @@ Namespace telroZo.Nucleus.Common
 
     ''' <summary>
     ''' The patient search window, kept in NucleusApp.AppForms.BetegKereso and shown again for each
-    ''' search. It lists the patients (personal-data records with their TAJ and record card) once,
-    ''' filters them as the user types, and returns the Root ID of the chosen one (on-call: the ID of
+    ''' search. It lists the patients (personal-data records with their TAJ and record card) at each
+    ''' search, filters them as the user types, and returns the Root ID of the chosen one (on-call: the ID of
     ''' the personal-data record).
     ''' </summary>
     Public Class Betegkereso
@@ -35,7 +35,7 @@ Namespace telroZo.Nucleus.Common
         Private ReadOnly _new As New Button With {.Text = "Új beteg"}
         Private ReadOnly _cancel As New Button With {.Text = "Mégsem", .DialogResult = DialogResult.Cancel}
 
-        ''' <summary>Builds the window; the list is read at the first search.</summary>
+        ''' <summary>Builds the window; the list is read at each search.</summary>
         Public Sub New()
             Text = "Beteg keresés"
             StartPosition = FormStartPosition.CenterScreen
@@ -70,7 +70,7 @@ Namespace telroZo.Nucleus.Common
         ''' the "Új beteg" button, which closes the search and raises <see cref="NewPatient"/>.
         ''' </summary>
         Public Function ShowDlg(Optional keepOpen As Boolean = False, Optional allowNew As Boolean = False) As Long
-            If _betegek Is Nothing Then LoadBetegek()
+            LoadBetegek()
             _newRequested = False
             _new.Visible = allowNew
             _query.Text = ""

@@ -151,4 +151,19 @@ Friend Module BehindTheGate
                        End Sub)
     End Sub
 
+    ''' <summary>The words of the print since <paramref name="since"/> that holds the texts (<see cref="PrintedPdf"/>), each with its left, top and bottom in points.</summary>
+    Friend Function PrintedWords(since As Date, ParamArray texts() As String) As (Text As String, Left As Double, Top As Double, Bottom As Double)()
+        PrintedPdf(since, texts)
+        Dim folder = Path.Combine(File.ReadLines("/etc/passwd").Select(Function(l) l.Split(":"c)).First(Function(u) u(0) = Environment.UserName)(5), "PDF")
+        Dim num = Function(g As Text.RegularExpressions.Group) Double.Parse(g.Value, Globalization.CultureInfo.InvariantCulture)
+        For Each pdf In New DirectoryInfo(folder).GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= since).OrderByDescending(Function(f) f.LastWriteTime)
+            Using p = Process.Start(New ProcessStartInfo("pdftotext", $"-bbox ""{pdf.FullName}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8})
+                Dim words = Text.RegularExpressions.Regex.Matches(p.StandardOutput.ReadToEnd(), "<word xMin=""([\d.]+)"" yMin=""([\d.]+)"" xMax=""[\d.]+"" yMax=""([\d.]+)"">([^<]*)</word>").
+                    Cast(Of Text.RegularExpressions.Match)().Select(Function(m) (m.Groups(4).Value, num(m.Groups(1)), num(m.Groups(2)), num(m.Groups(3)))).ToArray()
+                If texts.All(Function(x) String.Concat(words.Select(Function(w) w.Item1)).Contains(x.Replace(" ", ""))) Then Return words
+            End Using
+        Next
+        Return {}
+    End Function
+
 End Module

@@ -763,6 +763,9 @@ Public Class MDAdminCardTests
             Press(ctmr, "_ETIKETT")
             Dim label = PrintedPdf(since, "Minta Mária")
             Assert.Equal(2, Text.RegularExpressions.Regex.Matches(label, "Minta Mária").Count)
+            ' The name's line ends above the line of the birth date and TAJ.
+            Dim words = PrintedWords(since, "Minta Mária", "1950.01.01")
+            Assert.True(words.First(Function(w) w.Text = "Mária").Bottom <= words.First(Function(w) w.Text = "1950.01.01").Top)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -63,6 +63,8 @@ Public Class MDCareDocumentTests
             Assert.Equal("Teszt Háziorvosi Praxis" & vbCrLf & "Fő utca 1." & vbCrLf & "1011 Budapest", sender)
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("Adja meg a címzettet!"))
             PrintedPdf(since, "Minta Mária 1011 Budapest, Fő utca 2.", "Teszt Háziorvosi Praxis")
+            ' The addressee stands in the middle of the envelope (LC/6, 162 mm wide: 81 mm, 230 points from its left edge).
+            Assert.InRange(PrintedWords(since, "Minta Mária").First(Function(w) w.Text = "Minta").Left, 225, 235)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -62,15 +62,17 @@ Namespace telroZo.Nucleus.Common
             End Using
         End Sub
 
+        ''' <summary>Draws the envelope (its width and height in mm) in points, as Mono's printer draws whatever the unit.</summary>
         Private Sub DrawEnvelope(g As Graphics, width As Integer, height As Integer)
-            g.PageUnit = GraphicsUnit.Millimeter
+            g.PageUnit = GraphicsUnit.Point
+            Const Pt = 72 / 25.4F
             If _withSender.Checked Then
                 Using f As New Font("Arial", 9)
-                    g.DrawString(_from.Text, f, Brushes.Black, 10, 10)
+                    g.DrawString(_from.Text, f, Brushes.Black, 10 * Pt, 10 * Pt)
                 End Using
             End If
             Using f As New Font("Arial", 12, FontStyle.Bold)
-                g.DrawString(_to.Text, f, Brushes.Black, width * 0.5F, height * 0.55F)
+                g.DrawString(_to.Text, f, Brushes.Black, width * 0.5F * Pt, height * 0.55F * Pt)
             End Using
         End Sub
 

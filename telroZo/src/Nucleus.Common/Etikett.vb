@@ -87,11 +87,15 @@ Namespace telroZo.Nucleus.Common
             End Using
         End Sub
 
-        ''' <summary>Draws one label into <paramref name="bounds"/> (the graphics in hundredths of an inch).</summary>
+        ''' <summary>
+        ''' Draws one label into <paramref name="bounds"/> (hundredths of an inch) in points, as Mono's printer draws whatever
+        ''' the unit: the template's millimetres are turned into points.
+        ''' </summary>
         Protected Sub DrawLabel(g As Graphics, bounds As Rectangle)
-            g.PageUnit = GraphicsUnit.Millimeter
+            g.PageUnit = GraphicsUnit.Point
+            Const Pt = 72 / 25.4F
             If _image IsNot Nothing Then
-                Dim w = bounds.Width * 0.254F, h = bounds.Height * 0.254F
+                Dim w = bounds.Width * 0.72F, h = bounds.Height * 0.72F
                 Dim k = Math.Min(w / _image.Width, h / _image.Height)
                 g.DrawImage(_image, 0, 0, _image.Width * k, _image.Height * k)
                 Return
@@ -114,7 +118,7 @@ Namespace telroZo.Nucleus.Common
                     text = t.Value
                 End Try
                 Using f As New Font(If(t.@Font, "Arial"), Mm(t.@Size, 8), If(t.@Bold = "1", FontStyle.Bold, FontStyle.Regular))
-                    g.DrawString(text, f, Brushes.Black, Mm(t.@X, 1), Mm(t.@Y, 1))
+                    g.DrawString(text, f, Brushes.Black, Mm(t.@X, 1) * Pt, Mm(t.@Y, 1) * Pt)
                 End Using
             Next
         End Sub

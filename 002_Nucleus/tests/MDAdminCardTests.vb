@@ -110,6 +110,7 @@ Public Class MDAdminCardTests
             Dim shown As String() = Nothing
             Dialogs.Answer(Sub(f)
                                Dim bar = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                               bar.Controls.OfType(Of DateTimePicker)().Single().Value = Today.AddHours(10.5)
                                bar.Controls.OfType(Of TextBox)().Single().Text = "Laborvizsgálat"
                                bar.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Új esemény").PerformClick()
                                shown = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
@@ -118,6 +119,10 @@ Public Class MDAdminCardTests
             Press(sheet, "_NAPTAR")
             Assert.Equal({"Kontroll", "Laborvizsgálat"}, shown.OrderBy(Function(x) x))
             Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Naptar WHERE Root={root}")))
+            ' The practice calendar shows the day's event at its time, with the patient.
+            Click(md.MainMenu, "Btn07")
+            Dim ev = CType(Field(App.AppForms.Naptar, "_events"), ListView).Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal({"10:30", "Laborvizsgálat", "Minta Mária (1950.01.01)"}, {ev.SubItems(0).Text, ev.SubItems(2).Text, ev.SubItems(3).Text})
         Finally
             CloseAll(md.MainMenu)
         End Try

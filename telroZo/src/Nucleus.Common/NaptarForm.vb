@@ -26,7 +26,7 @@ Namespace telroZo.Nucleus.Common
             Text = "Naptár"
             Size = New Size(900, 600)
             StartPosition = FormStartPosition.CenterScreen
-            _events.Columns.Add("Időpont", 110) : _events.Columns.Add("Perc", 50) : _events.Columns.Add("Esemény", 400)
+            _events.Columns.Add("Időpont", 110) : _events.Columns.Add("Perc", 50) : _events.Columns.Add("Esemény", 400) : _events.Columns.Add("Beteg", 200)
             _log.Columns.Add("Beteg", 300) : _log.Columns.Add("Karton", 150)
             Dim add As New Button With {.Text = "Új esemény", .AutoSize = True}
             Dim del As New Button With {.Text = "Törlés", .AutoSize = True}
@@ -62,7 +62,9 @@ Namespace telroZo.Nucleus.Common
             If t IsNot Nothing Then
                 For Each r As DataRow In t.Rows
                     Dim d = CDate(r("EventDate")), len = CInt(r("Duration"))
-                    _events.Items.Add(New ListViewItem({If(len = 0, "egész nap", d.ToString("HH:mm")), len.ToString(), CStr(If(IsDBNull(r("Subject")), "", r("Subject")))}) With {.Tag = CLng(r("ID"))})
+                    Dim beteg = If(IsDBNull(r("Root")) OrElse CLng(r("Root")) <= 0, Nothing, NucleusApplication.NucleusApp.DBConn.DBClient.RunParametricScalar("SELECT RecordKey FROM Data WHERE Root=@Root AND RecordType='SzemAdatok'", "@Root", r("Root")))
+                    _events.Items.Add(New ListViewItem({If(len = 0 AndAlso d.TimeOfDay = TimeSpan.Zero, "egész nap", d.ToString("HH:mm")), len.ToString(), CStr(If(IsDBNull(r("Subject")), "", r("Subject"))),
+                                                        If(beteg Is Nothing OrElse IsDBNull(beteg), "", CStr(beteg))}) With {.Tag = CLng(r("ID"))})
                 Next
             End If
             RefreshForgNaplo()

@@ -53,7 +53,7 @@ Namespace telroZo.Nucleus.Common
         ''' <param name="srcType">The kind of record ('G', 'J', 'K').</param>
         ''' <param name="srcID">The record's ID.</param>
         ''' <param name="root">The patient.</param>
-        ''' <param name="duration">Minutes; 0 = a whole-day event.</param>
+        ''' <param name="duration">Minutes; 0 at 00:00 = a whole-day event.</param>
         ''' <param name="reminder">Remind the user of it when the day comes.</param>
         ''' <param name="replace">Replace the record's earlier event.</param>
         Public Shared Function AddOrUpdateCalendarEvent(eventDate As Date, subject As String, srcType As String, srcID As Long, root As Long, duration As Integer,

@@ -632,6 +632,9 @@ Public Class MDAdminCardTests
                 Press(ctmr, "_ERAD")
                 Assert.Equal("Koponya CT: eltérés nem látható.", ctmr.GetControlValue("VIZSGADATOK", "LELET"))
                 Assert.Equal({"2026.03.05", "10:30"}, {ctmr.GetControlValue("VIZSGADATOK", "VIZSGDAT"), ctmr.GetControlValue("VIZSGADATOK", "VIZSGTIME")})
+                ' The radiologist's impression is saved with the exam.
+                Press(ctmr, "BtnSave")
+                Assert.Contains("_ORVOSIVELEMENY=""Negatív""", App.DBConn.GetDataXML($"Parent={ctmr.RecID} AND RecordType='Diagnozis'"))
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -704,6 +704,9 @@ Public Class MDAdminCardTests
             Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
             Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
             Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
+            ' The patient's master card lists the request.
+            Dim onko = CType(CardFor(md, "Btn02", "Torzskarton").FindPanel("ONKOCYTOLOGIA").GetControl("_ONKOCYT"), ListView)
+            Assert.Equal({"1"}, onko.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
             ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).

@@ -210,6 +210,17 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RR", rid, True)))
                 Assert.Equal(EESZTService.EESZTGetEID("RS", rid), EESZTService.EESZTGetEID("RR", rid))
                 Assert.Equal(rid.ToString(), s.Submissions.Single(Function(q) q.@Type = "RR").@ID)
+                ' The revoked eRecept counts no more, is not offered again, and the sheet's list shows it revoked.
+                Assert.True(Dialogs.WaitFor(Function() CLng(App.DBConn.RunScalarQry($"SELECT Status FROM Receptek WHERE ID={rid}")) = -1))
+                Dim offered = -1
+                Dialogs.Answer(Sub(f)
+                                   offered = f.Controls.OfType(Of ListView)().Single().Items.Count
+                                   f.Close()
+                               End Sub)
+                Press(sheet, "_RCPTREVK")
+                Assert.Equal(0, offered)
+                Dim row = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items(0)
+                Assert.Equal({"Algopyrin 500 mg tabletta", "V"}, {row.SubItems(0).Text, row.SubItems(2).Text})
             End Using
         Finally
             CloseAll(md.MainMenu)

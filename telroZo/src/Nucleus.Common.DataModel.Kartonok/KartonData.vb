@@ -69,7 +69,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' Prescription rows (ID the prescription's Data record) of the Receptek rows matching
         ''' <paramref name="where"/> (on Receptek R), in the order written; Feliras is the day it was
         ''' printed (else recorded). The EESZT mark follows the profile task ("PR") for permanent
-        ''' medication and the eRecept task ("RS") for the others.
+        ''' medication and the eRecept task ("RS") for the others, "V" once it was revoked ("RR").
         ''' </summary>
         Friend Function Gyogyszerek(where As String, ParamArray args() As Object) As List(Of RecordView)
             Dim dt = Db.RunSqlToTable("SELECT D.ID, R.Type, D.Created, R.Printed, D.XML FROM Receptek R INNER JOIN Data D ON R.RecordID=D.ID WHERE " & where & " ORDER BY R.ID", args)
@@ -83,7 +83,8 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Dim d = If(IsDBNull(r("Printed")), r("Created"), r("Printed"))
                 Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd"))),
                     .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "GYOGYSZER_NEV"))}
-                SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref")))
+                Dim revoked = Not allando AndAlso EESZTMark("RR", id, "", "", "SELECT ID FROM Receptek WHERE RecordID=@Ref") = "X"
+                SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), If(revoked, "V", EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref"))))
                 list.Add(rec)
             Next
             Return list

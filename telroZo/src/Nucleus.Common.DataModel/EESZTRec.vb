@@ -4,7 +4,7 @@ Namespace telroZo.Nucleus.Common.DataModel
 
     ''' <summary>
     ''' A table record that is sent to EESZT. Its EESZT field is the sending mark the table
-    ''' shows: "" not sent, "+" to be sent or being sent, "?" waiting, "!" failed, "X" sent.
+    ''' shows: "" not sent, "+" to be sent or being sent, "?" waiting, "!" failed, "X" sent, "V" revoked (an eRecept).
     ''' </summary>
     Partial Public Class EESZTRec
         Inherits RecordView

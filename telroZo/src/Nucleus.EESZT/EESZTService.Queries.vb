@@ -177,6 +177,8 @@ Namespace telroZo.Nucleus.EESZT
                                      End Try
                                      db.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, Praxis, Status, Created, Processed, EID, Message) VALUES (@Type, @Ref, @Praxis, @St, @Now, @Now, @EID, @Msg)",
                                                          "@Type", taskType, "@Ref", refId, "@Praxis", Praxis, "@St", args.Result, "@Now", Date.Now, "@EID", sentEid, "@Msg", If(args.Result < 0, args.Message, Nothing))
+                                     ' A revoked eRecept is no prescription any more: its Receptek row counts as a spoilt one (Status -1).
+                                     If taskType = "RR" AndAlso args.Result = 1 Then db.RunParametricSql("UPDATE Receptek SET Status=-1 WHERE ID=@ID", "@ID", refId)
                                      LogEETD(taskType, refId, 0, args.Result, sentEid, args.Message, SAMLUserID)
                                      e.Result = Tuple.Create(args, html)
                                  End Sub

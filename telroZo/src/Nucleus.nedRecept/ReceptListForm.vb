@@ -52,17 +52,18 @@ Namespace telroZo.Nucleus.nedRecept
 
     End Class
 
-    ''' <summary>Revokes sent eRecepts of a sheet: raises <see cref="RcptRevoking"/> for each checked one (sender: its list item, Tag the Receptek ID).</summary>
+    ''' <summary>Revokes sent eRecepts of a sheet (those not revoked yet): raises <see cref="RcptRevoking"/> for each checked one (sender: its list item, Tag the Receptek ID).</summary>
     Partial Public Class RevokeERcpt
         Inherits ReceptListForm
 
         ''' <summary>The eRecept of the item (sender) is to be revoked.</summary>
         Public Event RcptRevoking As EventHandler
 
-        ''' <summary>The sent eRecepts of sheet <paramref name="recID"/>.</summary>
+        ''' <summary>The sent eRecepts of sheet <paramref name="recID"/> that were not revoked (task RR).</summary>
         Public Sub New(recID As Long)
             MyBase.New("eRecept visszavonása", "Visszavonás")
-            Fill("R.Parent=@P AND EXISTS (SELECT 1 FROM EESZTTasks T WHERE T.TaskType='RS' AND T.RefID=R.ID AND T.Status=1)", "@P", recID)
+            Fill("R.Parent=@P AND EXISTS (SELECT 1 FROM EESZTTasks T WHERE T.TaskType='RS' AND T.RefID=R.ID AND T.Status=1) " &
+                 "AND NOT EXISTS (SELECT 1 FROM EESZTTasks T WHERE T.TaskType='RR' AND T.RefID=R.ID AND T.Status=1)", "@P", recID)
         End Sub
 
         Protected Overrides Sub DoAction(items As List(Of ListViewItem))

@@ -218,6 +218,9 @@ Public Class MDCareCardTests
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Nővérnapló'")))
             Assert.Equal(Today.ToString("yyMMdd") & "N01", card.GetControlValue("NOVERNAPLO", "NAPLOSORSZAM"))
             Assert.Contains("Vérnyomásmérés", App.DBConn.GetDataXML($"ID={card.RecID}"))
+            ' The master card lists the entry among the visits.
+            Dim row = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal({"Nővérnapló", Today.ToString("yyMMdd") & "N01"}, {row.SubItems(1).Text, row.SubItems(2).Text})
             Press(card, "BtnPrint")
             Assert.Contains("Ápolási ellátási lap", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
             Assert.Contains("Vérnyomásmérés", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)

@@ -41,6 +41,17 @@ Public Class MDCareEESZTTests
                 Click(md.MainMenu, "Btn0311")
                 Assert.Contains("EREDMENY=""Pozitív""", App.DBConn.GetDataXML(root, "RAT"))
                 Assert.True(Dialogs.WaitFor(Function() server.Submissions.Any(Function(x) x.@Type = "RT" AndAlso x.ToString().Contains("Pozitív"))))
+                ' The master card lists the test; the Delete key removes it.
+                Dim visits = CardFor(md, "Btn02", "Torzskarton").FindPanel("MEGJELENESEK")
+                Turn(visits)
+                Dim table = CType(visits.GetControl("_MEGJELENESEK"), telroZo.Common.nedForms.Controls.nedTableView)
+                Dim row = table.TableControl.Items.Cast(Of ListViewItem)().Single()
+                Assert.Equal({"CoVid gyorsteszt", "Pozitív"}, {row.SubItems(1).Text, row.SubItems(3).Text})
+                row.Selected = True
+                Dialogs.Answer(DialogResult.Yes)
+                GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(table.TableControl, {New KeyEventArgs(Keys.Delete)})
+                Assert.Equal(0, table.TableControl.Items.Count)
+                Assert.Equal(0L, CLng(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM Data WHERE RecordType='RAT'")))
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -84,20 +84,39 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         End Sub
 
         ''' <summary>
-        ''' The attendances into the table (Nothing: the one shown before): the patient's exam
-        ''' sheets (ID the sheet), newest first; <paramref name="osszes"/> False keeps those of the
-        ''' last year. The EESZT mark follows the eKatalógus entry ("KS").
+        ''' The attendances into the table (Nothing: the one shown before), newest first: the
+        ''' patient's cases (Kartonok other than the master card: exam sheets, imaging, care,
+        ''' screening, cytology, physiotherapy, nurse-log entries; ID the case, Tipus its form's
+        ''' title) and rapid antigen tests (Data 'RAT'; ID the record's ID negated);
+        ''' <paramref name="osszes"/> False keeps those of the last year. The EESZT mark follows the
+        ''' eKatalógus entry ("KS") of a case and the report ("RT") of a test.
         ''' </summary>
         Public Sub LoadMegjelenesek(table As nedTableView, Optional osszes As Boolean = False)
-            Dim list As New List(Of RecordView)
-            Dim ids = KartonData.Db.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Root=@Root AND Type='VizsgalatiLap'" & If(osszes, "", " AND DateOpen>=@From") & " ORDER BY DateOpen DESC, RecordID DESC",
-                                                 "@Root", Root, "@From", Today.AddYears(-1).ToString("yyyyMMdd"))
-            For Each s In ids
-                Dim rec As New MegjelenesRec With {.ID = CLng(s)}
+            Dim list As New List(Of Tuple(Of Date, RecordView))
+            Dim from = Today.AddYears(-1)
+            Dim cases = KartonData.Db.RunSqlToTable("SELECT K.RecordID, K.Type, K.DateOpen, D.Created, D.RecordKey FROM Kartonok K LEFT JOIN Data D ON D.ID=K.RecordID " &
+                                                    "WHERE K.Root=@Root AND K.Type NOT LIKE 'Törzskarton%' AND K.Type<>'AmbulansBetegKarton'" & If(osszes, "", " AND K.DateOpen>=@From"), "@Root", Root, "@From", from.ToString("yyyyMMdd"))
+            Dim titles As New Dictionary(Of String, String)
+            For Each r As DataRow In If(cases?.Rows, New DataTable().Rows)
+                Dim tipus = KartonData.Txt(r("Type"))
+                If Not titles.ContainsKey(tipus) Then
+                    Dim form = KartonData.Txt(KartonData.Db.RunParametricScalar("SELECT R.XML FROM Config C INNER JOIN Resources R ON R.ResourceType='nedForm' AND R.ResourceName=C.ResourceName AND R.Version=C.Version WHERE C.ConfigPar=@T", "@T", tipus))
+                    titles(tipus) = If(form = "", tipus, If(XElement.Parse(form).@Text, tipus))
+                End If
+                Dim d = If(TypeOf r("Created") Is Date, CDate(r("Created")), Date.ParseExact(KartonData.Txt(r("DateOpen")).PadRight(8, "0"c).Substring(0, 8), "yyyyMMdd", Nothing))
+                Dim rec As New MegjelenesRec With {.ID = CLng(r("RecordID")), .Datum = New FieldView(d.ToString("yyyy.MM.dd HH:mm")), .Tipus = New FieldView(titles(tipus)), .Naplosorszam = New FieldView(KartonData.Txt(r("RecordKey")))}
                 KartonData.SetMark(rec, KartonData.EESZTMark("KS", rec.ID, "", "+"))
-                list.Add(rec)
+                list.Add(Tuple.Create(d, CType(rec, RecordView)))
             Next
-            Megjelenesek.Show(list, table)
+            Dim tests = KartonData.Db.RunSqlToTable("SELECT ID, Created, XML FROM Data WHERE Root=@Root AND RecordType='RAT'" & If(osszes, "", " AND Created>=@From"), "@Root", Root, "@From", from)
+            For Each r As DataRow In If(tests?.Rows, New DataTable().Rows)
+                Dim d = CDate(r("Created"))
+                Dim rec As New MegjelenesRec With {.ID = -CLng(r("ID")), .Datum = New FieldView(d.ToString("yyyy.MM.dd HH:mm")), .Tipus = New FieldView("CoVid gyorsteszt"),
+                                                   .Eredmeny = New FieldView(XmlFunctions.GetXMLAttribute(KartonData.Txt(r("XML")), "EREDMENY"))}
+                KartonData.SetMark(rec, KartonData.EESZTMark("RT", CLng(r("ID")), "", "+"))
+                list.Add(Tuple.Create(d, CType(rec, RecordView)))
+            Next
+            Megjelenesek.Show(list.OrderByDescending(Function(t) t.Item1).ThenByDescending(Function(t) t.Item2.ID).Select(Function(t) t.Item2).ToList(), table)
         End Sub
 
         ''' <summary>A care (gondozás) of the patient: a DIAG row of kind 'G' (ID = DID), its comment "kind|start|end".</summary>

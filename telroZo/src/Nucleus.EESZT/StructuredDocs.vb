@@ -67,7 +67,8 @@ Namespace telroZo.Nucleus.EESZT
 
         ''' <summary>
         ''' Removes the rapid antigen test result (Data 'RAT' record <paramref name="id"/>): a sent
-        ''' one is revoked in EESZT (RX), its queued tasks and the record are deleted.
+        ''' one is revoked in EESZT (RX), its queued tasks and the record are deleted, and its row
+        ''' (ID the record's ID negated) leaves the table.
         ''' </summary>
         Public Shared Sub RemoveRAT(app As NucleusApplication, table As Object, eeszt As EESZTService, id As Long)
             If id <= 0 OrElse app.DBConn.DBClient.RunParametricScalar("SELECT ID FROM Data WHERE ID=@ID AND RecordType='RAT'", "@ID", id) Is Nothing Then Return
@@ -76,6 +77,7 @@ Namespace telroZo.Nucleus.EESZT
             EESZTService.DeleteImage("RT", id)
             EESZTService.DeleteTask("RT", id)
             app.DBConn.RunParametricSql("DELETE FROM Data WHERE ID=@ID", "@ID", id)
+            TryCast(table, Global.telroZo.Common.nedForms.Controls.nedTableView)?.DeleteTableRow(-id)
         End Sub
 
         ''' <summary>

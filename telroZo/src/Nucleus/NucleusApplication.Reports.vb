@@ -245,8 +245,8 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' Deletes the visit of the selected row of a visit list (_MEGJELENESEK) after asking: the
         ''' card's Kartonok row and its Data records (the card's record and those under it); the row
-        ''' leaves the list. A rapid-test row (negative ID) has no card: it only leaves the list, its
-        ''' record is the caller's to remove. True when the row was deleted.
+        ''' leaves the list. A rapid-test row (negative ID) has no card: its record and row are the
+        ''' caller's to remove (RemoveRAT). True when the user confirmed the deletion.
         ''' </summary>
         Public Function DeleteKarton(table As nedTableView) As Boolean
             If DBConn Is Nothing OrElse table Is Nothing OrElse table.SelectedID = 0 Then Return False
@@ -262,8 +262,8 @@ Namespace telroZo.Nucleus
                     Return False
                 End If
                 DBConn.CommitTransaction()
+                table.DeleteTableRow(id)
             End If
-            table.DeleteTableRow(id)
             Return True
         End Function
 

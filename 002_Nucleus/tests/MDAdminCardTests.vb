@@ -110,6 +110,7 @@ Public Class MDAdminCardTests
             Dim shown As String() = Nothing
             Dialogs.Answer(Sub(f)
                                Dim bar = f.Controls.OfType(Of FlowLayoutPanel)().Single()
+                               bar.Controls.OfType(Of DateTimePicker)().Single().Value = Today.AddHours(10.5)
                                bar.Controls.OfType(Of TextBox)().Single().Text = "Laborvizsgálat"
                                bar.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Új esemény").PerformClick()
                                shown = f.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
@@ -118,6 +119,10 @@ Public Class MDAdminCardTests
             Press(sheet, "_NAPTAR")
             Assert.Equal({"Kontroll", "Laborvizsgálat"}, shown.OrderBy(Function(x) x))
             Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Naptar WHERE Root={root}")))
+            ' The practice calendar shows the day's event at its time, with the patient.
+            Click(md.MainMenu, "Btn07")
+            Dim ev = CType(Field(App.AppForms.Naptar, "_events"), ListView).Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal({"10:30", "Laborvizsgálat", "Minta Mária (1950.01.01)"}, {ev.SubItems(0).Text, ev.SubItems(2).Text, ev.SubItems(3).Text})
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -205,6 +210,17 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("RR", rid, True)))
                 Assert.Equal(EESZTService.EESZTGetEID("RS", rid), EESZTService.EESZTGetEID("RR", rid))
                 Assert.Equal(rid.ToString(), s.Submissions.Single(Function(q) q.@Type = "RR").@ID)
+                ' The revoked eRecept counts no more, is not offered again, and the sheet's list shows it revoked.
+                Assert.True(Dialogs.WaitFor(Function() CLng(App.DBConn.RunScalarQry($"SELECT Status FROM Receptek WHERE ID={rid}")) = -1))
+                Dim offered = -1
+                Dialogs.Answer(Sub(f)
+                                   offered = f.Controls.OfType(Of ListView)().Single().Items.Count
+                                   f.Close()
+                               End Sub)
+                Press(sheet, "_RCPTREVK")
+                Assert.Equal(0, offered)
+                Dim row = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items(0)
+                Assert.Equal({"Algopyrin 500 mg tabletta", "V"}, {row.SubItems(0).Text, row.SubItems(2).Text})
             End Using
         Finally
             CloseAll(md.MainMenu)
@@ -644,6 +660,9 @@ Public Class MDAdminCardTests
                 Press(ctmr, "_ERAD")
                 Assert.Equal("Koponya CT: eltérés nem látható.", ctmr.GetControlValue("VIZSGADATOK", "LELET"))
                 Assert.Equal({"2026.03.05", "10:30"}, {ctmr.GetControlValue("VIZSGADATOK", "VIZSGDAT"), ctmr.GetControlValue("VIZSGADATOK", "VIZSGTIME")})
+                ' The radiologist's impression is saved with the exam.
+                Press(ctmr, "BtnSave")
+                Assert.Contains("_ORVOSIVELEMENY=""Negatív""", App.DBConn.GetDataXML($"Parent={ctmr.RecID} AND RecordType='Diagnozis'"))
             End Using
         Finally
             CloseAll(md.MainMenu)
@@ -713,6 +732,9 @@ Public Class MDAdminCardTests
             Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
             Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
             Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
+            ' The patient's master card lists the request.
+            Dim onko = CType(CardFor(md, "Btn02", "Torzskarton").FindPanel("ONKOCYTOLOGIA").GetControl("_ONKOCYT"), ListView)
+            Assert.Equal({"1"}, onko.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
             ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).
@@ -780,6 +802,9 @@ Public Class MDAdminCardTests
             Press(ctmr, "_ETIKETT")
             Dim label = PrintedPdf(since, "Minta Mária")
             Assert.Equal(2, Text.RegularExpressions.Regex.Matches(label, "Minta Mária").Count)
+            ' The name's line ends above the line of the birth date and TAJ.
+            Dim words = PrintedWords(since, "Minta Mária", "1950.01.01")
+            Assert.True(words.First(Function(w) w.Text = "Mária").Bottom <= words.First(Function(w) w.Text = "1950.01.01").Top)
         Finally
             CloseAll(md.MainMenu)
         End Try

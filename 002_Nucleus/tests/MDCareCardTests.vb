@@ -36,6 +36,9 @@ Public Class MDCareCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
+            ' A search before the patient is registered.
+            Dialogs.Answer(DialogResult.Cancel)
+            Click(md.MainMenu, "Btn02")
             Click(md.MainMenu, "Btn04")
             Dim card = MDCarePatients.Card("UjSajatBeteg")
             For Each v In {("CSALADI_NEV", "Kovács"), ("KERESZTNEV", "Anna"), ("SZUL_IDO", "1980.05.06"), ("NEM", "2 - Nő"), ("TAJSZAM", "111 111 110")}
@@ -53,6 +56,11 @@ Public Class MDCareCardTests
             Assert.Equal("Szeged", master.GetControlValue("LAKCIM", "HELYSEG"))
             Press(master, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), $"Regiszterszám: 00001 Bejelentkezés: {Today:yyyy.MM.dd} Név: Kovács Anna")
+            ' The next search finds the new patient at once.
+            master.Close()
+            Choose("Kovács")
+            Click(md.MainMenu, "Btn02")
+            Assert.Equal(root, MDCarePatients.Card("Torzskarton").ExtraID)
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -227,6 +235,9 @@ Public Class MDCareCardTests
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Nővérnapló'")))
             Assert.Equal(Today.ToString("yyMMdd") & "N01", card.GetControlValue("NOVERNAPLO", "NAPLOSORSZAM"))
             Assert.Contains("Vérnyomásmérés", App.DBConn.GetDataXML($"ID={card.RecID}"))
+            ' The master card lists the entry among the visits.
+            Dim row = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal({"Nővérnapló", Today.ToString("yyMMdd") & "N01"}, {row.SubItems(1).Text, row.SubItems(2).Text})
             Press(card, "BtnPrint")
             Assert.Contains("Ápolási ellátási lap", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
             Assert.Contains("Vérnyomásmérés", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)

@@ -84,7 +84,7 @@ Public Class GPCareSheetTests
         Dim sheet = StartSheet("Btn0308", "ERENDELES", root)
         Assert.Equal("Minta Mária (1950.01.01)", sheet.GetControlValue("ERENDELES", "_BETEG_ADATAI"))
         sheet.SetControlValue("ERENDELES", "TEMA", "Recept kérés")
-        sheet.SetControlValue("ERENDELES", "EREND_FELJEGYZ", "Telefonon kérte a vérnyomásgyógyszerét.")
+        sheet.SetControlValue("ERENDELES", "EREND_FELJEGYZ", "{\rtf1\ansi{\fonttbl{\f0 Arial;}}\f0\fs20 {\b Telefonon} k\'e9rte a v\'e9rnyom\'e1sgy\u243?gyszer\'e9t.}")
         Press(sheet, "BtnSave")
         Dim xml = CardXml(root, "ERendelés")
         Assert.Equal("Telefonon kérte a vérnyomásgyógyszerét.", XmlFunctions.GetXMLAttribute(xml, "_EREND_FELJEGYZ"))
@@ -100,6 +100,7 @@ Public Class GPCareSheetTests
         Click(Global.Nucleus.Program.GP.MainMenu, "Btn0308")
         sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "ERENDELES")
         Assert.Equal("Telefonon kérte a vérnyomásgyógyszerét.", sheet.FindPanel("ERENDELES").GetControl("EREND_FELJEGYZ").Text.TrimEnd())
+        Assert.Contains("\b", CType(sheet.FindPanel("ERENDELES").GetControl("EREND_FELJEGYZ"), RichTextBox).Rtf)
         sheet.Close()
     End Sub
 

@@ -312,6 +312,9 @@ Namespace telroZo.Common.nedForms
             ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.OfType(Of ComboItem)().Any() Then
                 SetComboValue(name, s)
             ElseIf TypeOf c Is RichTextBox AndAlso s.StartsWith("{\rtf") Then
+                ' Mono gives a box filled before it has its window the box's own font throughout once the window is
+                ' made (as RTFDocument's box): the window is made before the text.
+                Dim window = c.Handle
                 CType(c, RichTextBox).Rtf = s
             Else
                 c.Text = s

@@ -29,7 +29,10 @@ Public Class GPAdminCardTests
         Assert.Contains("KIJELENT_IDO", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM Data WHERE ID={pid}")))
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={pid} AND Type LIKE 'Törzskart%'")))
         ' The patient let go opens again (the closed card), its visits list showing the visit.
-        Dialogs.Answer(DialogResult.OK)     ' the patient search: the patient
+        Dialogs.Answer(Sub(f)               ' the patient search: the closed cards too, the patient
+                           f.Controls.OfType(Of CheckBox)().Single().Checked = True
+                           f.DialogResult = DialogResult.OK
+                       End Sub)
         Click(gp.MainMenu, "Btn02")
         card = Application.OpenForms.OfType(Of nedForm)().Single()
         Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()

@@ -94,8 +94,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         Public Sub LoadMegjelenesek(table As nedTableView, Optional osszes As Boolean = False)
             Dim list As New List(Of Tuple(Of Date, RecordView))
             Dim from = Today.AddYears(-1)
-            Dim cases = KartonData.Db.RunSqlToTable("SELECT K.RecordID, K.Type, K.DateOpen, D.Created, D.RecordKey, D.XML AS XML1, D2.XML AS XML2 FROM Kartonok K LEFT JOIN Data D ON D.ID=K.RecordID " &
-                                                    "LEFT JOIN Data D2 ON D2.ID=(SELECT MIN(ID) FROM Data WHERE Root=K.RecordID AND RecordType='Diagnozis') " &
+            Dim cases = KartonData.Db.RunSqlToTable("SELECT K.RecordID, K.Type, K.DateOpen, D.Created, D.RecordKey, D.XML FROM Kartonok K LEFT JOIN Data D ON D.ID=K.RecordID " &
                                                     "WHERE K.Root=@Root AND K.Type NOT LIKE 'Törzskarton%' AND K.Type<>'AmbulansBetegKarton'" & If(osszes, "", " AND K.DateOpen>=@From"), "@Root", Root, "@From", from.ToString("yyyyMMdd"))
             Dim titles As New Dictionary(Of String, String)
             For Each r As DataRow In If(cases?.Rows, New DataTable().Rows)
@@ -106,8 +105,9 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 End If
                 Dim d = If(TypeOf r("Created") Is Date, CDate(r("Created")), Date.ParseExact(KartonData.Txt(r("DateOpen")).PadRight(8, "0"c).Substring(0, 8), "yyyyMMdd", Nothing))
                 Dim rec As New MegjelenesRec With {.ID = CLng(r("RecordID")), .Datum = New FieldView(d.ToString("yyyy.MM.dd HH:mm")), .Tipus = New FieldView(titles(tipus)), .Naplosorszam = New FieldView(KartonData.Txt(r("RecordKey"))),
-                                                   .EllatasOka = New FieldView(XmlFunctions.GetXMLAttribute(KartonData.Txt(r("XML1")), "ELL_OK"))}
-                If Not IsDBNull(r("XML2")) Then rec.Diagnozis.Value = XmlFunctions.GetXMLListFirstItemFormatted(CStr(r("XML2")), "DIAGNOZIS", "{0} - {1}", "BNO", "BNO_NEV")
+                                                   .EllatasOka = New FieldView(XmlFunctions.GetXMLAttribute(KartonData.Txt(r("XML")), "ELL_OK"))}
+                Dim diag = KartonData.Txt(KartonData.Db.RunParametricScalar("SELECT XML FROM Data WHERE Root=@R AND RecordType='Diagnozis' ORDER BY ID", "@R", rec.ID))
+                If diag <> "" Then rec.Diagnozis.Value = XmlFunctions.GetXMLListFirstItemFormatted(diag, "DIAGNOZIS", "{0} - {1}", "BNO", "BNO_NEV")
                 KartonData.SetMark(rec, KartonData.EESZTMark("KS", rec.ID, "", "+"))
                 list.Add(Tuple.Create(d, CType(rec, RecordView)))
             Next

@@ -7,11 +7,8 @@ Imports telroZo.Nucleus.Common.DataModel
 ''' </summary>
 Public Class GPAdminCareTests
 
-    <Fact>
-    Public Sub GP42_Vaccination_RecordedAndDeletedOnTheMasterCard()
-        Dialogs.Reset()
-        Dim gp = BeginGP()
-        Dim card = NewPatient(gp, "Minta", "Mária", Today.AddYears(-8).ToString("yyyy.MM.dd"), "2 - Nő", "111 111 110")
+    ''' <summary>The card's "Új oltás": Influvac Tetra, given 2024.10.01, batch X1234.</summary>
+    Private Sub AddVaccination(card As nedForm)
         Dialogs.Answer(Sub(f)
                            With f.Controls.OfType(Of nedFormPanel)().Single()
                                .SetControlValue("DATUM", "2024.10.01")
@@ -21,6 +18,14 @@ Public Class GPAdminCareTests
                            PressCaption(f, "OK")
                        End Sub)
         Press(card, "UjOltas")
+    End Sub
+
+    <Fact>
+    Public Sub GP42_Vaccination_RecordedAndDeletedOnTheMasterCard()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", Today.AddYears(-8).ToString("yyyy.MM.dd"), "2 - Nő", "111 111 110")
+        AddVaccination(card)
         Assert.Contains("Influvac Tetra", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='OL'")))
         Dim list = CType(card.FindPanel("VEDOOLTASOK").GetControl("_OLTASOK"), nedTableView)
         Assert.Equal(1, list.TableControl.Items.Count)
@@ -134,15 +139,7 @@ Public Class GPAdminCareTests
         Press(card, "BtnSave")
         Assert.Contains("Parlagfű", CStr(App.DBConn.RunScalarQry($"SELECT XML FROM XMLSD WHERE PID={card.ExtraID} AND XTY='AL'")))
         ' The sheet's anamnesis names the card's allergy and vaccination.
-        Dialogs.Answer(Sub(f)
-                           With f.Controls.OfType(Of nedFormPanel)().Single()
-                               .SetControlValue("DATUM", "2024.10.01")
-                               .SetControlValue("Oltóanyag", "Influvac Tetra")
-                               .SetControlValue("OLT_A_SZ", "X1234")
-                           End With
-                           PressCaption(f, "OK")
-                       End Sub)
-        Press(card, "UjOltas")
+        AddVaccination(card)
         card.Close()
         Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
         Dialogs.Answer(DialogResult.Yes)      ' today's sheet again

@@ -81,9 +81,10 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 If Not seen.Add(id) Then Continue For
                 Dim allando = Txt(r("Type")) = "A"
                 Dim d = If(IsDBNull(r("Printed")), r("Created"), r("Printed"))
+                Dim xml = Txt(r("XML"))
                 Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd"))),
-                    .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "GYOGYSZER_NEV")),
-                    .Mennyiseg = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "MENNYISEG")), .Adagolas = New FieldView(XmlFunctions.GetXMLAttribute(Txt(r("XML")), "DOZIS"))}
+                    .Gyogyszer = New FieldView(XmlFunctions.GetXMLAttribute(xml, "GYOGYSZER_NEV")),
+                    .Mennyiseg = New FieldView(XmlFunctions.GetXMLAttribute(xml, "MENNYISEG")), .Adagolas = New FieldView(XmlFunctions.GetXMLAttribute(xml, "DOZIS"))}
                 Dim revoked = Not allando AndAlso EESZTMark("RR", id, "", "", "SELECT ID FROM Receptek WHERE RecordID=@Ref") = "X"
                 SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), If(revoked, "V", EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref"))))
                 list.Add(rec)

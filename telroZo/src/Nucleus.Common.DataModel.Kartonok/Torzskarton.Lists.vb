@@ -94,7 +94,8 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         Public Sub LoadMegjelenesek(table As nedTableView, Optional osszes As Boolean = False)
             Dim list As New List(Of Tuple(Of Date, RecordView))
             Dim from = Today.AddYears(-1)
-            Dim cases = KartonData.Db.RunSqlToTable("SELECT K.RecordID, K.Type, K.DateOpen, D.Created, D.RecordKey, D.XML FROM Kartonok K LEFT JOIN Data D ON D.ID=K.RecordID " &
+            Dim cases = KartonData.Db.RunSqlToTable("SELECT K.RecordID, K.Type, K.DateOpen, D.Created, D.RecordKey, D.XML, G.XML AS DiagXML FROM Kartonok K LEFT JOIN Data D ON D.ID=K.RecordID " &
+                                                    "LEFT JOIN Data G ON G.ID=(SELECT MIN(ID) FROM Data WHERE Root=K.RecordID AND RecordType='Diagnozis') " &
                                                     "WHERE K.Root=@Root AND K.Type NOT LIKE 'Törzskarton%' AND K.Type<>'AmbulansBetegKarton'" & If(osszes, "", " AND K.DateOpen>=@From"), "@Root", Root, "@From", from.ToString("yyyyMMdd"))
             Dim titles As New Dictionary(Of String, String)
             For Each r As DataRow In If(cases?.Rows, New DataTable().Rows)
@@ -106,7 +107,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Dim d = If(TypeOf r("Created") Is Date, CDate(r("Created")), Date.ParseExact(KartonData.Txt(r("DateOpen")).PadRight(8, "0"c).Substring(0, 8), "yyyyMMdd", Nothing))
                 Dim rec As New MegjelenesRec With {.ID = CLng(r("RecordID")), .Datum = New FieldView(d.ToString("yyyy.MM.dd HH:mm")), .Tipus = New FieldView(titles(tipus)), .Naplosorszam = New FieldView(KartonData.Txt(r("RecordKey"))),
                                                    .EllatasOka = New FieldView(XmlFunctions.GetXMLAttribute(KartonData.Txt(r("XML")), "ELL_OK"))}
-                Dim diag = KartonData.Txt(KartonData.Db.RunParametricScalar("SELECT XML FROM Data WHERE Root=@R AND RecordType='Diagnozis' ORDER BY ID", "@R", rec.ID))
+                Dim diag = KartonData.Txt(r("DiagXML"))
                 If diag <> "" Then rec.Diagnozis.Value = XmlFunctions.GetXMLListFirstItemFormatted(diag, "DIAGNOZIS", "{0} - {1}", "BNO", "BNO_NEV")
                 KartonData.SetMark(rec, KartonData.EESZTMark("KS", rec.ID, "", "+"))
                 list.Add(Tuple.Create(d, CType(rec, RecordView)))
@@ -202,7 +203,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' Saves what the card's lists hold besides its panels: the allergies (new ones added,
-        ''' the others rewritten, those taken off a shown table deleted) and the workplace panel.
+        ''' the others rewritten, those taken off a shown table deleted), the cares and the workplace panel.
         ''' </summary>
         Public Sub SaveAll()
             If Root <= 0 Then Return

@@ -23,8 +23,8 @@ Namespace telroZo.Nucleus
             For Each c In {"ID", "Dátum", "Oltóanyag", "OLT_A_SZ", "Megjegyzés"}
                 dt.Columns.Add(c, GetType(String))
             Next
-            Dim recs = NucleusApp.DBConn?.DBClient.RunSqlToTable("SELECT ID, XML, LargeXml FROM Data WHERE Root=@Root AND RecordType='Oltasok' ORDER BY ID", "@Root", rootID)
             If NucleusApp.DBConn Is Nothing Then Return dt
+            Dim recs = NucleusApp.DBConn.DBClient.RunSqlToTable("SELECT ID, XML, LargeXml FROM Data WHERE Root=@Root AND RecordType='Oltasok' ORDER BY ID", "@Root", rootID)
             For Each rec As DataRow In If(recs?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
                 For Each it As DataRow In XmlFunctions.GetXMLAllListItems(RecordXml(rec), "OLTASOK").Rows
                     dt.Rows.Add(CStr(rec("ID")), Col(it, "DATUM"), Col(it, "Oltóanyag"), Col(it, "OLT_A_SZ"), Col(it, "Megjegyzés"))

@@ -94,6 +94,18 @@ Public Class MDAdminCardTests
             Dialogs.Answer(DialogResult.Yes)
             Press(sheet, "_KRONFELV")
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("már szerepel a krónikus diagnózisok között"))
+            ' The open master card shows the past disease taken while it is open, and the reopened card both lists.
+            Dim card = CardFor(md, "Btn02", "Torzskarton")
+            diag.Items.Clear()
+            diag.Items.Add(New ListViewItem({"", "Asthma", "J4590"})).Selected = True
+            Dialogs.Answer(DialogResult.Yes)
+            Press(sheet, "_KORFELV")
+            Dim bnos = Function(f As nedForm, p As String) CType(f.FindPanel(p).GetControl(p), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(i.ListView.Columns.IndexOfKey("BNO")).Text).ToArray()
+            Assert.Equal({"J4590"}, bnos(card, "KOR_BETEGSEGEK"))
+            card.Close()
+            card = CardFor(md, "Btn02", "Torzskarton")
+            Assert.Equal({"I10"}, bnos(card, "KRON_BETEGSEGEK"))
+            Assert.Equal({"J4590"}, bnos(card, "KOR_BETEGSEGEK"))
         Finally
             CloseAll(md.MainMenu)
         End Try
@@ -731,10 +743,11 @@ Public Class MDAdminCardTests
             Dim p = sheet.FindPanel("ONKOCYT")
             Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
             Assert.Contains("AZON=""1""", App.DBConn.GetDataXML(sheet.RecID, "OnkoCyt"))
-            Assert.Equal(1, CType(p.GetControl("_ONKOCYT"), ListView).Items.Count)
-            ' The patient's master card lists the request.
+            ' The sheet's list and the patient's master card list the request with its smear number.
+            Dim kenet = $"12345/{Today.Year}/1"
+            Assert.Equal({kenet}, CType(p.GetControl("_ONKOCYT"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text))
             Dim onko = CType(CardFor(md, "Btn02", "Torzskarton").FindPanel("ONKOCYTOLOGIA").GetControl("_ONKOCYT"), ListView)
-            Assert.Equal({"1"}, onko.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
+            Assert.Equal({"1" & kenet}, onko.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text & i.SubItems(3).Text))
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
             ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).

@@ -127,7 +127,7 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' The patient's oncocytology samples (the 'OnkoCyt' records kept under the patient's
         ''' sheets) for the "_ONKOCYT" list. Columns: ID (the record), Dátum (MINTA, the day of
-        ''' sampling, else the day it was recorded), Azonosító (AZON), Kenetszám (KENETSZ),
+        ''' sampling, else the day it was recorded), Azonosító (AZON), Kenetszám (ORVOS/year of MINTA/AZON),
         ''' Eszköz (ESZKOZ), Orvos (ORVOS), Sheet (the sheet's ID).
         ''' </summary>
         ''' <param name="root">The patient's root ID.</param>
@@ -143,7 +143,7 @@ Namespace telroZo.Nucleus
                 Dim x = AsString(r("XML"))
                 Dim datum = DotDate(XmlAttr(x, "MINTA"))
                 If datum = "" Then datum = DayText(r("Created"))
-                dt.Rows.Add(CStr(r("ID")), datum, XmlAttr(x, "AZON"), XmlAttr(x, "KENETSZ"), XmlAttr(x, "ESZKOZ"), XmlAttr(x, "ORVOS"), AsString(r("Root")))
+                dt.Rows.Add(CStr(r("ID")), datum, XmlAttr(x, "AZON"), If(XmlAttr(x, "AZON") = "", "", $"{XmlAttr(x, "ORVOS")}/{Left(XmlAttr(x, "MINTA"), 4)}/{XmlAttr(x, "AZON")}"), XmlAttr(x, "ESZKOZ"), XmlAttr(x, "ORVOS"), AsString(r("Root")))
             Next
             Return dt
         End Function

@@ -326,13 +326,28 @@ Public Class MDAdminCardTests
             Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
                 Dim lap = EarlierSheet(root)
-                Dim master = CardFor(md, "Btn02", "Torzskarton")
-                Turn(master.FindPanel("MEGJELENESEK"))
-                Dim table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
-                table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
+                Dim table As Controls.nedTableView = Nothing
+                Dim reopen = Sub()
+                                 Application.OpenForms.OfType(Of nedForm)().SingleOrDefault(Function(f) f.ResourceName = "Torzskarton")?.Close()
+                                 Dim master = CardFor(md, "Btn02", "Torzskarton")
+                                 Turn(master.FindPanel("MEGJELENESEK"))
+                                 table = CType(master.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView)
+                                 table.TableControl.Items.Cast(Of ListViewItem)().Single().Selected = True
+                             End Sub
+                Dim mark = Function() CType(table.SelectedRecord, Global.telroZo.Nucleus.Common.DataModel.EESZTRec).EESZT.Value.ToString()
+                reopen()
                 TableTool(table, "eKatalógus bejegyzés (újra)küldése")
                 Assert.True(Dialogs.WaitFor(Function() EESZTService.EESZTTask("KS", lap, True)))
                 Assert.Equal("261201001", s.Submissions.Single(Function(t) t.@Type = "KS").Element("Record").@NAPLOSORSZAM)
+                ' A deleted entry loses its mark, on the open and the reopened card, and is catalogued again.
+                reopen()
+                Assert.Equal("X", mark())
+                TableTool(table, "eKatalógus bejegyzés törlése")
+                Assert.True(Dialogs.WaitFor(Function() mark() = ""))
+                reopen()
+                Assert.Equal("", mark())
+                TableTool(table, "eKatalógus bejegyzés (újra)küldése")
+                Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM EESZTTasks WHERE TaskType='KS' AND Status=1 AND RefID={lap}")) = 2))
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -22,10 +22,12 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' The EESZT mark of a record from the state of its tasks (EESZTTasks.Status of the task
         ''' of kind <paramref name="taskType"/> on <paramref name="refId"/>, or on the ids the
         ''' subquery <paramref name="refIn"/> gives): "X" sent, "!" failed, <paramref name="waiting"/>
-        ''' while queued and <paramref name="none"/> when there is no task.
+        ''' while queued and <paramref name="none"/> when there is no task. An eKatalógus entry ("KS")
+        ''' counts from its last deletion ("KD") on.
         ''' </summary>
         Friend Function EESZTMark(taskType As String, refId As Long, none As String, waiting As String, Optional refIn As String = Nothing) As String
-            Dim st = Db.RunSqlToList("SELECT Status FROM EESZTTasks WHERE TaskType=@Type AND RefID" & If(refIn Is Nothing, "=@Ref", " IN (" & refIn & ")"),
+            Dim st = Db.RunSqlToList("SELECT Status FROM EESZTTasks WHERE TaskType=@Type AND RefID" & If(refIn Is Nothing, "=@Ref", " IN (" & refIn & ")") &
+                                     If(taskType = "KS", Global.telroZo.Nucleus.EESZT.EESZTService.SinceKatDelete, ""),
                                      "@Type", taskType, "@Ref", refId)
             If st Is Nothing OrElse st.Count = 0 Then Return none
             If st.Contains("1") Then Return "X"

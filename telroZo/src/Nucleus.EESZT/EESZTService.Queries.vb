@@ -193,6 +193,9 @@ Namespace telroZo.Nucleus.EESZT
 
         Private Sub ShowResult(target As Object, args As EESZTTaskEventArgs, html As String)
             Dim text = If(args.Result < 0, "Hiba: ", "") & args.Message
+            ' A deleted eKatalógus entry ("KD") is sent no more: its row loses the mark.
+            Dim row = If(args.TaskType = "KD" AndAlso args.Result = 1, TryCast(TryCast(target, Global.telroZo.Common.nedForms.Controls.nedTableView)?.FindRecord(args.RefId), EESZTRec), Nothing)
+            If row IsNot Nothing Then row.EESZT = New Global.telroZo.Common.Models.FieldView("") : CType(target, Global.telroZo.Common.nedForms.Controls.nedTableView).RefreshTableRow(row)
             If TypeOf target Is WebBrowser Then
                 CType(target, WebBrowser).DocumentText = If(html, "<html><body><p>" & Net.WebUtility.HtmlEncode(text) & "</p></body></html>")
             ElseIf TypeOf target Is ListViewItem Then

@@ -206,13 +206,17 @@ Namespace telroZo.Nucleus.EESZT
                                        "@Type", taskType, "@Ref", id, "@Img", imgid, "@Praxis", praxis, "@Now", Date.Now)
         End Function
 
+        ''' <summary>The condition that an eKatalógus entry's task came after its last deletion ("KD").</summary>
+        Friend Const SinceKatDelete = " AND ID>(SELECT COALESCE(MAX(ID), 0) FROM EESZTTasks WHERE TaskType='KD' AND Status=1 AND RefID=@Ref)"
+
         ''' <summary>
         ''' True when a task of that kind exists for the record; with <paramref name="done"/> only
-        ''' when it was sent successfully.
+        ''' when it was sent successfully. An eKatalógus entry's sending and closing ("KS", "KE") count
+        ''' from its last deletion ("KD") on.
         ''' </summary>
         Public Shared Function EESZTTask(taskType As String, id As Long, done As Boolean) As Boolean
             Dim n = NucleusApplication.NucleusApp.DBConn.DBClient.RunParametricScalar(
-                "SELECT COUNT(*) FROM EESZTTasks WHERE TaskType=@Type AND RefID=@Ref" & If(done, " AND Status=1", ""), "@Type", taskType, "@Ref", id)
+                "SELECT COUNT(*) FROM EESZTTasks WHERE TaskType=@Type AND RefID=@Ref" & If(done, " AND Status=1", "") & If(taskType = "KS" OrElse taskType = "KE", SinceKatDelete, ""), "@Type", taskType, "@Ref", id)
             Return n IsNot Nothing AndAlso Not IsDBNull(n) AndAlso CInt(n) > 0
         End Function
 

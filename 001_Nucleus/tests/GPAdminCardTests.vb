@@ -35,6 +35,8 @@ Public Class GPAdminCardTests
                        End Sub)
         Click(gp.MainMenu, "Btn02")
         card = Application.OpenForms.OfType(Of nedForm)().Single()
+        ' The let-go card shows the leave the export wrote.
+        Assert.Equal({Today.ToString("yyyy.MM.dd"), "1"}, {card.GetControlValue("REGISZTER", "KIJELENT_IDO"), card.FindPanel("REGISZTER").GetComboValue("KIJELENT_JC")})
         Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
         Assert.StartsWith(Today.ToString("yyyy.MM.dd"), visit.SubItems(0).Text)
         Assert.Equal({"0 - Betegség", "I10H0 - Magas vérnyomás"}, {visit.SubItems(2).Text, visit.SubItems(3).Text})

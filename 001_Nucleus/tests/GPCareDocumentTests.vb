@@ -183,6 +183,21 @@ Public Class GPCareDocumentTests
         Assert.Equal({"4 - Konzílium|Semmelweis Egyetem,  Kardiológia", "2 - Képalkotó diagnosztika|Semmelweis Egyetem,  Szemészet"},
                      list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text & "|" & i.SubItems(2).Text))
         sheet.Close()
+        ' GP 43: the month's B300 report gives the referral sent by patient transport its line, the means' code (3) at its end.
+        App.SzolgaltatoAdatok.Azonosito = "012345678"
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+        IO.Directory.CreateDirectory(folder)
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
+                           CType(f.Controls.Find("B300JEL", True).Single(), CheckBox).Checked = True
+                           f.Controls.Find("B300TOLEV", True).Single().Text = Today.ToString("yyyy")
+                           f.Controls.Find("B300TOLHO", True).Single().Text = Today.ToString("MM")
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Btn0108")
+        Dim lines = IO.File.ReadAllLines(IO.Directory.GetFiles(folder, "N3*").Single(), System.Text.Encoding.GetEncoding(852))
+        Assert.Equal({"01000001130"}, lines.Where(Function(l) l.StartsWith("B_302")).Select(Function(l) l.Substring(l.Length - 11)))
+        Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
     End Sub
 
     <Fact>

@@ -268,7 +268,7 @@ Public Class UGYSheetTests
         Assert.Contains("1-0-1", xml)
         Assert.Contains("Gyógyszer felírás: A recept tartalma elmentésre került.", Dialogs.Messages)
         Dim table = CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView)
-        Assert.Equal(1, table.TableControl.Items.Count)
+        Assert.Equal("Algopyrin 500 mg tabletta", table.TableControl.Items.Cast(Of ListViewItem)().Single().Text)
         ' A second drug, not printed yet, is deleted ("Recept törlése").
         Drug("223456789", "Rubophen 500 mg tabletta")
         Prescribe(f, "223456789")

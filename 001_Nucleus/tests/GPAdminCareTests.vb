@@ -162,7 +162,7 @@ Public Class GPAdminCareTests
         Press(sheet, "BtnSave")
         Dim prescribe = Sub()
                             Dialogs.Answer(Sub(f)
-                                               For Each fld In {("TTT", "100000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
+                                               For Each fld In {("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
                                                    f.Controls(fld.Item1).Text = fld.Item2
                                                Next
                                                f.BeginInvoke(Sub() PressCaption(f, "Mentés"))

@@ -57,7 +57,7 @@ Public Class GPAdminNetTests
             Dim sheet = SheetFor(gp, "Btn03")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")
-            For Each drug In {("100000011", "ALGOPYRIN 500 MG TABLETTA"), ("200000011", "NO-SPA 40 MG TABLETTA")}
+            For Each drug In {("200000011", "ALGOPYRIN 500 MG TABLETTA"), ("200000035", "NO-SPA 40 MG TABLETTA")}
                 Dialogs.Answer(Sub(f)
                                    For Each fld In {("TTT", drug.Item1), ("GYOGYSZER_NEV", drug.Item2), ("MENNYISEG", "1 doboz"), ("DOZIS", "1x1")}
                                        f.Controls(fld.Item1).Text = fld.Item2

@@ -31,7 +31,7 @@ Public Class MDAdminTests
         Dialogs.Reset()
         Dim source = OtherDatabase()
         Dim root = NewPatient("Minta", "Mária", "111 111 110", "1950.01.01")
-        App.DBConn.RunSqlAddRecord("Recept", 1, "100000011", root, root, "2|x|2|1x1|1|I10|40")
+        App.DBConn.RunSqlAddRecord("Recept", 1, "200000011", root, root, "2|x|2|1x1|1|I10|40")
         Dim md = BeginMD()
         Try
             TakeOverUpdates("Nucleus.MD.update.xml")                  ' the drug database the update site ships

@@ -75,10 +75,20 @@ Public Class MDCareDocumentTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
-            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
-            ' A permanent prescription of the patient, as the sheet's prescribing stores it.
-            Dim rx = App.DBConn.RunSqlAddRecord("Recept", 1, "200012345", root, 0, "<Record GYOGYSZER_NEV=""Algopyrin 500 mg tabletta"" DOZIS=""2x1"" />")
-            App.DBConn.RunSqlCmd($"INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES ({rx}, {root}, 0, 'A', 0)")
+            TakeOverUpdates("Nucleus.MD.update.xml")                  ' the drug database the update site ships
+            Dim root As Long
+            Dim sheet = NewCard(md, "Btn0301", "VizsgalatiLap", root)
+            Press(sheet, "BtnSave")
+            ' A permanent drug of the shipped drug database, prescribed on the sheet.
+            Dim ttt = CStr(App.DBConn.RunScalarQry("SELECT OEP_TTT FROM GYOGYSZ WHERE OEP_NEV LIKE 'TRITACE%'"))
+            Dialogs.Answer(Sub(f)
+                               For Each v In {("TTT", ttt), ("GYOGYSZER_NEV", "TRITACE 5 MG TABLETTA"), ("MENNYISEG", "1"), ("DOZIS", "2x1")}
+                                   f.Controls(v.Item1).Text = v.Item2
+                               Next
+                               PressCaption(f, "Mentés")
+                           End Sub)
+            Press(sheet, "_UJALL")
+            sheet.Close()
             Template("Gyógyszer kiviteli igazolás")
             Choose("Minta")
             Dialogs.Answer(Sub(f)
@@ -92,7 +102,7 @@ Public Class MDCareDocumentTests
             Dim text = report.GetReportElement("TEXT").Text
             Assert.Contains("Név: Minta Mária  Születési idő: 1950.01.01  TAJ szám: 111 111 110", text)
             Assert.Contains("Igazolás száma: IG-2024/7", text)
-            Assert.Contains("Gyógyszer: Algopyrin 500 mg tabletta", text, StringComparison.Ordinal)
+            Assert.Contains("Gyógyszer: TRITACE 5 MG TABLETTA", text, StringComparison.Ordinal)
             Assert.Contains("Adagolás: 2x1", text)
         Finally
             CloseAll(md.MainMenu)

@@ -213,7 +213,48 @@ Partial Public Class NucleusGP
             ' adding duplicates.
             NucleusApp.DBConn.RunSqlCmd("INSERT INTO EVNT (PID,EVG,EVT,DTM,REF,[KEY],CMT,STA,Prx) SELECT Root,'IN','L',RecordKey,ID,[IND],'',0,0 FROM (SELECT ID,[Root],[RecordKey],CASE WHEN XML Like '%Creatinin%' Then 'KR,' Else '' END + CASE WHEN XML Like '%Koleszterin%' Or XML Like '%LDH%' Or XML Like '%LDL%' Then 'LI,' Else '' END + CASE WHEN XML Like '%Húgysav%' Then 'HU,' Else '' END + CASE WHEN XML Like '%HgbA1c%' Then 'A1,' Else '' END + CASE WHEN XML Like '%Albumin%' Then 'MA,' Else '' END [IND] FROM Data WHERE RecordType='Labor' AND RecordKey>'2022.01.01') T WHERE IND<>'' AND ID NOT IN (SELECT REF from EVNT WHERE EVG='IN' AND EVT='L')")
         End If
+        UpdateIndikacio()
         NucleusApp.DBConn.SetConfig("MaintLevel", 5)
+    End Sub
+
+    ''' <summary>
+    ''' Fills TAJ.Indikacio: two bits an indicator in the order of the indicators window's columns,
+    ''' 1 the patient is in the target group (age, sex, chronic diseases), 3 the indicator is done
+    ''' too (the year's indicator events, for mammography and anaemia two years', vaccinations,
+    ''' complex screenings, visits). Where nothing recorded tells it done, only the group is marked.
+    ''' </summary>
+    Private Sub UpdateIndikacio()
+        Dim Db = NucleusApp.DBConn.DBClient
+        Dim Tbl = Db.RunSqlToTable("SELECT T.ID, D.Root, D.XML FROM TAJ T INNER JOIN Data D ON T.Root=D.Root AND D.RecordType='SzemAdatok'")
+        If Tbl Is Nothing Then Return
+        For Each Rec As DataRow In Tbl.Rows
+            Dim Root = CLng(Rec(1)), X = CStr(Rec(2))
+            Dim Ho = DataModel.Person.CalcEletkor(XmlFunctions.GetXMLAttribute(X, "SZUL_IDO"), DataModel.DateIntervals.Months), Ev = Ho \ 12
+            Dim No = XmlFunctions.GetXMLAttribute(X, "NEM").StartsWith("2")
+            Dim Bno = "," & String.Join(",", Db.RunSqlToList("SELECT BNO FROM DIAG WHERE PID=@P AND DGT='K'", "@P", Root))
+            Dim Van = Function(k As String) k.Split(","c).Any(Function(b) Bno.Contains("," & b))
+            Dim Ev1 = String.Concat(Db.RunSqlToList("SELECT [KEY] FROM EVNT WHERE PID=@P AND EVG='IN' AND DTM>DATEADD(yyyy,-1,GETDATE())", "@P", Root))
+            Dim Ev2 = String.Concat(Db.RunSqlToList("SELECT [KEY] FROM EVNT WHERE PID=@P AND EVG='IN' AND DTM>DATEADD(yyyy,-2,GETDATE())", "@P", Root))
+            Dim Olt = String.Join(",", Db.RunSqlToList("SELECT [XML] FROM XMLSD WHERE PID=@P AND XTY='OL'", "@P", Root).
+                Where(Function(o) DataModel.Person.CalcEletkor(XmlFunctions.GetXMLAttribute(o, "DATUM"), DataModel.DateIntervals.Months) < 12).
+                Select(Function(o) XmlFunctions.GetXMLAttribute(o, "Oltóanyag"))).ToLower
+            Dim Lapok = Db.RunSqlToList("SELECT [Type] FROM Kartonok WHERE Root=@P AND DateOpen>=@D", "@P", Root, "@D", Date.Today.AddYears(-1).ToString("yyyyMMdd"))
+            Dim Cel(), Kesz() As Boolean
+            If NucleusApp.IsChildPraxis Then
+                Dim Men = {"men", "bexsero", "neisvac", "trumenba"}.Any(Function(m) Olt.Contains(m)), Tul = Van("E65,E66,E67,E68")
+                Cel = {Ho >= 2 AndAlso Ho <= 11, Ho >= 12 AndAlso Ho <= 24, Ho < 36, Ho < 6, Ev < 6, No AndAlso Ev >= 10 AndAlso Ev <= 18, Ev = 5, Tul, Tul}
+                Kesz = {Men, Men, False, False, False, Ev2.Contains("AN,"), False, Ev1.Contains("LI,"), Lapok.LongCount(Function(t) t = "VizsgalatiLap") >= 4}
+            Else
+                Dim Hyp = Van("I10,I11,I12,I13,I15"), Dm = Van("E10,E11,E12,E13,E14")
+                Cel = {Ev >= 60, No AndAlso Ev >= 45 AndAlso Ev <= 65, Ev >= 65, False, False, Hyp, Hyp OrElse Dm, Hyp OrElse Dm, Van("I21,I22,Z951,Z955"), Dm, Dm}
+                Kesz = {Olt.Contains("flu") OrElse Olt.Contains("grip"), Ev2.Contains("MM,"), Lapok.Contains("SZURES1"), False, False, Ev1.Contains("KR,"), Ev1.Contains("LI,"), Ev1.Contains("HU,"), False, Ev1.Contains("A1,"), Ev1.Contains("MA,")}
+            End If
+            Dim Ind As Integer = 0
+            For I As Integer = 0 To Cel.Length - 1
+                If Cel(I) Then Ind += If(Kesz(I), 3, 1) << (2 * I)
+            Next
+            Db.RunParametricSql("UPDATE TAJ SET Indikacio=@I WHERE ID=@ID", "@I", Ind, "@ID", Rec(0))
+        Next
     End Sub
 
 End Class

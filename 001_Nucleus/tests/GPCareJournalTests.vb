@@ -8,21 +8,33 @@ Public Class GPCareJournalTests
     Public Sub GP12_Indicators_ShowEachPatientsIndicators()
         Dialogs.Reset()
         Dim gp = BeginGP()
-        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
-        NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
-        ' NEAK's indicator bits of the patients (two bits each: 3 done, 1 or 2 due).
-        App.DBConn.RunSqlCmd("UPDATE TAJ SET Indikacio=3 WHERE TAJ='111 111 110'")
-        App.DBConn.RunSqlCmd("UPDATE TAJ SET Indikacio=4 WHERE TAJ='333 333 330'")
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        card.Close()
+        NewPatient(gp, "Teszt", "Tamás", "1980.02.02", "1 - Férfi", "333 333 330").Close()
+        App.DBConn.DBClient.RunParametricSql("INSERT INTO DIAG (PID, DGT, BNO, BNT, DTM, RCR, RCH) VALUES (@P, 'K', 'E1190', 'Diabetes', '2020.01.01', @Now, @Now)", "@P", card.ExtraID, "@Now", Date.Now)
+        ' Labs loaded after the start, then the start's refresh: the diabetic's HgbA1c is done; Tamás is in no target group.
+        Dim file = Path.Combine(App.AppDataFolder, "leletek.txt")
+        IO.File.WriteAllLines(file, {$"111111110;{Today:yyyy.MM.dd};HgbA1c;6.1;%", $"333333330;{Today:yyyy.MM.dd};Húgysav;300;umol/l"})
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                PressCaption(f, "Leletfájlok betöltése...")
+                                                f.Close()
+                                            End Sub))
+        Dialogs.Answer(Sub(f) PickFile(f, file))
+        Click(gp.MainMenu, "FONIX")
+        Run(gp, "Maintenance2")
         Dim rows As New List(Of String)
         Dialogs.Answer(Sub(f)
                            Activate(f)
                            For Each it As ListViewItem In CType(f.Controls.Find("IndikatorList", True).Single(), ListView).Items
-                               rows.Add(String.Join("|", it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(4).Select(Function(s) s.Text)))
+                               rows.Add(String.Join("|", it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))
                            Next
                            f.Close()
                        End Sub)
         Click(gp.MainMenu, "Btn0106")
-        Assert.Equal({"Minta Mária (1950.01.01)|111 111 110|+|", "Teszt Tamás (1960.02.02)|333 333 330||!"}, rows)
+        ' Influenza, mammography, CV, (two hidden), creatinine, lipid, uric acid, ischaemia, HgbA1c, microalbumin.
+        Assert.Equal({"Minta Mária (1950.01.01)|111 111 110|!||!||||!|!||+|!"}, rows)
+        Dim hdr = SheetFor(gp, "Btn03").FindPanel("VLapHDR")
+        Assert.Equal({Drawing.Color.Red, Drawing.Color.Green}, {hdr.GetControl("IN01").BackColor, hdr.GetControl("IN10").BackColor})
     End Sub
 
     <Fact>

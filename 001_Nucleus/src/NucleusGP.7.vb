@@ -295,8 +295,8 @@ Partial Public Class NucleusGP
         CheckDBVer()
 
         ' An empty MaintLevel counts as 0, and a non-numeric value makes CDbl throw. Below 4,
-        ' both maintenance steps run, Maintenance1 first. From 4 up to below 5, only
-        ' Maintenance2 runs. At 5 or above, neither runs.
+        ' Maintenance1 runs first. Maintenance2, the indicator refresh, runs at every start, so
+        ' that results recorded since the last start count.
         Dim MaintLevelStr As String = NucleusApp.DBConn.GetConfig("MaintLevel")
         If MaintLevelStr.Length = 0 Then MaintLevelStr = "0"
         Dim MaintLevel As Double = CDbl(MaintLevelStr)
@@ -305,9 +305,9 @@ Partial Public Class NucleusGP
                 If Not CB.IsDisposed Then CB.SetProgress("Adakarbantartások ...")
                 Maintenance1()
             End If
-            If Not CB.IsDisposed Then CB.SetProgress("Indikátorok frissítése ...")
-            Maintenance2()
         End If
+        If Not CB.IsDisposed Then CB.SetProgress("Indikátorok frissítése ...")
+        Maintenance2()
 
         Dim Creds As Tuple(Of String, String) = NucleusApplication.Security.GetCredentials("OJOTE", NucleusApp.LoggedInUser.Praxis)
         OJOTEUser = Creds.Item1 : OJOTEPwd = Creds.Item2

@@ -228,7 +228,7 @@ Partial Public Class NucleusGP
         Dim Tbl = Db.RunSqlToTable("SELECT T.ID, D.Root, D.XML FROM TAJ T INNER JOIN Data D ON T.Root=D.Root AND D.RecordType='SzemAdatok'")
         If Tbl Is Nothing Then Return
         For Each Rec As DataRow In Tbl.Rows
-            Dim Root = CLng(Rec(1)), X = CStr(Rec(2))
+            Dim Root = CLng(Rec(1)), X = Rec(2).ToString
             Dim Ho = DataModel.Person.CalcEletkor(XmlFunctions.GetXMLAttribute(X, "SZUL_IDO"), DataModel.DateIntervals.Months), Ev = Ho \ 12
             Dim No = XmlFunctions.GetXMLAttribute(X, "NEM").StartsWith("2")
             Dim Bno = "," & String.Join(",", Db.RunSqlToList("SELECT BNO FROM DIAG WHERE PID=@P AND DGT='K'", "@P", Root))

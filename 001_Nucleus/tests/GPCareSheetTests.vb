@@ -42,6 +42,7 @@ Public Class GPCareSheetTests
         Press(sheet, "BtnPrint")                                      ' the screening sheet (PKSZ)
         Dim printed = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains($"napja: {day} 10:00", PlainText(printed.Rtf))
+        Assert.Contains($"Naplósorszám: 0{Today.AddDays(-20):MMdd}1001", PlainText(printed.Rtf))   ' the log number of the screening's day
         printed.Close()
         ' The ticked questionnaires open for the patient (OpenPKForms).
         Dim before = Application.OpenForms.OfType(Of RTFDocument)().Count()
@@ -91,7 +92,8 @@ Public Class GPCareSheetTests
         Assert.Equal("Recept kérés", App.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE RecordType='ERendeles'"))
         Press(sheet, "BtnPrint")                                      ' the note as a document (ERendeles)
         Dim doc = Application.OpenForms.OfType(Of nedReportForm)().Last()
-        PrintedPdf(PrintOut(doc), "Recept kérés", "Telefonon kérte a vérnyomásgyógyszerét.")
+        PrintedPdf(PrintOut(doc), "Recept kérés", "Telefonon kérte a vérnyomásgyógyszerét.", $"naplósorszám: 0{Today:MMdd}1001",
+                   $"A találkozó ideje: {Today:yyyy.MM.dd} {sheet.GetControlValue("ERENDELES", "_TIME")}")
         doc.Close()
         sheet.Close()
         ' The same day the menu item offers today's note again: Yes reopens it.
@@ -113,6 +115,10 @@ Public Class GPCareSheetTests
         sheet.SetControlValue("NOVERNAPLO", "IDOTART", "10")
         Press(sheet, "BtnSave")
         Assert.Equal("K - Kezelés (kötözés, injekció, vérvétel)", XmlFunctions.GetXMLAttribute(CardXml(root, "Nővérnapló"), "ELL_TIP"))
+        Press(sheet, "BtnPrint")                                      ' the care sheet (VLAP2) with the entry's time
+        Dim printed = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains($"{Today:yyyy.MM.dd} {sheet.GetControlValue("NOVERNAPLO", "_TIME")}", PlainText(printed.Rtf))
+        printed.Close()
         ' The diary of the entries from the period the user picks.
         Dialogs.Answer(Sub(f) f.DialogResult = DialogResult.OK)
         Press(sheet, "_BT1")
@@ -131,11 +137,18 @@ Public Class GPCareSheetTests
         Dim first = Today.AddDays(1 - Today.Day).ToString("yyyy.MM.dd")
         Dialogs.Answer(Sub(f)
                            f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("DATUM", first)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("IDOPONT", "11:20")
                            PressCaption(f, "OK")
                        End Sub)
         Press(sheet, "_BT2")
         Assert.Equal(Today.AddDays(1 - Today.Day).ToString("yyyyMMdd"), App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE RecordID={sheet.RecID}"))
         sheet.Close()
+        ' The master card lists the entry at the day and time it was written down for.
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
+        Click(gp.MainMenu, "Btn02")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        Assert.Contains($"{first} 11:20", CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView).TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        card.Close()
         ' The month's nurse report counts the entries by their types' letters.
         Dim monthly = ""
         Dialogs.Answer(Sub(f)

@@ -67,14 +67,14 @@ Namespace telroZo.Nucleus.Common.DataModel
 
         ''' <summary>
         ''' Sets the creation time of the record and of the records under it (Root = the record: a
-        ''' sheet's panels, e.g. a screening's tests) ("yyyy.MM.dd HH:mm", a date, or any date text);
+        ''' sheet's panels, e.g. a screening's tests) ("yyyy.MM.dd HH:mm", "yyyyMMdd HH:mm", a date, or any date text);
         ''' False when it is not a date.
         ''' </summary>
         Public Shared Function UpdateCrea(id As Long, created As Object) As Boolean
             Dim d As Date
             If TypeOf created Is Date Then
                 d = CDate(created)
-            ElseIf Not Date.TryParseExact(CStr(created).Trim(), {"yyyy.MM.dd HH:mm", "yyyy.MM.dd HH:mm:ss", "yyyy.MM.dd"}, CultureInfo.InvariantCulture, DateTimeStyles.None, d) AndAlso
+            ElseIf Not Date.TryParseExact(CStr(created).Trim(), {"yyyy.MM.dd HH:mm", "yyyy.MM.dd HH:mm:ss", "yyyy.MM.dd", "yyyyMMdd HH:mm"}, CultureInfo.InvariantCulture, DateTimeStyles.None, d) AndAlso
                    Not Date.TryParse(CStr(created), d) Then
                 Return False
             End If

@@ -638,7 +638,8 @@ Namespace telroZo.Nucleus
         ''' (series REGISZTERSZAM, five digits) into REGISZTERSZAM. BETEGFORGNAPLO: the next log
         ''' number of the day (series yyyyMMdd: the volume number, MMdd, the workplace code and a
         ''' three-digit counter) into NAPLOSORSZAM, the time into _TIME, the day and time after the
-        ''' window's title, and the button _BT2 hidden. Other panels need no number. True on
+        ''' window's title, and the button _BT2 hidden; ERENDELES the same; SZURNAPLO the number only
+        ''' (of its SZURDAT); NOVERNAPLO all but the number. Other panels need no number. True on
         ''' success or when no number is needed; False (after a message) when none could be made.
         ''' </summary>
         ''' <param name="oPanel">The panel being saved.</param>
@@ -671,15 +672,21 @@ Namespace telroZo.Nucleus
                     End If
                     sorszam = Right("00000" & n, 5)
                     SetChildText(oPanel, "REGISZTERSZAM", sorszam)
-                Case "BETEGFORGNAPLO"
-                    Dim key = idopont.ToString("yyyyMMdd")
-                    Dim n = DBConn.GetNewSerieNum(key)
-                    If n <= 0 Then
-                        If uzenet Then ShowWarrning("Naplósorszám generálási hiba", "A naplósorszám generálása nem sikerült. Az adatok elmentése nem folytatható!", oPanel.FindForm())
-                        Return False
+                Case "BETEGFORGNAPLO", "ERENDELES", "SZURNAPLO", "NOVERNAPLO"
+                    sorszam = ""
+                    If oPanel.Name <> "NOVERNAPLO" Then
+                        Dim nap As Date
+                        If oPanel.Name <> "SZURNAPLO" OrElse Not TryParseDate(oPanel.GetControlValue("SZURDAT"), nap) Then nap = idopont
+                        Dim key = nap.ToString("yyyyMMdd")
+                        Dim n = DBConn.GetNewSerieNum(key)
+                        If n <= 0 Then
+                            If uzenet Then ShowWarrning("Naplósorszám generálási hiba", "A naplósorszám generálása nem sikerült. Az adatok elmentése nem folytatható!", oPanel.FindForm())
+                            Return False
+                        End If
+                        sorszam = NaploSorszam(key, n)
+                        SetChildText(oPanel, "NAPLOSORSZAM", sorszam)
                     End If
-                    sorszam = NaploSorszam(key, n)
-                    SetChildText(oPanel, "NAPLOSORSZAM", sorszam)
+                    If oPanel.Name = "SZURNAPLO" Then Return True
                     SetChildText(oPanel, "_TIME", idopont.ToString("HH:mm"))
                     Dim f = oPanel.FindForm()
                     If f IsNot Nothing Then f.Text &= " : " & idopont.ToString("yyyy.MM.dd HH:mm")

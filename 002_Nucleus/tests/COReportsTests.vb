@@ -19,7 +19,8 @@ Public Class COReportsTests
         Click(md.MainMenu, "TAJELL_PWD")
         ' No OENO codes of the CT/MR report (INDEX 31) ship, none being at hand from a public source: the test enters one.
         App.DBConn.RunSqlCmd("INSERT INTO OENO (OENO_KOD, OENO_NEV, [INDEX], JEL) VALUES ('34000', 'CT vizsgálat', '31', '')")
-        Patient("Kiss", "Anna", "1960.01.01", "2 - Nő", "111 111 110")
+        ' A Hungarian patient registered on the new-patient card (citizenship HUN by default) and an EU insured.
+        Register(md, "Kiss", "Anna", "1960.01.01", "2 - Nő", "111 111 110")
         Patient("Müller", "Hans", "1970.05.06", "1 - Férfi", "000 000 000")
         ' The EU insured's card is recorded from his master card's e-card button, its country chosen from those offered.
         Choose("Müller")
@@ -82,6 +83,7 @@ Public Class COReportsTests
         Dim ct = IO.File.ReadAllLines(ctFile, Text.Encoding.GetEncoding(852))
         Assert.Equal(2, ct.Count(Function(l) l.Contains("34000")))
         Assert.Contains(ct, Function(l) l.Contains("E34000") AndAlso l.Contains("123456789") AndAlso l.Contains("DEU"))
+        Assert.Contains(ct, Function(l) l.Contains("134000") AndAlso l.Contains("111111110") AndAlso l.Contains("HUN"))
         Assert.Matches("EUCARD.*123456789.*Müller.*DE", IO.File.ReadAllLines(euFile, Text.Encoding.GetEncoding(852)).Single())
         ' Each report's cover sheet is shown to be printed.
         Dim covers = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().ToDictionary(Function(f) f.Title, Function(f) f.GetReportElement("TEXT1").Text)

@@ -718,7 +718,7 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
-    Public Sub MD62_CytologyOnSheets_TheRequestGetsItsSampleNumberAndDocument()
+    Public Sub MD62_MD18_CytologyOnSheets_TheRequestGetsItsSampleNumberAndDocumentAndTheLogPrintsItsData()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -727,6 +727,7 @@ Public Class MDAdminCardTests
             Dim sheet = NewSheet(md, root)
             Press(sheet, "BtnSave")
             Turn(sheet.FindPanel("ONKOCYT"))
+            sheet.FindPanel("ONKOCYT").SetControlValue("UTMENS", "2026.11.20")
             Press(sheet, "_BT1")
             Dim p = sheet.FindPanel("ONKOCYT")
             Assert.Equal({"1", Today.ToString("yyyy.MM.dd"), "12345"}, {p.GetControlValue("AZON"), p.GetControlValue("MINTA"), p.GetControlValue("ORVOS")})
@@ -737,6 +738,12 @@ Public Class MDAdminCardTests
             Assert.Equal({"1"}, onko.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
             Assert.Contains("Név: Minta Mária", Box(doc).Text)
+            ' The request's data typed into its fields (a mark as X), printed with the sample's last menstruation.
+            For Each v In {("Partus:", "2"), ("Terhes (X):", "X"), ("Fogamzásgátlás (X):", "X"), ("IUD (X):", "X")}
+                Box(doc).Select(Box(doc).Text.IndexOf(v.Item1) + v.Item1.Length + 1, 0)
+                Box(doc).SelectedText = v.Item2
+            Next
+            PrintedPdf(PrintOut(doc), "Utolsó menstruáció: 2026.11.20", "Partus: 2")
             ' The oncocytology log prints the request in the Szalay list (szalai.tx) and the narrowed list (cytonarrow.tx).
             CType(Field(doc, "_save"), ToolStripButton).PerformClick()
             Click(md.MainMenu, "Btn0106")
@@ -747,6 +754,10 @@ Public Class MDAdminCardTests
                 CType(Field(log, "_view"), ComboBox).SelectedItem = view
                 Find(Of Button)(log, "BtnPrint").PerformClick()
                 Assert.Contains("Minta Mária", Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text)
+            Next
+            Dim narrowed = Box(Application.OpenForms.OfType(Of RTFDocument)().Last()).Text
+            For Each t In {"Utolsó menses: 2026.11.20", "Partus: 2", "Terhes: Igen", "Fogamzásgátlás: Igen: IUD"}
+                Assert.Contains(t, narrowed)
             Next
         Finally
             CloseAll(md.MainMenu)

@@ -155,7 +155,7 @@ Public Class MDCareCardTests
     End Sub
 
     <Fact>
-    Public Sub MD05_ComplexScreening_SavesTheScreeningWithItsSummary()
+    Public Sub MD05_ComplexScreening_SavesTheScreeningWithItsSummaryAndCTFinding()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -165,14 +165,21 @@ Public Class MDCareCardTests
             card.FindPanel("SZURNAPLO").SetControlValue("SZURTIME", "09:30")
             card.FindPanel("SUMMARY").SetControlValue("SUMMARY", "Eltérés nem látható")
             card.FindPanel("SUMMARY").SetControlValue("VELEMENYEZO", "Dr. Tóth Éva")
+            card.FindPanel("CT").SetControlValue("CTLELET", "Mellkasban kóros eltérés nincs")
+            CType(card.FindPanel("CT").GetControl("CTDIAG"), ListView).Items.Add(New ListViewItem({"J189", "Pneumonia"}))
+            card.FindPanel("CT").SetControlValue("LELETEZO", "Dr. Kiss Ádám")
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
             Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
             Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
+            Assert.Contains("Dr. Kiss Ádám", App.DBConn.GetDataXML(card.RecID, "CTLelet"))
             Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone
             Press(card, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám: 002000001",
                        "Összegzés: Eltérés nem látható", "orvos: Dr. Tóth Éva")
+            Dialogs.Answer(Sub(f) Press(f, "OPT1"))                  ' the CT finding alone
+            Press(card, "BtnPrint")
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "CT vizsgálat lelet", "Mellkasban kóros eltérés nincs", "J189 - Pneumonia", "Leletezte: Dr. Kiss Ádám")
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -24,6 +24,24 @@ Friend Module MDCarePatients
         Return root
     End Function
 
+    ''' <summary>
+    ''' Registers a patient on MD's new-patient card (Btn04) as a user does, with the permanent address (post code,
+    ''' town, street); the master card it opens is closed. Returns the root.
+    ''' </summary>
+    Friend Function Register(md As Global.Nucleus.NucleusMD, familyName As String, givenName As String, birth As String, sex As String, taj As String, ParamArray address() As String) As Long
+        Click(md.MainMenu, "Btn04")
+        Dim card = MDCarePatients.Card("UjSajatBeteg")
+        For Each v In {("CSALADI_NEV", familyName), ("KERESZTNEV", givenName), ("SZUL_IDO", birth), ("NEM", sex), ("TAJSZAM", taj)}
+            card.FindPanel("SZEMADAT").SetControlValue(v.Item1, v.Item2)
+        Next
+        For Each v In {"IR_SZAM", "HELYSEG", "CIMSOR1"}.Zip(address, Function(n, a) (n, a))
+            card.FindPanel("LAKCIM").SetControlValue(v.Item1, v.Item2)
+        Next
+        Press(card, "BtnSave")
+        MDCarePatients.Card("Torzskarton").Close()
+        Return CLng(App.DBConn.RunScalarQry($"SELECT Root FROM TAJ WHERE TAJ='{taj}'"))
+    End Function
+
     ''' <summary>Opens the card of a menu item for a new patient, Minta Mária (chosen in the search), as a user does.</summary>
     Friend Function NewCard(md As Global.Nucleus.NucleusMD, item As String, resource As String, ByRef root As Long) As nedForm
         root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")

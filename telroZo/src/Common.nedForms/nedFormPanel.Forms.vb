@@ -177,7 +177,10 @@ Namespace telroZo.Common.nedForms
                 AddHandler ctl.Click, Sub()
                                           Dim lst = If(listName = "", Nothing, GetControl(listName, True))
                                           If TypeOf lst Is Controls.nedTableView Then lst = CType(lst, Controls.nedTableView).TableControl
-                                          If lst Is Nothing Then
+                                          If changeMsg = "" AndAlso ctl.ContextMenuStrip IsNot Nothing Then
+                                              ' A button without an Event opens the menu of its sub-items (AddButtonSubItems).
+                                              ctl.ContextMenuStrip.Show(ctl, 0, ctl.Height)
+                                          ElseIf lst Is Nothing Then
                                               Raise(If(changeMsg = "", ctl.Name, changeMsg), ctl)
                                           Else
                                               _callback?.Invoke(If(fromList, lst, CObj(Me)), New oEventArgs(changeMsg, lst, listName))

@@ -159,7 +159,9 @@ Namespace telroZo.Nucleus
         ''' The values of a document's form fields that every front-end fills alike (dates, the
         ''' provider's town, the patient's data, and "X&lt;-Y" panel fields: "&lt;-Y" gives control Y's
         ''' value, "X&lt;-Y" writes Y into control X and gives ""). A field is "KEY[,width]"; only KEY
-        ''' counts here. Unknown keys give "" for the front-end to fill. Nothing without fields.
+        ''' counts here. Other keys take the value of the card the document was written from (its
+        ''' record and its panels' records, as a sheet's print), else "" for the front-end to fill.
+        ''' Nothing without fields.
         ''' </summary>
         ''' <param name="reportPanel">The document's panel.</param>
         ''' <param name="formFields">The fields, in document order.</param>
@@ -174,6 +176,7 @@ Namespace telroZo.Nucleus
             Dim crlf = vbCrLf
             Dim lines = Function(s As String) s.Split({crlf}, StringSplitOptions.None)
             Dim r(formFields.Count - 1) As String
+            Dim card As Dictionary(Of String, String) = Nothing
             For i = 0 To formFields.Count - 1
                 Dim key = formFields(i).Split(","c)(0)
                 Select Case key
@@ -209,6 +212,11 @@ Namespace telroZo.Nucleus
                     Case Else
                         r(i) = ""
                         Dim pos = key.IndexOf("<-")
+                        If pos < 0 AndAlso parentID > 0 Then
+                            If card Is Nothing Then card = SheetValues(parentID, Nothing)
+                            card.TryGetValue(key, r(i))
+                            r(i) = If(r(i), "")
+                        End If
                         If pos < 0 OrElse reportPanel Is Nothing Then Continue For
                         If pos = 0 Then
                             r(i) = reportPanel.GetControlValue(key.Substring(2))

@@ -159,11 +159,15 @@ Namespace telroZo.Nucleus
 
         ''' <summary>
         ''' Stores the RTF document as <see cref="SaveReportToDB"/> does a report, its RTF as the
-        ''' "text" of the 'Report' record.
+        ''' "text" of the 'Report' record and its filled text fields as the record's other values.
         ''' </summary>
         Public Function SaveRTFDocToDB(doc As RTFDocument, Optional docDate As String = Nothing) As Boolean
             If doc Is Nothing Then Return False
             Dim rec As New XElement("Record", New XAttribute("text", doc.Rtf))
+            For Each f In doc.GetTextFields()
+                Dim v = doc.GetTextField(f).Trim()
+                If v <> "" AndAlso Not v.StartsWith("{\rtf") Then rec.SetAttributeValue(System.Xml.XmlConvert.EncodeLocalName(f.Split(","c)(0)), v)
+            Next
             Dim pnl = doc.GetReportPanel()
             Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), pnl?.CreateXML(), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False

@@ -168,6 +168,11 @@ Namespace telroZo.Nucleus
                 Dim v = doc.GetTextField(f).Trim()
                 If v <> "" AndAlso Not v.StartsWith("{\rtf") Then rec.SetAttributeValue(System.Xml.XmlConvert.EncodeLocalName(f.Split(","c)(0)), v)
             Next
+            ' A stored document reopened (no template, so no fields) keeps the fields it was stored with.
+            If doc.RecordID > 0 AndAlso doc.GetTextFields().Count = 0 AndAlso DBConn IsNot Nothing Then
+                Dim old = Str(DBConn.DBClient.RunParametricScalar("SELECT R.XML FROM Dokumentumok D INNER JOIN Data R ON R.ID=D.ReportRecordID WHERE D.ID=@ID", "@ID", doc.RecordID))
+                If old.StartsWith("<") Then rec.Add(XElement.Parse(old).Attributes().Where(Function(a) a.Name.LocalName <> "text"))
+            End If
             Dim pnl = doc.GetReportPanel()
             Dim id = SaveDocument(doc.RecordID, doc.DocName, doc.DocVersion, doc.RootID, doc.ParentID, doc.DocumentType, doc.DocumentTitle, rec.ToString(SaveOptions.DisableFormatting), pnl?.CreateXML(), docDate, pnl?.PanelXMLName)
             If id <= 0 Then Return False

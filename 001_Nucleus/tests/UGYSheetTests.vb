@@ -314,8 +314,6 @@ Public Class UGYSheetTests
         p.SetControlValue("TOV_OK", "Kórházi felvétel")
         p.SetControlValue("KGY_NEV", "Szent János Kórház")
         p.SetControlValue("BNO", "J1890")
-        ' The printed referral holds what is typed into it.
-        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890")
         SaveDocument(rep)
         Dim doc = App.DBConn.RunSqlToRow($"SELECT ID, Description, FormDataRecID FROM Dokumentumok WHERE Parent={f.RecID}")
         Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
@@ -327,10 +325,13 @@ Public Class UGYSheetTests
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         Assert.Equal({"Kórházi felvétel", "Szent János Kórház"}, {list.TableControl.Items(0).SubItems(2).Text, list.TableControl.Items(0).SubItems(3).Text})
 
-        ' Its buttons open it and, once the user agrees, delete it with its records.
+        ' Its buttons open it with what was typed into it (also on its print) and, once the user agrees, delete it with its records.
         list.TableControl.Items(0).Selected = True
         Press(f, "_TOVKNYIT")
-        Assert.Contains("Beteg: Minta Mária", Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("SZOVEG").Text)
+        rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        Assert.Contains("Beteg: Minta Mária", rep.GetReportElement("SZOVEG").Text)
+        Assert.Equal({"Kórházi felvétel", "Szent János Kórház", "J1890"}, {"TOV_OK", "KGY_NEV", "BNO"}.Select(Function(n) rep.GetReportPanel().GetControlValue(n)))
+        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890")
         Dialogs.Answer(DialogResult.Yes)
         Press(f, "_TOVKTORL")
         Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={doc(0)}")))

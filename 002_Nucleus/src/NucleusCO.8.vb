@@ -147,6 +147,8 @@ Partial Public Class NucleusCO
       End If
 
     End If
+    If ReportForm.DocumentType = "" Then ReportForm.DocumentType = "Egyéb dokumentum"
+    If ReportForm.DocumentTitle = "" Then ReportForm.DocumentTitle = ReportForm.Title
 
     If NucleusApp.SaveReportToDB(ReportForm, docdt) Then
 

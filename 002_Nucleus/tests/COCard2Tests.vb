@@ -68,9 +68,14 @@ Public Class COCard2Tests
         Dim iga = Application.OpenForms.OfType(Of RTFDocument).Last()
         Assert.Contains("Igazolom, hogy Kiss Éva", Box(iga).Text)
         CType(Field(iga, "_save"), ToolStripButton).PerformClick()
-        beu.Close() : iga.Close() : sheet.Close()
-        Dim docs = App.DBConn.RunSqlToTable($"SELECT ReportName, DocType, Description FROM Dokumentumok WHERE Parent={sheet.RecID} AND ReportRecordID>0 ORDER BY ID")
-        Assert.Equal({"rtf_Beutaló|Beutaló|Kardiológia", "rtf_Igazolás|Egyéb dokumentum|Igazolás"}, docs.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}").ToArray())
+        PickTemplate("Lőfegyvertartási alkalmassági vélemény")
+        Press(sheet, "_UJIRAT")
+        Dim vel = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last()
+        SaveDocument(vel)
+        beu.Close() : iga.Close() : vel.Close() : sheet.Close()
+        ' The master card lists them with their types and descriptions.
+        Dim table = CType(COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton").Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView)
+        Assert.Equal({"Egyéb dokumentum|Lőfegyvertartási alkalmassági vélemény", "Egyéb dokumentum|Igazolás", "Beutaló|Kardiológia"}, table.Rows.Cast(Of DokumentumRec).Select(Function(r) $"{r.Tipus.Value}|{r.Leiras.Value}").ToArray())
     End Sub
 
     <Fact>

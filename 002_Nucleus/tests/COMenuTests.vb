@@ -73,7 +73,7 @@ Public Class COMenuTests
         All(opinion).OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = "Mentés").PerformClick()
         opinion.Close() : kiss.Close()
         App.DBConn.RunSqlCmd("UPDATE Dokumentumok SET LastUpdated='2023.05.05 10:00' WHERE ReportName='JogsiAlkVel'")
-        Assert.Contains("ALKALMAS 1", Count(co, "RB_ALK", "Ellátások száma"))
+        Assert.Contains("Gépjárművezetői alkalmassági vélemény ALKALMAS 1", Count(co, "RB_ALK", "Ellátások száma"))
     End Sub
 
     <Fact>

@@ -79,8 +79,8 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>
-        ''' Opens the stored report or RTF document (Dokumentumok ID) in its window, or brings its
-        ''' open window to the front, and returns the window (a nedReportForm or an RTFDocument);
+        ''' Opens the stored report or RTF document (Dokumentumok ID) in its window (a report's panel
+        ''' filled from its 'FormData' record), or brings its open window to the front, and returns the window (a nedReportForm or an RTFDocument);
         ''' Nothing when the row holds no report. A copy saved from it belongs to newParentID.
         ''' </summary>
         Public Function OpenReport(id As Long, newParentID As Long, autoSave As Boolean) As Form
@@ -90,7 +90,7 @@ Namespace telroZo.Nucleus
                 open.BringToFront()
                 Return open
             End If
-            Dim row = DBConn.DBClient.RunSqlToRow("SELECT D.Root, D.Parent, D.Description, D.DocType, D.ReportName, D.ReportVersion, R.XML, R.LargeXml FROM Dokumentumok D INNER JOIN Data R ON R.ID=D.ReportRecordID WHERE D.ID=@ID", "@ID", id)
+            Dim row = DBConn.DBClient.RunSqlToRow("SELECT D.Root, D.Parent, D.Description, D.DocType, D.ReportName, D.ReportVersion, R.XML, R.LargeXml, F.XML FROM Dokumentumok D INNER JOIN Data R ON R.ID=D.ReportRecordID LEFT JOIN Data F ON F.ID=D.FormDataRecID WHERE D.ID=@ID", "@ID", id)
             If row Is Nothing Then Return Nothing
             Dim name = Str(row(4)), xml = Str(row(6))
             If xml = "" Then xml = Str(row(7))
@@ -106,6 +106,7 @@ Namespace telroZo.Nucleus
                 Dim rep = LaunchReport(name, Int(row(5)), Lng(row(0)), Lng(row(1)), Str(row(2)), autoSave)
                 If rep Is Nothing Then Return Nothing
                 rep.PopulateReport(xml, False)
+                rep.PopulatePanel(Str(row(8)))
                 rep.RecordID = id
                 rep.NewParentID = newParentID
                 rep.DocumentTitle = Str(row(2))

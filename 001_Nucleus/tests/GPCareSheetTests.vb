@@ -28,7 +28,6 @@ Public Class GPCareSheetTests
         Dim sheet = StartSheet("Btn0304", "SZURNAPLO", root)
         Assert.Equal("00001", sheet.GetControlValue("SZURNAPLO", "REGISZTERSZAM"))
         Dim day = Today.AddDays(-20).ToString("yyyy.MM.dd")             ' a screening written down later
-        sheet.SetControlValue("SZURNAPLO", "SZURDAT", day)
         sheet.SetControlValue("SZURNAPLO", "SZURTIME", "10:00")
         ' The periodic screenings offered for the patient's age and sex (SZURESEK); two are picked.
         TableTool(sheet.FindPanel("SZURES_LISTA").GetControl("SZURES"), "Időszakos szűrések")
@@ -37,6 +36,13 @@ Public Class GPCareSheetTests
         offer.Items(0).Checked = True
         offer.Items(1).Checked = True
         Run(OpenPopup(), "Pick")
+        ' Without its day the screening is refused with the reason, and nothing of it is stored.
+        Dim rows = Function() App.DBConn.RunScalarQry("SELECT (SELECT COUNT(*) FROM Data) + (SELECT COUNT(*) FROM Kartonok)")
+        Dim stored = rows()
+        Press(sheet, "BtnSave")
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("SZURNAPLO kötelező adatai nincsenek kitöltve"))
+        Assert.Equal(stored, rows())
+        sheet.SetControlValue("SZURNAPLO", "SZURDAT", day)
         Press(sheet, "BtnSave")
         Assert.Equal(day, XmlFunctions.GetXMLAttribute(CardXml(root, "SZURES1"), "SZURDAT"))
         Press(sheet, "BtnPrint")                                      ' the screening sheet (PKSZ)

@@ -39,6 +39,14 @@ Public Class MDCareDocumentTests
             Dim stored = App.DBConn.RunSqlToRow($"SELECT ReportName, ReportRecordID FROM Dokumentumok WHERE Root={root}")
             Assert.Equal("rtf_Igazolas", stored(0))
             Assert.Contains("Minta M", App.DBConn.GetDataXML($"ID={stored(1)}"))
+            ' The medical-aid proposal's BNO finder finds the names by an accented word typed in lower case.
+            Template("gysejav")
+            Choose("Minta")
+            Click(md.MainMenu, "Btn05")
+            Dim aid = App.FormMgr.Forms.OfType(Of RTFDocument)().Single(Function(d) d.DocName = "rtf_gysejav")
+            Dim bnos = RightClick(Of ListView)(aid, "Diagnózis:")
+            bnos.Parent.Controls.OfType(Of TextBox)().Single().Text = "épisode maniaque"
+            Assert.Equal({"F30", "F3090"}, bnos.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -1,5 +1,6 @@
 ' Stand-in for SQL Server / SQL Server Compact: the T-SQL functions that SQLite lacks, as SQLite functions.
 Imports System.Globalization
+Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace SqlServerCe
@@ -10,7 +11,7 @@ Namespace SqlServerCe
         Friend Sub Register()
             For Each t In {GetType(FnGetDate), GetType(FnNormDate), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
                            GetType(FnConvert), GetType(FnLen), GetType(FnCharIndex), GetType(FnNewId), GetType(FnLeft), GetType(FnRight),
-                           GetType(FnYear), GetType(FnMonth), GetType(FnDay)}
+                           GetType(FnYear), GetType(FnMonth), GetType(FnDay), GetType(FnLike)}
                 SqliteFunction.RegisterFunction(t)
             Next
         End Sub
@@ -255,6 +256,26 @@ Namespace SqlServerCe
             Dim s = Convert.ToString(args(0), CultureInfo.InvariantCulture)
             Dim n = Math.Max(0, Math.Min(s.Length, Convert.ToInt32(args(1))))
             Return s.Substring(s.Length - n)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The LIKE operator (SQLite calls like(pattern, text)): % and _ as in T-SQL, and a letter matches either case, an
+    ''' accented one too, as SQL Server's default collation compares them (SQLite's own LIKE folds only A-Z).
+    ''' </summary>
+    <SqliteFunction(Name:="LIKE", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Public Class FnLike
+        Inherits SqliteFunction
+        Private _pattern As String, _re As Regex
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsDBNull(args(0)) OrElse IsDBNull(args(1)) Then Return DBNull.Value
+            Dim p = Convert.ToString(args(0), CultureInfo.InvariantCulture)
+            If p <> _pattern OrElse _re Is Nothing Then
+                _re = New Regex("\A" & String.Concat(p.Select(Function(c) If(c = "%"c, ".*", If(c = "_"c, ".", Regex.Escape(c.ToString()))))) & "\z",
+                                RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant Or RegexOptions.Singleline)
+                _pattern = p
+            End If
+            Return If(_re.IsMatch(Convert.ToString(args(1), CultureInfo.InvariantCulture)), 1L, 0L)
         End Function
     End Class
 

@@ -92,7 +92,12 @@ Namespace telroZo.Common.nedForms
                 Dim btn As New Button With {.Name = If(b.Attribute("Name")?.Value, ""), .Text = If(b.Attribute("Text")?.Value, evName), .AutoSize = True}
                 ' An Event that is no EventTypes name goes as a message of the form (Source, Key: the button's).
                 Dim src = If(b.Attribute("Source")?.Value, ""), key = If(b.Attribute("Key")?.Value, "")
-                AddHandler btn.Click, Sub() _callback?.Invoke(Me, If(isType, CType(New nedEventArgs(evType, Me.RecID), EventArgs), New oEventArgs(evName, btn, src, key)))
+                AddHandler btn.Click, Sub()
+                                          ' A save (DocSave, onNewRecord) is refused before the program saves anything when the root panel, saved first, lacks a mandatory input.
+                                          Dim rootPnl = FindPanel(RootPanel)
+                                          If isType AndAlso (evType = EventTypes.DocSave OrElse evType = EventTypes.onNewRecord) AndAlso rootPnl?.RecordType <> "" AndAlso Not NucleusApplication.PanelFilled(rootPnl) Then Return
+                                          _callback?.Invoke(Me, If(isType, CType(New nedEventArgs(evType, Me.RecID), EventArgs), New oEventArgs(evName, btn, src, key)))
+                                      End Sub
                 _bar.Controls.Add(btn)
             Next
             If Not editMode Then

@@ -112,10 +112,7 @@ Namespace telroZo.Nucleus
             ' A panel the card keeps hidden (not shown for input yet) or left empty makes no new record.
             If panel.RecordID = 0 AndAlso (Not panel.Enabled OrElse panel.IsEmpty) Then Return 0
             ' A mandatory input left empty stops the panel's save; the input gets the focus.
-            If Not panel.Validate() Then
-                ShowWarrning("Mentés", $"A(z) {panel.Name} kötelező adatai nincsenek kitöltve, ezért nem menthetők!", panel.FindForm())
-                Return 0
-            End If
+            If Not PanelFilled(panel) Then Return 0
             If root > 0 Then panel.RecordRoot = root
             If parent > 0 Then panel.RecordParent = parent
             Dim key = panel.GetRecordKey()
@@ -128,6 +125,13 @@ Namespace telroZo.Nucleus
                 panel.RecordID = id
             End If
             Return panel.RecordID
+        End Function
+
+        ''' <summary>False, with a warning, when a mandatory input of the panel is left empty (the input gets the focus).</summary>
+        Public Shared Function PanelFilled(panel As nedFormPanel) As Boolean
+            If panel.Validate() Then Return True
+            ShowWarrning("Mentés", $"A(z) {panel.Name} kötelező adatai nincsenek kitöltve, ezért nem menthetők!", panel.FindForm())
+            Return False
         End Function
 
         Private Function SaveFailed(panel As nedFormPanel) As Long

@@ -281,10 +281,9 @@ Partial Public Class NucleusCO
         tForm = CType(CType(sender, nedFormPanel).FindForm, nedForm)
       End If
 
-      If VizsglapNeeded And tForm IsNot Nothing Then
+      If VizsglapNeeded AndAlso tForm.FindPanel("BETEGFORGNAPLO") IsNot Nothing Then
         ' Ha kell a vizsgálatlap,akkor ik előkeressük
         Dim vPanel As nedFormPanel = tForm.FindPanel("BETEGFORGNAPLO")
-        ' Without a BETEGFORGNAPLO panel, both RLoadID and RParentID stay 0.
         If (vPanel IsNot Nothing) Then
           If vPanel.RecordID > 0 Then
             RLoadID = tForm.ExtraID

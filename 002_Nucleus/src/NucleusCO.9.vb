@@ -302,8 +302,8 @@ Partial Public Class NucleusCO
 
     ''' <summary>
     ''' sender is either a Long root ID, which means no form and no parent, or a form or control
-    ''' on one. When VizsglapNeeded is set, the document becomes the child of the saved
-    ''' examination sheet, and Nothing is returned if there is no sheet or it is unsaved.
+    ''' on one. When VizsglapNeeded is set and the form has an examination sheet, the document
+    ''' becomes the child of the saved sheet, and Nothing is returned if the sheet is unsaved.
     ''' </summary>
     Friend Function NewRtfDoc(sender As Object, RName As String, RVersion As Integer, VizsglapNeeded As Boolean, ReportTitle As String) As RTFDocument
 
@@ -325,7 +325,7 @@ Partial Public Class NucleusCO
                 iForm = sender.FindForm()
             End If
 
-            If VizsglapNeeded And iForm IsNot Nothing Then
+            If VizsglapNeeded AndAlso iForm.FindPanel("BETEGFORGNAPLO") IsNot Nothing Then
                 Dim Vizslap As nedFormPanel = iForm.FindPanel("BETEGFORGNAPLO")
                 If Vizslap Is Nothing Then Exit Function
 

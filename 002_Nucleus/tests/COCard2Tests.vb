@@ -41,9 +41,17 @@ Public Class COCard2Tests
         opened.Close()
         table.TableControl.Items(0).Selected = True
         Press(master, "_DOKDEL")
-        master.Close()
         Assert.Single(table.Rows)
-        Assert.Equal(rep, CLng(App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root}")))
+        ' Új irat on the card: a fitness opinion of the employee, stored with the employee's documents.
+        PickTemplate("Gépjárművezetői alkalmassági vélemény")
+        Press(master, "_UJIRAT")
+        Dim opinion = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+        Assert.Contains("Név: Kiss Éva", opinion.GetReportElement("TEXT1").Text)
+        SaveDocument(opinion)
+        opinion.Close()
+        master.Close()
+        Assert.Equal(rep, CLng(App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Igazolás'")))
+        Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='JogsiAlkVel'")))
         Assert.False(File.Exists(stored))
     End Sub
 

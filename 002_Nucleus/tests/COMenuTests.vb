@@ -21,8 +21,8 @@ Public Class COMenuTests
                            f.Close()
                        End Sub)
         Click(co.MainMenu, "Btn0104")
-        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith(title))
-        Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+        Dim doc = Application.OpenForms.Cast(Of Form).Last(Function(d) d.Text.StartsWith(title))
+        Dim lines = If(TypeOf doc Is RTFDocument, Box(doc), CType(CType(doc, telroZo.Common.nedReports.nedReportForm).GetReportElement("TABLE"), RichTextBox)).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
         Return lines
     End Function
@@ -44,12 +44,19 @@ Public Class COMenuTests
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
         Press(card, "BtnSave")
         card.Close()
-        ' The job's physical load and class are chosen on each master card.
-        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C"),
-                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A")}
+        ' The job's physical load and class, an occupational disease and a screening (its code brings its name) on each master card.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C", "080"),
+                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A", "090")}
             Dim master = COData.OpenFor(co, "Btn02", p.Item2, "Törzskarton")
             master.SetControlValue("BEOSZTAS", "FIZTERH", p.Item3)
             master.SetControlValue("BEOSZTAS", "FOGL_E_OSZT", p.Item4)
+            For Each c In {("SZURES", p.Item5), ("FoglMegbetegedesek", "5.01 - Zaj okozta halláskárosodás")}
+                Dim list = CType(master.Controls.Find(c.Item1, True).Single(), nedListView)
+                GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(list, {list.Items(0), 2})
+                list.EditBox.Text = c.Item2
+                GetType(nedListView).GetMethod("EndEdit", nf).Invoke(list, {True})
+            Next
             Press(master, "BtnSave")
             master.Close()
         Next
@@ -64,6 +71,11 @@ Public Class COMenuTests
         Assert.Contains("0 Gyár Kft. 0 0 1 1", Count(co, "RB_LETSZAM_FIZTERH", "Dolgozók fizikai terhelés"))       ' A B C D
         Assert.Contains("0 Gyár Kft. 1 0 1 0", Count(co, "RB_LETSZAM_NAP", "Dolgozói létszám a"))
         Assert.Contains("C Feldolgozóipar 2", Count(co, "RB_LETSZAM_TEAOR", "Dolgozói létszám nemzetgazdasági"))
+        Assert.Contains("0Gyár Kft.1010", Count(co, "RB_LETSZAM_FELEV", "Félévi létszámjelentés"))
+        Assert.Contains("5.01 - Zaj okozta halláskárosodás 2", Count(co, "RB_FOGLMEGBET", "Felismert foglalkozási"))
+        Dim szuresek = Count(co, "RB_SZURESEK", "Szűrések száma")
+        Assert.Contains("080 - Vérnyomásmérés 1", szuresek)
+        Assert.Contains("090 - Vércukor meghatározása 1", szuresek)
         ' A driving-licence opinion written on a fitness exam (Új irat), as if in 2023, counts among the fitness results.
         Dim kiss = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         Press(kiss, "BtnSave")

@@ -207,18 +207,38 @@ Public Class COMenuTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         Dim kiss = COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim nagy = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        ' The employer's job Raktáros, its FEOR chosen in the FEOR search (F1) of its card.
+        Dim pick = Sub(d As Form)
+                       d.Controls.Find("MunkaltatokList", True).OfType(Of ListView).Single().Items(0).Selected = True
+                       Press(d, "B_OK")
+                   End Sub
+        Dialogs.Answer(pick)
+        Click(co.MainMenu, "Btn05")
+        Dim card = OpenCard("Munkáltató")
+        Press(card, "_UJMK")
+        card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Raktáros")
+        Dialogs.Answer(Sub(d)
+                           All(d).OfType(Of TextBox)().First().Text = "Raktár"
+                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
+                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                       End Sub)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKAKOR_INFO").GetControl("FEOR"), {New KeyEventArgs(Keys.F1)})
+        Press(card, "BtnSave")
+        card.Close()
         Dim listed As String() = Nothing
         Dialogs.Answer(Sub(f)
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            list.Items(0).Checked = True
+                           Dialogs.Answer(pick)                         ' the new employer: the same one, whose job it takes
                            Dialogs.Answer(DialogResult.Yes)
                            Find(Of Control)(f, "UjBeoszt").Text = "Raktáros"
-                           Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
+                           Later(f, Sub() Press(f, "B_UjMtato"), Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0502")
         Assert.Equal({"Kiss Éva (1980.02.02)", "Nagy Ilona (1985.03.03)"}, listed)
         Assert.Equal("Raktáros", App.DBConn.GetRecordKey(kiss, "Beosztas"))
+        Assert.Contains("_FEOR=""4224""", App.DBConn.GetDataXML($"Root={kiss} AND RecordType='Beosztas'"))
         Assert.Equal("Lakatos", App.DBConn.GetRecordKey(nagy, "Beosztas"))
     End Sub
 

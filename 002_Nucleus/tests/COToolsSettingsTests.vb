@@ -183,9 +183,10 @@ Public Class COToolsSettingsTests
     Public Sub CO20_Settings_FEORRecoding_GivesTheJobsTheNewCodes()
         Dim co = BeginWithAdmin()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
-        App.DBConn.RunSqlCmd($"UPDATE Data SET XML='<Record BEOSZTAS=""Lakatos"" FEOR=""7431 - Lakatos"" _FEOR=""7431"" />' WHERE RecordType='Beosztas' AND Root={root}")
-        App.DBConn.RunSqlCmd("INSERT INTO FEOR (FEOR_KOD, FEOR_NEV) VALUES ('7322', 'Lakatos')")
-        App.DBConn.RunSqlCmd("INSERT INTO _FEOR_UPDT (FEOR_93, FEOR_08) VALUES ('7431', '7322')")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")     ' the job's FEOR-93 code typed on the master card
+        master.SetControlValue("BEOSZTAS", "FEOR", "7431")
+        Press(master, "BtnSave")
+        master.Close()
         InSettings(co.MainMenu, Sub(f)
                                     AdminLogin(f)
                                     Dialogs.Answer(DialogResult.Yes)

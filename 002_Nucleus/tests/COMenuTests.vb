@@ -44,17 +44,23 @@ Public Class COMenuTests
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
         Press(card, "BtnSave")
         card.Close()
-        ' The job's physical load and class, an occupational disease and a screening (its code brings its name) on each master card.
+        ' The job's physical load and class, and a screening and an occupational disease picked in their cells' F1 lists, on each master card.
         Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C", "080"),
                        (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A", "090")}
             Dim master = COData.OpenFor(co, "Btn02", p.Item2, "Törzskarton")
             master.SetControlValue("BEOSZTAS", "FIZTERH", p.Item3)
             master.SetControlValue("BEOSZTAS", "FOGL_E_OSZT", p.Item4)
-            For Each c In {("SZURES", p.Item5), ("FoglMegbetegedesek", "5.01 - Zaj okozta halláskárosodás")}
+            For Each c In {("SZURES", p.Item5, p.Item5), ("FoglMegbetegedesek", "zaj", "5.01")}
                 Dim list = CType(master.Controls.Find(c.Item1, True).Single(), nedListView)
                 GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(list, {list.Items(0), 2})
                 list.EditBox.Text = c.Item2
+                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.F1)})
+                Dim popup = OpenPopup()
+                popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(c.Item3)).Selected = True
+                Run(popup, "Pick")                                      ' CO's F1 lists copy the pick: it is pasted over the typed text
+                list.EditBox.SelectAll()
+                list.EditBox.Paste()
                 GetType(nedListView).GetMethod("EndEdit", nf).Invoke(list, {True})
             Next
             Press(master, "BtnSave")

@@ -21,8 +21,8 @@ Public Class COMenuTests
                            f.Close()
                        End Sub)
         Click(co.MainMenu, "Btn0104")
-        Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last(Function(d) d.Text.StartsWith(title))
-        Dim lines = Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
+        Dim doc = Application.OpenForms.Cast(Of Form).Last(Function(d) d.Text.StartsWith(title))
+        Dim lines = If(TypeOf doc Is RTFDocument, Box(doc), CType(CType(doc, telroZo.Common.nedReports.nedReportForm).GetReportElement("TABLE"), RichTextBox)).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
         doc.Close()
         Return lines
     End Function
@@ -44,12 +44,25 @@ Public Class COMenuTests
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
         Press(card, "BtnSave")
         card.Close()
-        ' The job's physical load and class are chosen on each master card.
-        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C"),
-                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A")}
+        ' The job's physical load and class, and a screening and an occupational disease picked in their cells' F1 lists, on each master card.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each p In {(COData.Employee(card.RecID, "Kiss", "Éva", "1980.02.02", "222 222 220"), "Kiss", "3 - Nehéz fizikai munka", "C", "080"),
+                       (COData.Employee(card.RecID, "Nagy", "Ilona", "1985.03.03", "333 333 330"), "Nagy", "2 - Közepesen nehéz fizikai munka", "A", "090")}
             Dim master = COData.OpenFor(co, "Btn02", p.Item2, "Törzskarton")
             master.SetControlValue("BEOSZTAS", "FIZTERH", p.Item3)
             master.SetControlValue("BEOSZTAS", "FOGL_E_OSZT", p.Item4)
+            For Each c In {("SZURES", p.Item5, p.Item5), ("FoglMegbetegedesek", "zaj", "5.01")}
+                Dim list = CType(master.Controls.Find(c.Item1, True).Single(), nedListView)
+                GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(list, {list.Items(0), 2})
+                list.EditBox.Text = c.Item2
+                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.F1)})
+                Dim popup = OpenPopup()
+                popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(c.Item3)).Selected = True
+                Run(popup, "Pick")                                      ' CO's F1 lists copy the pick: it is pasted over the typed text
+                list.EditBox.SelectAll()
+                list.EditBox.Paste()
+                GetType(nedListView).GetMethod("EndEdit", nf).Invoke(list, {True})
+            Next
             Press(master, "BtnSave")
             master.Close()
         Next
@@ -64,6 +77,11 @@ Public Class COMenuTests
         Assert.Contains("0 Gyár Kft. 0 0 1 1", Count(co, "RB_LETSZAM_FIZTERH", "Dolgozók fizikai terhelés"))       ' A B C D
         Assert.Contains("0 Gyár Kft. 1 0 1 0", Count(co, "RB_LETSZAM_NAP", "Dolgozói létszám a"))
         Assert.Contains("C Feldolgozóipar 2", Count(co, "RB_LETSZAM_TEAOR", "Dolgozói létszám nemzetgazdasági"))
+        Assert.Contains("0Gyár Kft.1010", Count(co, "RB_LETSZAM_FELEV", "Félévi létszámjelentés"))
+        Assert.Contains("5.01 - Zaj okozta halláskárosodás 2", Count(co, "RB_FOGLMEGBET", "Felismert foglalkozási"))
+        Dim szuresek = Count(co, "RB_SZURESEK", "Szűrések száma")
+        Assert.Contains("080 - Vérnyomásmérés 1", szuresek)
+        Assert.Contains("090 - Vércukor meghatározása 1", szuresek)
         ' A driving-licence opinion written on a fitness exam (Új irat), as if in 2023, counts among the fitness results.
         Dim kiss = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         Press(kiss, "BtnSave")
@@ -195,18 +213,38 @@ Public Class COMenuTests
         Dim employer = COData.Employer(co, "Gyár Kft.")
         Dim kiss = COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim nagy = COData.Employee(employer, "Nagy", "Ilona", "1985.03.03", "333 333 330")
+        ' The employer's job Raktáros, its FEOR chosen in the FEOR search (F1) of its card.
+        Dim pick = Sub(d As Form)
+                       d.Controls.Find("MunkaltatokList", True).OfType(Of ListView).Single().Items(0).Selected = True
+                       Press(d, "B_OK")
+                   End Sub
+        Dialogs.Answer(pick)
+        Click(co.MainMenu, "Btn05")
+        Dim card = OpenCard("Munkáltató")
+        Press(card, "_UJMK")
+        card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Raktáros")
+        Dialogs.Answer(Sub(d)
+                           All(d).OfType(Of TextBox)().First().Text = "Raktár"
+                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
+                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                       End Sub)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKAKOR_INFO").GetControl("FEOR"), {New KeyEventArgs(Keys.F1)})
+        Press(card, "BtnSave")
+        card.Close()
         Dim listed As String() = Nothing
         Dialogs.Answer(Sub(f)
                            Dim list = Find(Of ListView)(f, "DolgozokList")
                            listed = list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray()
                            list.Items(0).Checked = True
+                           Dialogs.Answer(pick)                         ' the new employer: the same one, whose job it takes
                            Dialogs.Answer(DialogResult.Yes)
                            Find(Of Control)(f, "UjBeoszt").Text = "Raktáros"
-                           Later(f, Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
+                           Later(f, Sub() Press(f, "B_UjMtato"), Sub() Find(Of Button)(f, "ProcessChanges").PerformClick(), Sub() f.Close())
                        End Sub)
         Click(co.MainMenu, "Btn0502")
         Assert.Equal({"Kiss Éva (1980.02.02)", "Nagy Ilona (1985.03.03)"}, listed)
         Assert.Equal("Raktáros", App.DBConn.GetRecordKey(kiss, "Beosztas"))
+        Assert.Contains("_FEOR=""4224""", App.DBConn.GetDataXML($"Root={kiss} AND RecordType='Beosztas'"))
         Assert.Equal("Lakatos", App.DBConn.GetRecordKey(nagy, "Beosztas"))
     End Sub
 

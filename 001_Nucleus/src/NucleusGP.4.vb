@@ -405,7 +405,8 @@ Partial Public Class NucleusGP
             Case "Krónikus betegség", "Korábbi betegség"
                 Dim tip As String = If(it.@Kategoria = "Krónikus betegség", "K", "A")
                 If Not Diag.IsExists(root, tip, it.@Kod) Then
-                    Call New Diag(tip, it.@Kod) With {.BNONev = it.@Nev, .Felfedezve = Today.ToString("yyyy.MM.dd")}.Save(root, 0L)
+                    Dim d As New Diag(tip, it.@Kod) With {.BNONev = it.@Nev, .Felfedezve = Today.ToString("yyyy.MM.dd")}
+                    If d.Save(root, 0L) Then EESZTService.SetTaskSent(If(tip = "K", "PB", "PK"), d.ID, it.@EID)
                 End If
                 tk?.LoadDiags(Nothing, Nothing)
             Case "Oltás"

@@ -37,7 +37,7 @@ Public Class GPAdminCardTests
         card = Application.OpenForms.OfType(Of nedForm)().Single()
         Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
         Assert.StartsWith(Today.ToString("yyyy.MM.dd"), visit.SubItems(0).Text)
-        Assert.Equal({"0 - Betegség", "I10H0 - Magas vérnyomás"}, {visit.SubItems(2).Text, visit.SubItems(3).Text})
+        Assert.Equal({"0 - Betegség", "I10H0 - Magas vérnyomás"}, {visit.SubItems(3).Text, visit.SubItems(4).Text})
         card.Close()
 
         gp = BeginGP()          ' the other practice

@@ -100,14 +100,15 @@ Public Class GPAdminMasterCardTests
         Assert.Contains("111 111 110", text)
         Assert.Matches("Munkahely neve:\s*Zöldség Kft\.\s*Címe:\s*1011 Budapest, Fő utca 1\.", text)
         card.Close()
-        ' A visit sheet prints as the outpatient sheet (VLAP1), a nurse diary entry as the care sheet (VLAP2).
-        For Each c In {("Btn03", "BETEGFORGNAPLO", "Ambuláns lap"), ("NEWNN", "NOVERNAPLO", "Ápolási ellátási lap")}
+        ' A visit sheet prints as the outpatient sheet (VLAP1) with its diagnosis, a nurse diary entry as the care sheet (VLAP2).
+        For Each c In {("Btn03", "BETEGFORGNAPLO", "Ambuláns lap", "I10H0"), ("NEWNN", "NOVERNAPLO", "Ápolási ellátási lap", "Minta Mária")}
             Dim sheet = SheetFor(gp, c.Item1, c.Item2)
             sheet.FindPanel(c.Item2).SetComboValue("ELL_TIP", "4")
+            sheet.FindPanel("ORVOSIVELEMENY")?.AddRowToListview("DIAGNOZIS", {"", "Magas vérnyomás", "I10H0", ""})
             Press(sheet, "BtnSave")
             Press(sheet, "BtnPrint")
             Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
-            PrintedPdf(PrintOut(doc), c.Item3, "Minta Mária")
+            PrintedPdf(PrintOut(doc), c.Item3, "Minta Mária", c.Item4)
             doc.Close()
             sheet.Close()
         Next

@@ -45,6 +45,9 @@ Public Class GPCard3EESZTTests
             Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
             Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
             Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
+            ' The entry taken over is in the profile already: the profile changes send no copy of it.
+            Press(card, "SendToEPRO")
+            Assert.Contains("eProfil frissítés: Nincs beküldendő profilváltozás!", Dialogs.Messages)
             card.Close()
         End Using
     End Sub
@@ -67,6 +70,9 @@ Public Class GPCard3EESZTTests
             Assert.Contains("eProfil frissítés: Az egészségügyi profilváltozások beküldése elkezdődött.", Dialogs.Messages)
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Where(Function(t) t.@Type = "PB").Count() = 2))
             Assert.Equal({"Asztma", "Magasvérnyomás-betegség"}, s.Submissions.Where(Function(t) t.@Type = "PB").Select(Function(t) t.Element("Record").@BNT).OrderBy(Function(n) n))
+            ' The open card shows them sent (green "X").
+            Dim kron = CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), Controls.nedTableView).TableControl
+            Assert.True(Dialogs.WaitFor(Function() kron.Items.Cast(Of ListViewItem)().All(Function(i) i.SubItems(4).Text = "X" AndAlso i.SubItems(4).BackColor = Drawing.Color.Green)))
             card.Close()
         End Using
     End Sub

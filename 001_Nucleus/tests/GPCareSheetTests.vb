@@ -76,6 +76,13 @@ Public Class GPCareSheetTests
         Press(sheet, "BtnSave")
         Assert.Equal("5,4", XmlFunctions.GetXMLAttribute(CardXml(root, "Kislabor"), "VERCUKOR"))
         sheet.Close()
+        ' The master card's visits say what the visit was.
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
+        Click(Global.Nucleus.Program.GP.MainMenu, "Btn02")
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
+        Assert.Equal("Kislabor", visit.SubItems(1).Text)
+        card.Close()
     End Sub
 
     <Fact>

@@ -233,6 +233,22 @@ Public Class UGYSheetTests
         Next
         Assert.Equal(f.RecID, sheet.ParentID)
         PrintedPdf(PrintOut(sheet), "Ambuláns lap", "Minta Mária", "Magas láz két napja", "Vérnyomás: 150/085")
+        ' Reopened from the patient's earlier visits and saved twice, the memos stay as they were.
+        Dim id = f.RecID, lookup = NewSheet(ugy, "111 111 110", "Minta", "Mária", "1950.01.01")
+        f.Dispose()
+        For i = 1 To 3
+            Dialogs.Answer(Sub(w)
+                               Dim list = w.Controls.Find("_MEGJELENESEK", True).OfType(Of ListView)().Single()
+                               list.Items(0).Selected = True
+                               ugy.CallBack(list.Parent, New oEventArgs("MegjDblClicked", list, "_MEGJELENESEK"))
+                               w.Close()
+                           End Sub)
+            Press(lookup, "_KORMEGJ")
+            f = Application.OpenForms.OfType(Of nedForm)().Single(Function(w) w.RecID = id)
+            Assert.Equal("Magas láz két napja", f.GetControlValue("PANASZOK", "PANASZOK"))
+            Press(f, "BtnSave")
+            f.Dispose()
+        Next
     End Sub
 
     ''' <summary>A drug of the drug database (test input).</summary>

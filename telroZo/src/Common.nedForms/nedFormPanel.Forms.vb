@@ -315,7 +315,10 @@ Namespace telroZo.Common.nedForms
                 ' Mono gives a box filled before it has its window the box's own font throughout once the window is
                 ' made (as RTFDocument's box): the window is made before the text.
                 Dim window = c.Handle
-                CType(c, RichTextBox).Rtf = s
+                Dim box = CType(c, RichTextBox)
+                box.Rtf = s
+                ' Mono gives the closing paragraph mark back as a line break (Windows' box drops it), which a save would keep.
+                If box.Text.EndsWith(vbLf) AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then box.Select(box.TextLength - 1, 1) : box.SelectedText = ""
             Else
                 c.Text = s
             End If

@@ -90,14 +90,14 @@ Namespace telroZo.Nucleus.Common
         End Sub
 
         ''' <summary>
-        ''' The open window of the kind with the ID (for Patient: any window of the patient), or
+        ''' The open window of the kind with the ID (for Patient: the patient's card or sheet of that record ID), or
         ''' Nothing; typed Object so that the window's own members are reached through it.
         ''' </summary>
         Public Function FindForm(type As FormTypes, id As Long, Optional extra As Object = Nothing) As Object
             For Each f In _forms.ToArray()
                 If f.IsDisposed Then Continue For
                 If type = FormTypes.Patient Then
-                    If IdOf(f, "ExtraID") = id Then Return f
+                    If IdOf(f, "RecID") = id Then Return f
                 ElseIf IsOfType(f, type) AndAlso (IdOf(f, "RecID") = id OrElse IdOf(f, "RecordID") = id OrElse
                                                    (Not TypeOf f Is Global.telroZo.Common.nedForms.nedForm AndAlso IdOf(f, "ExtraID") = id)) Then
                     Return f

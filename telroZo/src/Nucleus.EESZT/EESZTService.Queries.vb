@@ -76,6 +76,12 @@ Namespace telroZo.Nucleus.EESZT
                 "@Type", taskType, "@Ref", id, "@Img", imgid)
         End Sub
 
+        ''' <summary>Keeps the record as sent under the EESZT identifier <paramref name="eid"/> (an entry taken over from EESZT).</summary>
+        Public Shared Sub SetTaskSent(taskType As String, id As Long, eid As String)
+            NucleusApplication.NucleusApp.DBConn.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, Status, Created, Processed, EID) VALUES (@Type, @Ref, 1, @Now, @Now, @EID)",
+                                                                  "@Type", taskType, "@Ref", id, "@Now", Date.Now, "@EID", eid)
+        End Sub
+
         ''' <summary>Removes the tasks of that kind of the record from the queue.</summary>
         Public Shared Sub DeleteTask(taskType As String, id As Long)
             NucleusApplication.NucleusApp.DBConn.RunParametricSql("DELETE FROM EESZTTasks WHERE TaskType=@Type AND RefID=@Ref", "@Type", taskType, "@Ref", id)

@@ -415,7 +415,7 @@ Partial Public Class NucleusGP
             Case "Allergia", "Gyógyszerallergia"
                 If tk Is Nothing Then Exit Select
                 Dim lst = If(it.@Kategoria = "Allergia", tk.Allergiak, tk.GyAllergiak)
-                Dim ar As New AllergRec(If(it.@Kategoria = "Allergia", "A", "G"), it.@Nev, "", "", "")
+                Dim ar As New AllergRec(If(it.@Kategoria = "Allergia", "A", "G"), it.@Nev, "", "X", "")
                 ar.SetTempID(lst.Table.TempID)
                 lst.Records.Add(ar)
                 lst.Table.RefreshTable()

@@ -36,16 +36,20 @@ Public Class GPCard3EESZTTests
             Dim asked = s.Submissions.Single(Function(q) q.@Type = "PG")
             Assert.Equal({"111 111 110", "true"}, {asked.@TAJ, asked.@BreakGlass})
             Assert.Contains("Penicillin", page.DocumentText)
-            ' One entry taken over, onto the card's chronic diseases, and one deleted through their links on the page.
-            Dim take = FollowProfileLink(page, "Asztma", "get"), delete = FollowProfileLink(page, "Penicillin", "del")
+            ' Two entries taken over, onto the card's chronic diseases and allergies, and one deleted through their links on the page.
+            Dim take = FollowProfileLink(page, "Asztma", "get")
+            FollowProfileLink(page, "Penicillin", "get")
+            Dim delete = FollowProfileLink(page, "Penicillin", "del")
             Dim kron = CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), Controls.nedTableView).TableControl
             Assert.True(Dialogs.WaitFor(Function() kron.Items.Count = 1))
             Assert.Equal({"J4590", "Asztma"}, {kron.Items(0).SubItems(0).Text, kron.Items(0).SubItems(1).Text})
             Assert.Equal("J4590", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
-            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
-            Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 3))
+            Assert.Contains(take.Split("_"c)(1), App.DBConn.RunSqlToList("SELECT EID FROM EESZTTasks WHERE TaskType='PS'"))
             Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
-            ' The entry taken over is in the profile already: the profile changes send no copy of it.
+            ' The entries taken over are in the profile already: the saved card's profile changes send no copy of them.
+            Assert.True(Dialogs.WaitFor(Function() CType(card.FindPanel("ALLERGIAK").GetControl("_ALT_ALLERGIAK"), Controls.nedTableView).TableControl.Items.Count = 1))
+            Press(card, "BtnSave")
             Press(card, "SendToEPRO")
             Assert.Contains("eProfil frissítés: Nincs beküldendő profilváltozás!", Dialogs.Messages)
             card.Close()

@@ -36,15 +36,22 @@ Public Class GPCard3EESZTTests
             Dim asked = s.Submissions.Single(Function(q) q.@Type = "PG")
             Assert.Equal({"111 111 110", "true"}, {asked.@TAJ, asked.@BreakGlass})
             Assert.Contains("Penicillin", page.DocumentText)
-            ' One entry taken over, onto the card's chronic diseases, and one deleted through their links on the page.
-            Dim take = FollowProfileLink(page, "Asztma", "get"), delete = FollowProfileLink(page, "Penicillin", "del")
+            ' Two entries taken over, onto the card's chronic diseases and allergies, and one deleted through their links on the page.
+            Dim take = FollowProfileLink(page, "Asztma", "get")
+            FollowProfileLink(page, "Penicillin", "get")
+            Dim delete = FollowProfileLink(page, "Penicillin", "del")
             Dim kron = CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), Controls.nedTableView).TableControl
             Assert.True(Dialogs.WaitFor(Function() kron.Items.Count = 1))
             Assert.Equal({"J4590", "Asztma"}, {kron.Items(0).SubItems(0).Text, kron.Items(0).SubItems(1).Text})
             Assert.Equal("J4590", App.DBConn.RunScalarQry($"SELECT BNO FROM DIAG WHERE PID={card.ExtraID} AND DGT='K'"))
-            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 2))
-            Assert.Equal(take.Split("_"c)(1), CStr(App.DBConn.RunScalarQry("SELECT EID FROM EESZTTasks WHERE TaskType='PS'")))
+            Assert.True(Dialogs.WaitFor(Function() CInt(App.DBConn.RunScalarQry("SELECT COUNT(*) FROM EESZTTasks WHERE TaskType IN ('PS', 'PX') AND Status=1")) = 3))
+            Assert.Contains(take.Split("_"c)(1), App.DBConn.RunSqlToList("SELECT EID FROM EESZTTasks WHERE TaskType='PS'"))
             Assert.Equal(delete.Split("_"c)(1), s.Submissions.Single(Function(q) q.@Type = "PX").@EID)
+            ' The entries taken over are in the profile already: the saved card's profile changes send no copy of them.
+            Assert.True(Dialogs.WaitFor(Function() CType(card.FindPanel("ALLERGIAK").GetControl("_ALT_ALLERGIAK"), Controls.nedTableView).TableControl.Items.Count = 1))
+            Press(card, "BtnSave")
+            Press(card, "SendToEPRO")
+            Assert.Contains("eProfil frissítés: Nincs beküldendő profilváltozás!", Dialogs.Messages)
             card.Close()
         End Using
     End Sub
@@ -67,6 +74,9 @@ Public Class GPCard3EESZTTests
             Assert.Contains("eProfil frissítés: Az egészségügyi profilváltozások beküldése elkezdődött.", Dialogs.Messages)
             Assert.True(Dialogs.WaitFor(Function() s.Submissions.Where(Function(t) t.@Type = "PB").Count() = 2))
             Assert.Equal({"Asztma", "Magasvérnyomás-betegség"}, s.Submissions.Where(Function(t) t.@Type = "PB").Select(Function(t) t.Element("Record").@BNT).OrderBy(Function(n) n))
+            ' The open card shows them sent (green "X").
+            Dim kron = CType(card.FindPanel("KRON_BETEGSEGEK").GetControl("_KRONBET"), Controls.nedTableView).TableControl
+            Assert.True(Dialogs.WaitFor(Function() kron.Items.Cast(Of ListViewItem)().All(Function(i) i.SubItems(4).Text = "X" AndAlso i.SubItems(4).BackColor = Drawing.Color.Green)))
             card.Close()
         End Using
     End Sub

@@ -12,6 +12,16 @@ Public Class GPAdminOutsideTests
         Return file
     End Function
 
+    ''' <summary>Loads a FőnixWeb result file from the menu's FONIX window, as the user does.</summary>
+    Friend Shared Sub LoadResultFile(gp As Global.Nucleus.NucleusGP, file As String)
+        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
+                                                PressCaption(f, "Leletfájlok betöltése...")
+                                                f.Close()
+                                            End Sub))
+        Dialogs.Answer(Sub(f) PickFile(f, file))
+        Click(gp.MainMenu, "FONIX")
+    End Sub
+
     Private Shared Sub AssertLabStored(root As Long)
         Dim lab = App.DBConn.GetDataXML($"Root={root} AND RecordType='Labor'")
         Assert.Contains("Glükóz", lab)
@@ -46,13 +56,7 @@ Public Class GPAdminOutsideTests
         Dim gp = BeginGP()
         Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
         root.Close()
-        Dim file = ResultFile()
-        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                PressCaption(f, "Leletfájlok betöltése...")
-                                                f.Close()
-                                            End Sub))
-        Dialogs.Answer(Sub(f) PickFile(f, file))
-        Click(gp.MainMenu, "FONIX")
+        LoadResultFile(gp, ResultFile())
         AssertLabStored(root.ExtraID)
     End Sub
 

@@ -15,12 +15,7 @@ Public Class GPCareJournalTests
         ' Labs loaded after the start, then the start's refresh: the diabetic's HgbA1c is done; Tamás is in no target group.
         Dim file = Path.Combine(App.AppDataFolder, "leletek.txt")
         IO.File.WriteAllLines(file, {$"111111110;{Today:yyyy.MM.dd};HgbA1c;6.1;%", $"333333330;{Today:yyyy.MM.dd};Húgysav;300;umol/l"})
-        Dialogs.Answer(Sub(f) f.BeginInvoke(Sub()
-                                                PressCaption(f, "Leletfájlok betöltése...")
-                                                f.Close()
-                                            End Sub))
-        Dialogs.Answer(Sub(f) PickFile(f, file))
-        Click(gp.MainMenu, "FONIX")
+        GPAdminOutsideTests.LoadResultFile(gp, file)
         Run(gp, "Maintenance2")
         Dim rows As New List(Of String)
         Dialogs.Answer(Sub(f)

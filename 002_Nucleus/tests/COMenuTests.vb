@@ -4,6 +4,16 @@
 ''' </summary>
 Public Class COMenuTests
 
+    ''' <summary>Picks the first hit for <paramref name="text"/> in the search that F1 opens on the input.</summary>
+    Private Shared Sub SearchF1(input As Control, text As String)
+        Dialogs.Answer(Sub(d)
+                           All(d).OfType(Of TextBox)().First().Text = text
+                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
+                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
+                       End Sub)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(input, {New KeyEventArgs(Keys.F1)})
+    End Sub
+
     ''' <summary>An exam sheet (the way CO saves one) of the employee with the care type.</summary>
     Private Shared Sub Sheet(root As Long, type As String, ellTip As String, Optional day As String = Nothing)
         Dim id = App.DBConn.RunSqlAddRecord("VizsgalatiLap", 1, "", root, 0, $"<Record ELL_TIP=""{ellTip}"" />")
@@ -36,12 +46,7 @@ Public Class COMenuTests
         Click(co.MainMenu, "Btn05")
         Dim card = OpenCard("Munkáltató")
         card.SetControlValue("MUNKALTATO", "NEV", "Gyár Kft.")
-        Dialogs.Answer(Sub(d)
-                           All(d).OfType(Of TextBox)().First().Text = "Fémmegmunkálás"
-                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
-                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
-                       End Sub)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), {New KeyEventArgs(Keys.F1)})
+        SearchF1(card.FindPanel("MUNKALTATO").GetControl("FO_AGAZAT"), "Fémmegmunkálás")
         Press(card, "BtnSave")
         card.Close()
         ' The job's physical load and class, and a screening and an occupational disease picked in their cells' F1 lists, on each master card.
@@ -223,12 +228,7 @@ Public Class COMenuTests
         Dim card = OpenCard("Munkáltató")
         Press(card, "_UJMK")
         card.SetControlValue("MUNKAKOR_INFO", "MKOR_NEV", "Raktáros")
-        Dialogs.Answer(Sub(d)
-                           All(d).OfType(Of TextBox)().First().Text = "Raktár"
-                           All(d).OfType(Of ListView)().Single().Items(0).Selected = True
-                           All(d).OfType(Of Button)().Single(Function(b) b.Text = "Kiválaszt").PerformClick()
-                       End Sub)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card.FindPanel("MUNKAKOR_INFO").GetControl("FEOR"), {New KeyEventArgs(Keys.F1)})
+        SearchF1(card.FindPanel("MUNKAKOR_INFO").GetControl("FEOR"), "Raktár")
         Press(card, "BtnSave")
         card.Close()
         Dim listed As String() = Nothing

@@ -221,7 +221,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                                                  "@PID", Root, "@KEY", If(lst Is GyAllergiak, "G", "A"), "@XML", xml, "@Now", Date.Now)
                         ' An allergy taken over from the eProfile ("X") is kept as sent there.
                         Dim atvett = rec.EESZT.Value.ToString() = "X"
-                        If xid > 0 AndAlso atvett Then db.RunParametricSql("INSERT INTO EESZTTasks (TaskType, RefID, Status, Created, Processed) VALUES ('PA', @Ref, 1, @Now, @Now)", "@Ref", xid, "@Now", Date.Now)
+                        If xid > 0 AndAlso atvett Then Global.telroZo.Nucleus.EESZT.EESZTService.SetTaskSent("PA", xid, Nothing)
                         If xid > 0 Then rec.ID = xid : rec.EESZT.Value = If(atvett, "X", "+")
                     End If
                     If rec.ID > 0 Then kept.Add(rec.ID)

@@ -227,18 +227,28 @@ Partial Public Class NucleusGP
         Dim Db = NucleusApp.DBConn.DBClient
         Dim Tbl = Db.RunSqlToTable("SELECT T.ID, D.Root, D.XML FROM TAJ T INNER JOIN Data D ON T.Root=D.Root AND D.RecordType='SzemAdatok'")
         If Tbl Is Nothing Then Return
+        ' Each patient's rows of the records that decide the indicators, read once for all patients.
+        Dim PerBeteg = Function(Sql As String, Args As Object()) As ILookup(Of Long, String)
+                           Dim T = Db.RunSqlToTable(Sql, Args)
+                           Return If(T?.Rows, New DataTable().Rows).Cast(Of DataRow)().Where(Function(R) Not IsDBNull(R(0))).ToLookup(Function(R) CLng(R(0)), Function(R) If(IsDBNull(R(1)), "", Convert.ToString(R(1))))
+                       End Function
+        Dim Diags = PerBeteg("SELECT PID, BNO FROM DIAG WHERE DGT='K'", {})
+        Dim Evnt1 = PerBeteg("SELECT PID, [KEY] FROM EVNT WHERE EVG='IN' AND DTM>DATEADD(yyyy,-1,GETDATE())", {})
+        Dim Evnt2 = PerBeteg("SELECT PID, [KEY] FROM EVNT WHERE EVG='IN' AND DTM>DATEADD(yyyy,-2,GETDATE())", {})
+        Dim Oltasok = PerBeteg("SELECT PID, [XML] FROM XMLSD WHERE XTY='OL'", {})
+        Dim Esetek = PerBeteg("SELECT Root, [Type] FROM Kartonok WHERE DateOpen>=@D", {"@D", Date.Today.AddYears(-1).ToString("yyyyMMdd")})
         For Each Rec As DataRow In Tbl.Rows
             Dim Root = CLng(Rec(1)), X = Rec(2).ToString
             Dim Ho = DataModel.Person.CalcEletkor(XmlFunctions.GetXMLAttribute(X, "SZUL_IDO"), DataModel.DateIntervals.Months), Ev = Ho \ 12
             Dim No = XmlFunctions.GetXMLAttribute(X, "NEM").StartsWith("2")
-            Dim Bno = "," & String.Join(",", Db.RunSqlToList("SELECT BNO FROM DIAG WHERE PID=@P AND DGT='K'", "@P", Root))
+            Dim Bno = "," & String.Join(",", Diags(Root))
             Dim Van = Function(k As String) k.Split(","c).Any(Function(b) Bno.Contains("," & b))
-            Dim Ev1 = String.Concat(Db.RunSqlToList("SELECT [KEY] FROM EVNT WHERE PID=@P AND EVG='IN' AND DTM>DATEADD(yyyy,-1,GETDATE())", "@P", Root))
-            Dim Ev2 = String.Concat(Db.RunSqlToList("SELECT [KEY] FROM EVNT WHERE PID=@P AND EVG='IN' AND DTM>DATEADD(yyyy,-2,GETDATE())", "@P", Root))
-            Dim Olt = String.Join(",", Db.RunSqlToList("SELECT [XML] FROM XMLSD WHERE PID=@P AND XTY='OL'", "@P", Root).
+            Dim Ev1 = String.Concat(Evnt1(Root))
+            Dim Ev2 = String.Concat(Evnt2(Root))
+            Dim Olt = String.Join(",", Oltasok(Root).
                 Where(Function(o) DataModel.Person.CalcEletkor(XmlFunctions.GetXMLAttribute(o, "DATUM"), DataModel.DateIntervals.Months) < 12).
                 Select(Function(o) XmlFunctions.GetXMLAttribute(o, "Oltóanyag"))).ToLower
-            Dim Lapok = Db.RunSqlToList("SELECT [Type] FROM Kartonok WHERE Root=@P AND DateOpen>=@D", "@P", Root, "@D", Date.Today.AddYears(-1).ToString("yyyyMMdd"))
+            Dim Lapok = Esetek(Root).ToList()
             Dim Cel(), Kesz() As Boolean
             If NucleusApp.IsChildPraxis Then
                 Dim Men = {"men", "bexsero", "neisvac", "trumenba"}.Any(Function(m) Olt.Contains(m)), Tul = Van("E65,E66,E67,E68")

@@ -80,15 +80,22 @@ Public Class GPCareSheetTests
         Assert.Equal("12345", sheet.GetControlValue("LABORNAPLO", "ORVKOD"))
         sheet.SetControlValue("LABORNAPLO", "VERCUKOR", "5,4")
         sheet.SetControlValue("LABORNAPLO", "HGBA1C", "6,1")
-        Press(sheet, "BtnSave")
+        ' Written down later for a past day ("Utólagos rögzítés"): saved on that day.
+        Dim day = Today.AddDays(-10).ToString("yyyy.MM.dd")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of nedFormPanel)().Single().SetControlValue("DATUM", day)
+                           PressCaption(f, "OK")
+                       End Sub)
+        Press(sheet, "_BT2")
         Assert.Equal("5,4", XmlFunctions.GetXMLAttribute(CardXml(root, "Kislabor"), "VERCUKOR"))
         sheet.Close()
-        ' The master card's visits say what the visit was.
+        ' The master card's visits say what the visit was and its day.
         Dialogs.Answer(DialogResult.OK)                               ' the patient search: the patient
         Click(Global.Nucleus.Program.GP.MainMenu, "Btn02")
         Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
         Dim visit = CType(card.FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), Controls.nedTableView).TableControl.Items.Cast(Of ListViewItem)().Single()
         Assert.Equal("Kislabor", visit.SubItems(1).Text)
+        Assert.Equal($"{day} 08:00", visit.Text)
         card.Close()
     End Sub
 

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' GP job 31 behind the licence gate: the Nucleus communicator opens from its menu item, receives
 ''' the hospital's mails from the practice's mailbox and files a discharge report in the archive of
-''' the patient whose TAJ it names; a report of an unknown patient stays listed.
+''' the patient whose TAJ it names; a report of an unknown patient stays listed. It lists the lab requests written
+''' on visit sheets and mails them to the lab.
 ''' </summary>
 Public Class GPAdminCommTests
 
@@ -33,6 +34,55 @@ Public Class GPAdminCommTests
             comm.Controls.Find("B_ProcDoc", True).OfType(Of Button)().Single().PerformClick()
             Assert.Equal({"Zárójelentés", "Zárójelentés Minta Mária"}, App.DBConn.RunSqlToRow($"SELECT DocType, Description FROM Dokumentumok WHERE Root={card.ExtraID}").Select(Function(v) CStr(v)))
             Assert.Equal({"Zárójelentés Ismeretlen"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(4).Text))
+            comm.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GP31_Communicator_SendsTheLabRequestsWrittenOnSheets()
+        Dialogs.Reset()
+        Using mail As New MailServer.MailServer(Path.Combine(Path.GetTempPath(), $"mail-{Guid.NewGuid():N}"), 0, 0)
+            Dim gp = BeginGP("NucleusCOMMEnabled=true", "CommClientType=N", $"CommClient=127.0.0.1|{mail.Pop3Port}|{mail.SmtpPort}|rendelo@example.hu|titok|labor@example.hu")
+            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+            Dim naplo As New List(Of String)
+            ' Two visits' lab requests: the first's tests kept as a lab template (with its note), which the second loads.
+            For Each test In {"VERCUKOR", "VIZELET"}
+                Dim sheet = SheetFor(gp, "Btn03")
+                Press(sheet, "BtnSave")
+                naplo.Add(sheet.GetControlValue("BETEGFORGNAPLO", "NAPLOSORSZAM"))
+                PickTemplate("Laborvizsgálat kérése")
+                Press(sheet, "UjIrat")
+                Dim req = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+                Dim mark = Sub(n As String) GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(req.GetReportElement(n), {EventArgs.Empty})
+                mark(test)
+                Press(req, "_LaborSablon")
+                If naplo.Count = 1 Then
+                    mark("VERKEP")
+                    req.GetReportElement("MEGJ").Text = "éhgyomorra"
+                    Dialogs.TypeIn("Alap")            ' the template's name
+                Else
+                    OpenPopup().Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Last().Selected = True
+                End If
+                Run(OpenPopup(), "Pick")
+                SaveDocument(req)
+                req.Close()
+                sheet.Close()
+            Next
+            Click(gp.MainMenu, "NUCKOMM")
+            Dim comm = CType(App.AppForms.NucleusKomm, Form)
+            Activate(comm)
+            comm.Controls.Find("B_SendLab", True).OfType(Of Button)().Single().PerformClick()
+            Dim list = comm.Controls.Find("LabRequests", True).OfType(Of ListView)().Single()
+            Assert.Equal({"Új", "Új"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(4).Text))
+            comm.Controls.Find("B_SelectAllLab", True).OfType(Of Button)().Single().PerformClick()
+            Dialogs.Answer(DialogResult.Yes)      ' send them?
+            comm.Controls.Find("B_SendLabRequest", True).OfType(Of Button)().Single().PerformClick()
+            Assert.Equal({"Feladás alatt", "Feladás alatt"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(4).Text))
+            ' The mail to the lab: a line a request, its visit's number (less the volume digit) and its tests.
+            Dim eml = File.ReadAllText(mail.Messages().Single())
+            Dim lines = Text.Encoding.UTF8.GetString(Convert.FromBase64String(eml.Substring(eml.IndexOf(vbCrLf & vbCrLf)))).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(l) l.Split("|"c)).ToList()
+            Assert.Equal({"Minta", "111111110", naplo(0).Substring(1), "VERCUKOR|VERKEP"}, {lines(0)(0), lines(0)(4), lines(0)(9), String.Join("|", lines(0).Skip(11).OrderBy(Function(t) t))})
+            Assert.Equal({naplo(1).Substring(1), "VERCUKOR|VERKEP|VIZELET"}, {lines(1)(9), String.Join("|", lines(1).Skip(11).OrderBy(Function(t) t))})
             comm.Close()
         End Using
     End Sub

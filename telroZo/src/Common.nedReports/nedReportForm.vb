@@ -137,17 +137,17 @@ Namespace telroZo.Common.nedReports
         ''' The values of the elements as a record element &lt;Record NAME="value" … /&gt;
         ''' (check boxes as True/False, buttons left out), then the text of each page added
         ''' (<see cref="AddNewEmptyPage"/>) under its name. With <paramref name="selectedOnly"/>
-        ''' only the filled values (ticked boxes, non-empty texts) are written.
+        ''' only the selections are written (ticked boxes, marked options), as a lab template keeps them.
         ''' </summary>
         Public Function CreateXML(Optional selectedOnly As Boolean = False) As String
             Dim rec As New XElement("Record")
             For Each kv In _elements
                 If TypeOf kv.Value Is Button Then Continue For
                 Dim v = GetValue(kv.Value)
-                If selectedOnly AndAlso (v = "" OrElse v = "False") Then Continue For
+                If selectedOnly AndAlso Not (v = "True" AndAlso TypeOf kv.Value Is CheckBox OrElse v = "X" AndAlso TypeOf kv.Value Is TextBox AndAlso CType(kv.Value, TextBox).ReadOnly) Then Continue For
                 rec.SetAttributeValue(kv.Key, v)
             Next
-            For Each p In _pages.Where(Function(x) Not _elements.ContainsValue(x))
+            For Each p In _pages.Where(Function(x) Not selectedOnly AndAlso Not _elements.ContainsValue(x))
                 rec.SetAttributeValue(p.Name, p.Text)
             Next
             Return rec.ToString(SaveOptions.DisableFormatting)

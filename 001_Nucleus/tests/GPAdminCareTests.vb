@@ -275,6 +275,25 @@ Public Class GPAdminCareTests
         second.Close()
         sheet.Close()
         card.Close()
+
+        ' Another patient's leave whose save is refused (the BNO list lacks the code), its window closed: the week's
+        ' report (its check list) shows the two saved leaves only.
+        NewPatient(gp, "Kiss", "Kata", "1960.02.02", "2 - Nő", "333 333 330").Close()
+        Dim unsaved = SickLeave(SheetFor(gp, "Btn03"), "K9988")       ' the search offers Kiss Kata first
+        Dim het = unsaved.GetControlValue("TAPPENZNAPLO", "HET").Split("/"c)
+        unsaved.Close()
+        Dialogs.Answer(Sub(f)
+                           CType(f.Controls.Find("TPJEL", True).Single(), CheckBox).Checked = True
+                           CType(f.Controls.Find("TP_ELL", True).Single(), CheckBox).Checked = True
+                           f.Controls.Find("TPEV", True).Single().Text = het(0).Trim()
+                           f.Controls.Find("TPHET", True).Single().Text = het(1).Trim().PadLeft(2, "0"c)
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Btn0108")
+        Dim list = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Equal({"F 0001", "F 0002", "M 0001"}, PlainText(list.Rtf).Split(ChrW(10)).Where(Function(l) l.Contains("111111110")).Select(Function(l) l.Trim().Replace(vbTab, " ").Substring(0, 6)).OrderBy(Function(s) s))
+        Assert.DoesNotContain("333333330", PlainText(list.Rtf))
+        list.Close()
     End Sub
 
 End Class

@@ -17,12 +17,13 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' <summary>
         ''' The record IDs of the sheets of practice <paramref name="praxis"/> with an item due up to
         ''' <paramref name="htVege"/> (yyyyMMdd, the day before the report's week) that was never
-        ''' reported: a start not reported, or a closing not reported; sheets already marked (V, T) left out.
+        ''' reported: a start not reported, or a closing not reported; sheets already marked (V, T) and
+        ''' sheets never saved (<see cref="Mentett"/>) left out.
         ''' </summary>
         Public Shared Function Lejelentetlen(praxis As Integer, htVege As String) As String()
             Dim lst = Client.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Type LIKE 'TáppénzesLap%' AND (@Prx=0 OR Prx=@Prx) AND (Status & 96)=0 AND " &
                                           "(((Status & 1)=0 AND DateOpen<=@Veg) OR ((Status & 6)=2 AND DateClose<=@Veg)) ORDER BY RecordID", "@Prx", praxis, "@Veg", htVege)
-            Return If(lst, New List(Of String)).ToArray()
+            Return If(lst, New List(Of String)).Where(Function(id) Mentett(NucleusApplication.NucleusApp.DBConn.GetDataXML(CLng(id)))).ToArray()
         End Function
 
         ''' <summary>
@@ -32,8 +33,8 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' week, or of a V-marked sheet, not yet reported, its start reported or in this report),
         ''' with <paramref name="korrekcio"/> also K (marked for correction) and T (marked for
         ''' deletion; no F or M then); items already written in the file <paramref name="het"/>
-        ''' (yyyy + week) come again. Columns: JEL, RecordID, Root, ExtraID, Status, DateOpen,
-        ''' DateClose, XML1 (the sheet's record), XML2 (its closing record, TPLezaras, or DBNull).
+        ''' (yyyy + week) come again; a sheet never saved (<see cref="Mentett"/>) gives none. Columns:
+        ''' JEL, RecordID, Root, ExtraID, Status, DateOpen, DateClose, XML1 (the sheet's record), XML2 (its closing record, TPLezaras, or DBNull).
         ''' </summary>
         Public Shared Function TPJelentes(praxis As Integer, het As String, fromDate As String, toDate As String, korrekcio As Boolean) As DataTable
             Dim src = Client.RunSqlToTable("SELECT K.RecordID, K.Root, K.ExtraID, K.Status, K.DateOpen, K.DateClose, K.OFileName, K.CFileName, D.XML FROM Kartonok K INNER JOIN Data D ON D.ID=K.RecordID " &
@@ -46,6 +47,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
             Next
             Dim szoveg = Function(v As Object) If(IsDBNull(v), "", CStr(v).Trim())
             For Each r As DataRow In src.Rows
+                If Not Mentett(r("XML")) Then Continue For
                 Dim s = Convert.ToInt32(r("Status")), id = Convert.ToInt64(r("RecordID"))
                 Dim nyit = szoveg(r("DateOpen")), zar = szoveg(r("DateClose"))
                 Dim v = (s And 64) = 64
@@ -66,6 +68,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Next
             Next
             Return dt
+        End Function
+
+        ''' <summary>
+        ''' False for a sheet that "Táppénzre vétel" made but that was never saved (its save refused, its
+        ''' window closed): it lacks the admission mode (FELV_MOD), which every save writes. No leave to report.
+        ''' </summary>
+        Private Shared Function Mentett(xml As Object) As Boolean
+            Return GetXMLAttribute(xml, "FELV_MOD") <> ""
         End Function
 
     End Class

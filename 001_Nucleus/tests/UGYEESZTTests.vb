@@ -91,33 +91,43 @@ Public Class UGYEESZTTests
     End Sub
 
     <Fact>
-    Public Sub UGY12_InfectiousDiseaseReport_IsQueuedForEESZT()
+    Public Sub UGY12_InfectiousDiseaseReport_IsSentToEESZTAtOnce()
         Dim ugy = Sheets.Begin()
-        Sheets.SavedSheet(ugy).Close()
-        Dim listed As String() = Nothing
-        Dialogs.Answer(Sub(w)
-                           Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
-                           bno.Text = "A0860"                         ' a code the shipped BNO list does not hold
-                           w.BeginInvoke(New Action(Sub()
-                                                        PressCaption(w, "Új bejelentés")
-                                                        PressCaption(w, "Beküldés")
-                                                        bno.Text = "A0800"
-                                                        PressCaption(w, "Beküldés")
-                                                        listed = w.Controls.OfType(Of ListView)().Single().Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
-                                                        w.Close()
-                                                    End Sub))
+        Using s = SignedIn(ugy.MainMenu, MintaMaria)
+            Sheets.SavedSheet(ugy).Close()
+            Dim listed As String() = Nothing
+            Dialogs.Answer(Sub(w)
+                               Dim bno = w.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of TextBox)()).Single()
+                               bno.Text = "A0860"                         ' a code the shipped BNO list does not hold
+                               w.BeginInvoke(New Action(Sub()
+                                                            PressCaption(w, "Új bejelentés")
+                                                            PressCaption(w, "Beküldés")
+                                                            bno.Text = "A0800"
+                                                            PressCaption(w, "Beküldés")
+                                                            w.Close()
+                                                        End Sub))
                            End Sub)
-        ' The patient finder opened by "Új bejelentés".
-        Dialogs.Answer(Sub(w)
-                           w.Controls.OfType(Of TextBox)().Single().Text = "minta"
-                           w.DialogResult = DialogResult.OK
-                       End Sub)
-        Click(ugy.MainMenu, "Btn0105")
-        ' The report waits in the EESZT queue with its structured document.
-        Assert.Contains(Dialogs.Messages, Function(m) m.EndsWith("Adja meg a fertőző betegség érvényes BNO kódját!"))
-        Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldésre vár"}, listed.Skip(1))
-        Dim doc = App.DBConn.RunScalarQry("SELECT ImgID FROM EESZTTasks WHERE TaskType='SZ'")
-        Assert.Contains("A0800", App.DBConn.GetDataXML(CLng(doc)))
+            ' The patient finder opened by "Új bejelentés".
+            Dialogs.Answer(Sub(w)
+                               w.Controls.OfType(Of TextBox)().Single().Text = "minta"
+                               w.DialogResult = DialogResult.OK
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0105")
+            Assert.Contains(Dialogs.Messages, Function(m) m.EndsWith("Adja meg a fertőző betegség érvényes BNO kódját!"))
+            ' "Beküldés" sends the report with its structured document; the window opened again shows it sent, with its EESZT ID.
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(x) x.@Type = "SZ") AndAlso EESZTService.AllTasksFinished()))
+            Assert.Contains("A0800", s.Submissions.Single(Function(x) x.@Type = "SZ").ToString())
+            Dim xid As Long
+            Dialogs.Answer(Sub(w)
+                               Dim it = w.Controls.OfType(Of ListView)().Single().Items(0)
+                               listed = it.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray()
+                               xid = CLng(it.Tag)
+                               w.Close()
+                           End Sub)
+            Click(ugy.MainMenu, "Btn0105")
+            Assert.Equal({"Minta Mária", "111 111 110", "A0800", "12345", "Beküldve"}, listed.Skip(1))
+            Assert.StartsWith("SZ-", EESZTService.EESZTGetEID("SZ", xid))
+        End Using
     End Sub
 
     <Fact>

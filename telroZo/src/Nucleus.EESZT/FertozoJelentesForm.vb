@@ -11,7 +11,7 @@ Namespace telroZo.Nucleus.EESZT
     ''' "FertozoJelentes", Parent = the XMLSD ID, the layout of <see cref="StructuredDocs"/>) and
     ''' raises <see cref="JelentesSent"/> with Id = the XMLSD ID and Refer = the document's ID,
     ''' for the program to queue the EESZT task "SZ"; when nobody handles the event the window
-    ''' queues the task itself. The state shown is that of the task.
+    ''' queues the task itself and starts the queue. The state shown is that of the task.
     ''' </summary>
     Public Class FertozoJelentesForm
         Inherits Form
@@ -160,8 +160,9 @@ Namespace telroZo.Nucleus.EESZT
             End If
             If JelentesSentEvent IsNot Nothing Then
                 RaiseEvent JelentesSent(Me, New nedEventArgs(EventTypes.onEESZTSend, xid) With {.Refer = docId.ToString()})
-            ElseIf Not EESZTService.QueueTask(RowType, xid, docId, app.LoggedInUser.Praxis) Then
-                EESZTService.ReStartFailedTask(RowType, xid, docId)
+            Else
+                If Not EESZTService.QueueTask(RowType, xid, docId, app.LoggedInUser.Praxis) Then EESZTService.ReStartFailedTask(RowType, xid, docId)
+                EESZTService.Active?.ProcessTasks()
             End If
             LoadList(xid)
         End Sub

@@ -607,11 +607,13 @@ Public Class MDAdminCardTests
             Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
             Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(host.Items(0), ToolStripControlHost).Control.Controls(0).Text)
             host.Close()
-            ' F1 lists the codes holding the typed text; the pick takes the typed text's place: J45 in the sheet's diagnosis cell, K29 in the CT/MR card's BNO field.
+            ' F1 lists the codes holding the typed text (up to two characters in the BNO finder), no chapter or category rows; the pick takes the typed text's place and is kept: J45 and I1 in the sheet's diagnosis cells, K29 in the CT/MR card's BNO field.
             Dim f1 = Sub(box As Control, code As String)
                          GetType(Control).GetMethod("OnKeyDown", nf).Invoke(box, {New KeyEventArgs(Keys.F1)})
-                         Dim popup = OpenPopup()
-                         popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(code)).Selected = True
+                         Dim popup = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown).Items.OfType(Of ToolStripControlHost).Single().Control
+                         Dim items = popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem)
+                         Assert.DoesNotContain(items, Function(i) i.Text.Length < 5)
+                         items.First(Function(i) i.Text.StartsWith(code)).Selected = True
                          Run(popup, "Pick")
                      End Sub
             Dim diag = sheet.FindPanel("DIAGNOZIS").FindListView("DIAGNOZIS")
@@ -621,6 +623,12 @@ Public Class MDAdminCardTests
             f1(diag.EditBox, "J4590")
             GetType(Control).GetMethod("OnKeyDown", nf).Invoke(diag.EditBox, {New KeyEventArgs(Keys.Enter)})
             Assert.Equal({"J4590", "Asthme, sans précision"}, {row.SubItems(diag.ColumnIndexOf("BNO")).Text, row.SubItems(diag.ColumnIndexOf("BNO_NEV")).Text})
+            row = diag.AddEmptyRow()
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(diag, {row, diag.ColumnIndexOf("BNO")})
+            diag.EditBox.Text = "I1"
+            f1(diag.EditBox, "I10")
+            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(diag.EditBox, {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal({"I1000", "Hypertension essentielle (primitive)"}, {row.SubItems(diag.ColumnIndexOf("BNO")).Text, row.SubItems(diag.ColumnIndexOf("BNO_NEV")).Text})
             Dim fin = CardFor(md, "Btn0302", "CTMR").FindPanel("OEPFINA")
             fin.GetControl("BNO").Text = "K29"
             f1(fin.GetControl("BNO"), "K2900")

@@ -46,7 +46,7 @@ Public Class MDCareDocumentTests
             Dim aid = App.FormMgr.Forms.OfType(Of RTFDocument)().Single(Function(d) d.DocName = "rtf_gysejav")
             Dim bnos = RightClick(Of ListView)(aid, "Diagnózis:")
             bnos.Parent.Controls.OfType(Of TextBox)().Single().Text = "épisode maniaque"
-            Assert.Equal({"F30", "F3090"}, bnos.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+            Assert.Equal({"F3090"}, bnos.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         Finally
             CloseAll(md.MainMenu)
         End Try

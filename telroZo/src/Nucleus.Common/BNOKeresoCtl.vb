@@ -29,13 +29,13 @@ Namespace telroZo.Nucleus.Common
             If TypeOf target Is TextBoxBase AndAlso target.Text.Trim() <> "" Then _search.Text = target.Text.Trim()
         End Sub
 
-        ''' <summary>Lists the codes starting with the text and the names containing it (at most 200).</summary>
+        ''' <summary>Lists the codes starting with the text and the names containing it (at most 200), without the chapter and category rows (JEL 'FCS', 'ACS').</summary>
         Private Sub Search(text As String)
             _list.BeginUpdate()
             _list.Items.Clear()
             Dim t = text.Trim()
             If t.Length > 0 Then
-                Dim dt = NucleusApplication.NucleusApp.DBConn?.DBClient.RunSqlToTable("SELECT TOP (200) BNO, NEV FROM BNO WHERE BNO LIKE @Kod OR NEV LIKE @Nev ORDER BY BNO", "@Kod", t.ToUpperInvariant() & "%", "@Nev", "%" & t & "%")
+                Dim dt = NucleusApplication.NucleusApp.DBConn?.DBClient.RunSqlToTable("SELECT TOP (200) BNO, NEV FROM BNO WHERE (BNO LIKE @Kod OR NEV LIKE @Nev) AND JEL<>'FCS' AND JEL<>'ACS' ORDER BY BNO", "@Kod", t.ToUpperInvariant() & "%", "@Nev", "%" & t & "%")
                 If dt IsNot Nothing Then
                     For Each r As DataRow In dt.Rows
                         _list.Items.Add(New ListViewItem({CStr(r(0)), If(IsDBNull(r(1)), "", CStr(r(1)))}))

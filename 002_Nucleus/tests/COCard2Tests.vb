@@ -100,7 +100,8 @@ Public Class COCard2Tests
                 Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
                 beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
                 Verify(beu.GetReportPanel(), "KGY_KOD", kod)
-                Verify(beu.GetReportPanel(), "BEUT_OK", "Mellkasi fájdalom, kérem kivizsgálását")
+                ' The second reason is typed and saved straight away with the toolbar's Mentés (the input not left).
+                If kod = "123456789" Then Verify(beu.GetReportPanel(), "BEUT_OK", "Mellkasi fájdalom") Else beu.GetReportPanel().GetControl("BEUT_OK").Text = "Mellkasi fájdalom, kérem kivizsgálását"
                 CType(Field(beu, "_save"), ToolStripButton).PerformClick()
                 beu.Close()
             Next
@@ -117,6 +118,7 @@ Public Class COCard2Tests
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()
             Assert.Contains("Beutalva: 987654321 - Szűcs Kórház,  Bőrgyógyászat", Box(opened).Text, StringComparison.Ordinal)
+            Assert.Contains("A beutalás oka, kérdés: Mellkasi fájdalom, kérem kivizsgálását", Box(opened).Text, StringComparison.Ordinal)
             PrintedPdf(PrintOut(opened), "A beutalás oka, kérdés: Mellkasi fájdalom, kérem kivizsgálását")
             opened.Close()
             ' Delete on a referral's row deletes it, once the user agrees.

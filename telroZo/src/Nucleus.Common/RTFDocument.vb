@@ -142,7 +142,10 @@ Namespace telroZo.Nucleus.Common
                 _menu.Items.Add(fileMenu)
                 _menu.Items.Add(_insertMenu)
                 _tools.Items.Add(New ToolStripButton("Nyomtatás", Nothing, AddressOf PrintDoc))
-                AddHandler _save.Click, Sub() _callBack?.Invoke(Me, New oEventArgs("SaveReportToDB", Me, DocName))
+                AddHandler _save.Click, Sub()
+                                            TakePanelInputs()
+                                            _callBack?.Invoke(Me, New oEventArgs("SaveReportToDB", Me, DocName))
+                                        End Sub
                 _tools.Items.Add(_save)
                 _tools.Items.Add(_eeszt)
                 AddHandler _box.TextChanged, Sub()
@@ -326,11 +329,22 @@ Namespace telroZo.Nucleus.Common
                 ' A text field named after an input of the panel takes the input's value when the input is left with another value.
                 For Each f In GetTextFields()
                     Dim c = _panel.GetControl(f.Split(","c)(0))
-                    If TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox Then AddHandler c.Validated, Sub() If GetTextField(c.Name) <> c.Text Then SetTextField(c.Name, c.Text)
+                    If TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox Then AddHandler c.Validated, Sub() TakePanelInputs()
                 Next
                 Controls.Add(_panel)
                 Controls.SetChildIndex(_panel, 0)
                 Controls.SetChildIndex(_box, 0)
+            End Sub
+
+            ''' <summary>
+            ''' The text fields named after an input of the data panel take the input's value where it differs
+            ''' (on leaving an input, and before a save or print: the toolbar's buttons take no focus, so the input is not left).
+            ''' </summary>
+            Private Sub TakePanelInputs()
+                For Each f In GetTextFields()
+                    Dim c = _panel?.GetControl(f.Split(","c)(0))
+                    If (TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox) AndAlso GetTextField(c.Name) <> c.Text Then SetTextField(c.Name, c.Text)
+                Next
             End Sub
 
 #End Region
@@ -1245,6 +1259,7 @@ Namespace telroZo.Nucleus.Common
             End Sub
 
             Private Sub PrintDoc(sender As Object, e As EventArgs)
+                TakePanelInputs()
                 Using pd As New PrintDocument
                     pd.DocumentName = Title
                     pd.DefaultPageSettings.Landscape = _landscape

@@ -79,6 +79,9 @@ Public Class COCardTests
         Assert.Equal("Nagy", master.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("333 333 330", master.GetControlValue("SZEMADAT", "TAJSZAM"))
         Assert.Equal(root, master.ExtraID)
+        ' The exposures', screenings' and vaccinations' lists show titles, not their members' names.
+        Dim titles = Function(l As String) String.Join("|", master.Controls.Find(l, True).OfType(Of ListView).Single().Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text))
+        Assert.Equal({"|Felismerés ideje|Megszűnt|Típus|Expozíció|Érték|Megjegyzés", "ID|Dátum|Kód|Szűrés", "ID|Dátum|Oltóanyag|Olt.a. száma|Megjegyzés"}, {"DolgExpoziciok", "SZURES", "_OLTASOK"}.Select(titles).ToArray())
         master.Close()
     End Sub
 

@@ -106,7 +106,7 @@ Public Class UGYEESZTTests
                                                             PressCaption(w, "Beküldés")
                                                             w.Close()
                                                         End Sub))
-                           End Sub)
+                               End Sub)
             ' The patient finder opened by "Új bejelentés".
             Dialogs.Answer(Sub(w)
                                w.Controls.OfType(Of TextBox)().Single().Text = "minta"

@@ -139,6 +139,7 @@ Namespace telroZo.Nucleus.Common
                 fileMenu.DropDownItems.Add("Mentés PDF-ként az archívumba", Nothing, Sub() SavePdfToArchive("SaveReport"))
                 fileMenu.DropDownItems.Add("Mentés PDF-ként új példányként", Nothing, Sub() SavePdfToArchive("SaveReportCopy"))
                 fileMenu.DropDownItems.Add("Nyomtatás...", Nothing, AddressOf PrintDoc)
+                AddHandler fileMenu.DropDownOpening, Sub() TakePanelInputs()
                 _menu.Items.Add(fileMenu)
                 _menu.Items.Add(_insertMenu)
                 _tools.Items.Add(New ToolStripButton("Nyomtatás", Nothing, AddressOf PrintDoc))
@@ -338,7 +339,7 @@ Namespace telroZo.Nucleus.Common
 
             ''' <summary>
             ''' The text fields named after an input of the data panel take the input's value where it differs
-            ''' (on leaving an input, and before a save or print: the toolbar's buttons take no focus, so the input is not left).
+            ''' (on leaving an input, and before a save or print: the toolbar's buttons and the menu take no focus, so the input is not left).
             ''' </summary>
             Private Sub TakePanelInputs()
                 For Each f In GetTextFields()

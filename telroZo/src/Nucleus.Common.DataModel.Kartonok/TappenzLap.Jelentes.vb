@@ -21,9 +21,10 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' sheets never saved (<see cref="Mentett"/>) left out.
         ''' </summary>
         Public Shared Function Lejelentetlen(praxis As Integer, htVege As String) As String()
-            Dim lst = Client.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Type LIKE 'TáppénzesLap%' AND (@Prx=0 OR Prx=@Prx) AND (Status & 96)=0 AND " &
-                                          "(((Status & 1)=0 AND DateOpen<=@Veg) OR ((Status & 6)=2 AND DateClose<=@Veg)) ORDER BY RecordID", "@Prx", praxis, "@Veg", htVege)
-            Return If(lst, New List(Of String)).Where(Function(id) Mentett(NucleusApplication.NucleusApp.DBConn.GetDataXML(CLng(id)))).ToArray()
+            Dim dt = Client.RunSqlToTable("SELECT K.RecordID, D.XML FROM Kartonok K INNER JOIN Data D ON D.ID=K.RecordID WHERE K.Type LIKE 'TáppénzesLap%' AND (@Prx=0 OR K.Prx=@Prx) AND (K.Status & 96)=0 AND " &
+                                          "(((K.Status & 1)=0 AND K.DateOpen<=@Veg) OR ((K.Status & 6)=2 AND K.DateClose<=@Veg)) ORDER BY K.RecordID", "@Prx", praxis, "@Veg", htVege)
+            If dt Is Nothing Then Return {}
+            Return dt.Rows.Cast(Of DataRow)().Where(Function(r) Mentett(r("XML"))).Select(Function(r) CStr(r("RecordID"))).ToArray()
         End Function
 
         ''' <summary>

@@ -108,7 +108,7 @@ Public Class GPAdminCareTests
         sheet2.SetControlValue("VIZSGALATOK", "TESTSULY", "74")
         Press(sheet2, "BtnSave")
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet2.FindPanel("VIZSGALATOK").GetControl("TESTSULY"), {New KeyEventArgs(Keys.F3)})
-        Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+        Dim host = PopupHost()
         Dim chart = CType(CType(host.Items(0), ToolStripControlHost).Control, telroZo.Common.nedForms.nedChart)
         Dim points = CType(GetType(telroZo.Common.nedForms.nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(chart), Double(,))
         Assert.Equal({72.0, 74.0}, {points(0, 0), points(1, 0)}.OrderBy(Function(v) v))

@@ -220,10 +220,14 @@ Friend Module Gate
         Return All(CType(popup.Items(0), ToolStripControlHost).Control).OfType(Of T)().Single()
     End Function
 
+    ''' <summary>The drop-down holding the popup open now under a field (a list, the BNO finder, a chart, a field's history).</summary>
+    Friend Function PopupHost() As ToolStripDropDown
+        Return CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+    End Function
+
     ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>
     Friend Function OpenPopup() As nedPopup
-        Dim host = CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-        Return CType(CType(host.Items(0), ToolStripControlHost).Control, nedPopup)
+        Return CType(CType(PopupHost().Items(0), ToolStripControlHost).Control, nedPopup)
     End Function
 
     ''' <summary>Clicks the save button (Mentés) of a document window's tool bar.</summary>

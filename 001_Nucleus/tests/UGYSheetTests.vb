@@ -150,7 +150,7 @@ Public Class UGYSheetTests
         gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
         GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
         Assert.Contains("JÁRÓKERET ALUMÍNIUM", PopupControl().Controls(0).Text)
-        UGYSheetTests.Popup().Close()
+        PopupHost().Close()
         ' The post code brings its town from the shipped post code list.
         Dim cim = f.FindPanel("CIM")
         cim.SetControlValue("IR_SZAM", "6720")
@@ -181,14 +181,9 @@ Public Class UGYSheetTests
         Assert.Equal({"010000011", "Semmelweis Egyetem, Kardiológia"}, {r.GetControlValue("KGY_KOD"), r.GetControlValue("KGY_NEV")})
     End Sub
 
-    ''' <summary>The program's popup (a list, a chart, a field's history).</summary>
-    Friend Shared Function Popup() As ToolStripDropDown
-        Return CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-    End Function
-
     ''' <summary>The control shown in the program's popup.</summary>
     Friend Shared Function PopupControl() As Control
-        Return CType(Popup().Items(0), ToolStripControlHost).Control
+        Return CType(PopupHost().Items(0), ToolStripControlHost).Control
     End Function
 
     <Fact>
@@ -226,13 +221,13 @@ Public Class UGYSheetTests
         ugy.CallBack(p, New oEventArgs("F3Pressed", p.GetControl("VERNYOMAS"), "VERNYOMAS"))
         Dim chart = CType(GetType(nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(PopupControl()), Double(,))
         Assert.Equal({150.0, 85.0, 130.0, 80.0}, {chart(0, 1), chart(0, 0), chart(1, 1), chart(1, 0)})
-        UGYSheetTests.Popup().Close()
+        PopupHost().Close()
 
         ' Korábbi vizsgálati lapok shows the patient's earlier sheets whole, the newest first.
         Press(f, "_REGIVIZSG")
         Assert.Equal(2, PopupControl().Controls.OfType(Of ListBox)().Single().Items.Count)
         Assert.Contains("130/080", PopupControl().Controls.OfType(Of RichTextBox)().Single().Text)
-        UGYSheetTests.Popup().Close()
+        PopupHost().Close()
     End Sub
 
     <Fact>

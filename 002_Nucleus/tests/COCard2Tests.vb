@@ -316,8 +316,8 @@ Public Class COCard2Tests
         Turn(gyse)
         gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
         GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
-        Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(OpenPopupHost().Items(0), ToolStripControlHost).Control.Controls(0).Text)
-        OpenPopupHost().Close()
+        Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(PopupHost().Items(0), ToolStripControlHost).Control.Controls(0).Text)
+        PopupHost().Close()
         sheet.Close()
 
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
@@ -392,11 +392,6 @@ Public Class COCard2Tests
         Assert.Equal({"Laborlelet|laboreredmény"}, docs.Select(Function(d) $"{d.Tipus.Value}|{d.Leiras.Value}").ToArray())
         master.Close()
     End Sub
-
-    ''' <summary>The program's popup.</summary>
-    Private Shared Function OpenPopupHost() As ToolStripDropDown
-        Return CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
-    End Function
 
     ''' <summary>Double-clicks the row of a list.</summary>
     Private Shared Sub DoubleClick(list As ListView, item As ListViewItem)

@@ -604,13 +604,13 @@ Public Class MDAdminCardTests
             Turn(gyse)
             gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
             GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
-            Dim host = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
+            Dim host = PopupHost()
             Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(host.Items(0), ToolStripControlHost).Control.Controls(0).Text)
             host.Close()
             ' F1 lists the codes holding the typed text (up to two characters in the BNO finder), no chapter or category rows; the pick takes the typed text's place and is kept: J45 and I1 in the sheet's diagnosis cells, K29 in the CT/MR card's BNO field.
             Dim f1 = Sub(box As Control, code As String)
                          GetType(Control).GetMethod("OnKeyDown", nf).Invoke(box, {New KeyEventArgs(Keys.F1)})
-                         Dim popup = CType(GetType(NucleusApplication).GetField("_popup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown).Items.OfType(Of ToolStripControlHost).Single().Control
+                         Dim popup = PopupHost().Items.OfType(Of ToolStripControlHost).Single().Control
                          Dim items = popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem)
                          Assert.DoesNotContain(items, Function(i) i.Text.Length < 5)
                          items.First(Function(i) i.Text.StartsWith(code)).Selected = True

@@ -357,7 +357,9 @@ Partial Public Class NucleusUGY
                     Dim rid = Data.GetRoot(DocID)
                     PrintBiankoRecept(rid)
                 Else
-                    NewReport(DocID, CL, 1, False, Nothing)
+                    ' The document is written for the sheet the chosen record hangs under (its root), and is listed there.
+                    Dim rpt As nedReportForm = NewReport(Data.GetRoot(DocID), CL, 1, False, Nothing)
+                    If rpt IsNot Nothing Then rpt.ParentID = rpt.RootID
                 End If
             End If
         End If

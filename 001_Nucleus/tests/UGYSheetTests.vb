@@ -382,8 +382,16 @@ Public Class UGYSheetTests
         Dim rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
         Assert.StartsWith("Igazolom, hogy Minta Mária (szül.: 1950.01.01, TAJ: 111 111 110)", rep.GetReportElement("SZOVEG").Text)
         SaveDocument(rep)
-        Dim patient = CLng(App.DBConn.RunScalarQry("SELECT Root FROM TAJ"))
-        Assert.Equal("Orvosi igazolás", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={patient}")))
+        rep.Close()
+        ' It is stored under the patient's sheet, listed there, and opens and prints from it.
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok")))
+        Dim f = Application.OpenForms.OfType(Of nedForm)().Single()
+        Dim table = CType(f.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView)
+        Assert.Equal({"Orvosi igazolás"}, table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text))
+        table.TableControl.Items(0).Selected = True
+        Press(f, "_DOKOPEN")
+        rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        PrintedPdf(PrintOut(rep), "Igazolom, hogy Minta Mária")
     End Sub
 
     <Fact>

@@ -887,4 +887,35 @@ Public Class MDAdminCardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MD70_F2Lists_ACodePickedAtTheLastLevelLandsInTheSheetsCellAndTheCTMRCardsBox()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root As Long
+            Dim sheet = NewSheet(md, root)
+            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            ' F2 lists the chapters, a chapter its categories, a category its codes; the code picked goes into the field.
+            Dim f2 = Sub(box As Control)
+                         GetType(Control).GetMethod("OnKeyDown", nf).Invoke(box, {New KeyEventArgs(Keys.F2)})
+                         Dim popup = PopupHost().Items.OfType(Of ToolStripControlHost).Single().Control
+                         For Each level In {"J00-J99 ", "J45 ", "J4590 "}
+                             popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(level)).Selected = True
+                             Run(popup, "Pick")
+                         Next
+                     End Sub
+            Dim diag = sheet.FindPanel("DIAGNOZIS").FindListView("DIAGNOZIS")
+            Dim row = diag.AddEmptyRow()
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(diag, {row, diag.ColumnIndexOf("BNO")})
+            f2(diag.EditBox)
+            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(diag.EditBox, {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal({"J4590", "Asthme, sans précision"}, {row.SubItems(diag.ColumnIndexOf("BNO")).Text, row.SubItems(diag.ColumnIndexOf("BNO_NEV")).Text})
+            Dim fin = CardFor(md, "Btn0302", "CTMR").FindPanel("OEPFINA")
+            f2(fin.GetControl("BNO"))
+            Assert.Equal({"J4590", "Asthme, sans précision"}, {fin.GetControlValue("BNO"), fin.GetControlValue("BNO_NEV")})
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
 End Class

@@ -57,7 +57,7 @@ Namespace telroZo.Common.nedForms
 
         Private Const TextActions As SelectionAction = SelectionAction.ReplaceText Or SelectionAction.Replace Or SelectionAction.SetTextField Or
             SelectionAction.SelChange Or SelectionAction.SelectValue Or SelectionAction.SendValueToControl Or SelectionAction.PopulateText Or
-            SelectionAction.FillText Or SelectionAction.ReplaceListModeField
+            SelectionAction.FillText Or SelectionAction.ReplaceListModeField Or SelectionAction.CallFunction
         Private Const InsertActions As SelectionAction = SelectionAction.InsertToCursor Or SelectionAction.Insert Or SelectionAction.SelectisInsert
 
         ''' <summary>How the list is shown.</summary>
@@ -147,7 +147,8 @@ Namespace telroZo.Common.nedForms
         End Sub
 
         ''' <summary>
-        ''' Applies a picked text to the target: sets its text, inserts it at the caret (SelectisInsert: in place of the
+        ''' Applies a picked text to the target: sets its text (CallFunction: the last level of a list whose picks go to a
+        ''' function), inserts it at the caret (SelectisInsert: in place of the
         ''' field's text the list was searched by, when the pick holds it), copies it
         ''' to the clipboard or stores it in the target's Tag, as <see cref="Action"/> says.
         ''' </summary>

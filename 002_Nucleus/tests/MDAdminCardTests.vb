@@ -495,6 +495,28 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
+    Public Sub MD59_TAJChange_F4RefusesATakenNumberAndGivesTheCardANewOne()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Dim root = Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Patient("Teszt", "Elek", "1960.01.01", "1 - Férfi", "222 222 220")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Dim taj = master.FindPanel("SZEMADAT").GetControl("TAJSZAM")
+            Dim f4 = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            FillDialog(("TAJSZAM", "222 222 220"))
+            f4.Invoke(taj, {New KeyEventArgs(Keys.F4)})
+            Assert.Contains("már szerepel", Dialogs.Messages.Last())
+            FillDialog(("TAJSZAM", "333 333 330"))
+            f4.Invoke(taj, {New KeyEventArgs(Keys.F4)})
+            Assert.Equal({"333 333 330"}, App.DBConn.RunSqlToList($"SELECT TAJ FROM TAJ WHERE Root={root}"))
+            Assert.Contains("TAJSZAM=""333 333 330""", App.DBConn.GetDataXML($"Root={root} AND RecordType='SzemAdatok'"))
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD60_PatientDocuments_ScansADocumentInAndDeletesOne()
         Dialogs.Reset()
         Dim md = BeginMD()

@@ -284,6 +284,31 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
+    Public Sub CO37_TAJChange_F4GivesTheCardANewNumberAndATakenOneLinksTheCards()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        Dim employer = COData.Employer(co, "Gyár Kft.")
+        Dim root = COData.Employee(employer, "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim other = COData.Employee(employer, "Nagy", "Anna", "1975.05.05", "444 444 440")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        Dim taj = master.FindPanel("SZEMADAT").GetControl("TAJSZAM")
+        Dim f4 = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each t In {"333 333 330", "444 444 440"}
+            Dialogs.Answer(Sub(d)
+                               CType(d, PanelDialog).GetDialogPanel().SetControlValue("TAJSZAM", t)
+                               CType(d.AcceptButton, Button).PerformClick()
+                           End Sub)
+            If t = "444 444 440" Then Dialogs.Answer(DialogResult.Yes)
+            f4.Invoke(taj, {New KeyEventArgs(Keys.F4)})
+            Assert.Equal({t}, App.DBConn.RunSqlToList($"SELECT TAJ FROM TAJ WHERE Root={root}"))
+            Assert.Contains($"TAJSZAM=""{t}""", App.DBConn.GetDataXML($"Root={root} AND RecordType='SzemAdatok'"))
+        Next
+        Assert.Contains("kartonokat összekapcsolja", Dialogs.Messages.Last())
+        Assert.Equal(other, CLng(App.DBConn.RunScalarQry($"SELECT T.Root FROM SzemKarton S INNER JOIN TAJ T ON T.ID=S.SZID WHERE S.KID={root}")))
+        master.Close()
+    End Sub
+
+    <Fact>
     Public Sub CO39_DataEntryAids_F1ListsTheEmployersJobsAMacroFillsTheComplaintsAndTheHearingAndAidsShow()
         Dialogs.Reset()
         Dim co = BeginCO()

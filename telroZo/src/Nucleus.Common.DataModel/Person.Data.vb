@@ -328,6 +328,8 @@ Namespace telroZo.Nucleus.Common.DataModel
             Dim c = Client
             If c Is Nothing OrElse String.IsNullOrEmpty(newTaj) Then Return False
             c.RunParametricSql("DELETE FROM SzemKarton WHERE KID=@Root", "@Root", root)
+            ' A number in use: the card's own rows go, so that the first row of the number is the other cards'.
+            If exists Then c.RunParametricSql("DELETE FROM TAJ WHERE Root=@Root", "@Root", root)
             c.RunParametricSql("UPDATE TAJ SET TAJ=@TAJ, Valid=NULL, LastChecked=NULL WHERE Root=@Root", "@TAJ", newTaj, "@Root", root)
             Return AddTAJ(root, newTaj, True)
         End Function

@@ -330,6 +330,28 @@ Public Class COCard2Tests
     End Sub
 
     <Fact>
+    Public Sub CO33_TemplateReferral_ASavedTemplatePickedOnTheSheetIsSavedReopenedAndPrinted()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonokB', 'Code', 'Kardiológia', '{\rtf1\ansi K\u233?rem kardiol\u243?giai kivizsg\u225?l\u225?s\u225?t.\par}')")
+        Dim sheet = NewSheet(co)
+        Dim menu = sheet.Controls.Find("_BEUTBTN", True).Single().ContextMenuStrip     ' the referral button's right-click menu
+        menu.Items.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Kardiológia").PerformClick()
+        Dim beu = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last()
+        Assert.Contains("Név: Kiss Éva", beu.GetReportElement("Munkavallalo").Text)
+        Assert.Contains("Kérem kardiológiai kivizsgálását.", beu.GetReportElement("Szöveg").Text, StringComparison.Ordinal)
+        beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
+        Verify(beu.GetReportPanel(), "KGY_KOD", "123456789")
+        SaveDocument(beu)
+        beu.Close()
+        Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
+        DoubleClick(list, list.Items.Cast(Of ListViewItem).Single())                ' reopened under the institution's name
+        Dim printed = COData.Printed("Kardiológia", "Szöveg", "Név: Kiss Éva", "123456789", "Kérem kardiológiai kivizsgálását.")
+        Assert.Contains("Kérem kardiológiai kivizsgálását.", printed, StringComparison.Ordinal)
+        sheet.Close()
+    End Sub
+
+    <Fact>
     Public Sub CO39_CodeChecksAndTemplates_WrongCodesAreRefusedARightBNONamesTheDiagnosisAndATemplateIsFilled()
         Dialogs.Reset()
         Dim co = BeginCO()

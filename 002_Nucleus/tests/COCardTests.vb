@@ -93,6 +93,10 @@ Public Class COCardTests
         Dim card = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
         Assert.Equal("Lakatos", card.GetControlValue("ALK_VELEMENY", "BEOSZTAS"))
         card.SetControlValue("BETEGFORGNAPLO", "ELL_TIP", "2 - Időszakos alkalmassági vizsgálat")
+        ' The periodic exam's reasons (ELL_OK_A 10 and 13), the periodic one chosen.
+        Dim ok = CType(card.FindPanel("BETEGFORGNAPLO").GetControl("ELL_OK"), ComboBox)
+        Assert.Equal({"10", "13"}, ok.Items.Cast(Of nedFormPanel.ComboItem).Select(Function(i) i.Value).ToArray())
+        Assert.Equal("Az előírt időközönként esedékes vizsgálat", ok.Text)
         card.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
         card.SetControlValue("ALK_VELEMENY", "NEXTDATE", "2030.06.30")
         ' A driving-licence limitation typed as its code gets its text.
@@ -107,6 +111,7 @@ Public Class COCardTests
 
         Dim sheet = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='Alkalmassagi'"))
         Assert.Contains("ALK_VEL=""ALKALMAS""", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Alkvel'"))
+        Assert.Contains("_ELL_OK=""13""", App.DBConn.GetDataXML($"ID={sheet}"))
         Assert.Equal("2030.06.30", App.DBConn.RunScalarQry($"SELECT RecordKey FROM Data WHERE Root={root} AND RecordType='Torzskart'"))
     End Sub
 
@@ -177,10 +182,13 @@ Public Class COCardTests
         Dim co = BeginCO()
         Dim root = COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
-        Dim surveyed = ""
+        Dim surveyed = "", chemical As String() = Nothing
         Dialogs.Answer(Sub(f)
                            surveyed = f.Controls.Find("L_NEV", True).Single().Text
                            CType(f.Controls.Find("EXP2_3", True).Single(), CheckBox).Checked = True
+                           Dim bio = CType(f.Controls.Find("CLB_BIOLOGIAI", True).Single(), CheckedListBox)
+                           chemical = CType(f.Controls.Find("CLB_KEMIAI", True).Single(), CheckedListBox).Items.Cast(Of String).ToArray()
+                           bio.SetItemChecked(bio.Items.IndexOf("Hepatitis B vírus"), True)
                            Press(f, "B_OK")
                            f.Close()
                        End Sub)
@@ -193,6 +201,8 @@ Public Class COCardTests
         Dim xml = App.DBConn.GetDataXML($"Root={root} AND RecordType='DolgExpoz'")
         Assert.Contains("Baleseti veszély", xml)
         Assert.Contains("Tűz- és robbanásveszéllyel járó munka", xml)
+        Assert.Contains("Benzol", chemical)
+        Assert.Contains("Hepatitis B vírus", xml)
     End Sub
 
     <Fact>

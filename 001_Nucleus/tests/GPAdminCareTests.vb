@@ -137,9 +137,14 @@ Public Class GPAdminCareTests
                            PressCaption(f, "OK")
                        End Sub)
         Press(sheet, "GondozasbaVetel")
+        ' The care's closing reason typed as its code in the table is completed from the list.
+        Dim gond = sheet.FindPanel("GONDOZASOK").FindListView("Gondozások")
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(gond, {gond.Items.Cast(Of ListViewItem)().Last(), gond.ColumnIndexOf("GOND_VEGE_OKA")})
+        gond.EditBox.Text = "5"
+        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(gond.EditBox, {New KeyEventArgs(Keys.Enter)})
         Press(sheet, "BtnSave")
         Dim care = XmlFunctions.GetXMLAllListItems(App.DBConn.GetDataXML($"Root={rec} AND RecordType='Gondozasok'"), "Gondozások")
-        Assert.Equal({"1", "I1090"}, {CStr(care.Rows(0)("GOND_KOD")), CStr(care.Rows(0)("BNO"))})
+        Assert.Equal({"1", "I1090", "5 - Elhunyt"}, {CStr(care.Rows(0)("GOND_KOD")), CStr(care.Rows(0)("BNO")), CStr(care.Rows(0)("GOND_VEGE_OKA"))})
         sheet.Close()
         ' The card's allergies: a new one ("Új") is stored with the card.
         Dialogs.Answer(Sub(f)

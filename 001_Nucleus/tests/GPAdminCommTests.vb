@@ -2,7 +2,8 @@
 ''' GP job 31 behind the licence gate: the Nucleus communicator opens from its menu item, receives
 ''' the hospital's mails from the practice's mailbox and files a discharge report in the archive of
 ''' the patient whose TAJ it names; a report of an unknown patient stays listed. It lists the lab requests written
-''' on visit sheets and mails them to the lab.
+''' on visit sheets and mails them to the lab; the lab's answers (the requests taken, a result) file the result
+''' in the patient's lab results under the tests' names, and its request leaves the list.
 ''' </summary>
 Public Class GPAdminCommTests
 
@@ -39,11 +40,12 @@ Public Class GPAdminCommTests
     End Sub
 
     <Fact>
-    Public Sub GP31_Communicator_SendsTheLabRequestsWrittenOnSheets()
+    Public Sub GP31_Communicator_SendsTheLabRequestsWrittenOnSheetsAndFilesTheResult()
         Dialogs.Reset()
         Using mail As New MailServer.MailServer(Path.Combine(Path.GetTempPath(), $"mail-{Guid.NewGuid():N}"), 0, 0)
             Dim gp = BeginGP("NucleusCOMMEnabled=true", "CommClientType=N", $"CommClient=127.0.0.1|{mail.Pop3Port}|{mail.SmtpPort}|rendelo@example.hu|titok|labor@example.hu")
-            NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+            Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            card.Close()
             Dim naplo As New List(Of String)
             ' Two visits' lab requests: the first's tests kept as a lab template (with its note), which the second loads.
             For Each test In {"VERCUKOR", "VIZELET"}
@@ -83,6 +85,28 @@ Public Class GPAdminCommTests
             Dim lines = Text.Encoding.UTF8.GetString(Convert.FromBase64String(eml.Substring(eml.IndexOf(vbCrLf & vbCrLf)))).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(l) l.Split("|"c)).ToList()
             Assert.Equal({"Minta", "111111110", naplo(0).Substring(1), "VERCUKOR|VERKEP"}, {lines(0)(0), lines(0)(4), lines(0)(9), String.Join("|", lines(0).Skip(11).OrderBy(Function(t) t))})
             Assert.Equal({naplo(1).Substring(1), "VERCUKOR|VERKEP|VIZELET"}, {lines(1)(9), String.Join("|", lines(1).Skip(11).OrderBy(Function(t) t))})
+            ' The lab takes the mail, answers that both requests were taken (ACK) and sends the first one's result (HL7, OBX-3 its test code).
+            File.Delete(mail.Messages().Single())
+            Dim b64 = Function(t As String) Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(t))
+            Using smtp As New Net.Mail.SmtpClient("127.0.0.1", mail.SmtpPort)
+                smtp.Send("labor@example.hu", "rendelo@example.hu", "ACK", b64($"{lines(0)(10)}|AA{vbLf}{lines(1)(10)}|AA"))
+                smtp.Send("labor@example.hu", "rendelo@example.hu", $"LAB|{lines(0)(10)}", b64("MSH|^~\&|LAB|NKK|||20261210120000||ORU^R01|1|P|2.3" & vbCr & "PID|1||111111110" & vbCr &
+                          "OBR|1|" & lines(0)(10) & "||VERKEP" & New String("|"c, 18) & "20261210120000" & vbCr & "OBX|1|NM|HGB^Hemoglobin||142|g/l" & vbCr & "OBX|2|NM|GLU^Glukoz||6.8|mmol/l" & vbCr))
+            End Using
+            comm.Controls.Find("B_GetDocs", True).OfType(Of Button)().Single().PerformClick()
+            Dim status = comm.Controls.Find("StatusStrip1", True).OfType(Of StatusStrip)().Single().Items("CommStatus")
+            Assert.True(Dialogs.WaitFor(Function() status.Text = "Adatok fogadása kész"))
+            Activate(comm)
+            Dim docs = comm.Controls.Find("ReceivedDocs", True).OfType(Of ListView)().Single()
+            Assert.Equal({"Laboreredmény"}, docs.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text))
+            docs.Items(0).Checked = True
+            Dialogs.Answer(DialogResult.Yes)      ' process it?
+            comm.Controls.Find("B_ProcDoc", True).OfType(Of Button)().Single().PerformClick()
+            Dim labor = LaborForm.Results(card.ExtraID)
+            Assert.Equal({"Hemoglobin|142 g/l", "Glükóz|6,8 mmol/l"}, labor.Rows.Cast(Of DataRow)().Select(Function(r) r(0) & "|" & r("2026.12.10")))
+            ' The request of the result leaves the list; the other stays, sent and taken.
+            comm.Controls.Find("B_SendLab", True).OfType(Of Button)().Single().PerformClick()
+            Assert.Equal({lines(1)(10) & " Feladva"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text & " " & i.SubItems(4).Text))
             comm.Close()
         End Using
     End Sub

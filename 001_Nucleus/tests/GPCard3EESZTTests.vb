@@ -106,7 +106,8 @@ Public Class GPCard3EESZTTests
             Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(f) f.RootPanel = "BETEGFORGNAPLO")
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")
-            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "KS")))
+            ' The answer that _EKAT shows is the one the program stored (EETL), not merely the stand-in's receipt.
+            Assert.True(Dialogs.WaitFor(Function() App.DBConn.RunScalarQry($"SELECT L.ERR FROM EETD E INNER JOIN EETL L ON L.EED=E.EED WHERE E.ETY='KS' AND E.REF={sheet.RecID}") IsNot Nothing))
             Dialogs.Messages.Clear()
             Press(sheet, "_EKAT")
             Assert.Contains(Dialogs.Messages, Function(m) m.StartsWith("A beküldés eredménye:") AndAlso m.Contains("beküldve"))

@@ -396,7 +396,8 @@ Namespace telroZo.Nucleus
         ''' <summary>
         ''' Completes what was typed into the edit box of a driving-licence restriction list
         ''' (ALKKORL, KORFELT): a bare code becomes "code - text" from the list JOGS_KORL (Lists);
-        ''' an unknown code empties the column.
+        ''' an unknown code empties the column. In a document the text field named after the table
+        ''' takes the rows again ("{0} {1} - {2}" joined by "; "), as the row's deletion gives it.
         ''' </summary>
         ''' <param name="NLV">The list (its EditBox, SetColumnText).</param>
         ''' <param name="e">The list's event (unused).</param>
@@ -404,6 +405,8 @@ Namespace telroZo.Nucleus
             Dim box As Object = NLV?.EditBox
             If box Is Nothing Then Return
             CompleteListCode(NLV, CStr(box.Name), If(CStr(box.Text), ""), "JOGS_KORL")
+            Dim doc = TryCast(NLV.FindForm(), RTFDocument), tbl = TryCast(NLV.Parent, Controls.nedTableView)
+            If doc IsNot Nothing AndAlso tbl IsNot Nothing Then doc.SetTextField(tbl.Name, tbl.GetContentFormatted("{0} {1} - {2}", "; "))
         End Sub
 
         ''' <summary>

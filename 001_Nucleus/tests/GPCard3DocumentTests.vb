@@ -3,7 +3,7 @@ Imports telroZo.Nucleus.Common.ReportWindows
 
 ''' <summary>
 ''' GP job 9 behind the licence gate: the sleep apnoea questionnaire that the driving-licence
-''' fitness opinion sends (Apnoe) for the patient.
+''' fitness opinion sends (Apnoe) for the patient; the driving-licence restrictions document (JogsiKorl).
 ''' </summary>
 Public Class GPCard3DocumentTests
 
@@ -27,6 +27,29 @@ Public Class GPCard3DocumentTests
         Assert.Contains("Név: Minta Mária", text)
         questionnaire.Close()
         opinion.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_JogsiKorl_ATypedRestrictionCodeIsStoredAndPrintedWithTheDoctor()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        card.Close()
+        PickTemplate("JogsiKorl")
+        Dialogs.Answer(DialogResult.OK)                               ' the patient search
+        Click(gp.MainMenu, "Btn05")
+        Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        ' The restriction's code typed into the table's input row and Enter pressed.
+        Dim korl = CType(doc.GetReportPanel().GetControl("ALKKORL"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 0})
+        korl.EditBox.Text = "01"
+        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
+        SaveDocument(doc)
+        Dim stored = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={card.ExtraID} AND ReportName='rtf_JogsiKorl'")
+        Assert.Contains("Korlátozások: 01 - Látásjavítás és/vagy szemvédelem", PlainText(XElement.Parse(App.DBConn.GetDataXML($"ID={stored}")).@text))
+        PrintedPdf(PrintOut(doc), "Korlátozások: 01 - Látásjavítás és/vagy szemvédelem", "Dr. Teszt Elek (12345)")
+        doc.Close()
     End Sub
 
 End Class

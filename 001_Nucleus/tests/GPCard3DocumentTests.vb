@@ -45,10 +45,14 @@ Public Class GPCard3DocumentTests
         GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 0})
         korl.EditBox.Text = "01"
         GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
+        ' Its validity typed into the third column.
+        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 2})
+        korl.EditBox.Text = "2030.06.30"
+        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
         SaveDocument(doc)
         Dim stored = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={card.ExtraID} AND ReportName='rtf_JogsiKorl'")
-        Assert.Contains("Korlátozások: 01 - Látásjavítás és/vagy szemvédelem", PlainText(XElement.Parse(App.DBConn.GetDataXML($"ID={stored}")).@text))
-        PrintedPdf(PrintOut(doc), "Korlátozások: 01 - Látásjavítás és/vagy szemvédelem", "Dr. Teszt Elek (12345)")
+        Assert.Contains("Korlátozások: 01 Látásjavítás és/vagy szemvédelem - 2030.06.30", PlainText(XElement.Parse(App.DBConn.GetDataXML($"ID={stored}")).@text))
+        PrintedPdf(PrintOut(doc), "Korlátozások: 01 Látásjavítás és/vagy szemvédelem - 2030.06.30", "Dr. Teszt Elek (12345)")
         doc.Close()
     End Sub
 

@@ -105,7 +105,7 @@ Public Class COCardTests
         GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 0})
         korl.EditBox.Text = "01"
         GetType(nedListView).GetMethod("EndEdit", nf).Invoke(korl, {True})
-        Assert.Equal("01 - Látásjavítás és/vagy szemvédelem", korl.Items(0).Text)
+        Assert.Equal({"01", "Látásjavítás és/vagy szemvédelem"}, {korl.Items(0).Text, korl.Items(0).SubItems(1).Text})
         Press(card, "BtnSave")
         card.Close()
 

@@ -395,16 +395,24 @@ Namespace telroZo.Nucleus
 
         ''' <summary>
         ''' Completes what was typed into the edit box of a driving-licence restriction list
-        ''' (ALKKORL, KORFELT): a bare code becomes "code - text" from the list JOGS_KORL (Lists);
-        ''' an unknown code empties the column. In a document the text field named after the table
-        ''' takes the rows again ("{0} {1} - {2}" joined by "; "), as the row's deletion gives it.
+        ''' (ALKKORL, KORFELT): in its first column a bare code gets its text from the list JOGS_KORL
+        ''' (Lists) in the second column; an unknown code empties the column. In a document the text
+        ''' field named after the table takes the rows again ("{0} {1} - {2}": code, restriction and
+        ''' validity, joined by "; "), as the row's deletion gives it.
         ''' </summary>
         ''' <param name="NLV">The list (its EditBox, SetColumnText).</param>
         ''' <param name="e">The list's event (unused).</param>
         Public Sub ProcessJogsKorl(NLV As nedListView, e As nedEventArgs)
             Dim box As Object = NLV?.EditBox
             If box Is Nothing Then Return
-            CompleteListCode(NLV, CStr(box.Name), If(CStr(box.Text), ""), "JOGS_KORL")
+            Dim col = CStr(box.Name)
+            If NLV.ColumnIndexOf(col) = 0 Then
+                CompleteListCode(NLV, col, If(CStr(box.Text), ""), "JOGS_KORL")
+                Dim t = NLV.GetColumnText(col), i = t.IndexOf(" - ")
+                If i > 0 AndAlso NLV.Columns.Count > 1 Then NLV.SetColumnText(NLV.Columns(1).Text, t.Substring(i + 3)) : NLV.SetColumnText(col, t.Substring(0, i))
+            Else
+                NLV.SetColumnText(col, CStr(box.Text))
+            End If
             Dim doc = TryCast(NLV.FindForm(), RTFDocument), tbl = TryCast(NLV.Parent, Controls.nedTableView)
             If doc IsNot Nothing AndAlso tbl IsNot Nothing Then doc.SetTextField(tbl.Name, tbl.GetContentFormatted("{0} {1} - {2}", "; "))
         End Sub

@@ -61,6 +61,7 @@ Public Class GPCareWindowsTests
         nurse.Close()
         Dim window As Form = Nothing
         Dim docs As New List(Of String)
+        Dim ownGroups As Boolean, nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         ' Each statistic chosen with its period (control, text …) writes its document.
         Dim report = Sub(f As Form, choice As String, period As String())
                          CType(f.Controls.Find(choice, True).Single(), RadioButton).Checked = True
@@ -81,7 +82,22 @@ Public Class GPCareWindowsTests
                            report(f, "RB_InfluHeti", {"INFL_EV", thursday.Year.ToString(), "INFL_HET", ((thursday.DayOfYear - 1) \ 7 + 1).ToString("00")})
                            report(f, "RB_Daganat", {})
                            report(f, "RB_InfluInf", {})
-                           f.Close()
+                           ' The BNO statistic's settings: the practice's own group typed into its list (a bad code refused), then its statistic.
+                           CType(f.Controls.Find("RB_BNO", True).Single(), RadioButton).Checked = True
+                           Dialogs.Answer(Sub(d) d.BeginInvoke(Sub()
+                                                                   Try
+                                                                       Dim groups = d.Controls.OfType(Of nedFormPanel)().Single().FindListView("BNO_LISTA")
+                                                                       ownGroups = groups.IsEmpty
+                                                                       For Each cell In {"BETEGSEG|Emlődaganat", "KEZD_BNO|C50", "VEG_BNO|C5X"}
+                                                                           GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(groups, {groups.Items(0), groups.ColumnIndexOf(cell.Split("|"c)(0))})
+                                                                           groups.EditBox.Text = cell.Split("|"c)(1)
+                                                                           GetType(Control).GetMethod("OnKeyDown", nf).Invoke(groups.EditBox, {New KeyEventArgs(Keys.Enter)})
+                                                                       Next
+                                                                   Finally
+                                                                       PressCaption(d, "OK")
+                                                                   End Try
+                                                               End Sub))
+                           Later(f, Sub() Press(f, "B_BNO"), Sub() report(f, "RB_BNO", {}), Sub() f.Close())
                        End Sub)
         Click(gp.MainMenu, "Btn0104")
         Assert.IsType(Of Statisztikak)(window)
@@ -93,6 +109,9 @@ Public Class GPCareWindowsTests
         Assert.Matches("Összesen:\s+2\s+2\s+1\s", docs(4))            ' visits, acute respiratory (J00-J22), influenza-like (J10-J11)
         Assert.Matches("C50\s.*\s1\s+0\s+1\s+0\s", docs(5))           ' C5040 counted in C50: a woman, 65 or over
         Assert.Matches("Rosszindulatú daganatok \(C00-C97\)\s+0\s+1\s+1\s", docs(6))   ' under 65, 65 and over, together
+        Assert.True(ownGroups)                                        ' the settings open the practice's own groups, none yet
+        Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A beírt BNO kód hibás!"))
+        Assert.Matches("Emlődaganat \(C50\)\s+0\s+1\s+1\s", docs(7))     ' men, women, together
     End Sub
 
     <Fact>

@@ -296,4 +296,33 @@ Public Class GPAdminCareTests
         list.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP44_SickLeaveChange_F4MovesTheStartDayAndGivesANewLogNumber()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim sheet = SheetFor(gp, "Btn03")
+        Dim tp = SickLeave(sheet, "J0690")
+        Dim uj = Today.AddDays(If(Today.DayOfWeek = DayOfWeek.Monday, 1, -1)).ToString("yyyy.MM.dd")     ' the same week
+        Dim shown = ""
+        Dialogs.Answer(Sub(f)
+                           shown = f.Controls.Find("TP_KEZDETE", True).Single().Text
+                           f.Controls.Find("TP_KEZDETE", True).Single().Text = uj
+                           f.Controls.Find("NAPLOSSZ", True).Single().Text = "5"
+                           PressCaption(f, "OK")
+                       End Sub)
+        Dialogs.Answer(DialogResult.Yes)      ' change the sheet?
+        Press(tp, "BtnEdit")                  ' the saved leave opens locked
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tp.FindPanel("TAPPENZNAPLO").GetControl("TP_DATUM"), {New KeyEventArgs(Keys.F4)})
+        Assert.Equal(Today.ToString("yyyy.MM.dd"), shown)
+        Press(tp, "BtnSave")
+        Press(tp, "BetegTPNaplok")
+        Dim naplo = CType(App.AppForms.TPNaplo, Global.Nucleus.TPNaplo)
+        Assert.Equal({$"0005 {uj}"}, naplo.TPNaploView.Rows.Cast(Of DataGridViewRow)().Select(Function(r) $"{r.Cells(2).Value} {r.Cells(3).Value}"))
+        naplo.Close()
+        tp.Close()
+        sheet.Close()
+        card.Close()
+    End Sub
+
 End Class

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' GP job 37 behind the licence gate: the corrections of the settings dialog's maintenance page, a
-''' user's (a wrong deregistration taken back) and, after the administrator's password, the data
-''' corrections (the patients' TAJ rows joined again).
+''' user's (a wrong deregistration taken back, a drug's supply date, a new registration date) and,
+''' after the administrator's password, the data corrections (the patients' TAJ rows joined again).
 ''' </summary>
 Public Class GPAdminCorrectionTests
 
@@ -26,6 +26,75 @@ Public Class GPAdminCorrectionTests
                                 End Sub)
         Assert.Equal({"0", ""}, App.DBConn.RunSqlToRow($"SELECT Status, ISNULL(DateClose,'') FROM Kartonok WHERE Root={root}").Select(Function(v) CStr(v)))
         Dim reopened = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.ExtraID = root)
+        reopened.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP37_UserCorrection_SetsTheDrugSupplyDate()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        TakeOverUpdates("Nucleus.GP.update.xml")                      ' the drug database the update site ships
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim sheet = SheetFor(gp, "Btn03")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        Dialogs.Answer(Sub(f)
+                           For Each fld In {("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1"), ("ELLATOTT_NAPOK", "30")}
+                               f.Controls(fld.Item1).Text = fld.Item2
+                           Next
+                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
+                       End Sub)
+        Press(sheet, "UjAkutGyszer")
+        sheet.Close()
+        card.Close()
+        Dim offered As String() = Nothing
+        InSettings(gp.MainMenu, Sub(f)
+                                    Dialogs.Answer(Sub(k) PressCaption(k, "Gyógyszer ellátottság számláló kézi beálítása"))
+                                    Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+                                    Dialogs.Answer(Sub(d)
+                                                       Dim p = d.Controls.OfType(Of nedFormPanel)().Single()
+                                                       offered = CType(p.GetControl("GYSZER"), ComboBox).Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
+                                                       p.SetComboValue("GYSZER", "200000011")
+                                                       p.SetControlValue("ELLAT_DATUM", "2030.01.31")
+                                                       PressCaption(d, "OK")
+                                                   End Sub)
+                                    PressCaption(f, "Korrekciók")
+                                End Sub)
+        Assert.Equal({"ALGOPYRIN 500 MG TABLETTA"}, offered)
+        Assert.Equal("2030.01.31", CStr(App.DBConn.RunScalarQry($"SELECT ELLATVA FROM Gyogyszereles WHERE Root={card.ExtraID} AND OEP_TTT='200000011'")))
+    End Sub
+
+    <Fact>
+    Public Sub GP37_UserCorrection_GivesANewRegistrationDate()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim root = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").ExtraID
+        Application.OpenForms.OfType(Of nedForm)().Single().Close()
+        ' The month's report of registrations has reported the card (its status 1).
+        App.SzolgaltatoAdatok.Azonosito = "012345678"
+        Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
+        IO.Directory.CreateDirectory(folder)
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
+                           CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
+                           f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
+                           f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(gp.MainMenu, "Btn0108")
+        Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
+        InSettings(gp.MainMenu, Sub(f)
+                                    Dialogs.Answer(Sub(k) PressCaption(k, "Új bejelentkezési dátum beállítása"))
+                                    Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
+                                    Dialogs.Answer(Sub(d)
+                                                       d.Controls.Find("DATUM", True).Single().Text = "2024.02.01"
+                                                       PressCaption(d, "OK")
+                                                   End Sub)
+                                    PressCaption(f, "Korrekciók")
+                                End Sub)
+        Assert.Equal({"0", "20240201"}, App.DBConn.RunSqlToRow($"SELECT Status, DateOpen FROM Kartonok WHERE Root={root}").Select(Function(v) CStr(v)))
+        Dim reopened = Application.OpenForms.OfType(Of nedForm)().Single(Function(c) c.ExtraID = root)
+        Assert.Equal("2024.02.01", reopened.GetControlValue("REGISZTER", "BEJELENT_IDO"))
         reopened.Close()
     End Sub
 

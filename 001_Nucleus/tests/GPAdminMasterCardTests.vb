@@ -2,7 +2,8 @@ Imports telroZo.Common.nedForms.Controls
 
 ''' <summary>
 ''' GP jobs 38, 39, 43 and 46 behind the licence gate: the master card's own work (the patient
-''' deregistered from it, its documents and referral), saving a changed card, and printing it.
+''' deregistered from it, a child's new TAJ number, its documents and referral), saving a changed card,
+''' and printing it.
 ''' </summary>
 Public Class GPAdminMasterCardTests
 
@@ -18,6 +19,21 @@ Public Class GPAdminMasterCardTests
         Press(card, "BtnSave")
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateClose FROM Kartonok WHERE Root={card.ExtraID}")))
         Assert.Contains("KIJELENT_IDO", App.DBConn.GetDataXML($"ID={card.ExtraID}"))
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP38_ChildsNewTaj_TakesThePlaceOfTheTemporaryNumber()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Kata", Today.AddYears(-1).ToString("yyyy.MM.dd"), "2 - Nő", "800 000 006")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("TAJSZAM", True).Single().Text = "111 111 110"
+                           PressCaption(f, "OK")
+                       End Sub)
+        PressCaption(card, "Új TAJ rögzítése")
+        Assert.Equal({"111 111 110"}, App.DBConn.RunSqlToList($"SELECT TAJ FROM TAJ WHERE Root={card.ExtraID}"))
+        Assert.Contains("TAJSZAM=""111 111 110""", App.DBConn.GetDataXML($"Root={card.ExtraID} AND RecordType='SzemAdatok'"))
         card.Close()
     End Sub
 

@@ -409,6 +409,7 @@ Public Class MDAdminCardTests
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
+            TakeOverUpdates("Nucleus.MD.update.xml")                  ' the institutions the update site ships
             Using s = SignedIn(md.MainMenu, MintaMaria)
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
@@ -427,6 +428,9 @@ Public Class MDAdminCardTests
                                    w.SetControlValue("P1", "True")
                                    w.SetControlValue("P1P", "Kolléga")
                                    w.SetControlValue("P10", "True")
+                                   w.SetControlValue("TOV_OK", "4 - Konzílium")
+                                   w.SetControlValue("BNO", "I1000")
+                                   w.SetComboValue("TOV_IR", "010000011")
                                    PressCaption(f, "OK")
                                End Sub)
                 doc.Controls.OfType(Of MenuStrip)().Single().Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Beszúrás").DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Beutaló gyorskitöltés").PerformClick()
@@ -437,6 +441,11 @@ Public Class MDAdminCardTests
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
                 Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
                 Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
+                ' The quick fill's reason, BNO and institution land in the referral's panel: stored, titled and listed on the sheet.
+                Assert.Equal("Kardiológia", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
+                Assert.Contains("BNO_NEV=""Hypertension essentielle (primitive)""", CStr(App.DBConn.RunScalarQry($"SELECT F.XML FROM Dokumentumok D INNER JOIN Data F ON F.ID=D.FormDataRecID WHERE D.Root={root}")))
+                Dim beut = CType(CType(sheet.Content, DataModel.Kartonok.VizsgalatiLap).Tovabbkuldesek.Records.Single(), DataModel.TovkuldesRec)
+                Assert.Equal({"4 - Konzílium", "Semmelweis Egyetem,  Kardiológia"}, {beut.Ok.Value, beut.Intezmeny.Value})
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -108,11 +108,10 @@ Public Class GPAdminCareTests
         sheet2.SetControlValue("VIZSGALATOK", "TESTSULY", "74")
         Press(sheet2, "BtnSave")
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sheet2.FindPanel("VIZSGALATOK").GetControl("TESTSULY"), {New KeyEventArgs(Keys.F3)})
-        Dim host = PopupHost()
-        Dim chart = CType(CType(host.Items(0), ToolStripControlHost).Control, telroZo.Common.nedForms.nedChart)
+        Dim chart = CType(PopupControl(), telroZo.Common.nedForms.nedChart)
         Dim points = CType(GetType(telroZo.Common.nedForms.nedChart).GetField("_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(chart), Double(,))
         Assert.Equal({72.0, 74.0}, {points(0, 0), points(1, 0)}.OrderBy(Function(v) v))
-        host.Close()
+        PopupHost().Close()
         sheet2.Close()
         Dim diag = sheet.FindPanel("ORVOSIVELEMENY").FindListView("DIAGNOZIS")
         ' J20 typed in a diagnosis cell, F1 lists the codes; the pick goes into the cell with its name.

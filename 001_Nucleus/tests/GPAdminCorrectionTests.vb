@@ -72,16 +72,7 @@ Public Class GPAdminCorrectionTests
         Application.OpenForms.OfType(Of nedForm)().Single().Close()
         ' The month's report of registrations has reported the card (its status 1).
         App.SzolgaltatoAdatok.Azonosito = "012345678"
-        Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
-        IO.Directory.CreateDirectory(folder)
-        Dialogs.Answer(Sub(f)
-                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
-                           CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
-                           f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
-                           f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
-                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
-                       End Sub)
-        Click(gp.MainMenu, "Btn0108")
+        MonthsReport(gp.MainMenu, IO.Path.Combine(App.AppDataFolder, "Jelentesek"), "BKJEL", "BKEV", "BKHO")
         Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
         InSettings(gp.MainMenu, Sub(f)
                                     Dialogs.Answer(Sub(k) PressCaption(k, "Új bejelentkezési dátum beállítása"))

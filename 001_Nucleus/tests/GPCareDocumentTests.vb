@@ -165,7 +165,7 @@ Public Class GPCareDocumentTests
                            w.SetControlValue("P8", "True")
                            PressCaption(f, "OK")
                        End Sub)
-        doc.Controls.OfType(Of MenuStrip)().Single().Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Beszúrás").DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Beutaló gyorskitöltés").PerformClick()
+        PickMenu(doc, "Beszúrás", "Beutaló gyorskitöltés")
         Assert.Contains("Tisztelt Debreceni Egyetem Klinikai Központ, Belgyógyászat,", PlainText(doc.Rtf))
         Assert.Contains("ALGOPYRIN 500 MG TABLETTA", PlainText(doc.Rtf))
         Assert.DoesNotContain("Jelen panaszok:", PlainText(doc.Rtf))
@@ -201,15 +201,7 @@ Public Class GPCareDocumentTests
         ' GP 43: the month's B300 report gives the referral sent by patient transport its line, the means' code (3) at its end.
         App.SzolgaltatoAdatok.Azonosito = "012345678"
         Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
-        IO.Directory.CreateDirectory(folder)
-        Dialogs.Answer(Sub(f)
-                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
-                           CType(f.Controls.Find("B300JEL", True).Single(), CheckBox).Checked = True
-                           f.Controls.Find("B300TOLEV", True).Single().Text = Today.ToString("yyyy")
-                           f.Controls.Find("B300TOLHO", True).Single().Text = Today.ToString("MM")
-                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
-                       End Sub)
-        Click(gp.MainMenu, "Btn0108")
+        MonthsReport(gp.MainMenu, folder, "B300JEL", "B300TOLEV", "B300TOLHO")
         Dim lines = IO.File.ReadAllLines(IO.Directory.GetFiles(folder, "N3*").Single(), System.Text.Encoding.GetEncoding(852))
         Assert.Equal({"01000001130"}, lines.Where(Function(l) l.StartsWith("B_302")).Select(Function(l) l.Substring(l.Length - 11)))
         Application.OpenForms.OfType(Of RTFDocument)().Last().Close()

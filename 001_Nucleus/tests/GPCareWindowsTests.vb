@@ -148,18 +148,7 @@ Public Class GPCareWindowsTests
         NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330").Close()
         Assert.Null(App.DBConn.GetDataXML("RecordType='KozgyogyEl'"))    ' B300 refuses a közgyógy record without its data
         Dim folder = IO.Path.Combine(App.AppDataFolder, "Jelentesek")
-        IO.Directory.CreateDirectory(folder)
-        Dim window As Form = Nothing
-        Dialogs.Answer(Sub(f)
-                           window = f
-                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
-                           f.Controls.Find("BKEV", True).Single().Text = Today.ToString("yyyy")
-                           f.Controls.Find("BKHO", True).Single().Text = Today.ToString("MM")
-                           CType(f.Controls.Find("BKJEL", True).Single(), CheckBox).Checked = True
-                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
-                       End Sub)
-        Click(gp.MainMenu, "Btn0108")
-        Assert.IsType(Of Jelentesek)(window)
+        Assert.IsType(Of Jelentesek)(MonthsReport(gp.MainMenu, folder, "BKJEL", "BKEV", "BKHO"))
         Dim lines = IO.File.ReadAllLines(IO.Directory.GetFiles(folder, "B00*").Single(), Text.Encoding.GetEncoding(852))
         Assert.Equal(2, lines.Count(Function(l) l.StartsWith("BK_1012")))
         Assert.Contains(lines, Function(l) l.Contains("111111110"))

@@ -225,9 +225,38 @@ Friend Module Gate
         Return CType(GetType(NucleusApplication).GetField("_popup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ToolStripDropDown)
     End Function
 
+    ''' <summary>The one control shown in the popup open now (a list, the BNO finder, a chart, a field's history).</summary>
+    Friend Function PopupControl() As Control
+        Return PopupHost().Items.OfType(Of ToolStripControlHost)().Single().Control
+    End Function
+
     ''' <summary>The list popup open now (the one F1/F2 and the macro buttons open under a field).</summary>
     Friend Function OpenPopup() As nedPopup
-        Return CType(CType(PopupHost().Items(0), ToolStripControlHost).Control, nedPopup)
+        Return CType(PopupControl(), nedPopup)
+    End Function
+
+    ''' <summary>Clicks the item of that text in the window's menu of that text, as a user picks it.</summary>
+    Friend Sub PickMenu(w As Form, menu As String, item As String)
+        w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = menu).DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = item).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Runs the NEAK reports of the main menu (Btn0108) for this month into <paramref name="folder"/>, the report's
+    ''' check box ticked and its year and month boxes filled; returns the reports window.
+    ''' </summary>
+    Friend Function MonthsReport(menu As Form, folder As String, check As String, yearBox As String, monthBox As String) As Form
+        Dim window As Form = Nothing
+        IO.Directory.CreateDirectory(folder)
+        Dialogs.Answer(Sub(f)
+                           window = f
+                           f.Controls.Find("KimenetiFolder", True).Single().Text = folder
+                           CType(f.Controls.Find(check, True).Single(), CheckBox).Checked = True
+                           f.Controls.Find(yearBox, True).Single().Text = Today.ToString("yyyy")
+                           f.Controls.Find(monthBox, True).Single().Text = Today.ToString("MM")
+                           f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
+                       End Sub)
+        Click(menu, "Btn0108")
+        Return window
     End Function
 
     ''' <summary>Clicks the save button (Mentés) of a document window's tool bar.</summary>

@@ -181,11 +181,6 @@ Public Class UGYSheetTests
         Assert.Equal({"010000011", "Semmelweis Egyetem, Kardiológia"}, {r.GetControlValue("KGY_KOD"), r.GetControlValue("KGY_NEV")})
     End Sub
 
-    ''' <summary>The control shown in the program's popup.</summary>
-    Friend Shared Function PopupControl() As Control
-        Return CType(PopupHost().Items(0), ToolStripControlHost).Control
-    End Function
-
     <Fact>
     Public Sub UGY04_PatientHistory_EarlierVisitsAreListed()
         Dim ugy = Begin()

@@ -341,7 +341,7 @@ Public Class COCard2Tests
         Turn(gyse)
         gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
         GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
-        Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(PopupHost().Items(0), ToolStripControlHost).Control.Controls(0).Text)
+        Assert.Contains("JÁRÓKERET ALUMÍNIUM", PopupControl().Controls(0).Text)
         PopupHost().Close()
         sheet.Close()
 
@@ -395,7 +395,7 @@ Public Class COCard2Tests
         Assert.Equal("Lombalgie basse", panel.GetControlValue("BNO_NEV"))
         Assert.Contains("Diagnózis: M5450 - Lombalgie basse", Box(beu).Text)
         ' The doctor's referral template, chosen from the document's template menu, is filled for the patient.
-        beu.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = "Sablonok").DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Kardiológia").PerformClick()
+        PickMenu(beu, "Sablonok", "Kardiológia")
         Assert.Contains("Kérem Kiss Éva kardiológiai kivizsgálását.", Box(beu).Text)
         beu.Close() : sheet.Close()
     End Sub

@@ -433,7 +433,7 @@ Public Class MDAdminCardTests
                                    w.SetComboValue("TOV_IR", "010000011")
                                    PressCaption(f, "OK")
                                End Sub)
-                doc.Controls.OfType(Of MenuStrip)().Single().Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Beszúrás").DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Beutaló gyorskitöltés").PerformClick()
+                PickMenu(doc, "Beszúrás", "Beutaló gyorskitöltés")
                 Assert.Contains("Tisztelt Kolléga,", Box(doc).Text)
                 Assert.Contains("Budapest, " & Today.ToString("yyyy.MM.dd"), Box(doc).Text)
                 Assert.DoesNotContain("Jelen panaszok:", Box(doc).Text)
@@ -647,13 +647,12 @@ Public Class MDAdminCardTests
             Turn(gyse)
             gyse.Items.Insert(0, New ListViewItem({"Járókeret", "100000001", "1"})).Selected = True
             GetType(Control).GetMethod("OnMouseDoubleClick", nf).Invoke(gyse, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
-            Dim host = PopupHost()
-            Assert.Contains("JÁRÓKERET ALUMÍNIUM", CType(host.Items(0), ToolStripControlHost).Control.Controls(0).Text)
-            host.Close()
+            Assert.Contains("JÁRÓKERET ALUMÍNIUM", PopupControl().Controls(0).Text)
+            PopupHost().Close()
             ' F1 lists the codes holding the typed text (up to two characters in the BNO finder), no chapter or category rows; the pick takes the typed text's place and is kept: J45 and I1 in the sheet's diagnosis cells, K29 in the CT/MR card's BNO field.
             Dim f1 = Sub(box As Control, code As String)
                          GetType(Control).GetMethod("OnKeyDown", nf).Invoke(box, {New KeyEventArgs(Keys.F1)})
-                         Dim popup = PopupHost().Items.OfType(Of ToolStripControlHost).Single().Control
+                         Dim popup = PopupControl()
                          Dim items = popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem)
                          Assert.DoesNotContain(items, Function(i) i.Text.Length < 5)
                          items.First(Function(i) i.Text.StartsWith(code)).Selected = True
@@ -941,7 +940,7 @@ Public Class MDAdminCardTests
             ' F2 lists the chapters, a chapter its categories, a category its codes; the code picked goes into the field.
             Dim f2 = Sub(box As Control)
                          GetType(Control).GetMethod("OnKeyDown", nf).Invoke(box, {New KeyEventArgs(Keys.F2)})
-                         Dim popup = PopupHost().Items.OfType(Of ToolStripControlHost).Single().Control
+                         Dim popup = PopupControl()
                          For Each level In {"J00-J99 ", "J45 ", "J4590 "}
                              popup.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(level)).Selected = True
                              Run(popup, "Pick")

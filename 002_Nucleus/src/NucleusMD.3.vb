@@ -395,7 +395,7 @@ Partial Public Class NucleusMD
                     Case "10"
                         ShowInfo("Időpont foglalás", "Ez a funkció jelenleg nem elérhető.", Nothing)
                     Case "11"
-
+                        EESZTQueueBEUReSend(tV)
                     Case "15"
                         If EESZTFunctions.EESZTEnabled(False) AndAlso tV.SelectedID > 0 AndAlso ShowYesNoQuestion("eHR dokumentumok törlése", "Biztos, hogy törli az eset eHR dokumentumát az EESZT-ből?", Nothing) Then
                             EESZTStarteHRDelete(sender)

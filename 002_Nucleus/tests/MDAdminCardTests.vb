@@ -410,42 +410,69 @@ Public Class MDAdminCardTests
         Dim md = BeginMD()
         Try
             TakeOverUpdates("Nucleus.MD.update.xml")                  ' the institutions the update site ships
-            Using s = SignedIn(md.MainMenu, MintaMaria)
+            Using s = StandIn(MintaMaria)                             ' signed in to only once both referrals are saved
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
-                Dialogs.Answer(Sub(f)
-                                   Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                                   tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
-                                   PressCaption(f, "Kiválaszt")
-                               End Sub)
-                Press(sheet, "_UJIRAT")
-                Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-                Assert.Contains("Név: Minta Mária", Box(doc).Text)
-                ' MD 10: the insert menu's quick fill writes the ticked sections into the referral.
-                Dialogs.Answer(Sub(f)
-                                   Dim w = f.Controls.OfType(Of nedFormPanel)().Single()
-                                   w.SetControlValue("P1", "True")
-                                   w.SetControlValue("P1P", "Kolléga")
-                                   w.SetControlValue("P10", "True")
-                                   w.SetControlValue("TOV_OK", "4 - Konzílium")
-                                   w.SetControlValue("BNO", "I1000")
-                                   w.SetComboValue("TOV_IR", "010000011")
-                                   PressCaption(f, "OK")
-                               End Sub)
-                PickMenu(doc, "Beszúrás", "Beutaló gyorskitöltés")
+                ' A referral from the sheet's "Új irat"; MD 10: the insert menu's quick fill writes the ticked sections into it.
+                Dim write = Function(reason As String, institution As String) As RTFDocument
+                                Dialogs.Answer(Sub(f)
+                                                   Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                                                   tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
+                                                   PressCaption(f, "Kiválaszt")
+                                               End Sub)
+                                Press(sheet, "_UJIRAT")
+                                Dim d = Application.OpenForms.OfType(Of RTFDocument)().Single()
+                                Assert.Contains("Név: Minta Mária", Box(d).Text)
+                                Dialogs.Answer(Sub(f)
+                                                   Dim w = f.Controls.OfType(Of nedFormPanel)().Single()
+                                                   w.SetControlValue("P1", "True")
+                                                   w.SetControlValue("P1P", "Kolléga")
+                                                   w.SetControlValue("P10", "True")
+                                                   w.SetControlValue("TOV_OK", reason)
+                                                   w.SetControlValue("BNO", "I1000")
+                                                   w.SetComboValue("TOV_IR", institution)
+                                                   PressCaption(f, "OK")
+                                               End Sub)
+                                PickMenu(d, "Beszúrás", "Beutaló gyorskitöltés")
+                                Return d
+                            End Function
+                Dim doc = write("4 - Konzílium", "010000011")
                 Assert.Contains("Tisztelt Kolléga,", Box(doc).Text)
                 Assert.Contains("Budapest, " & Today.ToString("yyyy.MM.dd"), Box(doc).Text)
                 Assert.DoesNotContain("Jelen panaszok:", Box(doc).Text)
                 SaveDocument(doc)
-                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
-                Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
+                doc.Close()
                 Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
-                ' The quick fill's reason, BNO and institution land in the referral's panel: stored, titled and listed on the sheet.
+                ' The quick fill's reason, BNO and institution land in the referral's panel: stored and titled.
                 Assert.Equal("Kardiológia", CStr(App.DBConn.RunScalarQry($"SELECT Description FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
                 Assert.Contains("BNO_NEV=""Hypertension essentielle (primitive)""", CStr(App.DBConn.RunScalarQry($"SELECT F.XML FROM Dokumentumok D INNER JOIN Data F ON F.ID=D.FormDataRecID WHERE D.Root={root}")))
-                Dim beut = CType(CType(sheet.Content, DataModel.Kartonok.VizsgalatiLap).Tovabbkuldesek.Records.Single(), DataModel.TovkuldesRec)
-                Assert.Equal({"4 - Konzílium", "Semmelweis Egyetem,  Kardiológia"}, {beut.Ok.Value, beut.Intezmeny.Value})
+                doc = write("2 - Képalkotó diagnosztika", "010000028")
+                SaveDocument(doc)
+                doc.Close()
+                ' The sheet lists both with their reason and institution, not yet sent; a double click opens one.
+                Dim table = CType(sheet.FindPanel("xTOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), Controls.nedTableView), list = table.TableControl
+                Assert.Equal({"4 - Konzílium|Semmelweis Egyetem,  Kardiológia|", "2 - Képalkotó diagnosztika|Semmelweis Egyetem,  Szemészet|"},
+                             list.Items.Cast(Of ListViewItem)().Select(Function(i) $"{i.SubItems(1).Text}|{i.SubItems(2).Text}|{i.SubItems(3).Text}"))
+                Dim sent = CType(list.Items(0).Tag, DataModel.TovkuldesRec).ID
+                Turn(list)
+                list.Items(0).Selected = True
+                GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+                Assert.Equal(sent, Application.OpenForms.OfType(Of RTFDocument)().Single().RecordID)
+                ' Signed in, the tool bar's resend sends the first as an eBeutaló.
+                SignIn(md.MainMenu).Close()
+                TableTool(table, "eBeutaló (újra)küldése")
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
+                Assert.Equal({sent.ToString(), "111 111 110"}, {s.Submissions.Single(Function(t) t.@Type = "BS").@RefID, s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ})
+                ' Delete: the sent one only once recalled from EESZT, the other one after the question.
+                Dim delete = Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
+                delete()
+                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("visszahívást követően"))
+                list.Items(1).Selected = True
+                Dialogs.Answer(DialogResult.Yes)
+                delete()
+                Assert.Equal({sent}, list.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, DataModel.TovkuldesRec).ID))
+                Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
             End Using
         Finally
             CloseAll(md.MainMenu)

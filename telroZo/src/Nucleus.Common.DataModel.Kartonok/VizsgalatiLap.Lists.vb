@@ -45,11 +45,16 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         End Sub
 
         ''' <summary>
-        ''' The referrals of the sheet into the table (Nothing: the one shown before): its documents
+        ''' The referrals of the sheet into the table (Nothing: the one shown before, else the
+        ''' _TOVABBKULDESEK table of the sheet's open window): its documents
         ''' whose form data key starts with "Tovabbkuld", with their day, reason and institution; the
         ''' EESZT mark follows the eBeutaló task ("BS").
         ''' </summary>
         Public Sub LoadTovkuldLista(table As nedTableView)
+            If table Is Nothing AndAlso Tovabbkuldesek.Table Is Nothing Then
+                Dim frm = TryCast(If(Form, NucleusApplication.NucleusApp.FormMgr.FindForm(FormManager.FormTypes.Kartonok, ID)), Control)
+                table = TryCast(frm?.Controls.Find("_TOVABBKULDESEK", True).FirstOrDefault(), nedTableView)
+            End If
             Dim list As New List(Of RecordView)
             Dim rows = If(ID > 0, KartonData.Db.RunSqlToTable("SELECT D1.ID, D1.Created, D2.XML FROM Dokumentumok D1 INNER JOIN Data D2 ON D1.FormDataRecID=D2.ID WHERE D2.RecordKey LIKE 'Tovabbkuld%' AND D1.Parent=@Parent ORDER BY D2.Created", "@Parent", ID), Nothing)
             For Each r As DataRow In If(rows?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())

@@ -410,7 +410,7 @@ Public Class MDAdminCardTests
         Dim md = BeginMD()
         Try
             TakeOverUpdates("Nucleus.MD.update.xml")                  ' the institutions the update site ships
-            Using s = StandIn(MintaMaria)                             ' signed in to only once both referrals are saved
+            Using s = StandIn(MintaMaria)                             ' signed in to only once two referrals are saved
                 Dim root As Long
                 Dim sheet = NewSheet(md, root)
                 Press(sheet, "BtnSave")
@@ -454,25 +454,30 @@ Public Class MDAdminCardTests
                 Dim table = CType(sheet.FindPanel("xTOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), Controls.nedTableView), list = table.TableControl
                 Assert.Equal({"4 - Konzílium|Semmelweis Egyetem,  Kardiológia|", "2 - Képalkotó diagnosztika|Semmelweis Egyetem,  Szemészet|"},
                              list.Items.Cast(Of ListViewItem)().Select(Function(i) $"{i.SubItems(1).Text}|{i.SubItems(2).Text}|{i.SubItems(3).Text}"))
-                Dim sent = CType(list.Items(0).Tag, DataModel.TovkuldesRec).ID
+                Dim first = CType(list.Items(0).Tag, DataModel.TovkuldesRec).ID
                 Turn(list)
                 list.Items(0).Selected = True
                 GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
-                Assert.Equal(sent, Application.OpenForms.OfType(Of RTFDocument)().Single().RecordID)
-                ' Signed in, the tool bar's resend sends the first as an eBeutaló.
-                SignIn(md.MainMenu).Close()
-                TableTool(table, "eBeutaló (újra)küldése")
-                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
-                Assert.Equal({sent.ToString(), "111 111 110"}, {s.Submissions.Single(Function(t) t.@Type = "BS").@RefID, s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ})
-                ' Delete: the sent one only once recalled from EESZT, the other one after the question.
+                Assert.Equal(first, Application.OpenForms.OfType(Of RTFDocument)().Single().RecordID)
+                Application.OpenForms.OfType(Of RTFDocument)().Single().Close()
+                ' Delete: one never sent goes after the question.
                 Dim delete = Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Delete)})
-                delete()
-                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("visszahívást követően"))
                 list.Items(1).Selected = True
                 Dialogs.Answer(DialogResult.Yes)
                 delete()
-                Assert.Equal({sent}, list.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, DataModel.TovkuldesRec).ID))
-                Assert.Equal(1L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
+                Assert.Equal({first}, list.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, DataModel.TovkuldesRec).ID))
+                ' Signed in, a saved referral is sent as an eBeutaló, and the tool bar's resend sends the one saved before.
+                SignIn(md.MainMenu).Close()
+                SaveDocument(write("2 - Képalkotó diagnosztika", "010000028"))
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
+                Assert.Equal("111 111 110", s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").@TAJ)
+                list.Items(0).Selected = True
+                TableTool(table, "eBeutaló (újra)küldése")
+                Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS" AndAlso t.@RefID = first.ToString())))
+                ' The sent one is deleted only once recalled from EESZT.
+                delete()
+                Assert.Contains(Dialogs.Messages, Function(m) m.Contains("visszahívást követően"))
+                Assert.Equal(2L, CLng(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE Root={root} AND ReportName='rtf_Beut'")))
             End Using
         Finally
             CloseAll(md.MainMenu)

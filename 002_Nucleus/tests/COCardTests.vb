@@ -138,6 +138,28 @@ Public Class COCardTests
         Assert.Equal($"0{Today:MMdd}1001", App.DBConn.GetRecordKey(sheet))
         Assert.Contains("Hátfájás", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='Panasz'"))
         Assert.Contains("OENO_KOD=""11040""", App.DBConn.GetDataXML($"Root={sheet} AND RecordType='OENO'"))
+
+        ' A back-dated sheet (_BT2): an empty day is refused; the day given saves it at once under that day's log number.
+        Dim day = Today.AddDays(-7)                                     ' within the year that the card lists
+        Choose("Kiss")
+        Dialogs.Answer(DialogResult.No)                                 ' not today's sheet again: a new one
+        Click(co.MainMenu, "Btn0306")
+        Dim back = OpenCard("Kiss Éva")
+        Dialogs.Answer(Sub(f)
+                           Dim ok = CType(f.AcceptButton, Button)
+                           Later(f, Sub() ok.PerformClick(), Sub()
+                                                                 CType(f, PanelDialog).GetDialogPanel().SetControlValue("DATUM", $"{day:yyyy.MM.dd}")
+                                                                 ok.PerformClick()
+                                                             End Sub)
+                       End Sub)
+        Press(back, "_BT2")
+        Assert.Contains("Betegnapló visszamenőleges rögzítése: Nincs minden kötelező adat kitöltve!", Dialogs.Messages)
+        back.Close()
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), Controls.nedTableView).TableControl
+        Assert.Equal({$"0{Today:MMdd}1001", $"0{day:MMdd}1001"}, visits.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+        Assert.StartsWith($"{day:yyyy.MM.dd} 08:00", visits.Items(1).Text)
+        master.Close()
     End Sub
 
     <Fact>

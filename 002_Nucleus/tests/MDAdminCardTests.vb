@@ -538,6 +538,46 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
+    Public Sub MD59_Allergies_TheCardsAllergiesShowOnTheSheetAndInItsReferral()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Dim allergies = master.FindPanel("ALLERGIAK")
+            Turn(allergies)
+            ' A click below a list's rows opens a new row, where the allergy is typed.
+            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            For Each a In {("GYOGYSZ_ALLERGIAK", "Metamizol"), ("ALT_ALLERGIAK", "Parlagfű")}
+                Dim list = allergies.FindListView(a.Item1)
+                GetType(Control).GetMethod("OnMouseUp", nf).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
+                list.EditBox.Text = a.Item2
+                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
+            Next
+            Press(master, "BtnSave")
+            master.Close()
+            ' The next exam sheet shows the drug-allergy warning; its referral's insert menu lists both allergies.
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
+            Turn(sheet.FindPanel("GYOGYSZERELES"))
+            Assert.True(sheet.FindPanel("GYOGYSZERELES").GetControl("_GYOGYSZALLERG").Visible)
+            Press(sheet, "BtnSave")
+            Dialogs.Answer(Sub(f)
+                               Dim tree = f.Controls.OfType(Of TreeView)().Single()
+                               tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
+                               PressCaption(f, "Kiválaszt")
+                           End Sub)
+            Press(sheet, "_UJIRAT")
+            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
+            ' The caret on the empty line under the address, where the user inserts the list.
+            Box(doc).Select(Box(doc).Text.IndexOf(vbLf & vbLf) + 1, 0)
+            PickMenu(doc, "Beszúrás", "Allergiák")
+            Assert.Contains("A beteg ismert allergiái:" & vbLf & "Parlagfű, Metamizol,", Box(doc).Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD60_PatientDocuments_ScansADocumentInAndDeletesOne()
         Dialogs.Reset()
         Dim md = BeginMD()

@@ -39,20 +39,21 @@ Public Class GPCard3DocumentTests
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Click(gp.MainMenu, "Btn05")
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
-        ' The restriction's code typed into the table's input row and Enter pressed.
+        ' Two restrictions: each code typed into the table's input row and Enter pressed, its validity into the third column.
         Dim korl = CType(doc.GetReportPanel().GetControl("ALKKORL"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
         Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 0})
-        korl.EditBox.Text = "01"
-        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
-        ' Its validity typed into the third column.
-        GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(0), 2})
-        korl.EditBox.Text = "2030.06.30"
-        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
+        Dim typed = {"02", "2028.01.31", "05", "2030.12.31"}
+        For i = 0 To 3
+            GetType(nedListView).GetMethod("BeginEdit", nf).Invoke(korl, {korl.Items(i \ 2), If(i Mod 2 = 0, 0, 2)})
+            korl.EditBox.Text = typed(i)
+            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(korl.EditBox, {New KeyEventArgs(Keys.Enter)})
+        Next
         SaveDocument(doc)
         Dim stored = App.DBConn.RunScalarQry($"SELECT ReportRecordID FROM Dokumentumok WHERE Root={card.ExtraID} AND ReportName='rtf_JogsiKorl'")
-        Assert.Contains("Korlátozások: 01 Látásjavítás és/vagy szemvédelem - 2030.06.30", PlainText(XElement.Parse(App.DBConn.GetDataXML($"ID={stored}")).@text))
-        PrintedPdf(PrintOut(doc), "Korlátozások: 01 Látásjavítás és/vagy szemvédelem - 2030.06.30", "Dr. Teszt Elek (12345)")
+        Const korlText = "Korlátozások: 02 Hallókészülék vagy kommunikációs segédeszköz - 2028.01.31; 05 Korlátozott használat (egészségügyi okból) - 2030.12.31"
+        Assert.Contains(korlText, PlainText(XElement.Parse(App.DBConn.GetDataXML($"ID={stored}")).@text))
+        ' The long line is printed whole, broken within the margins (none of it runs off the page); pdftotext drops a " -" that ends a line.
+        PrintedPdf(PrintOut(doc), korlText.Split({" - "}, StringSplitOptions.None).Append("Dr. Teszt Elek (12345)").ToArray())
         doc.Close()
     End Sub
 

@@ -1184,7 +1184,7 @@ Namespace telroZo.Nucleus.Common
                 Dim y = 0.0, pages = 0
                 Dim maxChars = If(_paper = "A5", 60, 90) * If(_landscape, 3, 2) \ 2
                 For Each para In _box.Text.Replace(vbTab, "    ").Split(ControlChars.Lf)
-                    For Each line In Wrap(para, maxChars)
+                    For Each line In Wrap(para, Function(l) l.Length <= maxChars)
                         If page Is Nothing OrElse y < margin Then
                             page = b.AddPage(size, Not _landscape)
                             pages += 1
@@ -1206,13 +1206,15 @@ Namespace telroZo.Nucleus.Common
                 Return b.Build()
             End Function
 
-            Private Shared Iterator Function Wrap(text As String, width As Integer) As IEnumerable(Of String)
+            ''' <summary>Breaks a line after its last word that fits; a word longer than a line breaks where it stops fitting.</summary>
+            Private Shared Iterator Function Wrap(text As String, fits As Func(Of String, Boolean)) As IEnumerable(Of String)
                 Dim rest = text.TrimEnd()
                 Do
-                    If rest.Length <= width Then
+                    If fits(rest) Then
                         Yield rest
                         Exit Do
                     End If
+                    Dim width = Math.Max(1, Enumerable.Range(1, rest.Length).TakeWhile(Function(n) fits(rest.Substring(0, n))).Count())
                     Dim cut = rest.LastIndexOf(" "c, width)
                     If cut <= 0 Then cut = width
                     Yield rest.Substring(0, cut)
@@ -1278,21 +1280,24 @@ Namespace telroZo.Nucleus.Common
             Private _printPage As Integer
 
             Private Sub PrintPage(sender As Object, e As PrintPageEventArgs)
-                Dim y As Single = e.MarginBounds.Top
+                ' The margins are in hundredths of an inch (0.72 pt); Mono draws and measures a printed page in points whatever its unit,
+                ' so the page is drawn in points and a line's height is measured as drawn (Font.GetHeight follows the unit, Mono's drawing doesn't).
+                e.Graphics.PageUnit = GraphicsUnit.Point
+                Dim m As New RectangleF(e.MarginBounds.X * 0.72F, e.MarginBounds.Y * 0.72F, e.MarginBounds.Width * 0.72F, e.MarginBounds.Height * 0.72F)
+                Dim y As Single = m.Top
                 _printPage += 1
                 If _printPage = 1 AndAlso _logoBox.Image IsNot Nothing Then
                     Dim img = _logoBox.Image, h = Math.Min(80, img.Height), w = CInt(h * img.Width / img.Height)
-                    e.Graphics.DrawImage(img, e.MarginBounds.Right - w, e.MarginBounds.Top, w, h)
+                    e.Graphics.DrawImage(img, m.Right - w, m.Top, w, h)
                     y += h + 8
                 End If
                 If _printPage = 1 Then
-                    ' A line wider than the page (a table's row) wraps within the margins, as in the PDF.
-                    Dim maxChars = CInt(0.9 * e.MarginBounds.Width * 26 / e.Graphics.MeasureString("abcdefghijklmnopqrstuvwxyz", _box.Font).Width)
-                    _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) Wrap(l.Replace(vbTab, "    "), maxChars)))
+                    ' A line wider than the page (a table's row) breaks where its measured width would pass the right margin.
+                    _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) Wrap(l.Replace(vbTab, "    "), Function(p) e.Graphics.MeasureString(p, _box.Font).Width <= m.Width)))
                 End If
-                Dim lh = _box.Font.GetHeight(e.Graphics)
-                While _printLines.Count > 0 AndAlso y + lh <= e.MarginBounds.Bottom
-                    e.Graphics.DrawString(_printLines.Dequeue(), _box.Font, Brushes.Black, e.MarginBounds.Left, y)
+                Dim lh = e.Graphics.MeasureString("Ág", _box.Font).Height
+                While _printLines.Count > 0 AndAlso y + lh <= m.Bottom
+                    e.Graphics.DrawString(_printLines.Dequeue(), _box.Font, Brushes.Black, m.Left, y)
                     y += lh
                 End While
                 e.HasMorePages = _printLines.Count > 0

@@ -38,6 +38,40 @@ Public Class GPAdminMasterCardTests
     End Sub
 
     <Fact>
+    Public Sub GP38_TajChange_F4GivesTheCardANewNumberAndATakenOneLinksTheCards()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim first = NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "333 333 330")
+        Dim other = first.ExtraID
+        first.Close()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim root = card.ExtraID
+        Dim f4 = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dialogs.TypeIn("249 173 859")
+        f4.Invoke(card.FindPanel("SZEMADAT").GetControl("TAJSZAM"), {New KeyEventArgs(Keys.F4)})
+        card.Close()
+        ' The card is found by its new number and opens showing it.
+        Dim listed As String() = Nothing
+        Dialogs.Answer(Sub(f)
+                           f.Controls.OfType(Of TextBox)().First().Text = "249173859"
+                           listed = f.Controls.OfType(Of ListView)().First().Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                           f.DialogResult = DialogResult.OK
+                       End Sub)
+        Click(gp.MainMenu, "Btn02")
+        Assert.Equal({"249 173 859"}, listed)
+        card = Application.OpenForms.OfType(Of nedForm)().Single()
+        Assert.Equal(root, card.ExtraID)
+        Assert.Equal("249 173 859", card.GetControlValue("SZEMADAT", "TAJSZAM"))
+        ' A number another card holds, confirmed, ties the card to that card's person.
+        Dialogs.TypeIn("333 333 330")
+        Dialogs.Answer(DialogResult.Yes)
+        f4.Invoke(card.FindPanel("SZEMADAT").GetControl("TAJSZAM"), {New KeyEventArgs(Keys.F4)})
+        Assert.Contains("TAJSZAM=""333 333 330""", App.DBConn.GetDataXML($"Root={root} AND RecordType='SzemAdatok'"))
+        Assert.Equal(other, CLng(App.DBConn.RunScalarQry($"SELECT T.Root FROM SzemKarton S INNER JOIN TAJ T ON T.ID=S.SZID WHERE S.KID={root}")))
+        card.Close()
+    End Sub
+
+    <Fact>
     Public Sub GP39_SaveCard_KeepsTheChangedData()
         Dialogs.Reset()
         Dim gp = BeginGP()

@@ -50,12 +50,25 @@ Public Class GPCareSheetTests
         Assert.Contains($"napja: {day} 10:00", PlainText(printed.Rtf))
         Assert.Contains($"Naplósorszám: 0{Today.AddDays(-20):MMdd}1001", PlainText(printed.Rtf))   ' the log number of the screening's day
         printed.Close()
-        ' The ticked questionnaires open for the patient (OpenPKForms).
+        ' The ticked questionnaires open for the patient (OpenPKForms); FINDRISC takes the sheet's measures.
         Dim before = Application.OpenForms.OfType(Of RTFDocument)().Count()
-        For Each pk In {"PK4", "PK12", "PK16", "PK17", "PK18", "PK54"}
+        For Each pk In {"PK4", "PK12", "PK13", "PK16", "PK17", "PK18", "PK54"}
             sheet.SetControlValue("PKFORMS", pk, "True")
         Next
+        sheet.SetControlValue("VIZSGALATOK", "MAGASSAG", "170")
+        sheet.SetControlValue("VIZSGALATOK", "TESTSULY", "90")
+        sheet.SetControlValue("VIZSGALATOK", "DEREKKORF", "100")
         Press(sheet, "OpenPKForms")
+        Dim risk = Application.OpenForms.OfType(Of nedReportForm)().Single()
+        ' 76 years: 4 points, BMI 31,1: 3 points, a woman's waist of 100 cm: 4 points; the answers add 2 + 1 + 0 + 5 + 3.
+        Assert.Equal({"4", "3", "4"}, {"PT1", "PT2", "PT3"}.Select(Function(n) risk.GetReportElement(n).Text))
+        For Each tick In {"P4-2", "P5-1", "P6-0", "P7-5", "P8-3"}
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(risk.GetReportElement(tick), {EventArgs.Empty})
+        Next
+        SaveDocument(risk)
+        Assert.Contains("PTOSSZ=""22""", App.DBConn.GetDataXML($"ID=(SELECT ReportRecordID FROM Dokumentumok WHERE Root={root} AND ReportName='FINDRISC2')"))
+        PrintedPdf(PrintOut(risk), "Minta Mária", "Összpontszám: 22")
+        risk.Close()
         Dim forms = Application.OpenForms.OfType(Of RTFDocument)().Skip(before).ToList()
         Assert.Equal(6, forms.Count)
         Assert.Contains(forms, Function(f) PlainText(f.Rtf).Contains("ALVÁSI APNOE"))

@@ -570,7 +570,7 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
-    Public Sub MD59_Allergies_TheCardsAllergiesShowOnTheSheetAndInItsReferral()
+    Public Sub MD59_Allergies_TheCardsAllergiesShowOnTheSheetAndInAReport()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
@@ -588,22 +588,18 @@ Public Class MDAdminCardTests
             Next
             Press(master, "BtnSave")
             master.Close()
-            ' The next exam sheet shows the drug-allergy warning; its referral's insert menu lists both allergies.
+            ' The next exam sheet shows the drug-allergy warning; F2 in its questionnaire's text offers "Allergiák listája", which lists both.
             Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Turn(sheet.FindPanel("GYOGYSZERELES"))
             Assert.True(sheet.FindPanel("GYOGYSZERELES").GetControl("_GYOGYSZALLERG").Visible)
             Press(sheet, "BtnSave")
-            Dialogs.Answer(Sub(f)
-                               Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                               tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
-                               PressCaption(f, "Kiválaszt")
-                           End Sub)
-            Press(sheet, "_UJIRAT")
-            Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Single()
-            ' The caret on the empty line under the address, where the user inserts the list.
-            Box(doc).Select(Box(doc).Text.IndexOf(vbLf & vbLf) + 1, 0)
-            PickMenu(doc, "Beszúrás", "Allergiák")
-            Assert.Contains("A beteg ismert allergiái:" & vbLf & "Parlagfű, Metamizol,", Box(doc).Text)
+            Press(sheet, "_FINDRISC")
+            Dim text = CType(Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("BETEG"), RichTextBox)
+            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(text, {New KeyEventArgs(Keys.F2)})
+            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Allergiák listája").Selected = True
+            Run(OpenPopup(), "Pick")
+            Assert.Contains("Parlagfű", text.Text)
+            Assert.Contains("Metamizol", text.Text)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -128,6 +128,7 @@ Namespace telroZo.Common.nedReports
         Public Function AddNewEmptyPage() As Control
             Dim page As New nedRichTextBoxCtlr With {.Name = "Page" & (_pages.Count + 1), .Dock = DockStyle.Fill, .Height = 300}
             AddHandler page.TextChanged, Sub() If Not _loading Then Changed = True
+            AddHandler page.KeyDown, AddressOf PageKeyDown
             _pages.Add(page)
             _layout.Controls.Add(page)
             _layout.SetColumnSpan(page, 2)

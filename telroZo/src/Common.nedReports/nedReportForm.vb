@@ -16,8 +16,8 @@ Namespace telroZo.Common.nedReports
     ''' (<see cref="NucleusApplication.ExtCallBackHandler"/>): "SaveReport" from the save button
     ''' (and on closing a changed report when <see cref="AutoSave"/> is on), "ReportOptionChanged"
     ''' when a choice list changes, "ReportButtonClicked" from a button and "ReportOptionClicked" from a
-    ''' questionnaire's option (Type Option, marked "X" by a click), each with the element's
-    ''' name as Source and the element as Target.
+    ''' questionnaire's option (Type Option, marked "X" by a click) and "F2Pressed" from F2 in a text page (the
+    ''' program's insert list), each with the element's name as Source and the element as Target.
     ''' </summary>
     Partial Public Class nedReportForm
         Inherits Form
@@ -92,6 +92,7 @@ Namespace telroZo.Common.nedReports
                 Case "RichText"
                     ctl = New nedRichTextBoxCtlr With {.Height = 300}
                     _pages.Add(CType(ctl, RichTextBox))
+                    AddHandler ctl.KeyDown, AddressOf PageKeyDown
                 Case "ComboBox"
                     Dim cb As New ComboBox
                     cb.Items.AddRange(If(el.Attribute("Items")?.Value, "").Split("|"c))
@@ -192,6 +193,10 @@ Namespace telroZo.Common.nedReports
             Else
                 c.Text = value
             End If
+        End Sub
+
+        Private Sub PageKeyDown(sender As Object, e As KeyEventArgs)
+            If e.KeyCode = Keys.F2 Then Raise("F2Pressed", CType(sender, Control).Name, sender)
         End Sub
 
         Private Sub Raise(message As String, source As String, target As Object)

@@ -12,11 +12,7 @@ Public Class GPCard3DocumentTests
         Dialogs.Reset()
         Dim gp = BeginGP()
         NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
-        Dialogs.Answer(Sub(f)
-                           Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                           tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Gépjárművezetői alkalmassági vélemény")
-                           ButtonOf(f, "Kiválaszt").PerformClick()
-                       End Sub)
+        PickTemplate("Gépjárművezetői alkalmassági vélemény")
         Dialogs.Answer(DialogResult.OK)                               ' the patient search
         Click(gp.MainMenu, "Btn05")
         Dim opinion = Application.OpenForms.OfType(Of nedReportForm)().Single()

@@ -169,13 +169,13 @@ Friend Module Gate
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
-    ''' <summary>Answers the next template tree: the template of that title is chosen; the titles offered are added to <paramref name="offered"/>.</summary>
+    ''' <summary>Answers the next template tree: the template of that title (or name) is chosen; the titles offered are added to <paramref name="offered"/>.</summary>
     Friend Sub PickTemplate(title As String, Optional offered As List(Of String) = Nothing)
         Dialogs.Answer(Sub(f)
                            Dim tree = All(f).OfType(Of TreeView)().Single()
                            Dim nodes = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).ToList()
                            offered?.AddRange(nodes.Select(Function(n) n.Text))
-                           tree.SelectedNode = nodes.First(Function(n) n.Text = title)
+                           tree.SelectedNode = nodes.First(Function(n) n.Text = title OrElse CType(n.Tag, Tuple(Of String, Integer)).Item1 = title)
                            PressCaption(f, "Kiválaszt")
                        End Sub)
     End Sub

@@ -416,11 +416,7 @@ Public Class MDAdminCardTests
                 Press(sheet, "BtnSave")
                 ' A referral from the sheet's "Új irat"; MD 10: the insert menu's quick fill writes the ticked sections into it.
                 Dim write = Function(reason As String, institution As String) As RTFDocument
-                                Dialogs.Answer(Sub(f)
-                                                   Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                                                   tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_Beut")
-                                                   PressCaption(f, "Kiválaszt")
-                                               End Sub)
+                                PickTemplate("rtf_Beut")
                                 Press(sheet, "_UJIRAT")
                                 Dim d = Application.OpenForms.OfType(Of RTFDocument)().Single()
                                 Assert.Contains("Név: Minta Mária", Box(d).Text)

@@ -156,11 +156,7 @@ Public Class MDAdminTests
             ' Written from an exam sheet's Új irat.
             Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
             Press(sheet, "BtnSave")
-            Dialogs.Answer(Sub(f)
-                               Dim tree = f.Controls.OfType(Of TreeView)().Single()
-                               tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) CType(n.Tag, Tuple(Of String, Integer)).Item1 = "rtf_dornyil")
-                               PressCaption(f, "Kiválaszt")
-                           End Sub)
+            PickTemplate("rtf_dornyil")
             Press(sheet, "_UJIRAT")
             Dim docs = Application.OpenForms.OfType(Of RTFDocument)().ToList()
             Assert.Equal(2, docs.Count)

@@ -175,15 +175,7 @@ Public Class GPAdminCareTests
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        Dim prescribe = Sub()
-                            Dialogs.Answer(Sub(f)
-                                               For Each fld In {("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1")}
-                                                   f.Controls(fld.Item1).Text = fld.Item2
-                                               Next
-                                               f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
-                                           End Sub)
-                            Press(sheet, "UjAkutGyszer")
-                        End Sub
+        Dim prescribe = Sub() Gate.Prescribe(sheet, "UjAkutGyszer", ("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1"))
         prescribe()
         Dim rec = CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Receptek WHERE Root={card.ExtraID} AND Type='T'"))
         Assert.Contains("ALGOPYRIN", App.DBConn.GetDataXML($"ID={rec}"))

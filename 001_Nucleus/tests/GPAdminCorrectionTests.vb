@@ -38,13 +38,7 @@ Public Class GPAdminCorrectionTests
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        Dialogs.Answer(Sub(f)
-                           For Each fld In {("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1"), ("ELLATOTT_NAPOK", "30")}
-                               f.Controls(fld.Item1).Text = fld.Item2
-                           Next
-                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
-                       End Sub)
-        Press(sheet, "UjAkutGyszer")
+        Prescribe(sheet, "UjAkutGyszer", ("TTT", "200000011"), ("GYOGYSZER_NEV", "ALGOPYRIN 500 MG TABLETTA"), ("MENNYISEG", "1 doboz"), ("DOZIS", "3x1"), ("ELLATOTT_NAPOK", "30"))
         sheet.Close()
         card.Close()
         Dim offered As String() = Nothing

@@ -58,13 +58,7 @@ Public Class GPAdminNetTests
             sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
             Press(sheet, "BtnSave")
             For Each drug In {("200000011", "ALGOPYRIN 500 MG TABLETTA"), ("200000035", "NO-SPA 40 MG TABLETTA")}
-                Dialogs.Answer(Sub(f)
-                                   For Each fld In {("TTT", drug.Item1), ("GYOGYSZER_NEV", drug.Item2), ("MENNYISEG", "1 doboz"), ("DOZIS", "1x1")}
-                                       f.Controls(fld.Item1).Text = fld.Item2
-                                   Next
-                                   f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
-                               End Sub)
-                Press(sheet, "UjAllGyszer")
+                Prescribe(sheet, "UjAllGyszer", ("TTT", drug.Item1), ("GYOGYSZER_NEV", drug.Item2), ("MENNYISEG", "1 doboz"), ("DOZIS", "1x1"))
             Next
             Dim ids = wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234").Split(ChrW(10)).Select(Function(l) "&recordid=" & l.Split(";"c)(0))
             Assert.Equal("OK 2", wc.UploadString(room.Url & "igeny", "login=111111110&jelszo=1234" & String.Concat(ids)))

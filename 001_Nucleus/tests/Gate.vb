@@ -180,6 +180,17 @@ Friend Module Gate
                        End Sub)
     End Sub
 
+    ''' <summary>Writes a drug with the sheet's button of that name: its dialog gets the fields' values and is saved.</summary>
+    Friend Sub Prescribe(sheet As Control, button As String, ParamArray fields() As (Name As String, Value As String))
+        Dialogs.Answer(Sub(f)
+                           For Each fld In fields
+                               f.Controls(fld.Name).Text = fld.Value
+                           Next
+                           f.BeginInvoke(Sub() PressCaption(f, "Mentés"))
+                       End Sub)
+        Press(sheet, button)
+    End Sub
+
     ''' <summary>Clicks the item of that text on the tool bar of a card's table (or of its command menu), as the user picks it.</summary>
     Friend Sub TableTool(table As Control, text As String)
         Dim bar = table.Controls.OfType(Of ToolStrip)().Single()

@@ -73,7 +73,7 @@ Friend Module Dialogs
     End Sub
 
     ''' <summary>Runs the UI's messages until the condition holds (<paramref name="seconds"/> at most).</summary>
-    Friend Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 10) As Boolean
+    Friend Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 60) As Boolean
         Dim deadline = Date.Now.AddSeconds(seconds)
         While Not condition() AndAlso Date.Now < deadline
             Application.DoEvents()

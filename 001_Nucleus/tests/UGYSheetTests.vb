@@ -339,6 +339,9 @@ Public Class UGYSheetTests
         p.SetControlValue("TOV_OK", "Kórházi felvétel")
         p.SetControlValue("KGY_NEV", "Szent János Kórház")
         p.SetControlValue("BNO", "J1890")
+        ' A word wider than the printed line (lab results typed without spaces).
+        Const lab = "Labor:WBC=14,2;RBC=4,1;HGB=128;HCT=0,38;PLT=412;CRP=86,4;PCT=0,9;Na=138;K=4,2;Kreatinin=96;GFR=74;Troponin=12"
+        rep.GetReportElement("SZOVEG").Text &= vbLf & lab
         SaveDocument(rep)
         Dim doc = App.DBConn.RunSqlToRow($"SELECT ID, Description, FormDataRecID FROM Dokumentumok WHERE Parent={f.RecID}")
         Assert.Equal("Beutaló", CStr(App.DBConn.RunScalarQry($"SELECT DocType FROM Dokumentumok WHERE ID={doc(0)}")))
@@ -350,13 +353,13 @@ Public Class UGYSheetTests
         Assert.Equal({CStr(doc(0))}, list.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         Assert.Equal({"Kórházi felvétel", "Szent János Kórház"}, {list.TableControl.Items(0).SubItems(2).Text, list.TableControl.Items(0).SubItems(3).Text})
 
-        ' Its buttons open it with what was typed into it (also on its print) and, once the user agrees, delete it with its records.
+        ' Its buttons open it with what was typed into it (also on its print, the wide word broken inside the page) and, once the user agrees, delete it with its records.
         list.TableControl.Items(0).Selected = True
         Press(f, "_TOVKNYIT")
         rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
         Assert.Contains("Beteg: Minta Mária", rep.GetReportElement("SZOVEG").Text)
         Assert.Equal({"Kórházi felvétel", "Szent János Kórház", "J1890"}, {"TOV_OK", "KGY_NEV", "BNO"}.Select(Function(n) rep.GetReportPanel().GetControlValue(n)))
-        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890")
+        PrintedPdf(PrintOut(rep), "Kórházi felvétel", "Szent János Kórház", "J1890", lab)
         Dialogs.Answer(DialogResult.Yes)
         Press(f, "_TOVKTORL")
         Assert.Equal(0, CInt(App.DBConn.RunScalarQry($"SELECT COUNT(*) FROM Dokumentumok WHERE ID={doc(0)}")))

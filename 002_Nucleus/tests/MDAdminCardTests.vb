@@ -462,7 +462,7 @@ Public Class MDAdminCardTests
                 Dialogs.Answer(DialogResult.Yes)
                 delete()
                 Assert.Equal({first}, list.Items.Cast(Of ListViewItem)().Select(Function(i) CType(i.Tag, DataModel.TovkuldesRec).ID))
-                ' Signed in, a saved referral is sent as an eBeutaló, and the tool bar's resend sends the one saved before.
+                ' Signed in, a saved referral is sent as an eBeutaló, and the tool bar's resend sends the one saved before, with its document.
                 SignIn(md.MainMenu).Close()
                 SaveDocument(write("2 - Képalkotó diagnosztika", "010000028"))
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS")))
@@ -470,6 +470,7 @@ Public Class MDAdminCardTests
                 list.Items(0).Selected = True
                 TableTool(table, "eBeutaló (újra)küldése")
                 Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS" AndAlso t.@RefID = first.ToString())))
+                Assert.Contains("Tisztelt Koll", s.Submissions.Single(Function(t) t.@Type = "BS" AndAlso t.@RefID = first.ToString()).Element("Record").Element("Document").@text)
                 ' The sent one is deleted only once recalled from EESZT.
                 delete()
                 Assert.Contains(Dialogs.Messages, Function(m) m.Contains("visszahívást követően"))

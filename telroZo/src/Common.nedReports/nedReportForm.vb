@@ -242,12 +242,12 @@ Namespace telroZo.Common.nedReports
 
         ''' <summary>
         ''' Prints the lines that fit on the sheet, in points (Mono's printer draws in points whatever the unit; the margins are
-        ''' hundredths of an inch), a line wider than the sheet broken between its words; Nothing starts a new sheet.
+        ''' hundredths of an inch), a line wider than the sheet broken as a document's printout breaks it; Nothing starts a new sheet.
         ''' </summary>
         Private Sub PrintPage(sender As Object, e As PrintPageEventArgs)
             e.Graphics.PageUnit = GraphicsUnit.Point
             Dim m = RectangleF.FromLTRB(e.MarginBounds.Left * 0.72F, e.MarginBounds.Top * 0.72F, e.MarginBounds.Right * 0.72F, e.MarginBounds.Bottom * 0.72F)
-            If Not _printWrapped Then _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) Wrap(e.Graphics, l, m.Width)))
+            If Not _printWrapped Then _printLines = New Queue(Of String)(_printLines.SelectMany(Function(l) If(l Is Nothing, {l}, RTFDocument.Wrap(l, Function(p) e.Graphics.MeasureString(p, Font).Width <= m.Width))))
             _printWrapped = True
             Dim y = m.Top, h = Font.GetHeight(e.Graphics)
             While _printLines.Count > 0
@@ -262,22 +262,6 @@ Namespace telroZo.Common.nedReports
             End While
             e.HasMorePages = _printLines.Count > 0
         End Sub
-
-        ''' <summary>The line in pieces no wider than the width, broken between words.</summary>
-        Private Function Wrap(g As Graphics, line As String, width As Single) As IEnumerable(Of String)
-            If line Is Nothing Then Return {line}
-            Dim pieces As New List(Of String), piece = ""
-            For Each word In line.Split(" "c)
-                If piece <> "" AndAlso g.MeasureString(piece & " " & word, Font).Width > width Then
-                    pieces.Add(piece)
-                    piece = word
-                Else
-                    piece = If(piece = "", word, piece & " " & word)
-                End If
-            Next
-            pieces.Add(piece)
-            Return pieces
-        End Function
 
     End Class
 

@@ -1207,7 +1207,7 @@ Namespace telroZo.Nucleus.Common
             End Function
 
             ''' <summary>Breaks a line after its last word that fits; a word longer than a line breaks where it stops fitting.</summary>
-            Private Shared Iterator Function Wrap(text As String, fits As Func(Of String, Boolean)) As IEnumerable(Of String)
+            Friend Shared Iterator Function Wrap(text As String, fits As Func(Of String, Boolean)) As IEnumerable(Of String)
                 Dim rest = text.TrimEnd()
                 Do
                     If fits(rest) Then

@@ -11,7 +11,7 @@ Namespace telroZo.Nucleus.EESZT
         ''' and its XML's attributes and elements) with the patient's TAJ, and its image (the
         ''' stored document: the structured EESZTDoc record <paramref name="imgId"/>, else the
         ''' document of that Dokumentumok ID with its report's values, an RTF document's "text")
-        ''' as a Document element; a DS sends its document as its image. The record is
+        ''' as a Document element; a DS, and a BS queued without an image, sends its document as its image. The record is
         ''' the XMLSD row of PA, PO, SZ, the DIAG row of PB, PK, the Receptek row of RS (with its
         ''' drug's data), the Dokumentumok row of DS, BS and XS (a referral and a structured
         ''' document are stored documents) and the Data row otherwise.
@@ -35,6 +35,7 @@ Namespace telroZo.Nucleus.EESZT
                 Next
                 If taskType = "RS" Then AddXml(rec, Convert.ToString(db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID", "@ID", t.Rows(0)("RecordID"))))
             End If
+            If imgId = 0 AndAlso taskType = "BS" Then imgId = refId
             If imgId > 0 Then
                 Dim doc As New XElement("Document")
                 Dim x = db.DBClient.RunParametricScalar("SELECT XML FROM Data WHERE ID=@ID AND RecordType='EESZTDoc'", "@ID", imgId)

@@ -3,7 +3,7 @@ Imports telroZo.Common.nedReports
 ''' <summary>
 ''' GP job 9 behind the licence gate: documents from the templates (Btn05 and the cards' buttons),
 ''' the envelope, the drug-export certificate, the GP certificates (HaziorvIg, HaziorvIg2), the
-''' referral from a visit sheet and the DÖR override statement (TDBtn2).
+''' referral from a visit sheet, the DÖR override statement (TDBtn2) and a report's F2 insert list (RptF2List).
 ''' </summary>
 Public Class GPCareDocumentTests
 
@@ -49,6 +49,55 @@ Public Class GPCareDocumentTests
         page.SelectedText = line
         Assert.DoesNotContain("TEXT1", PrintedPdf(PrintOut(report), "Név: Minta Mária", "TAJ szám: 111 111 110", line))
         report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_ReportF2_InsertsAnEarlierCertificateAndTheDrugsWhichStaySaved()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Dim root = Begin(gp)
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim line = "Igazolom, hogy nevezett március 4-től 8-ig otthonában feküdt."
+        For Each earlier In {True, False}
+            PickTemplate("Orvosi igazolás")
+            Dialogs.Answer(DialogResult.OK)                           ' the patient search
+            Click(gp.MainMenu, "Btn05")
+            Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
+            Dim page = CType(report.GetReportElement("TEXT1"), RichTextBox)
+            If earlier Then
+                page.Select(page.Text.IndexOf("Igazolom, hogy nevezett ..."), "Igazolom, hogy nevezett ...".Length)
+                page.SelectedText = line
+            Else
+                ' F2 in the new certificate's text: the earlier certificate is copied in (its second-level list), then the drugs.
+                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(page, {New KeyEventArgs(Keys.F2)})
+                Dim list = OpenPopup().Controls.OfType(Of ListView).Single()
+                Assert.Equal(17, list.Items.Count)
+                Assert.Equal({"Mai dátum", "Továbbküldés iránya", "Szöveg sablonok ...", "Korábbi dokumentumok bemásolása"}, list.Items.Cast(Of ListViewItem).Take(4).Select(Function(i) i.Text))
+                list.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Korábbi dokumentumok bemásolása").Selected = True
+                Run(OpenPopup(), "Pick")
+                Assert.Equal({Today.ToString("yyyy.MM.dd") & " - Orvosi igazolás"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                Run(OpenPopup(), "Pick")
+                Assert.Contains(line, Text(report, "TEXT1"))
+                page = CType(report.GetReportElement("TEXT1"), RichTextBox)
+                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(page, {New KeyEventArgs(Keys.F2)})
+                OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Állandó gyógyszerek listája").Selected = True
+                Run(OpenPopup(), "Pick")
+                Assert.Contains("ALGOPYRIN 500 MG TABLETTA", Text(report, "TEXT1"))
+            End If
+            SaveDocument(report)
+            report.Close()
+        Next
+        ' The certificate opened again from the card's documents shows both insertions.
+        gp.OpenTorzsKartonByRoot(root)
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        Dim docs = CType(card.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
+        Assert.Equal(2, docs.Items.Count)
+        docs.Items(0).Selected = True
+        Press(card, "DokOpen")
+        Dim reopened = Application.OpenForms.OfType(Of nedReportForm)().Last()
+        Assert.Contains(line, Text(reopened, "TEXT1"))
+        Assert.Contains("ALGOPYRIN 500 MG TABLETTA", Text(reopened, "TEXT1"))
+        reopened.Close()
+        card.Close()
     End Sub
 
     <Fact>

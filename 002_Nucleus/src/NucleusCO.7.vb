@@ -258,13 +258,13 @@ Partial Public Class NucleusCO
         Dim datAllerg = XmlFunctions.GetXMLAllListItems(xml, "ALT_ALLERGIAK")
         Dim datGysz = XmlFunctions.GetXMLAllListItems(xml, "GYOGYSZ_ALLERGIAK")
 
-        If Not datAllerg Is Nothing Then
+        If datAllerg.Columns.Count > 0 Then
             ' Both lists are given the same first column name so Merge appends the medication
-            ' allergies into that column instead of adding a new one. If the general list is
-            ' Nothing, the result is the medication list alone, which may also be Nothing.
+            ' allergies into that column instead of adding a new one. A missing list is a table
+            ' without columns: without the general list, the result is the medication list alone.
             datAllerg.Columns(0).ColumnName = "Allergia"
 
-            If Not datGysz Is Nothing Then
+            If datGysz.Columns.Count > 0 Then
                 datGysz.Columns(0).ColumnName = "Allergia"
                 datAllerg.Merge(datGysz)
             End If

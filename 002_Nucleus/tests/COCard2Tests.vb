@@ -400,6 +400,38 @@ Public Class COCard2Tests
         beu.Close() : sheet.Close()
     End Sub
 
+    <Fact>
+    Public Sub CO39_ReportInsertList_F2InTheOpinionInsertsTheAllergiesAndATemplateWhichTheSavedOpinionKeeps()
+        Dialogs.Reset()
+        Dim co = BeginCO()
+        COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        ' The doctor's text template, as the settings' template editor stores it.
+        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonok', 'Code', 'Alkalmas', '{\rtf1\ansi A munkav\u225?llal\u243? a munkak\u246?rre alkalmas.\par}')")
+        Dim alk = COData.OpenFor(co, "Btn0305", "Kiss", "Kiss Éva")
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
+        Press(alk, "BtnSave")
+        Press(alk, "BtnPrint")
+        Dim opinion = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last()
+        Dim text = CType(opinion.GetReportElement("Szöveg"), RichTextBox)
+        ' F2 in the opinion's text: the allergies of an employee who has none, then a template from the templates' next level.
+        For Each pick In {"Allergiák listája", "Szöveg sablonok ...", "Alkalmas"}
+            If pick <> "Alkalmas" Then GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(text, {New KeyEventArgs(Keys.F2)})
+            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = pick).Selected = True
+            Run(OpenPopup(), "Pick")
+        Next
+        ' No allergy follows the heading: the template's text comes next.
+        Dim inserted = "A beteg ismert allergiái:" & vbLf & "A munkavállaló a munkakörre alkalmas."
+        Assert.Contains(inserted, text.Text)
+        SaveDocument(opinion)
+        opinion.Close() : alk.Close()
+        ' The saved opinion, reopened from the employee's documents, keeps the inserted text.
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).TableControl.Items(0).Selected = True
+        Press(master, "_DOKOPEN")
+        Assert.Contains(inserted, Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last().GetReportElement("Szöveg").Text)
+        master.Close()
+    End Sub
+
     ''' <summary>
     ''' No entry of CO's menus opens the communicator (CO's communication button opens eMedworks), so the
     ''' test opens the window itself, as the monthly reports' test does.

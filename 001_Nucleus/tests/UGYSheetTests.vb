@@ -427,4 +427,55 @@ Public Class UGYSheetTests
         Assert.Equal({"lelet", "Röntgen lelet"}, App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Parent={f.RecID} ORDER BY ID"))
     End Sub
 
+    <Fact>
+    Public Sub UGY03_DataEntryAids_F2InAReportsTextCopiesAnEarlierReferralAndTheDate()
+        Dim ugy = Begin()
+        Dim f = SavedSheet(ugy)
+        Dim referral = Function()
+                           Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))
+                           Press(f, "_UJIRAT")
+                           Return Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+                       End Function
+        Dim rep = referral()
+        CType(rep.GetReportElement("SZOVEG"), RichTextBox).AppendText(" Mellkasi fájdalom.")
+        Dim p = rep.GetReportPanel()
+        p.SetControlValue("TOV_OK", "Kórházi felvétel")
+        p.SetControlValue("KGY_NEV", "Szent János Kórház")
+        p.SetControlValue("BNO", "I2090")
+        SaveDocument(rep)
+        rep.Close()
+        ' F2 in the next referral's text offers the inserts: the earlier referral is copied in, today's date goes at the caret.
+        rep = referral()
+        Dim text = CType(rep.GetReportElement("SZOVEG"), RichTextBox)
+        Dim offered As String() = Nothing
+        Dim pick = Sub(caption As String)
+                       GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(text, {New KeyEventArgs(Keys.F2)})
+                       Dim items = OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem)()
+                       offered = items.Select(Function(i) i.Text).ToArray()
+                       items.Single(Function(i) i.Text = caption).Selected = True
+                       Run(OpenPopup(), "Pick")
+                   End Sub
+        pick("Korábbi dokumentumok bemásolása")
+        Assert.Equal({"Mai dátum", "Szöveg sablonok ...", "Korábbi dokumentumok bemásolása", "Panaszok beillesztése a vizsgálati lapról",
+                      "Vizsgálatok beillesztése a vizsgálati lapról", "Orvosi vélemény beillesztése a vizsgálati lapról", "Vizsgálati lap összefoglaló beillesztése",
+                      "Kórelőzmények", "Krónikus betegségek listája", "Diagnózisok beillesztése a vizsgálati lapról", "Allergiák listája",
+                      "Terápia beillesztése a vizsgálati lapról"}, offered)
+        Dim earlier = OpenPopup().Controls.OfType(Of ListView).Single()
+        Assert.Equal({Today.ToString("yyyy.MM.dd") & " - Beutaló, továbbküldés"}, earlier.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        earlier.Items(0).Selected = True
+        Run(OpenPopup(), "Pick")
+        text.Select(text.TextLength, 0)
+        pick("Mai dátum")
+        Assert.EndsWith("Mellkasi fájdalom." & Today.ToString("yyyy.MM.dd"), text.Text.TrimEnd())
+        SaveDocument(rep)
+        rep.Close()
+        ' Opened again from the sheet's referral list, it shows what was inserted.
+        Dim list = CType(f.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView)
+        list.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = CStr(rep.RecordID)).Selected = True
+        Press(f, "_TOVKNYIT")
+        rep = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single()
+        Assert.EndsWith("Mellkasi fájdalom." & Today.ToString("yyyy.MM.dd"), rep.GetReportElement("SZOVEG").Text.TrimEnd())
+        Assert.Equal("Szent János Kórház", rep.GetReportPanel().GetControlValue("KGY_NEV"))
+    End Sub
+
 End Class

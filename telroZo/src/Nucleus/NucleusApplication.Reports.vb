@@ -185,7 +185,7 @@ Namespace telroZo.Nucleus
         Private Function SaveDocument(docID As Long, name As String, version As Integer, root As Long, parent As Long, docType As String, title As String, xml As String, formXml As String, docDate As String, Optional formKey As String = Nothing) As Long
             If DBConn Is Nothing Then Return -1
             Dim dt As Date
-            If Not Date.TryParseExact(If(docDate, "").Trim(), "yyyy.MM.dd", CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then dt = Now
+            If Not Date.TryParseExact(If(docDate, "").Trim(), "yyyy.MM.dd", CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then dt = Today
             Dim c = DBConn.DBClient
             Dim old = If(docID > 0, c.RunSqlToRow("SELECT ReportRecordID, FormDataRecID FROM Dokumentumok WHERE ID=@ID", "@ID", docID), Nothing)
             Dim repID As Long = If(old Is Nothing, 0L, Lng(old(0))), formID As Long = If(old Is Nothing, 0L, Lng(old(1)))

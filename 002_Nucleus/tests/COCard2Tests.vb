@@ -428,7 +428,22 @@ Public Class COCard2Tests
         Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView).TableControl.Items(0).Selected = True
         Press(master, "_DOKOPEN")
-        Assert.Contains(inserted, Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last().GetReportElement("Szöveg").Text)
+        text = CType(Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last().GetReportElement("Szöveg"), RichTextBox)
+        Assert.Contains(inserted, text.Text)
+        ' Allergies of both kinds typed on the card are listed by the next insert.
+        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each a In {("GYOGYSZ_ALLERGIAK", "Metamizol"), ("ALT_ALLERGIAK", "Parlagfű")}
+            Dim list = master.FindPanel("ALLERGIAK").FindListView(a.Item1)
+            Turn(list)
+            GetType(Control).GetMethod("OnMouseUp", nf).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
+            list.EditBox.Text = a.Item2
+            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
+        Next
+        Press(master, "BtnSave")
+        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(text, {New KeyEventArgs(Keys.F2)})
+        OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Allergiák listája").Selected = True
+        Run(OpenPopup(), "Pick")
+        Assert.Contains("Parlagfű, Metamizol", text.Text)
         master.Close()
     End Sub
 

@@ -196,7 +196,9 @@ Namespace telroZo.Nucleus
                 repID = DBConn.RunSqlAddRecord("Report", version, title, root, parent, xml)
                 ok = repID > 0
             End If
-            If ok AndAlso Not String.IsNullOrEmpty(formXml) Then
+            ' A report without a panel keeps an empty one, which the front-ends' copy of an earlier document joins.
+            If ok Then
+                If String.IsNullOrEmpty(formXml) Then formXml = "<Record />"
                 If formID > 0 Then
                     ok = DBConn.RunSqlUpdtRecord(formID, "FormData", version, If(formKey, name), root, parent, formXml) > 0
                 Else

@@ -78,9 +78,7 @@ Public Class GPCareDocumentTests
                 Run(OpenPopup(), "Pick")
                 Assert.Contains(line, Text(report, "TEXT1"))
                 page = CType(report.GetReportElement("TEXT1"), RichTextBox)
-                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(page, {New KeyEventArgs(Keys.F2)})
-                OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Állandó gyógyszerek listája").Selected = True
-                Run(OpenPopup(), "Pick")
+                F2Pick(page, "Állandó gyógyszerek listája")
                 Assert.Contains("ALGOPYRIN 500 MG TABLETTA", Text(report, "TEXT1"))
             End If
             SaveDocument(report)

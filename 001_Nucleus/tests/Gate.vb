@@ -246,6 +246,23 @@ Friend Module Gate
         Return CType(PopupControl(), nedPopup)
     End Function
 
+    ''' <summary>Presses F2 in the box and picks the items of those texts: the first in the list F2 opens, each next one in the list the pick before opened.</summary>
+    Friend Sub F2Pick(box As Control, ParamArray picks() As String)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.F2)})
+        For Each pick In picks
+            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = pick).Selected = True
+            Run(OpenPopup(), "Pick")
+        Next
+    End Sub
+
+    ''' <summary>Types the text into the new row that a click below the list's rows opens, Enter ending it.</summary>
+    Friend Sub AddRow(list As nedListView, text As String)
+        Dim nf = BindingFlags.NonPublic Or BindingFlags.Instance
+        GetType(Control).GetMethod("OnMouseUp", nf).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
+        list.EditBox.Text = text
+        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
+    End Sub
+
     ''' <summary>Clicks the item of that text in the window's menu of that text, as a user picks it.</summary>
     Friend Sub PickMenu(w As Form, menu As String, item As String)
         w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = menu).DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = item).PerformClick()

@@ -393,11 +393,7 @@ Public Class UGYSheetTests
         ' F2's "Korábbi dokumentumok bemásolása" copies the stored certificate (a report without a panel) back in.
         Dim text = rep.GetReportElement("SZOVEG")
         text.Text = ""
-        For Each pick In {"Korábbi dokumentumok bemásolása", Today.ToString("yyyy.MM.dd") & " - Orvosi igazolás"}
-            If pick.StartsWith("Korábbi") Then GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(text, {New KeyEventArgs(Keys.F2)})
-            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = pick).Selected = True
-            Run(OpenPopup(), "Pick")
-        Next
+        F2Pick(text, "Korábbi dokumentumok bemásolása", Today.ToString("yyyy.MM.dd") & " - Orvosi igazolás")
         Assert.StartsWith("Igazolom, hogy Minta Mária", rep.GetReportElement("SZOVEG").Text)
     End Sub
 

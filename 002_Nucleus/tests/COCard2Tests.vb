@@ -414,11 +414,8 @@ Public Class COCard2Tests
         Dim opinion = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last()
         Dim text = CType(opinion.GetReportElement("Szöveg"), RichTextBox)
         ' F2 in the opinion's text: the allergies of an employee who has none, then a template from the templates' next level.
-        For Each pick In {"Allergiák listája", "Szöveg sablonok ...", "Alkalmas"}
-            If pick <> "Alkalmas" Then GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(text, {New KeyEventArgs(Keys.F2)})
-            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = pick).Selected = True
-            Run(OpenPopup(), "Pick")
-        Next
+        F2Pick(text, "Allergiák listája")
+        F2Pick(text, "Szöveg sablonok ...", "Alkalmas")
         ' No allergy follows the heading: the template's text comes next.
         Dim inserted = "A beteg ismert allergiái:" & vbLf & "A munkavállaló a munkakörre alkalmas."
         Assert.Contains(inserted, text.Text)
@@ -431,18 +428,12 @@ Public Class COCard2Tests
         text = CType(Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm).Last().GetReportElement("Szöveg"), RichTextBox)
         Assert.Contains(inserted, text.Text)
         ' Allergies of both kinds typed on the card are listed by the next insert.
-        Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        For Each a In {("GYOGYSZ_ALLERGIAK", "Metamizol"), ("ALT_ALLERGIAK", "Parlagfű")}
-            Dim list = master.FindPanel("ALLERGIAK").FindListView(a.Item1)
-            Turn(list)
-            GetType(Control).GetMethod("OnMouseUp", nf).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
-            list.EditBox.Text = a.Item2
-            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
-        Next
+        Dim allergies = master.FindPanel("ALLERGIAK")
+        Turn(allergies)
+        AddRow(allergies.FindListView("GYOGYSZ_ALLERGIAK"), "Metamizol")
+        AddRow(allergies.FindListView("ALT_ALLERGIAK"), "Parlagfű")
         Press(master, "BtnSave")
-        GetType(Control).GetMethod("OnKeyDown", nf).Invoke(text, {New KeyEventArgs(Keys.F2)})
-        OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Allergiák listája").Selected = True
-        Run(OpenPopup(), "Pick")
+        F2Pick(text, "Allergiák listája")
         Assert.Contains("Parlagfű, Metamizol", text.Text)
         master.Close()
     End Sub

@@ -576,13 +576,8 @@ Public Class MDAdminCardTests
             Dim allergies = master.FindPanel("ALLERGIAK")
             Turn(allergies)
             ' A click below a list's rows opens a new row, where the allergy is typed.
-            Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-            For Each a In {("GYOGYSZ_ALLERGIAK", "Metamizol"), ("ALT_ALLERGIAK", "Parlagfű")}
-                Dim list = allergies.FindListView(a.Item1)
-                GetType(Control).GetMethod("OnMouseUp", nf).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 1, 5, list.Height - 5, 0)})
-                list.EditBox.Text = a.Item2
-                GetType(Control).GetMethod("OnKeyDown", nf).Invoke(list.EditBox, {New KeyEventArgs(Keys.Enter)})
-            Next
+            AddRow(allergies.FindListView("GYOGYSZ_ALLERGIAK"), "Metamizol")
+            AddRow(allergies.FindListView("ALT_ALLERGIAK"), "Parlagfű")
             Press(master, "BtnSave")
             master.Close()
             ' The next exam sheet shows the drug-allergy warning; F2 in its questionnaire's text offers "Allergiák listája", which lists both.
@@ -592,9 +587,7 @@ Public Class MDAdminCardTests
             Press(sheet, "BtnSave")
             Press(sheet, "_FINDRISC")
             Dim text = CType(Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Single().GetReportElement("BETEG"), RichTextBox)
-            GetType(Control).GetMethod("OnKeyDown", nf).Invoke(text, {New KeyEventArgs(Keys.F2)})
-            OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Allergiák listája").Selected = True
-            Run(OpenPopup(), "Pick")
+            F2Pick(text, "Allergiák listája")
             Assert.Contains("Parlagfű", text.Text)
             Assert.Contains("Metamizol", text.Text)
         Finally

@@ -198,6 +198,7 @@ Partial Public Class NucleusGP
                             NucleusApplication.ShowInfo("Időpontok keresése", "Ez a funkció jelenleg nem elérhető.", Nothing)
                         End If
                     Case "11"
+                        EESZTQueueBEUReSend(pct)
                     Case "12"
                         ' eEszt kézipatikai kiadás (saját)
                         If NucleusApp.Kezipatika.Length > 0 Then

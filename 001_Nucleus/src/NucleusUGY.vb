@@ -148,11 +148,13 @@ Partial Public Class NucleusUGY
                             EESZTStartKatDelete(DirectCast(sender, nedTableView))
                         End If
                     Case "08"
+                        UpdateAkutGyogyszerList(DirectCast(DocKartyaView.FindForm, nedForm).Content)
                     Case "09"
                         If EESZTFunctions.EESZTEnabled(False) AndAlso DocKartyaView.SelectedID > 0 AndAlso NucleusApplication.ShowYesNoQuestion("eBeutaló törlése", "Biztos, hogy törli az eBeutalót az EESZT-ből?", Nothing) Then
                             EESZTFunctions.StartBeuDelete(EESZT, DocKartyaView)
                         End If
                     Case "11"
+                        EESZTQueueBEUReSend(DocKartyaView)
                     Case "12"
                         If EESZTFunctions.EESZTEnabled(True) AndAlso IsEESZTOK(True) Then
                             Dim AktKart As nedForm, rrcp As RevokeERcpt

@@ -46,14 +46,14 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' The documents of the patient <paramref name="root"/>, newest first, chosen by the
-        ''' table's document filter: "A vizs…" those of the sheet <paramref name="parent"/>,
+        ''' table's document filter: "A vizs…" those of the sheet <paramref name="parent"/> (none before it is saved),
         ''' "" or "Minden…" all of them, anything else those of that document type.
         ''' </summary>
         Friend Function Dokumentumok(root As Long, parent As Long, filter As String) As List(Of RecordView)
             filter = If(filter, "")
             Dim where = "Root=@Root"
             If filter.StartsWith("A vizs") Then
-                where &= " AND Parent=@Parent"
+                where &= " AND Parent=@Parent AND Parent<>0"
             ElseIf filter <> "" AndAlso Not filter.StartsWith("Minden") Then
                 where &= " AND DocType=@Type"
             End If

@@ -1,10 +1,8 @@
 Imports telroZo.Nucleus
-Imports telroZo.Nucleus.Common
 
 ''' <summary>
 ''' The corrections page of the GP and on-call settings dialog: the user's corrections, and after the
-''' administrator's password (Config AdminPWD) the data corrections, of the front-end that runs; and
-''' the editors of the text templates and the magistral preparations.
+''' administrator's password (Config AdminPWD) the data corrections, of the front-end that runs.
 ''' </summary>
 Partial Public Class BeallitasokGP
 
@@ -22,15 +20,7 @@ Partial Public Class BeallitasokGP
         korrAdmin = Side(page, 3, "Adatkorrekciók", Sub() If ugy Then Program.UGY.AdminKorrekciok() Else Program.GP.AdminKorrekciok(), 10, 240)
         korrAdmin.Name = "B_KorrAdmin"
         korrAdmin.Enabled = False
-        Side(page, 5, "Dokumentumsablonok", Sub() EditTemplates("A dokumentum sablon neve:", "Sablon", "sablon", "RTFSablonok"), 10, 240).Name = "B_RTF_Sablonok"
-        Side(page, 6, "Magisztrális készítmények", Sub() EditTemplates("A magisztrális készítmény neve:", "Magisztrális készítmény", "magisztrális készítmény", "Magisztrális"), 10, 240).Name = "B_MAGI_Sablonok"
         TabControl1.TabPages.Add(page)
-    End Sub
-
-    Private Sub EditTemplates(prompt As String, title As String, noun As String, listName As String)
-        Using RTFS As New RTFSablon(prompt, title, noun, listName)
-            RTFS.ShowDialog(Me)
-        End Using
     End Sub
 
 End Class

@@ -8,7 +8,7 @@ Imports telroZo.Nucleus.Common
 ''' The settings dialog of the GP front-end (and, through BeallitasokMD, of the MD one). GetConfig reads the machine's configuration into the
 ''' fields, Load copies them into the controls, OK_Button_Click reads them back and
 ''' UpdateAndSaveConfig writes them (NucleusApp.AppConfig and the configuration file). Tabs: screen
-''' (menu, cards, fonts, ask on save), database (SQL Server Compact file 3.5/4.0 or SQL Server
+''' (menu, cards, fonts, ask on save, the text templates and magistral preparations), database (SQL Server Compact file 3.5/4.0 or SQL Server
 ''' "server|database", archive folder, connection test), printers (default printers, offsets,
 ''' logo) and provider (provider data, licence file). Without a working database only the
 ''' database tab can be used. Cancel writes nothing back.
@@ -119,6 +119,8 @@ Public Class BeallitasokGP
         Side(TabPage1, 4, "Betűtípus...", AddressOf B_DocFontSelect_Click)
         CB_AskOnSave.Location = New Point(10, 12 + 5 * 30)
         TabPage1.Controls.Add(CB_AskOnSave)
+        Side(TabPage1, 7, "Dokumentumsablonok", Sub() EditTemplates("A dokumentum sablon neve:", "Sablon", "sablon", "RTFSablonok"), 10, 240).Name = "B_RTF_Sablonok"
+        Side(TabPage1, 8, "Magisztrális készítmények", Sub() EditTemplates("A magisztrális készítmény neve:", "Magisztrális készítmény", "magisztrális készítmény", "Magisztrális"), 10, 240).Name = "B_MAGI_Sablonok"
 
         Row(TabPage2, 0, "Adatbázis típusa:", DBType, 300)
         Row(Panel_SQLCE, 0, "Adatbázis helye:", DBFileName)
@@ -188,6 +190,13 @@ Public Class BeallitasokGP
         ctl.Location = New Point(200, 9 + index * 30)
         ctl.Width = width
         page.Controls.Add(ctl)
+    End Sub
+
+    ''' <summary>Opens the editor of the text templates (RTFSablonok) or of the magistral preparations (Magisztrális).</summary>
+    Private Sub EditTemplates(prompt As String, title As String, noun As String, listName As String)
+        Using RTFS As New RTFSablon(prompt, title, noun, listName)
+            RTFS.ShowDialog(Me)
+        End Using
     End Sub
 
     ''' <summary>Puts a button in the given row (by default beside a field) and wires its click.</summary>

@@ -140,6 +140,7 @@ Public Class GPAdminMasterCardTests
         card.SetControlValue("MUNKAHELY", "IR_SZAM", "1011")
         card.SetControlValue("MUNKAHELY", "HELYSEG", "Budapest")
         card.SetControlValue("MUNKAHELY", "CIMSOR1", "Fő utca 1.")
+        card.SetControlValue("KORELOZMENYEK", "KORELOZMENYEK", "Appendectomia 1975-ben.")
         Press(card, "BtnSave")
         Dim before = Directory.GetFiles(Path.GetTempPath(), "*.rtf")
         Dialogs.Answer(DialogResult.OK)       ' what to print: the ticked parts
@@ -149,6 +150,7 @@ Public Class GPAdminMasterCardTests
         Assert.Contains("Minta Mária", text)
         Assert.Contains("111 111 110", text)
         Assert.Matches("Munkahely neve:\s*Zöldség Kft\.\s*Címe:\s*1011 Budapest, Fő utca 1\.", text)
+        Assert.Contains("Appendectomia 1975-ben.", text)
         card.Close()
         ' A visit sheet prints as the outpatient sheet (VLAP1) with its diagnosis, a nurse diary entry as the care sheet (VLAP2).
         For Each c In {("Btn03", "BETEGFORGNAPLO", "Ambuláns lap", "I10H0"), ("NEWNN", "NOVERNAPLO", "Ápolási ellátási lap", "Minta Mária")}

@@ -52,9 +52,15 @@ Public Class GPCareDocumentTests
     End Sub
 
     <Fact>
-    Public Sub GP09_ReportF2_InsertsAnEarlierCertificateAndTheDrugsWhichStaySaved()
+    Public Sub GP09_ReportF2_InsertsAnEarlierCertificateTheDrugsAndTheHistoryWhichStaySaved()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Dim root = Begin(gp)
+        ' GP 40: the medical history typed on the master card.
+        gp.OpenTorzsKartonByRoot(root)
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        card.SetControlValue("KORELOZMENYEK", "KORELOZMENYEK", "Appendectomia 1975-ben.")
+        Press(card, "BtnSave")
+        card.Close()
         Dim nf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim line = "Igazolom, hogy nevezett március 4-től 8-ig otthonában feküdt."
         For Each earlier In {True, False}
@@ -80,13 +86,19 @@ Public Class GPCareDocumentTests
                 page = CType(report.GetReportElement("TEXT1"), RichTextBox)
                 F2Pick(page, "Állandó gyógyszerek listája")
                 Assert.Contains("ALGOPYRIN 500 MG TABLETTA", Text(report, "TEXT1"))
+                F2Pick(page, "Kórelőzmények")
+                Assert.Contains("Appendectomia 1975-ben.", Text(report, "TEXT1"))
             End If
             SaveDocument(report)
             report.Close()
         Next
-        ' The certificate opened again from the card's documents shows both insertions.
+        ' A new visit sheet has no documents of its own yet (GP 43).
+        Dim sheet = SheetFor(gp, "Btn03")
+        Assert.Empty(CType(sheet.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl.Items)
+        sheet.Close()
+        ' The certificate opened again from the card's documents shows the insertions.
         gp.OpenTorzsKartonByRoot(root)
-        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        card = Application.OpenForms.OfType(Of nedForm)().Last()
         Dim docs = CType(card.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
         Assert.Equal(2, docs.Items.Count)
         docs.Items(0).Selected = True
@@ -94,7 +106,32 @@ Public Class GPCareDocumentTests
         Dim reopened = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Contains(line, Text(reopened, "TEXT1"))
         Assert.Contains("ALGOPYRIN 500 MG TABLETTA", Text(reopened, "TEXT1"))
+        Assert.Contains("Appendectomia 1975-ben.", Text(reopened, "TEXT1"))
         reopened.Close()
+        card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP09_TextTemplates_MadeInTheSettingsAreOfferedByF2AndTheReferralsMenu()
+        Dim gp As Global.Nucleus.NucleusGP = Nothing
+        Dim root = Begin(gp)
+        MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva.")
+        MakeTemplate(gp.MainMenu, "RTFSablonokB", "Sürgős", "Sürgős vizsgálatot kérek.")
+        PickTemplate("Orvosi igazolás")
+        Dialogs.Answer(DialogResult.OK)                           ' the patient search
+        Click(gp.MainMenu, "Btn05")
+        Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
+        F2Pick(report.GetReportElement("TEXT1"), "Szöveg sablonok ...", "Kontroll")
+        Assert.Contains("Kontroll egy hét múlva.", Text(report, "TEXT1"))
+        report.Close()
+        gp.OpenTorzsKartonByRoot(root)
+        Dim card = Application.OpenForms.OfType(Of nedForm)().Last()
+        PickTemplate("Beut")
+        Press(card, "BeutaloIras")
+        Dim referral = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        PickMenu(referral, "Sablonok", "Sürgős")
+        Assert.Contains("Sürgős vizsgálatot kérek.", PlainText(referral.Rtf))
+        referral.Close()
         card.Close()
     End Sub
 
@@ -186,7 +223,7 @@ Public Class GPCareDocumentTests
     End Sub
 
     <Fact>
-    Public Sub GP09_Referral_FromTheSavedVisitSheet_NamesThePatient()
+    Public Sub GP09_Referral_FromTheSavedVisitSheet_NamesThePatientAndIsSentFromTheList()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Begin(gp)
         TakeOverUpdates("Nucleus.GP.update.xml")                      ' the institutions the update site ships
@@ -240,10 +277,20 @@ Public Class GPCareDocumentTests
             doc = Nothing
         Next
         Assert.Equal({"Kardiológia", "Szemészet"}, App.DBConn.RunSqlToList("SELECT Description FROM Dokumentumok WHERE DocType='Beutaló' ORDER BY ID"))
-        Dim list = CType(sheet.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
+        Dim table = CType(sheet.FindPanel("TOVABBKULDESEK").GetControl("_TOVABBKULDESEK"), telroZo.Common.nedForms.Controls.nedTableView), list = table.TableControl
         Assert.Equal({"Dátum", "Továbbküldés oka", "Intézmény", "EESZT"}, list.Columns.Cast(Of ColumnHeader)().Select(Function(c) c.Text))
         Assert.Equal({"4 - Konzílium|Semmelweis Egyetem,  Kardiológia", "2 - Képalkotó diagnosztika|Semmelweis Egyetem,  Szemészet"},
                      list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text & "|" & i.SubItems(2).Text))
+        ' GP 43: signed in to EESZT, the list's tool bar sends the referral saved before, with its document.
+        Using s = StandIn(MintaMaria)
+            SignIn(gp.MainMenu).Close()
+            Turn(list)
+            list.Items(0).Selected = True
+            TableTool(table, "eBeutaló (újra)küldése")
+            Dim first = CType(list.Items(0).Tag, telroZo.Nucleus.Common.DataModel.TovkuldesRec).ID.ToString()
+            Assert.True(Dialogs.WaitFor(Function() s.Submissions.Any(Function(t) t.@Type = "BS" AndAlso t.@RefID = first)))
+            Assert.Contains("Név: Minta Mária", PlainText(s.Submissions.Single(Function(t) t.@Type = "BS").Element("Record").Element("Document").@text))
+        End Using
         sheet.Close()
         ' GP 43: the month's B300 report gives the referral sent by patient transport its line, the means' code (3) at its end.
         App.SzolgaltatoAdatok.Azonosito = "012345678"

@@ -198,6 +198,22 @@ Friend Module Gate
         items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
+    ''' <summary>Makes a text template in the settings' editor ("Dokumentumsablonok"): of the group (RTFSablonok, RTFSablonokB, RTFSablonokI), its name and text, saved.</summary>
+    Friend Sub MakeTemplate(menu As Form, group As String, name As String, text As String)
+        InSettings(menu, Sub(f)
+                             Dialogs.Answer(Sub(e)
+                                                All(e).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains(group)).SelectedItem = group
+                                                All(e).OfType(Of TextBox)().Single().Text = name
+                                                All(e).OfType(Of RichTextBox)().Single().Text = text
+                                                e.BeginInvoke(Sub()
+                                                                  PressCaption(e, "Mentés")
+                                                                  e.Close()
+                                                              End Sub)
+                                            End Sub)
+                             PressCaption(f, "Dokumentumsablonok")
+                         End Sub)
+    End Sub
+
     ''' <summary>Opens the settings from the main menu and does <paramref name="work"/> on the dialog (the windows it opens answered by the answers it queues), then closes it.</summary>
     Friend Sub InSettings(menu As Form, work As Action(Of Form))
         Dim failed As Exception = Nothing

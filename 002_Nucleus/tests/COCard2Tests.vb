@@ -436,6 +436,12 @@ Public Class COCard2Tests
         F2Pick(text, "Allergiák listája")
         Assert.Contains("Parlagfű, Metamizol", text.Text)
         master.Close()
+        ' A new exam sheet warns of the drug allergy on its medication page.
+        Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
+        Dim drugs = sheet.FindPanel("GYOGYSZERELES")
+        Turn(drugs)
+        Assert.True(drugs.GetControl("_GYOGYSZALLERG")?.Visible)
+        sheet.Close()
     End Sub
 
     ''' <summary>

@@ -567,10 +567,11 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
-    Public Sub MD59_Allergies_TheCardsAllergiesShowOnTheSheetAndInAReport()
+    Public Sub MD59_Allergies_TheCardsAllergiesShowOnTheSheetAndInAReportBesideATemplateMadeInTheSettings()
         Dialogs.Reset()
         Dim md = BeginMD()
         Try
+            MakeTemplate(md.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hónap múlva.")
             Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
             Dim master = CardFor(md, "Btn02", "Torzskarton")
             Dim allergies = master.FindPanel("ALLERGIAK")
@@ -590,6 +591,9 @@ Public Class MDAdminCardTests
             F2Pick(text, "Allergiák listája")
             Assert.Contains("Parlagfű", text.Text)
             Assert.Contains("Metamizol", text.Text)
+            ' MD 68: F2's templates offer the one made in the settings, and its text is inserted.
+            F2Pick(text, "Szöveg sablonok ...", "Kontroll")
+            Assert.Contains("Kontroll egy hónap múlva.", text.Text)
         Finally
             CloseAll(md.MainMenu)
         End Try

@@ -436,8 +436,18 @@ Public Class UGYSheetTests
     End Sub
 
     <Fact>
-    Public Sub UGY03_DataEntryAids_F2InAReportsTextCopiesAnEarlierReferralAndTheDate()
+    Public Sub UGY03_DataEntryAids_F2InAReportsTextCopiesAnEarlierReferralTheDateAndATemplate()
         Dim ugy = Begin()
+        ' A referral text template made in the settings' "Dokumentumsablonok".
+        InSettings(ugy.MainMenu, Sub(s)
+                                     Dialogs.Answer(Sub(w)
+                                                        All(w).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains("RTFSablonokB")).SelectedItem = "RTFSablonokB"
+                                                        All(w).OfType(Of TextBox)().Single().Text = "Kontroll"
+                                                        All(w).OfType(Of RichTextBox)().Single().Text = "Kontroll egy hét múlva. "
+                                                        Later(w, Sub() PressCaption(w, "Mentés"), AddressOf w.Close)
+                                                    End Sub)
+                                     PressCaption(s, "Dokumentumsablonok")
+                                 End Sub)
         Dim f = SavedSheet(ugy)
         Dim referral = Function()
                            Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))
@@ -475,6 +485,9 @@ Public Class UGYSheetTests
         text.Select(text.TextLength, 0)
         pick("Mai dátum")
         Assert.EndsWith("Mellkasi fájdalom." & Today.ToString("yyyy.MM.dd"), text.Text.TrimEnd())
+        text.Select(0, 0)
+        F2Pick(text, "Szöveg sablonok ...", "Kontroll")
+        Assert.StartsWith("Kontroll egy hét múlva. ", text.Text)
         SaveDocument(rep)
         rep.Close()
         ' Opened again from the sheet's referral list, it shows what was inserted.

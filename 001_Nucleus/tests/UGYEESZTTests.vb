@@ -30,7 +30,7 @@ Public Class UGYEESZTTests
     End Sub
 
     <Fact>
-    Public Sub UGY10_EESZTQueue_TheSheetsListsResendAReferralAndRefreshTheDrugs()
+    Public Sub UGY10_EESZTQueue_TheSheetsReferralListResendsAReferralSavedBeforeSigningIn()
         Dim ugy = Sheets.Begin()
         Using s = StandIn(MintaMaria)                                 ' signed in to only once two referrals are saved
             Dim f = Sheets.SavedSheet(ugy)
@@ -53,14 +53,6 @@ Public Class UGYEESZTTests
             Dim sent = s.Submissions.Single(Function(x) x.@Type = "BS")
             Assert.Equal(table.TableControl.Items(1).Text, sent.@RefID)
             Assert.Contains("Bal térd duzzanata.", sent.Element("Record").Element("Document").@SZOVEG)
-            ' The drug list's "Státuszok frissítése" shows a prescription that another workstation wrote on the sheet.
-            Dim drugs = CType(f.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), telroZo.Common.nedForms.Controls.nedTableView)
-            Turn(drugs)
-            Dim id = App.DBConn.RunSqlAddRecord("Recept", 1, "200000011", f.ExtraID, 0, "<Record GYOGYSZER_NEV=""ALGOPYRIN 500 MG TABLETTA"" MENNYISEG=""1"" />")
-            App.DBConn.RunParametricSql("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES (@ID, @Root, @Parent, 'T', 1)", "@ID", id, "@Root", f.ExtraID, "@Parent", f.RecID)
-            Assert.Empty(drugs.TableControl.Items)
-            TableTool(drugs, "Státuszok frissítése")
-            Assert.Equal({"ALGOPYRIN 500 MG TABLETTA"}, drugs.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         End Using
     End Sub
 

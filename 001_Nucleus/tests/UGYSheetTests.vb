@@ -439,15 +439,7 @@ Public Class UGYSheetTests
     Public Sub UGY03_DataEntryAids_F2InAReportsTextCopiesAnEarlierReferralTheDateAndATemplate()
         Dim ugy = Begin()
         ' A referral text template made in the settings' "Dokumentumsablonok".
-        InSettings(ugy.MainMenu, Sub(s)
-                                     Dialogs.Answer(Sub(w)
-                                                        All(w).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains("RTFSablonokB")).SelectedItem = "RTFSablonokB"
-                                                        All(w).OfType(Of TextBox)().Single().Text = "Kontroll"
-                                                        All(w).OfType(Of RichTextBox)().Single().Text = "Kontroll egy hét múlva. "
-                                                        Later(w, Sub() PressCaption(w, "Mentés"), AddressOf w.Close)
-                                                    End Sub)
-                                     PressCaption(s, "Dokumentumsablonok")
-                                 End Sub)
+        MakeTemplate(ugy.MainMenu, "RTFSablonokB", "Kontroll", "Kontroll egy hét múlva. ")
         Dim f = SavedSheet(ugy)
         Dim referral = Function()
                            Dialogs.Answer(Sub(w) ChooseTemplate(w, "Beutalo"))

@@ -205,10 +205,7 @@ Friend Module Gate
                                                 All(e).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains(group)).SelectedItem = group
                                                 All(e).OfType(Of TextBox)().Single().Text = name
                                                 All(e).OfType(Of RichTextBox)().Single().Text = text
-                                                e.BeginInvoke(Sub()
-                                                                  PressCaption(e, "Mentés")
-                                                                  e.Close()
-                                                              End Sub)
+                                                Later(e, Sub() PressCaption(e, "Mentés"), AddressOf e.Close)
                                             End Sub)
                              PressCaption(f, "Dokumentumsablonok")
                          End Sub)

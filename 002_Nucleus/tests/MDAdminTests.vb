@@ -186,7 +186,7 @@ Public Class MDAdminTests
                 ' Signing in sends the queue; the entry's success, with no sheet open, closes it.
                 Assert.True(Dialogs.WaitFor(Function() EESZT.EESZTService.EESZTTask("KE", lap, True)))
                 Assert.Equal({"KS", "KE"}, s.Submissions.Select(Function(t) t.@Type))
-                Assert.Equal("111 111 110", s.Submissions(0).Element("Record").@TAJ)
+                Assert.Equal("111 111 110", s.Submissions.First().Element("Record").@TAJ)
             End Using
         Finally
             CloseAll(md.MainMenu)

@@ -32,8 +32,8 @@ Namespace EESZTStandIn
         Public ReadOnly Property UserName As String
         ''' <summary>The ticket's lifetime (a test may shorten it or make it negative).</summary>
         Public Property TicketLifetime As TimeSpan = TimeSpan.FromMinutes(60)
-        ''' <summary>The tasks and the changing queries taken so far, as they came.</summary>
-        Public ReadOnly Property Submissions As New List(Of XElement)
+        ''' <summary>The tasks and the changing queries taken so far, as they came (read while the listener adds).</summary>
+        Public ReadOnly Property Submissions As New Concurrent.ConcurrentQueue(Of XElement)
 
         ''' <summary>The base address, e.g. http://127.0.0.1:8390/ (the Config row EESZTURL).</summary>
         Public ReadOnly Property URL As String
@@ -93,7 +93,7 @@ Namespace EESZTStandIn
             Dim req = XElement.Parse(text)
             Dim changed As Boolean
             Dim ans = If(path = "/tasks", _Store.Submit(req), _Store.Ask(req, changed))
-            If path = "/tasks" OrElse changed Then Submissions.Add(req)
+            If path = "/tasks" OrElse changed Then Submissions.Enqueue(req)
             Return ans.ToString()
         End Function
 

@@ -212,6 +212,28 @@ Public Class GPAdminCareTests
         card.Close()
     End Sub
 
+    <Fact>
+    Public Sub GP41_Prescribing_AMagistralTakesTheSavedPreparation()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim card = NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+        Dim sheet = SheetFor(gp, "Btn03")
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        MakeTemplate(gp.MainMenu, "Magisztrális", "Szalicilos kenőcs", "Rp. Acidi salicylici 2,0" & vbLf & "Vaselini albi ad 100,0")
+        Dim saved = App.DBConn.RunScalarQry("SELECT Value FROM Lists WHERE Name='Magisztrális'")
+        Prescribe(sheet, "UjAkutGyszer", ("MAGISZT_SABLON", "Szalicilos kenőcs"), ("MENNYISEG", "1 tégely"), ("DOZIS", "naponta 2x"))
+        Assert.DoesNotContain(Dialogs.Messages, Function(m) m.Contains("Elmenti a magisztrális"))
+        Assert.Equal(saved, App.DBConn.RunScalarQry("SELECT Value FROM Lists WHERE Name='Magisztrális'"))
+        Dim list = CType(sheet.FindPanel("GYOGYSZERELES").GetControl("_AKT_GYOGYSZ"), nedTableView).TableControl
+        Assert.Equal("Szalicilos kenőcs", list.Items(0).SubItems(0).Text)
+        Dim since = Date.Now
+        Press(sheet, "PrintRcpt")
+        PrintedPdf(since, "Szalicilos kenőcs", "Acidi salicylici 2,0", "Vaselini albi ad 100,0", "S.: naponta 2x")
+        sheet.Close()
+        card.Close()
+    End Sub
+
     ''' <summary>Puts the visit sheet's patient on sick leave: the new sheet with its reason, saved.</summary>
     Private Shared Function SickLeave(sheet As nedForm, bno As String) As nedForm
         Dim before = Application.OpenForms.OfType(Of nedForm)().ToList()

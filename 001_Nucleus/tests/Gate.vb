@@ -198,16 +198,16 @@ Friend Module Gate
         items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
-    ''' <summary>Makes a text template in the settings' editor ("Dokumentumsablonok"): of the group (RTFSablonok, RTFSablonokB, RTFSablonokI), its name and text, saved.</summary>
+    ''' <summary>Makes a text template in the settings' editor ("Dokumentumsablonok"): of the group (RTFSablonok, RTFSablonokB, RTFSablonokI), its name and text, saved; group Magisztrális a preparation ("Magisztrális készítmények").</summary>
     Friend Sub MakeTemplate(menu As Form, group As String, name As String, text As String)
         InSettings(menu, Sub(f)
                              Dialogs.Answer(Sub(e)
-                                                All(e).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains(group)).SelectedItem = group
+                                                If group <> "Magisztrális" Then All(e).OfType(Of ComboBox)().Single(Function(c) c.Items.Contains(group)).SelectedItem = group
                                                 All(e).OfType(Of TextBox)().Single().Text = name
                                                 All(e).OfType(Of RichTextBox)().Single().Text = text
                                                 Later(e, Sub() PressCaption(e, "Mentés"), AddressOf e.Close)
                                             End Sub)
-                             PressCaption(f, "Dokumentumsablonok")
+                             PressCaption(f, If(group = "Magisztrális", "Magisztrális készítmények", "Dokumentumsablonok"))
                          End Sub)
     End Sub
 

@@ -143,6 +143,7 @@ Namespace telroZo.Nucleus.nedRecept
                 lines.Add("Rp.")
                 If r.TTT = nedRecept.MagisztralisTTT Then
                     lines.Add(r.MAGISZT_NEV)
+                    If r.MAGISTR.StartsWith("{\rtf") Then lines.Add(New RichTextBox With {.Rtf = r.MAGISTR}.Text)
                 Else
                     lines.Add($"{r.GYOGYSZER_NEV} {r.KISZERELES}   ({r.TTT})")
                 End If

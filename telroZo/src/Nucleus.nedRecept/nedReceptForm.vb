@@ -33,6 +33,10 @@ Namespace telroZo.Nucleus.nedRecept
         Private ReadOnly _Warn As New Label With {.ForeColor = Color.Red, .AutoSize = False, .Dock = DockStyle.Bottom, .Height = 36}
         Private ReadOnly _BSave As New Button With {.Text = "Mentés", .Width = 100}
         Private ReadOnly _BClose As New Button With {.Text = "Bezárás", .Width = 100, .DialogResult = DialogResult.Cancel}
+        ' A magistral: a saved preparation (Magisztrális of SzotarTable, where the front-ends' SaveMagisztr compares) and its composition (MAGISTR, RTF), the RTF loaded kept while its text is unchanged.
+        Private ReadOnly _Magi As New ComboBox With {.Name = "MAGISZT_SABLON", .DropDownStyle = ComboBoxStyle.DropDownList}
+        Private ReadOnly _Magistr As New RichTextBox With {.Name = "MAGISTR"}
+        Private _MagiRtf As String = "", _MagiText As String = ""
 
         Private Shared ReadOnly Layout As String(,) = {
             {"TTT", "TTT kód"}, {"GYOGYSZER_NEV", "Gyógyszer"}, {"KISZERELES", "Kiszerelés"}, {"MAGISZT_NEV", "Magisztrális"},
@@ -61,6 +65,12 @@ Namespace telroZo.Nucleus.nedRecept
                 Controls.Add(tb)
                 y += 28
             Next
+            Controls.Add(New Label With {.Text = "Magisztrális sablon", .Left = CInt(10 * s), .Top = CInt((y + 3) * s), .Width = CInt(150 * s)})
+            _Magi.Bounds = New Rectangle(CInt(165 * s), CInt(y * s), CInt(330 * s), CInt(21 * s)) : _Magi.Enabled = editable
+            _Magi.Items.AddRange(Common.Sablonok.GetList("Magisztrális", True).ToArray())
+            _Magistr.Bounds = New Rectangle(CInt(165 * s), CInt((y + 28) * s), CInt(330 * s), CInt(80 * s)) : _Magistr.ReadOnly = Not editable
+            Controls.AddRange({_Magi, _Magistr})
+            y += 116
             _Helyett.Location = New Point(CInt(10 * s), CInt(y * s)) : _Kgy.Location = New Point(CInt(200 * s), CInt(y * s))
             _Helyett.Enabled = editable : _Kgy.Enabled = editable
             y += 32
@@ -76,6 +86,11 @@ Namespace telroZo.Nucleus.nedRecept
                                                    If e.KeyCode = Keys.F2 Then RaiseEvent BNO_F2Pressed(o, e)
                                                End Sub
             AddHandler _BSave.Click, AddressOf SaveClicked
+            AddHandler _Magi.SelectedIndexChanged, Sub()
+                                                       _Fields("TTT").Text = nedRecept.MagisztralisTTT
+                                                       _Fields("MAGISZT_NEV").Text = CStr(_Magi.SelectedItem)
+                                                       ShowMagistr(Common.Sablonok.GetListItem("Magisztrális", CStr(_Magi.SelectedItem), True))
+                                                   End Sub
         End Sub
 
         ''' <summary>Fills the fields from <see cref="Recept"/>.</summary>
@@ -89,6 +104,13 @@ Namespace telroZo.Nucleus.nedRecept
             Next
             _Helyett.Checked = r.HELYETT
             _Kgy.Checked = r.KGY
+            ShowMagistr(r.MAGISTR)
+        End Sub
+
+        Private Sub ShowMagistr(rtf As String)
+            _MagiRtf = If(rtf, "")
+            If _MagiRtf.StartsWith("{\rtf") Then _Magistr.Rtf = _MagiRtf Else _Magistr.Text = _MagiRtf
+            _MagiText = _Magistr.Text
         End Sub
 
         ''' <summary>Shows what needs attention: an unknown drug code, an expired recommendation, a missing quantity or dosage.</summary>
@@ -124,6 +146,7 @@ Namespace telroZo.Nucleus.nedRecept
             r.GYOGYSZER_NEV = _Fields("GYOGYSZER_NEV").Text.Trim()
             r.KISZERELES = _Fields("KISZERELES").Text.Trim()
             r.MAGISZT_NEV = _Fields("MAGISZT_NEV").Text.Trim()
+            r.MAGISTR = If(_Magistr.Text = _MagiText, _MagiRtf, Global.telroZo.Common.nedForms.Controls.nedFormattedTextBox.RtfOf(_Magistr))
             r.MENNYISEG = _Fields("MENNYISEG").Text.Trim()
             r.DOZIS = _Fields("DOZIS").Text.Trim()
             r.NAPI_MENNY = _Fields("NAPI_MENNY").Text.Trim()

@@ -59,10 +59,12 @@ Public Class COCard2Tests
     Public Sub CO32_DocumentsAndReferrals_AReferralAndACertificateAreWrittenOnTheSheet()
         Dialogs.Reset()
         Dim co = BeginCO()
+        App.DBConn.RunSqlCmd("INSERT INTO Lists (Name, ListType, Code, Value) VALUES ('RTFSablonokB', 'Code', 'Kardiológia', 'Kérem kardiológiai kivizsgálását.')")
         Dim sheet = NewSheet(co)
         PickTemplate("Beutaló")
         Press(sheet, "_BEUTALO")
         Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        PickMenu(beu, "Sablonok", "Kardiológia")                       ' the template picked before the fields are filled
         beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
         Verify(beu.GetReportPanel(), "KGY_KOD", "123456789")
         Dim text = Box(beu).Text
@@ -82,8 +84,15 @@ Public Class COCard2Tests
         SaveDocument(vel)
         beu.Close() : iga.Close() : vel.Close() : sheet.Close()
         ' The master card lists them with their types and descriptions.
-        Dim table = CType(COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton").Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView)
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        Dim table = CType(master.Controls.Find("_DOKUMENTUMOK", True).Single(), nedTableView)
         Assert.Equal({"Egyéb dokumentum|Lőfegyvertartási alkalmassági vélemény", "Egyéb dokumentum|Igazolás", "Beutaló|Kardiológia"}, table.Rows.Cast(Of DokumentumRec).Select(Function(r) $"{r.Tipus.Value}|{r.Leiras.Value}").ToArray())
+        ' The stored referral keeps the template's text beside its fields.
+        table.TableControl.Items(2).Selected = True
+        Press(master, "_DOKOPEN")
+        text = Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text
+        Assert.Contains("Kérem kardiológiai kivizsgálását.", text, StringComparison.Ordinal)
+        Assert.Contains("Beutalva: 123456789 - Városi Kórház,  Kardiológia", text)
     End Sub
 
     <Fact>

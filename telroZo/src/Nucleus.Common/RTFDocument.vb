@@ -465,14 +465,33 @@ Namespace telroZo.Nucleus.Common
             End Sub
 
             ''' <summary>
-            ''' Sets one text field (a fixed-width field "NAME,xxx" is found by its NAME). The
-            ''' document is drawn again from its template, so text typed in meanwhile is lost.
+            ''' Sets one text field (a fixed-width field "NAME,xxx" is found by its NAME). Until the
+            ''' text is edited the document is drawn again from its template; after that the new value
+            ''' (text or RTF) replaces the old one where it stands, and the rest of the text stays.
             ''' </summary>
             Public Sub SetTextField(name As String, value As String)
                 For Each f In GetTextFields()
                     If f = name OrElse f.Split(","c)(0) = name Then _fieldValues(f) = value
                 Next
-                RenderTemplate()
+                If Not _boxEdited Then
+                    RenderTemplate()
+                    Return
+                End If
+                Dim delta = 0
+                _rendering = True
+                Edit(Sub()
+                         For i = 0 To _fieldSpans.Count - 1
+                             Dim s = _fieldSpans(i), len = _box.Text.Length
+                             If s.Item1 = name OrElse s.Item1.Split(","c)(0) = name Then
+                                 _box.Select(s.Item2 + delta, s.Item3)
+                                 If If(value, "").StartsWith("{\rtf") Then _box.SelectedRtf = ForDisplay(value) Else _box.SelectedText = If(value, "").Replace(vbCrLf, vbLf)
+                             End If
+                             _fieldSpans(i) = Tuple.Create(s.Item1, s.Item2 + delta, s.Item3 + _box.Text.Length - len)
+                             delta += _box.Text.Length - len
+                         Next
+                     End Sub)
+                _rendering = False
+                _shownText = _box.Text
             End Sub
 
             ''' <summary>The value of a text field ("NAME" or "NAME,xxx"); "" when it has none.</summary>
@@ -483,7 +502,7 @@ Namespace telroZo.Nucleus.Common
                 Return ""
             End Function
 
-            ''' <summary>The text field the caret stands in (located by its value in the text); "" when none.</summary>
+            ''' <summary>The text field the caret stands in (or at, when it is empty); "" when none.</summary>
             Public ReadOnly Property SelectedFieldName As String
                 Get
                     Dim p = _box.SelectionStart
@@ -494,42 +513,52 @@ Namespace telroZo.Nucleus.Common
                 End Get
             End Property
 
+            Private Shared ReadOnly SpanMark As New Regex("<#(\d+)>")
+
             Private Sub RenderTemplate()
                 If _template Is Nothing OrElse _redrawLocked Then Return
-                Dim body = FieldPattern.Replace(_template, Function(m)
-                                                               Dim v As String = Nothing
-                                                               _fieldValues.TryGetValue(m.Groups(1).Value, v)
-                                                               Return If(If(v, "").StartsWith("{\rtf"), RtfBody(v), RtfEscape(v))
-                                                           End Function)
+                ' Shown, the n-th field's value stands between the marks <#n> and <#>, which tell where it stands and go again.
+                Dim names As New List(Of String)
+                Dim fill = Function(marked As Boolean) FieldPattern.Replace(_template, Function(m)
+                                                                                          Dim v As String = Nothing
+                                                                                          _fieldValues.TryGetValue(m.Groups(1).Value, v)
+                                                                                          If marked Then names.Add(m.Groups(1).Value)
+                                                                                          Return If(marked, $"<#{names.Count - 1}>", "") & If(If(v, "").StartsWith("{\rtf"), RtfBody(v), RtfEscape(v)) & If(marked, "<#>", "")
+                                                                                      End Function)
+                Dim body = fill(False)
                 _rendering = True
                 Try
                     If _withTitle Then
-                        LoadContent(Title, "", body)
+                        LoadContent(Title, "", fill(True))
                     Else
                         Edit(Sub()
                                  _box.Clear()
-                                 AppendPart(body)
+                                 AppendPart(fill(True))
                                  _box.Select(0, 0)
                              End Sub)
                     End If
+                    ' Where each field's value stands in the shown text (in template order).
+                    _fieldSpans.Clear()
+                    Edit(Sub()
+                             Dim m = SpanMark.Match(_box.Text)
+                             While m.Success
+                                 Dim e = _box.Text.IndexOf("<#>", m.Index, StringComparison.Ordinal)
+                                 If e < 0 Then Exit While
+                                 _box.Select(e, 3)
+                                 _box.SelectedText = ""
+                                 _box.Select(m.Index, m.Length)
+                                 _box.SelectedText = ""
+                                 _fieldSpans.Add(Tuple.Create(names(CInt(m.Groups(1).Value)), m.Index, e - m.Index - m.Length))
+                                 m = SpanMark.Match(_box.Text, m.Index)
+                             End While
+                             _box.Select(0, 0)
+                         End Sub)
                 Finally
                     _rendering = False
                 End Try
                 _rendered = body
                 _boxEdited = False
-                ' Where each field's value stands in the shown text (in template order).
-                _fieldSpans.Clear()
-                Dim text = _box.Text, pos = 0
-                For Each m As Match In FieldPattern.Matches(_template)
-                    Dim v As String = Nothing
-                    If Not _fieldValues.TryGetValue(m.Groups(1).Value, v) OrElse String.IsNullOrEmpty(v) OrElse v.StartsWith("{\rtf") Then Continue For
-                    v = v.Replace(vbCrLf, vbLf)
-                    Dim idx = text.IndexOf(v, pos, StringComparison.Ordinal)
-                    If idx < 0 Then Continue For
-                    _fieldSpans.Add(Tuple.Create(m.Groups(1).Value, idx, v.Length))
-                    pos = idx + v.Length
-                Next
-                _shownText = text
+                _shownText = _box.Text
             End Sub
 
             Private _shownText As String = ""
@@ -537,7 +566,8 @@ Namespace telroZo.Nucleus.Common
             ''' <summary>
             ''' Text typed where a field's value stands (a fixed-width field's blank) becomes the
             ''' field's value, without its leading and trailing spaces; the fields after it move with
-            ''' the text. A change running over a field's edge leaves that field where it can't be found.
+            ''' the text (an empty field's place takes no text: it moves after it). A change running over a
+            ''' field's edge leaves that field where it can't be found.
             ''' </summary>
             Private Sub TakeTypedField()
                 Dim was = _shownText, now = _box.Text
@@ -552,7 +582,7 @@ Namespace telroZo.Nucleus.Common
                 Dim wasEnd = was.Length - suf, delta = now.Length - was.Length, taken = False
                 For i = _fieldSpans.Count - 1 To 0 Step -1
                     Dim s = _fieldSpans(i), e = s.Item2 + s.Item3
-                    If Not taken AndAlso s.Item2 <= pre AndAlso wasEnd <= e Then
+                    If Not taken AndAlso s.Item3 > 0 AndAlso s.Item2 <= pre AndAlso wasEnd <= e Then
                         _fieldSpans(i) = Tuple.Create(s.Item1, s.Item2, s.Item3 + delta)
                         _fieldValues(s.Item1) = now.Substring(s.Item2, s.Item3 + delta).Trim()
                         taken = True

@@ -92,10 +92,10 @@ Namespace telroZo.Common.nedReports
                 Dim field = "[#" & fields(i) & "]"
                 Dim pos = rtb.Text.IndexOf(field, StringComparison.Ordinal)
                 If pos < 0 Then Continue For
-                Dim value = values(i)
-                If fields(i).Contains(",") Then value = value.PadRight(field.Length).Substring(0, field.Length)
+                Dim value = values(i), isRtf = value.StartsWith("{\rtf")
+                If fields(i).Contains(",") AndAlso Not isRtf Then value = value.PadRight(field.Length).Substring(0, field.Length)
                 rtb.Select(pos, field.Length)
-                rtb.SelectedText = value
+                If isRtf Then rtb.SelectedRtf = value Else rtb.SelectedText = value
             Next
         End Sub
 

@@ -664,9 +664,10 @@ Namespace telroZo.Nucleus.Common
                              Dim marker = "<#" & words(i) & ">", v = If(vals(i)?.ToString(), "").Replace(vbCrLf, vbLf)
                              Dim p = _box.Text.IndexOf(marker, StringComparison.Ordinal)
                              While p >= 0
+                                 Dim len = _box.Text.Length
                                  _box.Select(p, marker.Length)
-                                 _box.SelectedText = v
-                                 p = _box.Text.IndexOf(marker, p + v.Length, StringComparison.Ordinal)
+                                 If v.StartsWith("{\rtf") Then _box.SelectedRtf = ForDisplay(v) Else _box.SelectedText = v
+                                 p = _box.Text.IndexOf(marker, p + marker.Length + _box.Text.Length - len, StringComparison.Ordinal)
                              End While
                          Next
                      End Sub)

@@ -192,9 +192,10 @@ Public Class BeallitasokGP
         page.Controls.Add(ctl)
     End Sub
 
-    ''' <summary>Opens the editor of the text templates (RTFSablonok) or of the magistral preparations (Magisztrális).</summary>
+    ''' <summary>Opens the editor of the text templates (RTFSablonok, offering the fields of Lists CtlField as CO's settings do) or of the magistral preparations (Magisztrális).</summary>
     Private Sub EditTemplates(prompt As String, title As String, noun As String, listName As String)
         Using RTFS As New RTFSablon(prompt, title, noun, listName)
+            If listName = "RTFSablonok" Then RTFS.ToolList = NucleusApp.DBConn.RunSqlToTable("SELECT Code, Value FROM Lists WHERE Name='CtlField' ORDER BY Value")?.Rows.Cast(Of DataRow).Select(Function(r) New telroZo.Common.nedForms.nedFormPanel.ComboItem(CStr(r(0)), CStr(r(1)))).ToList()
             RTFS.ShowDialog(Me)
         End Using
     End Sub

@@ -897,7 +897,7 @@ Partial Public Class NucleusGP
                 Case "TappenzreVetel"
                     If NucleusApp.AppConfig.Workplacecode = "1" Then
                         Dim frm As nedForm = CType(oPanel.FindForm(), nedForm)
-                        Dim appReg As Long = Common.DataModel.Kartonok.TappenzLap.TappenzreVetel(frm, CType(Arg.Target, Control).Text.Contains("gondviselő"), Nothing)
+                        Dim appReg As Long = Common.DataModel.Kartonok.TappenzLap.TappenzreVetel(frm, CType(Arg.Target, Control).Text.ToLower.Contains("gondviselő"), Nothing)
                         If appReg > 0 Then OpenKarton(appReg)
                     Else
                         MsgBox("A paciensek táppénzre vétele csak a fő rendelésen lehetséges!", MsgBoxStyle.Exclamation, "Táppénzre vétel")

@@ -215,7 +215,7 @@ Public Class GPAdminCareTests
     ''' <summary>Puts the visit sheet's patient on sick leave: the new sheet with its reason, saved.</summary>
     Private Shared Function SickLeave(sheet As nedForm, bno As String) As nedForm
         Dim before = Application.OpenForms.OfType(Of nedForm)().ToList()
-        Press(sheet, "TappenzreVetel")
+        Press(sheet, "_TAPPENZ")
         Dim tp = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) Not before.Contains(f))
         With tp.FindPanel("TAPPENZNAPLO")
             .SetControlValue("BNO", bno)
@@ -225,6 +225,20 @@ Public Class GPAdminCareTests
         Press(tp, "BtnSave")
         Return tp
     End Function
+
+    <Fact>
+    Public Sub GP44_SickLeave_ForAChildUnder12_PutsTheCarerOnLeave()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Bence", "2020.01.01", "1 - Férfi", "111 111 110").Close()
+        Dim sheet = SheetFor(gp, "Btn03")
+        Dim before = Application.OpenForms.OfType(Of nedForm)().ToList()
+        PressCaption(sheet, "Gondviselő táppénzre vétele")
+        Dim tp = Application.OpenForms.OfType(Of nedForm)().Single(Function(f) Not before.Contains(f))
+        Assert.StartsWith("Minta Bence (", tp.GetControlValue("TAPPENZNAPLO", "GONDOZOTT"))
+        tp.Close()
+        sheet.Close()
+    End Sub
 
     <Fact>
     Public Sub GP44_SickLeave_OpenedClosedAndListedInTheLog()

@@ -25,6 +25,24 @@ Public Class GPAdminMenuTests
     End Sub
 
     <Fact>
+    Public Sub GP33_Settings_TheTemplateEditorInsertsAField()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        Dim text = ""
+        InSettings(gp.MainMenu, Sub(f)
+                                    Dialogs.Answer(Sub(e)
+                                                       Dim fields = All(e).OfType(Of ComboBox)().Single(Function(c) Not c.Items.Contains("RTFSablonokB"))
+                                                       fields.SelectedItem = fields.Items.Cast(Of Object).Single(Function(i) i.ToString() = "Beteg neve")
+                                                       PressCaption(e, "Mező beszúrása")
+                                                       text = All(e).OfType(Of RichTextBox)().Single().Text
+                                                       e.Close()
+                                                   End Sub)
+                                    PressCaption(f, "Dokumentumsablonok")
+                                End Sub)
+        Assert.Equal("<#BETEG_NEVE>", text)
+    End Sub
+
+    <Fact>
     Public Sub GP34_About_ShowsTheVersions()
         Dialogs.Reset()
         Dim gp = BeginGP()

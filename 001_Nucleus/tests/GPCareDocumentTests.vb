@@ -117,6 +117,26 @@ Public Class GPCareDocumentTests
         Dim root = Begin(gp)
         MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva.")
         MakeTemplate(gp.MainMenu, "RTFSablonokB", "Sürgős", "Sürgős vizsgálatot kérek.")
+        MakeTemplate(gp.MainMenu, "RTFSablonokB", "Konzílium", "Konzíliumot kérek.")
+        MakeTemplate(gp.MainMenu, "RTFSablonokI", "Iskola", "Igazolom, hogy [#BETEG_NEVE] iskolába járhat.")
+        ' The certificate from a certificate template: "Új irat" offers it and, opened, the templates.
+        PickTemplate("OrvIgaz_F1")
+        Dialogs.Answer(DialogResult.OK)                           ' the patient search
+        Dialogs.Answer(Sub(f) PressCaption(f, "Iskola"))
+        Click(gp.MainMenu, "Btn05")
+        Dim cert = Application.OpenForms.OfType(Of nedReportForm)().Last()
+        Assert.Contains("Igazolom, hogy Minta Mária iskolába járhat.", Text(cert, "Szöveg"))
+        cert.Close()
+        ' The visit sheet's referral button: the referral templates as its menu.
+        Dim sheet = SheetFor(gp, "Btn03")
+        Press(sheet, "BtnSave")
+        Dim menu = sheet.Controls.Find("_BEUTBTN", True).Single().ContextMenuStrip.Items
+        Assert.Equal({"Konzílium", "Sürgős"}, menu.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+        menu(1).PerformClick()
+        Dim fromMenu = Application.OpenForms.OfType(Of RTFDocument)().Last()
+        Assert.Contains("Sürgős vizsgálatot kérek.", PlainText(fromMenu.Rtf))
+        fromMenu.Close()
+        sheet.Close()
         PickTemplate("Orvosi igazolás")
         Dialogs.Answer(DialogResult.OK)                           ' the patient search
         Click(gp.MainMenu, "Btn05")
@@ -233,7 +253,7 @@ Public Class GPCareDocumentTests
         Press(sheet, "BtnSave")
         Dim offered As New List(Of String)
         PickTemplate("Beut", offered)
-        Press(sheet, "BeutaloIras")
+        Press(sheet, "_BEUTBTN")
         Assert.DoesNotContain("Orvosi igazolás", offered)
         Dim doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
         Assert.Contains("Név: Minta Mária", PlainText(doc.Rtf))
@@ -266,7 +286,7 @@ Public Class GPCareDocumentTests
         For Each r In {("010000011", "I4800", "4"), ("010000028", "H2500", "2")}
             If doc Is Nothing Then
                 PickTemplate("Beut")
-                Press(sheet, "BeutaloIras")
+                Press(sheet, "_BEUTBTN")
                 doc = Application.OpenForms.OfType(Of RTFDocument)().Last()
             End If
             doc.GetReportPanel().SetComboValue("TOV_OK", r.Item3)

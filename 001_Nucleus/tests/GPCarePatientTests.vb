@@ -40,11 +40,22 @@ Public Class GPCarePatientTests
         Click(gp.MainMenu, "Btn0402")
         Dim f = OpenCard("Új ambuláns beteg")
         FillPatient(f, "Vendég", "Viktor", "1980.05.05", "1 - Férfi", "222 222 220")
+        ' GP 46: the passport's type picked, its number and issuer typed in the popup that F1 opens in its field.
+        f.FindPanel("SZEMADAT").SetComboValue("SZEM_AZON", "3")
+        Run(f.FindPanel("SZEMADAT").GetControl("AZON_SZ"), "OnKeyDown", New KeyEventArgs(Keys.F1))
+        Dim fields = All(PopupControl()).Where(Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox).ToList()
+        fields(0).Text = "AB123456"
+        fields(1).Text = "SRB"
+        ButtonOf(PopupControl(), "OK").PerformClick()
         Press(f, "BtnSave")
         Dim card = Application.OpenForms.OfType(Of nedForm)().Last(Function(c) c.RootPanel = "AMB_BETEG_KARTON")
         Assert.Equal("AmbulansBetegKarton", App.DBConn.RunScalarQry("SELECT Type FROM Kartonok"))
         Assert.Equal("Ambuláns", App.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE RecordType='Regiszter'"))
         Assert.Equal("Vendég", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
+        Dim before = Directory.GetFiles(Path.GetTempPath(), "*.rtf")
+        Dialogs.Answer(DialogResult.OK)       ' what to print: the ticked parts
+        Press(card, "BtnPrint")
+        Assert.Matches("Személyi azonosító:\s*3 - Útlevél: AB123456 \(SRB\)", PlainText(File.ReadAllText(Directory.GetFiles(Path.GetTempPath(), "*.rtf").Except(before).Single())))
         card.Close()
     End Sub
 

@@ -545,6 +545,26 @@ Public Class MDAdminCardTests
     End Sub
 
     <Fact>
+    Public Sub MD59_PatientNote_WrittenOnTheMasterCardIsShownWhenTheCardIsOpenedAgain()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110")
+            Dim master = CardFor(md, "Btn02", "Torzskarton")
+            Dim note = Find(Of PostitCtl)(master, "POSTIT")
+            ClickOn(note)
+            All(note).OfType(Of TextBox)().Single().Text = "Hívja vissza a leletért"
+            ButtonOf(note, "×").PerformClick()
+            master.Close()
+            note = Find(Of PostitCtl)(CardFor(md, "Btn02", "Torzskarton"), "POSTIT")
+            ClickOn(note)
+            Assert.Equal("Hívja vissza a leletért", All(note).OfType(Of TextBox)().Single().Text)
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MD59_TAJChange_F4RefusesATakenNumberAndGivesTheCardANewOne()
         Dialogs.Reset()
         Dim md = BeginMD()
@@ -959,6 +979,45 @@ Public Class MDAdminCardTests
                 GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(uh.GetControl(v.Item1), {EventArgs.Empty})
             Next
             Assert.Equal({"05 hét 5 nap", Today.AddDays(240).ToString("yyyy.MM.dd"), Today.AddDays(238).ToString("yyyy.MM.dd")}, {uh.GetControlValue("SZTERH"), uh.GetControlValue("SZSZIDEJE"), uh.GetControlValue("UHSZIDEJE")})
+        Finally
+            CloseAll(md.MainMenu)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MD63_FeminaGynaecology_TheWeeksCareDataSavedAsTemplateIsLoadedOnTheNextSheet()
+        Dialogs.Reset()
+        Dim md = BeginMD()
+        Try
+            Patient("Minta", "Mária", "1990.01.01", "2 - Nő", "111 111 110")
+            Femina()
+            Dim sheet = CardFor(md, "Btn0301", "VizsgalatiLap")
+            ' The pregnancy's last menstruation, and an IUD put in five years ago, which the next sheet's header reminds of.
+            sheet.FindPanel("NGYINFO").GetControl("UTMENS").Text = Today.AddDays(-84).ToString("yyyy.MM.dd")
+            sheet.FindPanel("NGYINFO").SetControlValue("ANTCP", "IUD")
+            sheet.FindPanel("NGYINFO").SetControlValue("IUDDatum", Today.AddYears(-5).ToString("yyyy.MM.dd"))
+            sheet.FindPanel("NGYINFO").SetComboValue("HORMP", "5")
+            sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_TIP", "F3")         ' pregnancy care shows its panel
+            Dim care = sheet.FindPanel("TERHGOND")
+            care.SetControlValue("SZTERHH", "12 hét")
+            care.SetControlValue("GONDADAT", "Kombinált teszt")
+            ' The menu of the care's template button saves the care data as the week's template.
+            Dialogs.Answer(DialogResult.Yes)
+            CType(care.GetControl("_SABL"), Button).ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Gondozási adatok mentése heti sablonként").PerformClick()
+            Press(sheet, "BtnSave")
+            sheet.Close()
+            Choose("Minta")
+            Dialogs.Answer(DialogResult.No)           ' a sheet of today is open: a new one
+            Click(md.MainMenu, "Btn0301")
+            sheet = Card("VizsgalatiLap")
+            Assert.True(sheet.FindPanel("VLapHDR").GetControl("_A1").Visible)
+            Assert.Equal("5 - Kombinált", sheet.GetControlValue("NGYINFO", "HORMP"))
+            sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_TIP", "F3")
+            care = sheet.FindPanel("TERHGOND")
+            care.SetControlValue("SZTERHH", "12 hét")
+            Dialogs.Answer(DialogResult.Yes)
+            Press(care, "_SABL")
+            Assert.Equal("Kombinált teszt", care.GetControlValue("GONDADAT"))
         Finally
             CloseAll(md.MainMenu)
         End Try

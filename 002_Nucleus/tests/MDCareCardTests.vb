@@ -168,6 +168,12 @@ Public Class MDCareCardTests
             card.FindPanel("CT").SetControlValue("CTLELET", "Mellkasban kóros eltérés nincs")
             CType(card.FindPanel("CT").GetControl("CTDIAG"), ListView).Items.Add(New ListViewItem({"J189", "Pneumonia"}))
             card.FindPanel("CT").SetControlValue("LELETEZO", "Dr. Kiss Ádám")
+            ' The screening's other findings, which its summary prints beside the CT finding.
+            card.FindPanel("EKG").SetControlValue("EKG", "Sinus ritmus")
+            CType(card.FindPanel("EKG").GetControl("EKGDIAG"), ListView).Items.Add(New ListViewItem({"I10", "Hypertonia"}))
+            card.FindPanel("EKG").SetControlValue("LELETEZO", "Dr. Szív Béla")
+            card.FindPanel("SPIRO").SetControlValue("SPIROLELET", "Normális légzésfunkció")
+            card.FindPanel("SPIRO").SetControlValue("VIZSGALO", "Nagy Ilona")
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
             Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
@@ -176,7 +182,8 @@ Public Class MDCareCardTests
             Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone
             Press(card, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám: 002000001",
-                       "Összegzés: Eltérés nem látható", "orvos: Dr. Tóth Éva")
+                       "Összegzés: Eltérés nem látható", "orvos: Dr. Tóth Éva", "EKG vizsgálat:", "Sinus ritmus", "I10 - Hypertonia", "Leletezte: Dr. Szív Béla",
+                       "Légzésfunkció vizsgálat:", "Normális légzésfunkció", "Vizsgálatot végezte: Nagy Ilona")
             Dialogs.Answer(Sub(f) Press(f, "OPT1"))                  ' the CT finding alone
             Press(card, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "CT vizsgálat lelet", "Mellkasban kóros eltérés nincs", "J189 - Pneumonia", "Leletezte: Dr. Kiss Ádám")

@@ -131,6 +131,31 @@ Public Class GPAdminMasterCardTests
     End Sub
 
     <Fact>
+    Public Sub GP43_SheetDocuments_TheToolBarReloadsTheListWithThePick()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Dim sheet = SheetFor(gp, "Btn03")
+        Press(sheet, "BtnSave")
+        PickTemplate("Orvosi igazolás")
+        Press(sheet, "UjIrat")
+        Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+        SaveDocument(report)
+        report.Close()
+        Dim table = CType(sheet.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), nedTableView)
+        Turn(table)
+        Dim listed = Function() String.Join("|", table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
+        TableTool(table, "Dok.lista frissítése")
+        Assert.Equal("Orvosi igazolás", listed())
+        Dim pick = table.Controls.OfType(Of ToolStrip)().Single().Items.OfType(Of ToolStripComboBox)().Single()
+        pick.SelectedItem = "Beutaló"
+        Assert.Equal("", listed())
+        pick.SelectedItem = "Minden dokumentum"
+        Assert.Equal("Orvosi igazolás", listed())
+        sheet.Close()
+    End Sub
+
+    <Fact>
     Public Sub GP46_PrintCard_WritesThePatientsCard()
         Dialogs.Reset()
         Dim gp = BeginGP()

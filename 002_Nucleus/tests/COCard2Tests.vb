@@ -106,6 +106,8 @@ Public Class COCard2Tests
                 beu.Close()
             Next
             Assert.True(Dialogs.WaitFor(Function() server.Submissions.Where(Function(x) x.@Type = "BS").Count() = 2))
+            Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)        ' listed on the open sheet at once
+            Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
             Dim id = sheet.RecID
             sheet.Close()
 
@@ -113,7 +115,7 @@ Public Class COCard2Tests
             Dim visits = CType(master.Controls.Find("_MEGJELENESEK", True).Single(), nedTableView)
             DoubleClick(visits.TableControl, visits.TableControl.Items.Cast(Of ListViewItem).Single(Function(i) CType(i.Tag, telroZo.Common.Models.RecordView).ID = id))
             sheet = OpenCard("Kiss Éva")
-            Dim list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
+            list = CType(sheet.Controls.Find("_TOVABBKULDESEK", True).Single(), ListView)
             Assert.Equal({"123456789 - Városi Kórház,  Kardiológia", "987654321 - Szűcs Kórház,  Bőrgyógyászat"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray())
             DoubleClick(list, list.Items(1))
             Dim opened = Application.OpenForms.OfType(Of RTFDocument).Last()

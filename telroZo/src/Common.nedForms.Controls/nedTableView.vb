@@ -47,6 +47,8 @@ Namespace telroZo.Common.nedForms.Controls
 
         ''' <summary>Receives the table's events (nedEventArgs).</summary>
         Public Property Callback As EventHandler
+        ''' <summary>Reloads the rows with the combo's text when the tool bar's command runs (set by the list's loader).</summary>
+        Public Property Reload As Action(Of String)
 
         Public Sub New()
             Controls.Add(_list)
@@ -284,6 +286,7 @@ Namespace telroZo.Common.nedForms.Controls
 
         ''' <summary>Sends an event of the table to the callback; returns the arguments the handler saw.</summary>
         Private Function Send(what As Act, refer As String, Optional source As nedEventArgs = Nothing) As nedEventArgs
+            If what = Act.Command Then Reload?.Invoke(refer)
             If Callback Is Nothing Then Return Nothing
             ' A row without a record (typed in) is sent as its ListViewItem.
             Dim rec = If(SelectedRecord, If(_list.SelectedItems.Count > 0, _list.SelectedItems(0), Nothing))

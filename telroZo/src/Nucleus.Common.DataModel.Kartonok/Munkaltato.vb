@@ -25,6 +25,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' <summary>The employer's documents chosen by <paramref name="filter"/> ("Minden…" or "" all, else a type) into the table.</summary>
         Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
             Dokumentumok.Show(KartonData.Dokumentumok(Root, 0, filter), table)
+            If table IsNot Nothing Then table.Reload = Sub(pick) LoadDokumentumok(table, pick)
         End Sub
 
         ''' <summary>Notes whether the card's root panel changed (False: its values are being saved).</summary>

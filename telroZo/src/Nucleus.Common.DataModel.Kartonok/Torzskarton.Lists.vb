@@ -199,6 +199,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
         ''' <summary>The patient's documents chosen by <paramref name="filter"/> ("Minden…" or "" all, else a type) into the table.</summary>
         Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
             Dokumentumok.Show(KartonData.Dokumentumok(Root, 0, filter), table)
+            If table IsNot Nothing Then table.Reload = Sub(pick) LoadDokumentumok(table, pick)
         End Sub
 
         ''' <summary>

@@ -46,16 +46,21 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
 
         ''' <summary>
         ''' The referrals of the sheet into the table (Nothing: the one shown before, else the
-        ''' _TOVABBKULDESEK table of the sheet's open window): its documents
+        ''' _TOVABBKULDESEK table of the sheet's open window, or its list, filled as CO fills it on opening): its documents
         ''' whose form data key starts with "Tovabbkuld", with their day, reason and institution; the
         ''' EESZT mark follows the eBeutaló task ("BS").
         ''' </summary>
         Public Sub LoadTovkuldLista(table As nedTableView)
+            Dim panel As nedFormPanel = Nothing
             If table Is Nothing AndAlso Tovabbkuldesek.Table Is Nothing Then
                 Dim frm = TryCast(If(Form, NucleusApplication.NucleusApp.FormMgr.FindForm(FormManager.FormTypes.Kartonok, ID)), Control)
                 table = TryCast(frm?.Controls.Find("_TOVABBKULDESEK", True).FirstOrDefault(), nedTableView)
+                If table Is Nothing Then panel = TryCast(frm, nedForm)?.FindPanel("TOVABBKULDESEK")
             End If
-            Dim list As New List(Of RecordView)
+            Dim list As New List(Of RecordView), dt As New DataTable
+            For Each c In {"ID", "Továbbküldés oka", "Beut. azonosítója", "BNO", "Diagnózis", "Tov.küld iránya", "Tov.küld eszköze"}
+                dt.Columns.Add(c)
+            Next
             Dim rows = If(ID > 0, KartonData.Db.RunSqlToTable("SELECT D1.ID, D1.Created, D2.XML FROM Dokumentumok D1 INNER JOIN Data D2 ON D1.FormDataRecID=D2.ID WHERE D2.RecordKey LIKE 'Tovabbkuld%' AND D1.Parent=@Parent ORDER BY D2.Created", "@Parent", ID), Nothing)
             For Each r As DataRow In If(rows?.Rows.Cast(Of DataRow)(), Enumerable.Empty(Of DataRow)())
                 Dim x = KartonData.Txt(r("XML"))
@@ -63,13 +68,17 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                     .Ok = New FieldView(XmlFunctions.GetXMLAttribute(x, "TOV_OK")), .Intezmeny = New FieldView(XmlFunctions.GetXMLAttribute(x, "KGY_NEV"))}
                 KartonData.SetMark(rec, KartonData.EESZTMark("BS", rec.ID, "", "+"))
                 list.Add(rec)
+                dt.Rows.Add(rec.ID, rec.Ok.Value, XmlFunctions.GetXMLAttribute(x, "BEUT_OK"), XmlFunctions.GetXMLAttribute(x, "BNO"), XmlFunctions.GetXMLAttribute(x, "BNO_NEV"),
+                            XmlFunctions.GetXMLFormatted(x, "{0} - {1}", "KGY_KOD", "KGY_NEV"), XmlFunctions.GetXMLAttribute(x, "TOV_ESZK"))
             Next
             Tovabbkuldesek.Show(list, table)
+            panel?.PopulateListview("_TOVABBKULDESEK", dt)
         End Sub
 
         ''' <summary>The patient's documents (those under <see cref="PID"/>) chosen by <paramref name="filter"/> ("A vizs…" the sheet's, "Minden…" or "" all, else a type) into the table.</summary>
         Public Sub LoadDokumentumok(table As nedTableView, Optional filter As String = "")
             Dokumentumok.Show(KartonData.Dokumentumok(PID, ID, filter), table)
+            If table IsNot Nothing Then table.Reload = Sub(pick) LoadDokumentumok(table, pick)
         End Sub
 
         ''' <summary>

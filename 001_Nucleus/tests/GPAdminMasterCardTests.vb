@@ -117,6 +117,7 @@ Public Class GPAdminMasterCardTests
         Assert.Equal(1, docs.Items.Count)
         ' A scanned file is taken into the archive from the card.
         Dialogs.Answer(Sub(d) PickFile(d, scan))
+        Dialogs.Answer(Sub(d) Press(d, "OPT3"))           ' its type: Lelet
         Dialogs.TypeIn("Laborlelet")
         Press(card, "DokScanIn")
         Assert.Contains("Laborlelet", App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))

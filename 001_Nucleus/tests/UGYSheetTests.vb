@@ -414,6 +414,7 @@ Public Class UGYSheetTests
         Assert.Equal({CStr(archived(2))}, table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         ' So does a scanned one ("Szkennelés").
         Dialogs.Answer(Sub(d) PickFile(d, file))
+        Dialogs.Answer(Sub(d) Press(d, "OPT3"))           ' its type: Lelet
         Dialogs.TypeIn("Röntgen lelet")
         Press(f, "_DOKSCAN")
 

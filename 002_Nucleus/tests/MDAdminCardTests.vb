@@ -613,6 +613,7 @@ Public Class MDAdminCardTests
             Dim master = CardFor(md, "Btn02", "Torzskarton")
             Turn(master.FindPanel("DOKUMENTUMOK"))
             Dialogs.Answer(Sub(f) PickFile(f, scanned))
+            Dialogs.Answer(Sub(f) Press(f, "OPT3"))           ' its type: Lelet
             Dialogs.Answer(Sub(f) CType(f.AcceptButton, Button).PerformClick())
             Press(master, "_DOKSCAN")
             Dim table = CType(master.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), Controls.nedTableView)

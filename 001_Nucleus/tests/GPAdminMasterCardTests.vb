@@ -117,6 +117,7 @@ Public Class GPAdminMasterCardTests
         Assert.Equal(1, docs.Items.Count)
         ' A scanned file is taken into the archive from the card.
         Dialogs.Answer(Sub(d) PickFile(d, scan))
+        Dialogs.Answer(Sub(d) Press(d, "OPT3"))           ' its type: Lelet
         Dialogs.TypeIn("Laborlelet")
         Press(card, "DokScanIn")
         Assert.Contains("Laborlelet", App.DBConn.RunSqlToList($"SELECT Description FROM Dokumentumok WHERE Root={root}"))
@@ -128,6 +129,31 @@ Public Class GPAdminMasterCardTests
         Assert.Contains("Név: Minta Mária", PlainText(referral.Rtf))
         referral.Close()
         card.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GP43_SheetDocuments_TheToolBarReloadsTheListWithThePick()
+        Dialogs.Reset()
+        Dim gp = BeginGP()
+        NewPatient(gp, "Minta", "Mária", "1950.01.01", "2 - Nő", "111 111 110").Close()
+        Dim sheet = SheetFor(gp, "Btn03")
+        Press(sheet, "BtnSave")
+        PickTemplate("Orvosi igazolás")
+        Press(sheet, "UjIrat")
+        Dim report = Application.OpenForms.OfType(Of telroZo.Common.nedReports.nedReportForm)().Last()
+        SaveDocument(report)
+        report.Close()
+        Dim table = CType(sheet.FindPanel("DOKUMENTUMOK").GetControl("_DOKUMENTUMOK"), nedTableView)
+        Turn(table)
+        Dim listed = Function() String.Join("|", table.TableControl.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text))
+        TableTool(table, "Dok.lista frissítése")
+        Assert.Equal("Orvosi igazolás", listed())
+        Dim pick = table.Controls.OfType(Of ToolStrip)().Single().Items.OfType(Of ToolStripComboBox)().Single()
+        pick.SelectedItem = "Beutaló"
+        Assert.Equal("", listed())
+        pick.SelectedItem = "Minden dokumentum"
+        Assert.Equal("Orvosi igazolás", listed())
+        sheet.Close()
     End Sub
 
     <Fact>

@@ -85,7 +85,7 @@ Namespace telroZo.Nucleus.Common.DataModel.Kartonok
                 Dim d = If(IsDBNull(r("Printed")), r("Created"), r("Printed"))
                 Dim xml = Txt(r("XML"))
                 Dim rec As New GyogyszerRec With {.ID = id, .Allando = allando, .Feliras = New FieldView(If(IsDBNull(d), "", CDate(d).ToString("yyyy.MM.dd"))),
-                    .Gyogyszer = New FieldView(If(XmlFunctions.GetXMLAttribute(xml, "GYOGYSZER_NEV") <> "", XmlFunctions.GetXMLAttribute(xml, "GYOGYSZER_NEV"), XmlFunctions.GetXMLAttribute(xml, "MAGISZT_NEV"))),
+                    .Gyogyszer = New FieldView(NucleusApplication.GyszerNev(xml)),
                     .Mennyiseg = New FieldView(XmlFunctions.GetXMLAttribute(xml, "MENNYISEG")), .Adagolas = New FieldView(XmlFunctions.GetXMLAttribute(xml, "DOZIS"))}
                 Dim revoked = Not allando AndAlso EESZTMark("RR", id, "", "", "SELECT ID FROM Receptek WHERE RecordID=@Ref") = "X"
                 SetMark(rec, If(allando, EESZTMark("PR", id, "", "?"), If(revoked, "V", EESZTMark("RS", id, "", "+", "SELECT ID FROM Receptek WHERE RecordID=@Ref"))))

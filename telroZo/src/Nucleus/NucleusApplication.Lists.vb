@@ -83,7 +83,7 @@ Namespace telroZo.Nucleus
         End Function
 
         ''' <summary>The drug's name of a prescription record: GYOGYSZER_NEV, or MAGISZT_NEV when that is empty.</summary>
-        Private Shared Function GyszerNev(xml As String) As String
+        Friend Shared Function GyszerNev(xml As String) As String
             Dim n = XmlAttr(xml, "GYOGYSZER_NEV")
             Return If(n = "", XmlAttr(xml, "MAGISZT_NEV"), n)
         End Function

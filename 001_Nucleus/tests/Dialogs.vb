@@ -20,7 +20,30 @@ Friend Module Dialogs
         Watch?.Dispose()
         Watch = New Timer With {.Interval = 50}
         Watch.Start()
+        Threading.SynchronizationContext.SetSynchronizationContext(New LoopContext())
     End Sub
+
+    ''' <summary>
+    ''' What Application.Run gives the program's UI thread: a background worker's progress and end come back in
+    ''' this thread's message loop, not on a pool thread beside it (where they would start and stop its timers).
+    ''' </summary>
+    Private NotInheritable Class LoopContext
+        Inherits Threading.SynchronizationContext
+
+        Private ReadOnly _loop As New Control()
+
+        Public Sub New()
+            _loop.CreateControl()
+        End Sub
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            _loop.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Sub Send(d As Threading.SendOrPostCallback, state As Object)
+            _loop.Invoke(d, state)
+        End Sub
+    End Class
 
     ''' <summary>Queues the answer to the next modal window.</summary>
     Friend Sub Answer(action As Action(Of Form))

@@ -404,6 +404,7 @@ Partial Public Class NucleusGP
                         MsgBox("A beírt BNO szám hibás!", MsgBoxStyle.Exclamation, "BNO hiba")
                         Ctl.Text = ""
                         Panel.SetControlValue("BNO_NEV", "")
+                        bno = Nothing
                     End If
                 End If
             End If

@@ -289,6 +289,10 @@ Public Class GPCareDocumentTests
         Dim order = Application.OpenForms.OfType(Of nedReportForm)().Last()
         Assert.Equal("Szent Imre Kórház", order.GetReportElement("HOVA").Text)
         order.Close()
+        ' GP 9: a code the BNO list lacks is refused and leaves the referral's diagnosis empty.
+        panel.SetControlValue("BNO", "I4890")
+        Assert.Contains("BNO hiba: A beírt BNO szám hibás!", Dialogs.Messages)
+        Assert.DoesNotContain("I4890", PlainText(doc.Rtf))
         ' GP 43: two referrals written on the sheet are stored as "Beutaló" under their institutions and listed on the sheet.
         For Each r In {("010000011", "I4800", "4"), ("010000028", "H2500", "2")}
             If doc Is Nothing Then

@@ -39,10 +39,11 @@ Public Class GPCarePatientTests
         Dim gp = BeginGP()
         Click(gp.MainMenu, "Btn0402")
         Dim f = OpenCard("Új ambuláns beteg")
-        FillPatient(f, "Vendég", "Viktor", "1980.05.05", "1 - Férfi", "222 222 220")
+        FillPatient(f, "Vendég", "Viktor", "1980.05.05", "1 - Férfi", "000 000 000")
         ' GP 46: the passport's type picked, its number and issuer typed in the popup that F1 opens in its field.
         f.FindPanel("SZEMADAT").SetComboValue("SZEM_AZON", "3")
         Run(f.FindPanel("SZEMADAT").GetControl("AZON_SZ"), "OnKeyDown", New KeyEventArgs(Keys.F1))
+        Assert.True(Dialogs.WaitFor(Function() NucleusApplication.IsPopupVisible() AndAlso TypeOf PopupControl() Is AzonSzamExt))
         Dim fields = All(PopupControl()).Where(Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox).ToList()
         fields(0).Text = "AB123456"
         fields(1).Text = "SRB"
@@ -56,7 +57,18 @@ Public Class GPCarePatientTests
         Dialogs.Answer(DialogResult.OK)       ' what to print: the ticked parts
         Press(card, "BtnPrint")
         Assert.Matches("Személyi azonosító:\s*3 - Útlevél: AB123456 \(SRB\)", PlainText(File.ReadAllText(Directory.GetFiles(Path.GetTempPath(), "*.rtf").Except(before).Single())))
+        ' GP 2: the month's B300 report gives the visit of the patient without a TAJ ("000 000 000") the passport's type and number.
+        Press(card, "UjVizsgalat")
+        Dim sheet = Application.OpenForms.OfType(Of nedForm)().Last(Function(c) c.RootPanel = "BETEGFORGNAPLO")
         card.Close()
+        sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
+        Press(sheet, "BtnSave")
+        sheet.Close()
+        App.SzolgaltatoAdatok.Azonosito = "012345678"
+        Dim folder = Path.Combine(App.AppDataFolder, "Jelentesek")
+        MonthsReport(gp.MainMenu, folder, "B300JEL", "B300TOLEV", "B300TOLHO")
+        Assert.Contains(File.ReadAllLines(Directory.GetFiles(folder, "N3*").Single(), Text.Encoding.GetEncoding(852)), Function(l) l.StartsWith("B_300") AndAlso l.Contains("3AB123456 "))
+        Application.OpenForms.OfType(Of RTFDocument)().Last().Close()
     End Sub
 
     <Fact>

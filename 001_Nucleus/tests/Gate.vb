@@ -294,6 +294,8 @@ Friend Module Gate
                            CType(f.Controls.Find(check, True).Single(), CheckBox).Checked = True
                            f.Controls.Find(yearBox, True).Single().Text = Today.ToString("yyyy")
                            f.Controls.Find(monthBox, True).Single().Text = Today.ToString("MM")
+                           ' A report that stops leaves the window open: closed as a user closes it, the test goes on to fail.
+                           AddHandler f.EnabledChanged, Sub() If f.Enabled AndAlso Dialogs.Messages.Any(Function(m) m.Contains("Nem várt hiba")) Then f.Close()
                            f.BeginInvoke(Sub() CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick())
                        End Sub)
         Click(menu, "Btn0108")

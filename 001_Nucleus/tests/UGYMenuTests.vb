@@ -68,27 +68,21 @@ Public Class UGYMenuTests
         Dim ugy = Sheets.Begin()
         ' The NEAK files are named from the provider's nine-character identifier.
         App.SzolgaltatoAdatok.Azonosito = "112233445"
-        For Each p In {("111 111 110", "Minta"), ("123 456 788", "Kovács")}
+        For Each p In {("111 111 110", "Minta"), ("123 456 788", "Kovács"), ("", "Svensson")}
             Dim f = Sheets.NewSheet(ugy, p.Item1, p.Item2, "Anna", "1950.01.01")
+            If p.Item1 = "" Then f.FindPanel("SZEMADATOK").SetComboValue("SZEM_AZON", "3") : f.SetControlValue("SZEMADATOK", "AZON_SZ", "BK4729183 (HUN)")
             f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_OK", "2")
             f.FindPanel("BETEGFORGNAPLO").SetControlValue("ELL_HELY", "2 - A beteg lakásán")
             Press(f, "BtnSave")
         Next
         Dim folder = IO.Path.Combine(App.AppDataFolder, "jelentes")
-        IO.Directory.CreateDirectory(folder)
-        Dialogs.Answer(Sub(w)
-                           Find(Of CheckBox)(w, "B300JEL").Checked = True
-                           Find(Of MaskedTextBox)(w, "B300TOLEV").Text = Today.ToString("yyyy")
-                           Find(Of MaskedTextBox)(w, "B300TOLHO").Text = Today.ToString("MM")
-                           Find(Of TextBox)(w, "KimenetiFolder").Text = folder
-                           Find(Of Button)(w, "OK_Button").PerformClick()
-                       End Sub)
-        Click(ugy.MainMenu, "Btn0108")
+        MonthsReport(ugy.MainMenu, folder, "B300JEL", "B300TOLEV", "B300TOLHO")
         Dim file = IO.Path.Combine(folder, "U0113445." & Today.ToString("yyyy").Substring(3) & Today.ToString("MM"))
         Assert.True(IO.File.Exists(file), String.Join("|", Dialogs.Messages))
         Dim lines = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding(852))
         ' A visit line: the log number, the doctor, the TAJ, … the place and the reason of care.
-        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("U_100 ")))
+        Assert.Equal(3, lines.Count(Function(l) l.StartsWith("U_100 ")))
+        Assert.Contains(lines, Function(l) l.Contains("BK4729183") AndAlso l.Contains("Svensson Anna"))     ' a passport without a TAJ
         Assert.Contains(lines, Function(l) l.Contains("12345111111110") AndAlso l.Contains("Minta Anna") AndAlso l.Contains(Today.ToString("yyyyMMdd") & "22"))
         Assert.Contains("Jelentések: A havi ügyeleti jelentés elkészült.", Dialogs.Messages)
     End Sub

@@ -147,6 +147,7 @@ Partial Public Class NucleusCO
                     MsgBox("A beírt BNO szám hibás!", MsgBoxStyle.Exclamation, "BNO hiba")
                     Ctl.Text = ""
                     Panel.SetControlValue("BNO_NEV", "")
+                    Text = Nothing
                 End If
             End If
         End If

@@ -402,6 +402,7 @@ Public Class COCard2Tests
         Assert.Contains("BNO hiba: A beírt BNO szám hibás!", Dialogs.Messages)
         Assert.Contains("Intézmény kód hiba: A beírt intézmény kód hibás!", Dialogs.Messages)
         Assert.Equal({"", ""}, {panel.GetControlValue("BNO"), panel.GetControlValue("KGY_KOD")})
+        Assert.DoesNotContain("A0860", Box(beu).Text)                 ' nor in the referral's diagnosis
         Verify(panel, "BNO", "M5450")
         Assert.Equal("Lombalgie basse", panel.GetControlValue("BNO_NEV"))
         Assert.Contains("Diagnózis: M5450 - Lombalgie basse", Box(beu).Text)

@@ -177,9 +177,9 @@ Namespace telroZo.Nucleus.Common.DBConnection
             Return If(AsText(DBClient.RunParametricScalar("SELECT RecordKey FROM Data WHERE ID=@ID", "@ID", id)), "")
         End Function
 
-        ''' <summary>Data.RecordKey of the record of that type under root, "" when none.</summary>
+        ''' <summary>Data.RecordKey of the record of that type under root, Nothing when none.</summary>
         Public Function GetRecordKey(root As Long, recordType As String) As String
-            Return If(AsText(DBClient.RunParametricScalar("SELECT RecordKey FROM Data WHERE Root=@Root AND RecordType=@RecordType ORDER BY ID DESC", "@Root", root, "@RecordType", recordType)), "")
+            Return AsText(DBClient.RunParametricScalar("SELECT RecordKey FROM Data WHERE Root=@Root AND RecordType=@RecordType ORDER BY ID DESC", "@Root", root, "@RecordType", recordType))
         End Function
 
         ''' <summary>Data.ID of the first row matching the WHERE condition, 0 when none.</summary>

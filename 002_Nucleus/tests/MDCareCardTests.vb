@@ -161,6 +161,11 @@ Public Class MDCareCardTests
         Try
             Dim root As Long
             Dim card = NewCard(md, "Btn0304", "SZURES1", root)
+            ' Height, weight and waist typed in give the BMI and the body fat (a woman of 76).
+            For Each v In {("MAGASSAG", "170"), ("TESTSULY", "72"), ("DEREKKORF", "90")}
+                card.FindPanel("ANAMNEZIS").SetControlValue(v.Item1, v.Item2)
+            Next
+            Assert.Equal({24.9.ToString(), 36.1.ToString()}, {card.GetControlValue("ANAMNEZIS", "BMI"), card.GetControlValue("ANAMNEZIS", "TESTZS")})
             card.FindPanel("SZURNAPLO").SetControlValue("SZURDAT", "2026.03.02")
             card.FindPanel("SZURNAPLO").SetControlValue("SZURTIME", "09:30")
             card.FindPanel("SUMMARY").SetControlValue("SUMMARY", "Eltérés nem látható")
@@ -174,15 +179,26 @@ Public Class MDCareCardTests
             card.FindPanel("EKG").SetControlValue("LELETEZO", "Dr. Szív Béla")
             card.FindPanel("SPIRO").SetControlValue("SPIROLELET", "Normális légzésfunkció")
             card.FindPanel("SPIRO").SetControlValue("VIZSGALO", "Nagy Ilona")
+            card.FindPanel("UH").SetControlValue("UHLELET", "Hasi UH negatív")
+            card.FindPanel("RTG").SetControlValue("RTGLELET", "Mellkas RTG negatív")
+            CType(card.FindPanel("SUMMARY").GetControl("SUMMDIAG"), ListView).Items.Add(New ListViewItem({"Z0000", "Általános orvosi vizsgálat"}))
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
             Assert.Equal("002000001", card.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
             Assert.Contains("Eltérés nem látható", App.DBConn.GetDataXML(card.RecID, "SUMMARY"))
             Assert.Contains("Dr. Kiss Ádám", App.DBConn.GetDataXML(card.RecID, "CTLelet"))
+            ' The saved screening reopens from the master card's list with its body fat.
+            card.Close()
+            Dim visits = CType(CardFor(md, "Btn02", "Torzskarton").FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
+            Turn(visits)
+            visits.Items.Cast(Of ListViewItem)().Single().Selected = True
+            GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(visits, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+            card = MDCarePatients.Card("SZURES1")
+            Assert.Equal(36.1.ToString(), card.GetControlValue("ANAMNEZIS", "TESTZS"))
             Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone
             Press(card, "BtnPrint")
-            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám: 002000001",
-                       "Összegzés: Eltérés nem látható", "orvos: Dr. Tóth Éva", "EKG vizsgálat:", "Sinus ritmus", "I10 - Hypertonia", "Leletezte: Dr. Szív Béla",
+            PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám:", "002000001", $"BMI: {24.9}",
+                       "Összegzés: Eltérés nem látható", "Z0000 - Általános orvosi vizsgálat", "orvos: Dr. Tóth Éva", "EKG vizsgálat:", "Sinus ritmus", "I10 - Hypertonia", "Leletezte: Dr. Szív Béla",
                        "Légzésfunkció vizsgálat:", "Normális légzésfunkció", "Vizsgálatot végezte: Nagy Ilona")
             Dialogs.Answer(Sub(f) Press(f, "OPT1"))                  ' the CT finding alone
             Press(card, "BtnPrint")

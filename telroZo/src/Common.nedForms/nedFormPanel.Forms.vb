@@ -85,8 +85,9 @@ Namespace telroZo.Common.nedForms
                 If a("Width") <> "" Then ctl.Width = CInt(a("Width"))
                 If a("Height") <> "" Then ctl.Height = CInt(a("Height"))
                 If TypeOf ctl Is RichTextBox AndAlso _defRTBFont IsNot Nothing Then ctl.Font = _defRTBFont
-                ' A label's Tag is the program's own (a TAJ label's one-shot flag: Nothing, or False until it is clicked).
-                If Not TypeOf ctl Is Label Then ctl.Tag = If(a("List") = "", ctl.Name, a("List"))
+                ' An input with a List keeps it in its Tag (its events' source); any other Tag is the program's own, Nothing until it
+                ' sets one (a TAJ label's one-shot flag, the sex and age that CalcBMI caches in TESTZS's Tag).
+                If a("List") <> "" AndAlso Not TypeOf ctl Is Label Then ctl.Tag = a("List")
                 If a("Value") <> "" Then ctl.Text = a("Value")
                 If TypeOf ctl Is ListView Then CType(ctl, ListView).CheckBoxes = a("CheckBoxes").Equals("True", StringComparison.OrdinalIgnoreCase)
                 Controls.Add(ctl)

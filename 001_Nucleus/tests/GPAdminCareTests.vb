@@ -220,7 +220,8 @@ Public Class GPAdminCareTests
         Dim sheet = SheetFor(gp, "Btn03")
         sheet.FindPanel("BETEGFORGNAPLO").SetComboValue("ELL_OK", "0")
         Press(sheet, "BtnSave")
-        MakeTemplate(gp.MainMenu, "Magisztrális", "Szalicilos kenőcs", "Rp. Acidi salicylici 2,0" & vbLf & "Vaselini albi ad 100,0")
+        Dim lastLine = "Vaselini albi ad 100,0 misce ut unguentum, da in olla, signa: külsőleg, a bőrre vékonyan kenve és bedörzsölve, reggel, délben és este, naponta 3x [U14-B]"
+        MakeTemplate(gp.MainMenu, "Magisztrális", "Szalicilos kenőcs", "Rp. Acidi salicylici 2,0" & vbLf & lastLine)
         Dim saved = App.DBConn.RunScalarQry("SELECT Value FROM Lists WHERE Name='Magisztrális'")
         Prescribe(sheet, "UjAkutGyszer", ("MAGISZT_SABLON", "Szalicilos kenőcs"), ("MENNYISEG", "1 tégely"), ("DOZIS", "naponta 2x"))
         Assert.DoesNotContain(Dialogs.Messages, Function(m) m.Contains("Elmenti a magisztrális"))
@@ -229,7 +230,7 @@ Public Class GPAdminCareTests
         Assert.Equal("Szalicilos kenőcs", list.Items(0).SubItems(0).Text)
         Dim since = Date.Now
         Press(sheet, "PrintRcpt")
-        PrintedPdf(since, "Szalicilos kenőcs", "Acidi salicylici 2,0", "Vaselini albi ad 100,0", "S.: naponta 2x")
+        PrintedPdf(since, "Szalicilos kenőcs", "Acidi salicylici 2,0", lastLine, "S.: naponta 2x")         ' a line wider than the form goes on in the next
         sheet.Close()
         card.Close()
     End Sub

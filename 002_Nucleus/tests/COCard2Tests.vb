@@ -64,6 +64,7 @@ Public Class COCard2Tests
         PickTemplate("Beutaló")
         Press(sheet, "_BEUTALO")
         Dim beu = Application.OpenForms.OfType(Of RTFDocument).Last()
+        Box(beu).Select(Box(beu).TextLength, 0)                        ' at the end of the body, where the user clicked
         PickMenu(beu, "Sablonok", "Kardiológia")                       ' the template picked before the fields are filled
         beu.GetReportPanel().SetControlValue("TOV_OK", "Szakorvosi vizsgálat")
         Verify(beu.GetReportPanel(), "KGY_KOD", "123456789")
@@ -91,7 +92,7 @@ Public Class COCard2Tests
         table.TableControl.Items(2).Selected = True
         Press(master, "_DOKOPEN")
         text = Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text
-        Assert.Contains("Kérem kardiológiai kivizsgálását.", text, StringComparison.Ordinal)
+        Assert.Contains(")" & vbLf & "Kérem kardiológiai kivizsgálását.", text, StringComparison.Ordinal)   ' on its own line, as the window showed it
         Assert.Contains("Beutalva: 123456789 - Városi Kórház,  Kardiológia", text)
     End Sub
 

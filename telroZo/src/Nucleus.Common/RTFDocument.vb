@@ -851,6 +851,13 @@ Namespace telroZo.Nucleus.Common
                 If text Is Nothing Then Return
                 Edit(Sub()
                          If pos >= 0 Then _box.Select(pos, 0)
+                         ' A paragraph mark that RTF put last in Mono's text box stays in its line, and what is
+                         ' inserted after it would be stored on that line: the mark goes in again as a line break.
+                         Dim p = _box.SelectionStart
+                         If _box.SelectionLength = 0 AndAlso p > 0 AndAlso _box.Text(p - 1) = ControlChars.Lf Then
+                             _box.Select(p - 1, 1)
+                             _box.SelectedText = vbLf
+                         End If
                          If text.TrimStart().StartsWith("{\rtf") Then
                              _box.SelectedRtf = ForDisplay(text)
                          Else

@@ -120,12 +120,14 @@ Namespace telroZo.Nucleus.nedRecept
             End Try
         End Function
 
+        ''' <summary>Draws the lines into <paramref name="b"/> (hundredths of an inch) in points, as Mono's printer draws whatever the unit.</summary>
         Private Sub DrawLines(g As Graphics, b As Rectangle, lines As IEnumerable(Of String))
+            g.PageUnit = GraphicsUnit.Point
             Using f As New Font("Arial", 10, If(_Bold, FontStyle.Bold, FontStyle.Regular))
-                Dim y = b.Top
-                ' A value of more lines (the address) takes a line each.
-                For Each l In lines.SelectMany(Function(x) If(x, "").Split({vbCrLf, vbLf}, StringSplitOptions.None))
-                    g.DrawString(l, f, Brushes.Black, b.Left, y)
+                Dim y = b.Top * 0.72F
+                ' A value of more lines (the address) takes a line each, and a line wider than the field goes on in the next.
+                For Each l In lines.SelectMany(Function(x) If(x, "").Split({vbCrLf, vbLf}, StringSplitOptions.None)).SelectMany(Function(x) Common.RTFDocument.Wrap(x, Function(p) g.MeasureString(p, f).Width <= b.Width * 0.72F))
+                    g.DrawString(l, f, Brushes.Black, b.Left * 0.72F, y)
                     y += f.Height + 2
                 Next
             End Using

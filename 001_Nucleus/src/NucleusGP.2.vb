@@ -589,6 +589,8 @@ Partial Public Class NucleusGP
                         If rd IsNot Nothing Then
                             ' A document that did not load is disposed without loading a template.
                             If rd.Loaded Then
+                                ' The template goes into the referral's body, the empty line above its date, as picked there from "Sablonok".
+                                rd.SelectLineAbove("KELTEZES")
                                 rd.LoadSablon(CStr(e.Content), CStr(NucleusApp.DBConn.RunScalarQry(String.Format("SELECT Value FROM Lists WHERE Name='RTFSablonokB' AND Code='{0}'", CStr(e.Content).Replace("'", "''")))))
                                 RtfSablonCallBack(rd, e)
                             Else

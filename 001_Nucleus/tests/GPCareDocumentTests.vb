@@ -115,7 +115,7 @@ Public Class GPCareDocumentTests
     Public Sub GP09_TextTemplates_MadeInTheSettingsAreOfferedByF2AndTheReferralsMenu()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Dim root = Begin(gp)
-        MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva. [#KORELOZMENYEK]")
+        MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva. <#KORELOZMENYEK>")
         MakeTemplate(gp.MainMenu, "RTFSablonokB", "Sürgős", "Sürgős vizsgálatot kérek. <#KORELOZMENYEK>")
         MakeTemplate(gp.MainMenu, "RTFSablonokB", "Konzílium", "Konzíliumot kérek.")
         MakeTemplate(gp.MainMenu, "RTFSablonokI", "Iskola", "Igazolom, hogy [#BETEG_NEVE] iskolába járhat.")
@@ -147,8 +147,8 @@ Public Class GPCareDocumentTests
         Dim menu = sheet.Controls.Find("_BEUTBTN", True).Single().ContextMenuStrip.Items
         Assert.Equal({"Konzílium", "Sürgős"}, menu.Cast(Of ToolStripItem).Select(Function(i) i.Text))
         menu(1).PerformClick()
-        Dim fromMenu = Application.OpenForms.OfType(Of RTFDocument)().Last()
-        Assert.Contains("Sürgős vizsgálatot kérek.", PlainText(fromMenu.Rtf))
+        Dim fromMenu = Application.OpenForms.OfType(Of RTFDocument)().Last(), drawn = PlainText(fromMenu.Rtf)
+        Assert.InRange(drawn.IndexOf("Sürgős vizsgálatot kérek."), drawn.IndexOf("Beutaló diagnózis"), drawn.IndexOf(Today.ToString("yyyy.MM.dd")))
         fromMenu.Close()
         sheet.Close()
         PickTemplate("Orvosi igazolás")

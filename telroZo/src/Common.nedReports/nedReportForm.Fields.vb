@@ -8,12 +8,13 @@ Namespace telroZo.Common.nedReports
     ''' The report's panel and its form fields. The template may name a panel definition that
     ''' stands above the elements (&lt;nedReport Panel="name" PanelVersion="1" …&gt;); an element of
     ''' Type "RichText" is a formatted text page. A form field is written in a page's text as
-    ''' [#KEY] or [#KEY,width] (KEY as CollectFormData knows it); filling it replaces the whole
-    ''' field by its value, a field with a width padded or cut to the field's length.
+    ''' [#KEY] or [#KEY,width] (KEY as CollectFormData knows it), or as the settings' template
+    ''' editor puts it in, &lt;#KEY&gt;; filling it replaces the whole field by its value, a field
+    ''' with a width padded or cut to the field's length.
     ''' </summary>
     Partial Public Class nedReportForm
 
-        Private Shared ReadOnly FieldPattern As New Regex("\[#([^\]\r\n]+)\]")
+        Private Shared ReadOnly FieldPattern As New Regex("\[#([^\]\r\n]+)\]|<#([^<>#\r\n]+)>")
         Private Shared ReadOnly MisreadLetter As New Regex("[\x10-\x1F][0-9A-F]")
         Private _panel As nedFormPanel
         Private ReadOnly _pages As New List(Of RichTextBox)
@@ -60,11 +61,11 @@ Namespace telroZo.Common.nedReports
         End Sub
 
         ''' <summary>
-        ''' The fields ([#KEY] → "KEY") of a text, in their order; fields "Form.…" are left out:
+        ''' The fields ([#KEY] or &lt;#KEY&gt; → "KEY") of a text, in their order; fields "Form.…" are left out:
         ''' the program fills them from its own dialog, page by page (<see cref="PopulateFormFields(Integer, List(Of String), String())"/>).
         ''' </summary>
         Public Shared Function GetFormFields(text As String) As List(Of String)
-            Return FieldPattern.Matches(If(text, "")).Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Where(Function(k) Not k.StartsWith("Form.")).ToList()
+            Return FieldPattern.Matches(If(text, "")).Cast(Of Match)().Select(Function(m) m.Groups(1).Value & m.Groups(2).Value).Where(Function(k) Not k.StartsWith("Form.")).ToList()
         End Function
 
         ''' <summary>
@@ -91,6 +92,10 @@ Namespace telroZo.Common.nedReports
                 If values(i) Is Nothing Then Continue For
                 Dim field = "[#" & fields(i) & "]"
                 Dim pos = rtb.Text.IndexOf(field, StringComparison.Ordinal)
+                If pos < 0 Then
+                    field = "<#" & fields(i) & ">"
+                    pos = rtb.Text.IndexOf(field, StringComparison.Ordinal)
+                End If
                 If pos < 0 Then Continue For
                 Dim value = values(i), isRtf = value.StartsWith("{\rtf")
                 If fields(i).Contains(",") AndAlso Not isRtf Then value = value.PadRight(field.Length).Substring(0, field.Length)

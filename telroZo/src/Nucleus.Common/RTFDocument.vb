@@ -513,6 +513,19 @@ Namespace telroZo.Nucleus.Common
                 End Get
             End Property
 
+            ''' <summary>
+            ''' Puts the caret at the end of the line above the text field's value (a referral's body
+            ''' stands on the empty line above its date); where the field is not shown, it stays.
+            ''' </summary>
+            Public Sub SelectLineAbove(name As String)
+                For Each s In _fieldSpans
+                    If s.Item1.Split(","c)(0) = name Then
+                        _box.Select(Math.Max(s.Item2 - 1, 0), 0)
+                        Return
+                    End If
+                Next
+            End Sub
+
             Private Shared ReadOnly SpanMark As New Regex("<#(\d+)>")
 
             Private Sub RenderTemplate()

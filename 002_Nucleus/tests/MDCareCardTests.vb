@@ -192,7 +192,7 @@ Public Class MDCareCardTests
             Dim visits = CType(CardFor(md, "Btn02", "Torzskarton").FindPanel("MEGJELENESEK").GetControl("_MEGJELENESEK"), telroZo.Common.nedForms.Controls.nedTableView).TableControl
             Turn(visits)
             visits.Items.Cast(Of ListViewItem)().Single().Selected = True
-            GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(visits, {New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0)})
+            Run(visits, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0))
             card = MDCarePatients.Card("SZURES1")
             Assert.Equal(36.1.ToString(), card.GetControlValue("ANAMNEZIS", "TESTZS"))
             Dialogs.Answer(Sub(f) Press(f, "OPT2"))                  ' the summary, not the CT finding alone

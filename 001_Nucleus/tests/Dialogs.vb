@@ -21,6 +21,8 @@ Friend Module Dialogs
         Watch = New Timer With {.Interval = 50}
         Watch.Start()
         Threading.SynchronizationContext.SetSynchronizationContext(New LoopContext())
+        ' A popup an earlier test left open closes, as a user's click elsewhere closes it: while one is open, F1 opens none.
+        If NucleusApplication.IsPopupVisible() Then PopupHost().Close()
     End Sub
 
     ''' <summary>

@@ -443,13 +443,13 @@ Partial Public Class NucleusGP
                                 Else
                                     SQLCmd = NucleusApp.DBConn.GetDataXML("Root=" & Root & " AND RecordType='SzemAdatok'")
                                     KP.SetControlValue("_ANYJA_NEVE", Common.XmlFunctions.GetXMLAttribute(SQLCmd, "ANYJA_NEVE"))
+                                    NewForm.Text = Common.XmlFunctions.GetXMLAttributesFormatted(SQLCmd, "Record", "{0} {1} ({2})", "CSALADI_NEV", "KERESZTNEV", "SZUL_IDO")
                                     ' A stored address is kept. The permanent address is filled in
                                     ' only when LAKCIM is empty.
                                     If KP.GetControlValue("LAKCIM") = "" Then
                                         SQLCmd = NucleusApp.DBConn.GetDataXML("Root=" & Root & " AND RecordType='Lakcim' and RecordKey='Állandó lakcím'")
                                         KP.SetControlValue("LAKCIM", Common.XmlFunctions.GetXMLFormatted(SQLCmd, "{0} {1}, {2}" & vbCrLf & "{3}", "IR_SZAM", "HELYSEG", "CIMSOR1", "CIMSOR2"))
                                     End If
-                                    NewForm.Text = Common.XmlFunctions.GetXMLAttributesFormatted(SQLCmd, "Record", "{0} {1} ({2})", "CSALADI_NEV", "KERESZTNEV", "SZUL_IDO")
                                 End If
 
                                 ' The workplace selector button appears only for patients with

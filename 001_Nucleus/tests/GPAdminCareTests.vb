@@ -271,6 +271,7 @@ Public Class GPAdminCareTests
         Dim sheet = SheetFor(gp, "Btn03")
         Dim tp = SickLeave(sheet, "J0690")
         Assert.Equal({"0001", "Minta Mária"}, {tp.GetControlValue("TAPPENZNAPLO", "TPNAPLOSORSZAM"), tp.GetControlValue("TAPPENZNAPLO", "NEV")})
+        Assert.Equal("Minta Mária (1950.01.01)", tp.Text)
         Assert.Equal(Today.ToString("yyyyMMdd"), CStr(App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE Type='TáppénzesLap' AND Root={card.ExtraID}")))
         ' A code the BNO list does not hold is refused.
         tp.SetControlValue("TAPPENZNAPLO", "BNO", "K9988")

@@ -115,8 +115,8 @@ Public Class GPCareDocumentTests
     Public Sub GP09_TextTemplates_MadeInTheSettingsAreOfferedByF2AndTheReferralsMenu()
         Dim gp As Global.Nucleus.NucleusGP = Nothing
         Dim root = Begin(gp)
-        MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva. <#KORELOZMENYEK>")
-        MakeTemplate(gp.MainMenu, "RTFSablonokB", "Sürgős", "Sürgős vizsgálatot kérek. <#KORELOZMENYEK>")
+        MakeTemplate(gp.MainMenu, "RTFSablonok", "Kontroll", "Kontroll egy hét múlva. <#KORELOZMENYEK> Visszavárjuk.")
+        MakeTemplate(gp.MainMenu, "RTFSablonokB", "Sürgős", "Sürgős vizsgálatot kérek. <#KORELOZMENYEK> Köszönöm.")
         MakeTemplate(gp.MainMenu, "RTFSablonokB", "Konzílium", "Konzíliumot kérek.")
         MakeTemplate(gp.MainMenu, "RTFSablonokI", "Iskola", "Igazolom, hogy [#BETEG_NEVE] iskolába járhat.")
         ' GP 40: the history typed on the master card goes into both templates as text.
@@ -149,14 +149,19 @@ Public Class GPCareDocumentTests
         menu(1).PerformClick()
         Dim fromMenu = Application.OpenForms.OfType(Of RTFDocument)().Last(), drawn = PlainText(fromMenu.Rtf)
         Assert.InRange(drawn.IndexOf("Sürgős vizsgálatot kérek."), drawn.IndexOf("Beutaló diagnózis"), drawn.IndexOf(Today.ToString("yyyy.MM.dd")))
+        PickMenu(fromMenu, "Sablonok", "Konzílium")                ' a second pick goes after the first template's end
+        Assert.Matches("Köszönöm\.\s*Konzíliumot kérek\.", PlainText(fromMenu.Rtf))
         fromMenu.Close()
         sheet.Close()
         PickTemplate("Orvosi igazolás")
         Dialogs.Answer(DialogResult.OK)                           ' the patient search
         Click(gp.MainMenu, "Btn05")
         Dim report = Application.OpenForms.OfType(Of nedReportForm)().Last()
-        F2Pick(report.GetReportElement("TEXT1"), "Szöveg sablonok ...", "Kontroll")
-        Assert.Contains("Kontroll egy hét múlva.", Text(report, "TEXT1"))
+        Dim body = CType(report.GetReportElement("TEXT1"), RichTextBox)
+        body.Select(body.Text.IndexOf(vbLf & "Budapest,"), 0)     ' the empty line above the date
+        F2Pick(body, "Szöveg sablonok ...", "Kontroll")
+        F2Pick(body, "Szöveg sablonok ...", "Kontroll")
+        Assert.Matches("Visszavárjuk\.\s*Kontroll egy hét múlva\.", Text(report, "TEXT1"))
         Assert.Contains("Appendectomia 1975-ben.", Text(report, "TEXT1"))
         Assert.DoesNotContain("{\rtf", Text(report, "TEXT1"))
         report.Close()

@@ -167,6 +167,11 @@ Public Class COCardTests
         Dialogs.Reset()
         Dim co = BeginCO()
         COData.Employee(COData.Employer(co, "Gyár Kft."), "Kiss", "Éva", "1980.02.02", "222 222 220")
+        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        Press(master, "BtnEdit")
+        master.SetControlValue("DOLGMUNKAHELY", "TORZSSZAM", "TP-4471")   ' the employee's registry number, which the opinion prints
+        Press(master, "BtnSave")
+        master.Close()
         Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
         Press(sheet, "BtnSave")
@@ -184,15 +189,17 @@ Public Class COCardTests
         Assert.Contains("Kiss Éva", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         Assert.Contains("Dr. Teszt Elek (12345)", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         Dialogs.Answer(Sub(d) Press(d, "OPT2"))
+        App.GlobalOptions.PrintMvallID = True
         Press(alk, "BtnPrint")
         App.GlobalOptions.PrintAlkVizsg = False
-        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Név: Kiss Éva", "TAJ szám: 222 222 220", "Gyár Kft.", "NEM ALKALMAS", "Szédülés")
+        App.GlobalOptions.PrintMvallID = False
+        Dim opinion = COData.Printed("orvosi alkalmassági vélemény", "Szöveg", "Név: Kiss Éva", "TAJ szám: 222 222 220", "Gyár Kft.", "NEM ALKALMAS", "Szédülés", "A dolgozó törzsszáma: TP-4471")
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
 
-        Dim master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+        master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
         Press(master, "BtnPrint")
         Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1", "Kiss Éva", "222 222 220"))
         master.Close()

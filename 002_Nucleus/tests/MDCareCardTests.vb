@@ -181,6 +181,8 @@ Public Class MDCareCardTests
             card.FindPanel("SPIRO").SetControlValue("VIZSGALO", "Nagy Ilona")
             card.FindPanel("UH").SetControlValue("UHLELET", "Hasi UH negatív")
             card.FindPanel("RTG").SetControlValue("RTGLELET", "Mellkas RTG negatív")
+            card.FindPanel("AUDIOMETR").SetControlValue("AUDIOMET", "Enyhe halláscsökkenés")
+            CType(card.FindPanel("AUDIOMETR").GetControl("AUDDIAG"), ListView).Items.Add(New ListViewItem({"H919", "Hallásvesztés"}))
             CType(card.FindPanel("SUMMARY").GetControl("SUMMDIAG"), ListView).Items.Add(New ListViewItem({"Z0000", "Általános orvosi vizsgálat"}))
             Press(card, "BtnSave")
             Assert.Equal(card.RecID, CLng(App.DBConn.RunScalarQry($"SELECT RecordID FROM Kartonok WHERE Root={root} AND Type='SZURES1'")))
@@ -199,7 +201,7 @@ Public Class MDCareCardTests
             Press(card, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "Minta Mária", "2026.03.02 09:30", "Sorszám:", "002000001", $"BMI: {24.9}",
                        "Összegzés: Eltérés nem látható", "Z0000 - Általános orvosi vizsgálat", "orvos: Dr. Tóth Éva", "EKG vizsgálat:", "Sinus ritmus", "I10 - Hypertonia", "Leletezte: Dr. Szív Béla",
-                       "Légzésfunkció vizsgálat:", "Normális légzésfunkció", "Vizsgálatot végezte: Nagy Ilona")
+                       "Légzésfunkció vizsgálat:", "Normális légzésfunkció", "Vizsgálatot végezte: Nagy Ilona", "Audiometria vizsgálat:", "Enyhe halláscsökkenés", "H919 - Hallásvesztés")
             Dialogs.Answer(Sub(f) Press(f, "OPT1"))                  ' the CT finding alone
             Press(card, "BtnPrint")
             PrintedPdf(PrintOut(Application.OpenForms.OfType(Of RTFDocument)().Last()), "CT vizsgálat lelet", "Mellkasban kóros eltérés nincs", "J189 - Pneumonia", "Leletezte: Dr. Kiss Ádám")

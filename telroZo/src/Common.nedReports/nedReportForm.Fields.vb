@@ -88,6 +88,8 @@ Namespace telroZo.Common.nedReports
         ''' </summary>
         Public Shared Sub ProcessFormFields(rtb As RichTextBox, fields As List(Of String), values As String())
             If rtb Is Nothing OrElse fields Is Nothing OrElse values Is Nothing Then Return
+            ' The caret (an inserted template's end) is kept where it stands in the changed text.
+            Dim caret = rtb.SelectionStart
             For i = 0 To Math.Min(fields.Count, values.Length) - 1
                 If values(i) Is Nothing Then Continue For
                 Dim field = "[#" & fields(i) & "]"
@@ -99,9 +101,12 @@ Namespace telroZo.Common.nedReports
                 If pos < 0 Then Continue For
                 Dim value = values(i), isRtf = value.StartsWith("{\rtf")
                 If fields(i).Contains(",") AndAlso Not isRtf Then value = value.PadRight(field.Length).Substring(0, field.Length)
+                Dim len = rtb.Text.Length
                 rtb.Select(pos, field.Length)
                 If isRtf Then rtb.SelectedRtf = value Else rtb.SelectedText = value
+                If pos < caret Then caret += rtb.Text.Length - len
             Next
+            rtb.Select(caret, 0)
         End Sub
 
         ''' <summary>Fills the report's fields (<see cref="GetFormFields()"/>) with the values, on every text page.</summary>

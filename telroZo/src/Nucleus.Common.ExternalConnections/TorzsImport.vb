@@ -112,7 +112,7 @@ Namespace telroZo.Nucleus.Common.ExternalConnections
                 Data(1, "Regiszter", reg, 0, 0, New XElement("Record", New XAttribute("REGISZTERSZAM", reg), New XAttribute("STATUSZ", "Aktív dolgozó"), New XAttribute("BEJELENT_IDO", today))),
                 Data(2, "Torzskart", erv, 1, 1, New XElement("Record", New XAttribute("TORZSKART_KITOLT", today), New XAttribute("TORZSKART_LEJAR", erv))),
                 Data(3, "SzemAdatok", $"{nev} ({szulIdo})", 1, 1, szem),
-                Data(5, "DolgMunkh", ceg.Value, 1, 1, mh),
+                Data(5, "DolgMunkh", "", 1, 1, mh),
                 Data(6, "Beosztas", v("BEOSZTAS"), 1, 1, Rec({"BEOSZTAS"}, v)),
                 New XElement("Kartonok", New XAttribute("RecordID", 2), New XAttribute("Root", 1), New XAttribute("Type", If(nem.StartsWith("1"), "Törzskarton_FI", "Törzskarton_NO")),
                              New XAttribute("Status", 0), New XAttribute("DateOpen", Date.Today.ToString("yyyyMMdd")), New XAttribute("ExtraID", ceg.Key),

@@ -236,6 +236,9 @@ Namespace telroZo.Nucleus.Common
                                                                 End Try
                                                             End Function)
                 End If
+                ' It draws no picture (a letter I stands in its place) and stops on one that begins a line
+                ' of an inserted part: pictures are left out of the shown text.
+                rtf = Regex.Replace(rtf, "\{\\pict[^{}]*\}", "")
                 rtf = Regex.Replace(rtf, "(\\cell(?![a-z])\s?)?\\row(?![a-z])\s?", "\par ")
                 Return Regex.Replace(rtf, "\\cell(?![a-z])\s?", "\tab ")
             End Function
@@ -672,6 +675,8 @@ Namespace telroZo.Nucleus.Common
             Public Sub ReplaceControlWords(words As List(Of String), values As Object)
                 Dim vals = TryCast(values, IList)
                 If words Is Nothing OrElse vals Is Nothing Then Return
+                ' The caret (the inserted template's end) is kept where it stands in the changed text.
+                Dim caret = _box.SelectionStart
                 Edit(Sub()
                          For i = 0 To Math.Min(words.Count, vals.Count) - 1
                              Dim marker = "<#" & words(i) & ">", v = If(vals(i)?.ToString(), "").Replace(vbCrLf, vbLf)
@@ -680,9 +685,11 @@ Namespace telroZo.Nucleus.Common
                                  Dim len = _box.Text.Length
                                  _box.Select(p, marker.Length)
                                  If v.StartsWith("{\rtf") Then _box.SelectedRtf = ForDisplay(v) Else _box.SelectedText = v
+                                 If p < caret Then caret += _box.Text.Length - len
                                  p = _box.Text.IndexOf(marker, p + marker.Length + _box.Text.Length - len, StringComparison.Ordinal)
                              End While
                          Next
+                         _box.Select(caret, 0)
                      End Sub)
             End Sub
 

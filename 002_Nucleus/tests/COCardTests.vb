@@ -171,6 +171,8 @@ Public Class COCardTests
         Press(master, "BtnEdit")
         master.SetControlValue("DOLGMUNKAHELY", "TORZSSZAM", "TP-4471")   ' the employee's registry number, which the opinion prints
         Press(master, "BtnSave")
+        Press(master, "BtnPrint")
+        Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1", "Kiss Éva", "222 222 220"))
         master.Close()
         Dim sheet = COData.OpenFor(co, "Btn0306", "Kiss", "Kiss Éva")
         sheet.SetControlValue("PANASZOK", "PANASZOK", "Hátfájás")
@@ -198,11 +200,6 @@ Public Class COCardTests
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)
         alk.Close()
-
-        master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
-        Press(master, "BtnPrint")
-        Assert.Contains("Kiss Éva", COData.Printed("Törzskarton", "TEXT1", "Kiss Éva", "222 222 220"))
-        master.Close()
     End Sub
 
     <Fact>

@@ -259,6 +259,7 @@ Public Class Jelentesek
                 ReportDocument.SendToBack()
                 Me.BringToFront()
             End If
+            PrintReport = False
         End If
 
         If Not OptionalLabel.Visible Then
@@ -852,7 +853,7 @@ Public Class Jelentesek
             Dt1.Clear()
             Dt1.Dispose()
         End If
-        If Index = -1 Then
+        If Index = 0 Then
             DS.Tables("HIBAJEGYZÉK").Rows.Add("A jelentés egyetlen rekordot sem tartalmaz!")
         Else
             DS.Tables("A_100F  ").Rows.Add(SizeStr(NyilvTartSzam, 9), SizeStr(Azonosito, 9), FirstDay, Lastday, SizeNumStr(Index.ToString, 6))
@@ -1651,7 +1652,7 @@ Public Class Jelentesek
             ' The header version is "Nucleus GP" plus the program version, padded or cut to 30
             ' characters.
             DS.Tables("B_300F  ").Rows.Add(SizeStr(NyilvTartSzam, 9), SizeStr(Azonosito, 9), FromDate, ToDate, SizeNumStr(Rekszam.ToString, 6),
-                                           SizeStr("Nucleus GP " + My.Application.Info.Version.ToString, 30), SOFT_VERZ, Date.Now.ToString("yyyyMMddhhmmss"), JelTip)
+                                           SizeStr("Nucleus GP " + My.Application.Info.Version.ToString, 30), SOFT_VERZ, Date.Now.ToString("yyyyMMddHHmmss"), JelTip)
         End If
         Return DS
 

@@ -24,6 +24,7 @@ Public Class NucleusComm
     Private _ConnError As Boolean = False
     Private _HasNew As Boolean = False
     Private _FirstRun As Boolean = True
+    Private _CloseAfterComm As Boolean = False
     Private _MedSolLab As Dictionary(Of String, String) = Nothing
 
     Public Sub New()
@@ -40,8 +41,8 @@ Public Class NucleusComm
         Dim row As DataRow
 
         rs = NucleusApp.DBConn.RunSqlToTable("SELECT Code, Value FROM Lists WHERE Name='MedSolLab'")
+        _MedSolLab = New Dictionary(Of String, String)
         If rs IsNot Nothing Then
-            _MedSolLab = New Dictionary(Of String, String)
             For Each row In rs.Rows
                 _MedSolLab.Add(row(0), row(1))
             Next
@@ -181,6 +182,9 @@ Public Class NucleusComm
 
         If BGWorker.IsBusy Then
             BGWorker.CancelAsync()
+            _CloseAfterComm = True
+            e.Cancel = True
+            Return
         End If
         BGWorker.Dispose()
         If MailClnt IsNot Nothing Then
@@ -293,7 +297,7 @@ Public Class NucleusComm
                 End If
             End If
         End If
-        If Not _ConnError AndAlso _HasNew Then
+        If Not _ConnError AndAlso _HasNew AndAlso Not BGWorker.IsBusy Then
             Cursor.Current = Cursors.WaitCursor
             PreProcessDocs()
             ShowDocs()
@@ -342,8 +346,12 @@ Public Class NucleusComm
                 sendstr = "Mail"
             End If
 
-            POP3Clnt.Connect()
-            Mailcount = POP3Clnt.GetMailCount()
+            If POP3Clnt.Connect() Then
+                Mailcount = POP3Clnt.GetMailCount()
+            Else
+                e.Result = POP3Clnt.ErrMsg
+                abort = True
+            End If
 
             i = Mailcount
             Do While Not sender.CancellationPending AndAlso i > 0 AndAlso Not abort
@@ -658,8 +666,8 @@ Public Class NucleusComm
         Dim decoded As Byte() = Nothing
         Dim retval As Boolean = True
         Try
-            fs = New System.IO.FileStream(filename, IO.FileMode.Create)
             decoded = Convert.FromBase64String(base64string.Replace(vbCrLf + vbCrLf + ".", "").Replace(vbCrLf, ""))
+            fs = New System.IO.FileStream(filename, IO.FileMode.Create)
         Catch oe As Exception
             retval = False
         End Try
@@ -677,12 +685,20 @@ Public Class NucleusComm
     End Sub
 
     Private Sub CommCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        If _CloseAfterComm Then
+            Close()
+            Return
+        End If
         If e.Cancelled Then
             CommStatus.Text = "Végrehajtás leállítva"
+        ElseIf e.Error IsNot Nothing Then
+            CommStatus.Text = e.Error.Message
         Else
             CommStatus.Text = e.Result.ToString
-            LastGetDocs.Text = Now.ToString("yyyy.MM.dd HH:mm")
-            NucleusApp.DBConn.SetConfig("LastGetDocs", LastGetDocs.Text)
+            If CStr(e.Result) = "Adatok fogadása kész" Then
+                LastGetDocs.Text = Now.ToString("yyyy.MM.dd HH:mm")
+                NucleusApp.DBConn.SetConfig("LastGetDocs", LastGetDocs.Text)
+            End If
         End If
         If _HasNew Then
             If Form.ActiveForm Is Me Then
@@ -935,7 +951,7 @@ Public Class NucleusComm
             If root IsNot Nothing Then
                 linkroot = CLng(root)
                 RTB.Visible = True
-                filename = IO.Path.GetTempFileName.Replace(".tmp", ".rtf")
+                filename = IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName & ".rtf")
                 RTB.Text = MsgStr
                 RTB.SaveFile(filename)
                 If NucleusApp.AddFileToArchive(linkroot, 0, filename, act, descr, dt.Substring(0, 10), Document.DocStates.Scanned) > 0 Then
@@ -975,6 +991,7 @@ Public Class NucleusComm
             root = NucleusApp.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='" + TAJ11.Replace("'", "''") + "'")
             If root IsNot Nothing Then
                 filename = TempFilePath(dummy)
+                If Not filename.EndsWith("pdf") Then filename += ".pdf"
                 linkroot = CLng(root)
                 pos = MsgStr.IndexOf(vbCrLf + vbCrLf, pos2) + 2
                 If pos > 1 Then
@@ -1029,6 +1046,7 @@ Public Class NucleusComm
                 root = NucleusApp.DBConn.RunScalarQry("SELECT Root FROM TAJ WHERE TAJ='" + TAJ11.Replace("'", "''") + "'")
                 If root IsNot Nothing Then
                     filename = TempFilePath(dummy)
+                    If Not filename.EndsWith("pdf") Then filename += ".pdf"
                     linkroot = CLng(root)
                     pos = MsgStr.IndexOf(vbCrLf + vbCrLf, pos2) + 2
                     If pos > 1 Then
@@ -1081,7 +1099,7 @@ Public Class NucleusComm
         Else
             pos = MsgStr.IndexOf("inline")
             If pos > 0 Then
-                filename = IO.Path.ChangeExtension(IO.Path.GetTempFileName, "pdf")
+                filename = IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName & ".pdf")
                 pos2 = pos + 1
             End If
         End If
@@ -1221,7 +1239,9 @@ Public Class NucleusComm
             docs = DecodeBase64(CStr(NucleusApp.DBConn.RunScalarQry("SELECT Message FROM Communicator WHERE ID=" + id)), System.Text.Encoding.UTF8).Split("|")
             If docs.Length > 3 Then
                 proj = ""
-                filename = IO.Path.GetTempFileName & ".tiff"
+                filename = IO.Path.GetTempFileName
+                File.Delete(filename)
+                filename &= ".tiff"
                 If DecodeBase64ToFile(docs(3), filename) Then
                     doc = msg.ToString.Split("|")
                     If doc.Length > 4 Then
@@ -1267,6 +1287,7 @@ Public Class NucleusComm
                         File.Delete(filename)
                     Else
                         NucleusApp.DBConn.RunSqlCmd("UPDATE Communicator SET STATUS=2 WHERE ID=" + id)
+                        File.Delete(filename)
                     End If
                 Else
                     NucleusApp.DBConn.RunSqlCmd("UPDATE Communicator SET STATUS=3 WHERE ID=" + id)
@@ -1561,7 +1582,7 @@ Public Class NucleusComm
                     Else
                         pos = message.IndexOf("inline")
                         If pos > 0 Then
-                            atchname = IO.Path.ChangeExtension(IO.Path.GetTempFileName, "pdf")
+                            atchname = IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName & ".pdf")
                             pos2 = pos + 1
                         End If
                     End If

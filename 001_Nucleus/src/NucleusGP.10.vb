@@ -243,6 +243,9 @@ Partial Public Class NucleusGP
                 Else
                     nonDiagnosis = True
                 End If
+            Else
+                MsgBox("A törzslap arhíválása során hiba történt!", vbCritical, "Törzslap arhíválási hiba")
+                Exit Sub
             End If
             If nonDiagnosis Then
                 NucleusApp.DBConn.RollbackTransaction()
@@ -429,7 +432,7 @@ Partial Public Class NucleusGP
             If s <> "---------------------" Then
                 ' Every "/>" in the generated XML gets the MEGJ attribute, so the note is stored
                 ' with the selections.
-                Dim sXML As String = oReport.CreateXML(True).Replace("/>", " MEGJ=""" & oReport.GetReportElement("MEGJ").Text & """ />")
+                Dim sXML As String = oReport.CreateXML(True).Replace("/>", " MEGJ=""" & System.Security.SecurityElement.Escape(oReport.GetReportElement("MEGJ").Text) & """ />")
                 Sablonok.AddOrUpdateSablonItem(0, "LaborSablon", "CodedItem", s, sXML, False)
             End If
         ElseIf sItemName <> "" Then

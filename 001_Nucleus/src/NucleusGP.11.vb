@@ -146,7 +146,7 @@ Partial Public Class NucleusGP
               Dim e As Control = CType(CType(ReportPanel, Control).FindForm(), telroZo.Common.nedReports.nedReportForm).GetReportElement("TERULET_ELL")
               If e IsNot Nothing Then e.Text = "Területi ellátásra NEM kötelezett"
             Else
-              CType(CType(ReportPanel, Control).Parent, RTFDocument).SetTextField("TEK", "Területi ellátásra NEM kötelezett")
+              CType(CType(ReportPanel, Control).FindForm(), RTFDocument).SetTextField("TEK", "Területi ellátásra NEM kötelezett")
             End If
 
           Case "DIAG1"
@@ -194,7 +194,7 @@ Partial Public Class NucleusGP
             Dim pos2 As String
             ' The doctor's name is split at its last space: "A B C" gives family name "A B" and
             ' given name "C". A name without a space is all family name, with an empty given name.
-            If Not String.IsNullOrEmpty(OrvosAdatok.Nev) Then pos = OrvosAdatok.Nev.LastIndexOf(" ")
+            If Not String.IsNullOrEmpty(OrvosAdatok.Nev) Then pos = OrvosAdatok.Nev.LastIndexOf(" ") Else pos = -1
             If pos > -1 Then
               pos2 = OrvosAdatok.Nev.Substring(0, pos)
               knev = OrvosAdatok.Nev.Substring(pos + 1)

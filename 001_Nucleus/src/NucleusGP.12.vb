@@ -447,8 +447,8 @@ Partial Public Class NucleusGP
                                     ' A stored address is kept. The permanent address is filled in
                                     ' only when LAKCIM is empty.
                                     If KP.GetControlValue("LAKCIM") = "" Then
-                                        SQLCmd = NucleusApp.DBConn.GetDataXML("Root=" & Root & " AND RecordType='Lakcim' and RecordKey='Állandó lakcím'")
-                                        KP.SetControlValue("LAKCIM", Common.XmlFunctions.GetXMLFormatted(SQLCmd, "{0} {1}, {2}" & vbCrLf & "{3}", "IR_SZAM", "HELYSEG", "CIMSOR1", "CIMSOR2"))
+                                        Dim LakcimXml As String = NucleusApp.DBConn.GetDataXML("Root=" & Root & " AND RecordType='Lakcim' and RecordKey='Állandó lakcím'")
+                                        KP.SetControlValue("LAKCIM", Common.XmlFunctions.GetXMLFormatted(LakcimXml, "{0} {1}, {2}" & vbCrLf & "{3}", "IR_SZAM", "HELYSEG", "CIMSOR1", "CIMSOR2"))
                                     End If
                                 End If
 

@@ -287,12 +287,14 @@ Partial Public Class NucleusGP
                 If GondPanel IsNot Nothing Then GondData = CType(GondPanel.GetControl("Gondozások", False), nedTableView)
                 ' Checks first the rows already added in this form, where subitem 3 holds the BNO,
                 ' and only then the saved enrolments.
+                If GondData IsNot Nothing Then
                 For Each listItem As ListViewItem In GondData.TableControl.Items
                     If listItem.SubItems(3).Text = DiagList.SelectedItems(0).SubItems(2).Text Then
                         MsgBox("A kiválasztott diagnózis már hozzá van adva az új gondozások listához!", MsgBoxStyle.Exclamation, "Gondozásba vétel")
                         Exit Sub
                     End If
                 Next
+                End If
                 Dim GondList As DataTable = NucleusApplication.CreateGondozasokList(ActiveForm.ExtraID)
                 If GondList IsNot Nothing Then
                     For Each Gond_rec As DataRow In GondList.Rows
@@ -327,7 +329,7 @@ Partial Public Class NucleusGP
                     newGond(6) = ""
                     ' The row is added only when the selected diagnosis has a name (subitem 1).
                     ' Otherwise the dialog closes with no message.
-                    If newGond(4) <> "" Then
+                    If newGond(4) <> "" AndAlso GondPanel IsNot Nothing Then
                         GondPanel.AddRowToListview("Gondozások", newGond)
                         MsgBox("A kiválasztott diagnózis a gondozásba vételi listához hozzáadásra került!", MsgBoxStyle.Information, "Gondozásba vétel")
                     End If

@@ -356,9 +356,9 @@ Partial Public Class NucleusGP
             If Not NForm Is Nothing Then
                 NForm.Content = newKislabor
                 Dim FrmPanel As nedFormPanel = NForm.FindPanel("LABORNAPLO")
-                FrmPanel.SetControlValue("REGISZTERSZAM", RegElem(0))
-                FrmPanel.SetControlValue("ORVKOD", IIf(NucleusApp.LoggedInUser.UserLevel = 3, NucleusApp.LoggedInUser.RepresentedOrvos, NucleusApp.LoggedInUser.OrvosInfo.PecsetSzam))
                 If Not FrmPanel Is Nothing Then
+                    FrmPanel.SetControlValue("REGISZTERSZAM", RegElem(0))
+                    FrmPanel.SetControlValue("ORVKOD", IIf(NucleusApp.LoggedInUser.UserLevel = 3, NucleusApp.LoggedInUser.RepresentedOrvos, NucleusApp.LoggedInUser.OrvosInfo.PecsetSzam))
                     Dim FrmHdr As nedFormPanel = NForm.FindPanel("MLHDR")
                     Dim VizsgalatiAdatok As String = newKislabor.SetHeader(ID, RegElem(0), RegElem(3), FrmHdr)
                     NForm.Text = VizsgalatiAdatok

@@ -46,7 +46,7 @@ Partial Public Class NucleusGP
             ' person. The register row and the sheet are then reloaded, so every later check uses
             ' the new ID.
             If vl.PersonalData.TAJ = "000000000" AndAlso
-                (Not IsDBNull(reg(2)) Or DirectCast(reg(0), String) = "Ambuláns") Then
+                (Not IsDBNull(reg(2)) OrElse reg(0).ToString() = "Ambuláns") Then
                 ' Ha EU-s az új regisztráció, akkora kártyaazonosító lehet a TAJ, itt használjuk bele
                 ' Következtetni kell arra is, hogy lehet, hogy magyar TAJ-on van már rögzítve a beteg? Nem feltétlenül
                 adoszam = Base.TAJ.ToTaj11(vl.PersonalData.TAJ)
@@ -54,6 +54,11 @@ Partial Public Class NucleusGP
                 If newid > 0 Then
                     ID = newid
                     reg = Person.GetRegiszter(ID)
+                    If reg Is Nothing Then
+                        NucleusApplication.ShowWarrning("Új vizsgálat", "A beteg adatai nem tölthetők be, az új vizsgálat indítása nem lehetséges!", Nothing)
+                        Exit Sub
+                    End If
+                    tipus = CStr(reg(3))
                     vl = New VizsgalatiLap(0, ID)
                 End If
             End If

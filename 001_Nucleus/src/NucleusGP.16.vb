@@ -189,9 +189,9 @@ Partial Public Class NucleusGP
                         refpanel = oForm.FindPanel("SZEMADAT")
                         If Not refpanel Is Nothing And oForm.Text = "Új ambuláns beteg" Then
                             Dim _TAJ As String = refpanel.GetControlValue("TAJSZAM")
-                            ' No TAJ row is written for "000 000 000" or for numbers starting with
-                            ' 6, 7 or 8.
-                            If _TAJ <> "000 000 000" And _TAJ.Substring(0, 1) <> "6" And _TAJ.Substring(0, 1) <> "7" And _TAJ.Substring(0, 1) <> "8" Then
+                            ' No TAJ row is written for an empty value, for "000 000 000" or for
+                            ' numbers starting with 6, 7 or 8.
+                            If Not String.IsNullOrEmpty(_TAJ) AndAlso _TAJ <> "000 000 000" AndAlso _TAJ.Substring(0, 1) <> "6" AndAlso _TAJ.Substring(0, 1) <> "7" AndAlso _TAJ.Substring(0, 1) <> "8" Then
                                 NucleusApp.DBConn.RunSqlCmd("INSERT INTO TAJ (ROOT, TAJ) VALUES(" & PanelRecID & ",'" & _TAJ.Replace("'", "''") & "')")
                             End If
                         End If
@@ -204,7 +204,7 @@ Partial Public Class NucleusGP
                         refpanel = oForm.FindPanel("SZEMADAT")
                         If Not refpanel Is Nothing And oForm.Text = "Új saját beteg" Then
                             Dim _TAJ As String = refpanel.GetControlValue("TAJSZAM")
-                            If _TAJ <> "000 000 000" And _TAJ.Substring(0, 1) <> "6" And _TAJ.Substring(0, 1) <> "7" And _TAJ.Substring(0, 1) <> "8" Then
+                            If Not String.IsNullOrEmpty(_TAJ) AndAlso _TAJ <> "000 000 000" AndAlso _TAJ.Substring(0, 1) <> "6" AndAlso _TAJ.Substring(0, 1) <> "7" AndAlso _TAJ.Substring(0, 1) <> "8" Then
                                 NucleusApp.DBConn.RunSqlCmd("INSERT INTO TAJ (ROOT, TAJ) VALUES(" & PanelRecID & ",'" & _TAJ.Replace("'", "''") & "')")
                             Else
                                 ' For the excluded TAJ numbers the card opening date becomes

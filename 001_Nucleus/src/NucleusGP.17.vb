@@ -160,7 +160,7 @@ Partial Public Class NucleusGP
                             ListView = CType(tCont.GetControl("OENOList", False), nedTableView).TableControl
                             ' The extra list is offered only for these two codes in the selected
                             ' row.
-                            If ListView IsNot Nothing AndAlso (ListView.SelectedItems(0).SubItems(0).Text = "43591" Or ListView.SelectedItems(0).SubItems(0).Text = "43592") Then
+                            If ListView IsNot Nothing AndAlso ListView.SelectedItems.Count > 0 AndAlso (ListView.SelectedItems(0).SubItems(0).Text = "43591" Or ListView.SelectedItems(0).SubItems(0).Text = "43592") Then
                                 GenList = NucleusApp.DBConn.RunSqlToList("SELECT Code + ' - ' + Value FROM LISTS WHERE Name='FluAB_OK210' or Name='Vaxi_OK2010' ORDER BY Code")
                             End If
                         End If

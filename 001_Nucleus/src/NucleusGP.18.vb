@@ -104,7 +104,7 @@ Partial Public Class NucleusGP
     End Function
 
     Private Sub CopyDoc(ReportForm As nedReportForm, DateStr As String, DocDesc As String)
-        Dim DocVals As Object() = NucleusApp.DBConn.RunSqlToRow($"SELECT D1.XML,D1.LargeXml,D2.XML FROM Dokumentumok DC INNER JOIN Data D1 ON DC.ReportRecordID=D1.ID INNER JOIN Data D2 ON DC.FormDataRecID=D2.ID WHERE DC.Root={ReportForm.RootID} AND DC.LastUpdated='{SqlStr(DateStr)}' AND Description='{SqlStr(DocDesc)}'")
+        Dim DocVals As Object() = NucleusApp.DBConn.RunSqlToRow($"SELECT D1.XML,D1.LargeXml,D2.XML FROM Dokumentumok DC INNER JOIN Data D1 ON DC.ReportRecordID=D1.ID INNER JOIN Data D2 ON DC.FormDataRecID=D2.ID WHERE DC.Root={ReportForm.RootID} AND Convert(nvarchar(10), DC.LastUpdated, 102)='{SqlStr(DateStr)}' AND Description='{SqlStr(DocDesc)}' ORDER BY DC.LastUpdated DESC")
         ' No matching document leaves the form untouched.
         If DocVals Is Nothing Then Exit Sub
         ' When the report XML is empty, the report is rebuilt from LargeXml. The form panel is

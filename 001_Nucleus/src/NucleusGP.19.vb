@@ -381,7 +381,9 @@ Partial Public Class NucleusGP
             ' a lehetséges szabad szöveges bevitel ellen, hogy ha a "da2 - Valami valami" formában kézzel beleírják, akkor is beirja a 'valami valami' rész a leírásba.
             If Mid(bno, 6, 3) = " - " Then
                 Ctl.Text = Mid(bno, 1, 5)
-                Panel.SetControlValue("BNO_NEV", Mid(bno, 9))
+                bnonev = Mid(bno, 9)
+                bno = Mid(bno, 1, 5)
+                Panel.SetControlValue("BNO_NEV", bnonev)
             Else
                 ' A four-character code gets a trailing "0", for example "A123" becomes "A1230".
                 If bno.Length = 4 Then bno = bno & "0"
@@ -410,7 +412,7 @@ Partial Public Class NucleusGP
             End If
             If TypeOf Panel.FindForm Is nedReportForm Then
                 If CType(Panel.FindForm, nedReportForm).GetReportElement("DIAG") IsNot Nothing Then
-                    If bno IsNot Nothing Then
+                    If bnonev IsNot Nothing Then
                         ' The report DIAG element gets the name cut to 70 characters. The
                         ' RTFDocument field below gets the full name.
                         CType(Panel.FindForm, nedReportForm).GetReportElement("DIAG").Text = bno & " - " & Left(bnonev, 70)
@@ -420,7 +422,7 @@ Partial Public Class NucleusGP
                 End If
             End If
             If TypeOf Panel.FindForm Is RTFDocument Then
-                If bno IsNot Nothing Then
+                If bnonev IsNot Nothing Then
                     CType(Panel.FindForm, RTFDocument).SetTextField("DIAG", bno & " - " & bnonev)
                 Else
                     CType(Panel.FindForm, RTFDocument).SetTextField("DIAG", "")

@@ -474,7 +474,7 @@ Partial Public Class NucleusGP
             End If
 
             '' Megjelenítés
-            Dim tFN As String = System.IO.Path.GetTempFileName & ".rtf"
+            Dim tFN As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetRandomFileName & ".rtf")
             doc.save(tFN)
 
             Cursor.Current = Cursors.Arrow

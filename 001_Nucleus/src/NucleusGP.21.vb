@@ -276,6 +276,9 @@ Partial Public Class NucleusGP
                 Else
                     bHiba = True
                 End If
+            Else
+                MsgBox("A törzslap arhíválása során hiba történt!", MsgBoxStyle.Critical, "Törzslap arhíválási hiba")
+                Exit Sub
             End If
             If bHiba Then
                 NucleusApp.DBConn.RollbackTransaction()

@@ -41,19 +41,19 @@ Partial Public Class NucleusGP
                     Dim i As Integer = txt.IndexOf("Kiváltható")
                     If i > -1 Then
                         i = txt.IndexOf(":", i)
-                        If i > -1 AndAlso txt.Length > (i + 12) Then
+                        If i > -1 AndAlso txt.Length >= (i + 12) Then
                             KivIdo = txt.Substring(i + 2, 10)
                         End If
                     End If
                     ' After "Ellátva" there is either a full date or, in a shorter text, a day
-                    ' count. For "Ellátva: 30 nap" the first test fails (15 is not over 19), and
+                    ' count. For "Ellátva: 30 nap" the first test fails (15 is below 19), and
                     ' "30 na" is cut at the space to give "30".
                     i = txt.IndexOf("Ellátva")
                     If i > -1 Then
                         i = txt.IndexOf(":", i)
-                        If i > -1 AndAlso txt.Length > (i + 12) Then
+                        If i > -1 AndAlso txt.Length >= (i + 12) Then
                             EllIdo = txt.Substring(i + 2, 10)
-                        ElseIf i > -1 AndAlso txt.Length > (i + 5) Then
+                        ElseIf i > -1 AndAlso txt.Length > (i + 6) Then
                             EllNap = txt.Substring(i + 2, 5).Split(" "c)(0)
                         End If
                     End If
@@ -93,7 +93,7 @@ Partial Public Class NucleusGP
                         ' The list Code is the magistral name cut to 25 characters, so names that
                         ' share their first 25 characters share one entry. An existing entry gets
                         ' its Value overwritten.
-                        If NucleusApp.DBConn.RunScalarQry("SELECT 1 FROM Lists WHERE Name='Magisztrális' AND Code='" & Left(RP.MAGISZT_NEV.Replace("'", "''"), 25) & "'") Is Nothing Then
+                        If NucleusApp.DBConn.RunScalarQry("SELECT 1 FROM Lists WHERE Name='Magisztrális' AND Code='" & Left(RP.MAGISZT_NEV, 25).Replace("'", "''") & "'") Is Nothing Then
                             NucleusApp.DBConn.RunSqlCmd("INSERT INTO Lists(Name, ListType, Code, Value) Values('Magisztrális','CodedItem','" & Left(RP.MAGISZT_NEV, 25).Replace("'", "''") & "','" & RP.MAGISTR.Replace("'", "''") & "')")
                         Else
                             NucleusApp.DBConn.RunSqlCmd("UPDATE Lists SET Value='" & RP.MAGISTR.Replace("'", "''") & "' WHERE Name='Magisztrális' AND Code='" & Left(RP.MAGISZT_NEV, 25).Replace("'", "''") & "'")
@@ -222,14 +222,16 @@ Partial Public Class NucleusGP
             Dim nasm As [Assembly] = [Assembly].GetExecutingAssembly()
             ' The updater runs the embedded command script and returns the version it reached. An
             ' empty result means the update did not complete, and the program leaves.
-            NucleusApp.DBVersion = dbu.ShowDialog(New System.IO.StreamReader(nasm.GetManifestResourceStream("Nucleus.GP_DBUpdateCommands.txt")))
+            Using sr As New System.IO.StreamReader(nasm.GetManifestResourceStream("Nucleus.GP_DBUpdateCommands.txt"))
+                NucleusApp.DBVersion = dbu.ShowDialog(sr)
+            End Using
             dbu.Dispose()
             If NucleusApp.DBVersion = "" Then NucleusApplication.JumpOut(MainMenu)
         End If
         If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
-            ' The versions are compared as strings. A database older than expected after the
-            ' update means the update failed, and the program stops.
-            If NucleusApp.DBVersion < My.Resources.ExpectedDBVersion Then
+            ' The versions are compared by their numbers (1.10 after 1.9). A database older than
+            ' expected after the update means the update failed, and the program stops.
+            If AutoUpdate.CompareVersions(My.Resources.ExpectedDBVersion, NucleusApp.DBVersion) = -1 Then
                 MsgBox("Az adatbázis verziószáma eltér a program által elvárt adatbázis verziótól." & vbCrLf _
                        & "Valószínűleg hiba történt a legutóbbi frissítés közben." & vbCrLf _
                        & "Kérjük vegye fel a kapcsolatot a telroZo Services Kft. Ügyfélszolálatával!", MsgBoxStyle.Critical,
@@ -419,7 +421,7 @@ Partial Public Class NucleusGP
         End If
         NucleusApp.DBConn.BeginTransaction()
         Dim err As Boolean
-        ' The primary key includes Provider, which defaults to nine zeros, so the same user code
+        ' The primary key includes Provider, which defaults to the number 0, so the same user code
         ' can appear once for each type, record and provider.
         err = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [Users] (" _
                   & "[UserType] nchar(1) NOT NULL," _

@@ -625,7 +625,7 @@ Partial Public Class NucleusGP
                                 ' code and diagnoses. ELL_OK "3" sets type "7", and anything else
                                 ' sets "3".
                                 Dim vizsglID As Object = NucleusApp.DBConn.RunScalarQry($"SELECT MAX(RecordID) FROM Kartonok WHERE Root={ .ExtraID} AND Type='VizsgalatiLap'")
-                                If vizsglID Is Nothing Then Exit Sub
+                                If vizsglID Is Nothing OrElse IsDBNull(vizsglID) Then Exit Sub
                                 Dim LVData As String = NucleusApp.DBConn.GetDataXML($"ID={vizsglID}")
                                 Dim ell_ok As String = GetXMLAttribute(LVData, "_ELL_OK")
                                 oPanel.SetComboValue("ELL_OK", ell_ok)

@@ -186,7 +186,7 @@ Partial Public Class NucleusGP
                     ' patient's TAJ number. Below 2 means a card that is still registered, which
                     ' blocks re-registration. Quotes in the TAJ are doubled so they stay inside
                     ' the SQL literal.
-                    If CDbl(CStr(NucleusApp.DBConn.RunScalarQry($"SELECT K.STATUS FROM Kartonok K INNER JOIN TAJ T ON T.Root=K.Root AND K.Type Like 'Törzskarton%' AND T.TAJ='{If(XmlFunctions.GetXMLAttribute(NucleusApp.DBConn.GetDataXML($"Root={BetID} AND RecordType='SzemAdatok'"), "TAJSZAM"), "").Replace("'", "''")}'"))) < 2D Then
+                    If CDbl(CStr(If(NucleusApp.DBConn.RunScalarQry($"SELECT K.STATUS FROM Kartonok K INNER JOIN TAJ T ON T.Root=K.Root AND K.Type Like 'Törzskarton%' AND T.TAJ='{If(XmlFunctions.GetXMLAttribute(NucleusApp.DBConn.GetDataXML($"Root={BetID} AND RecordType='SzemAdatok'"), "TAJSZAM"), "").Replace("'", "''")}'"), CObj(2D)))) < 2D Then
                         NucleusApp.ShowWarrning("Saját beteg", "A kiválasztott betegnek van kijelentetlen törzskatonja is. A visszajelentés nem lehetséges!", Nothing)
                         Exit Sub
                     End If

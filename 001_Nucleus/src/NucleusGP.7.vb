@@ -188,6 +188,7 @@ Partial Public Class NucleusGP
                 LF.Dispose()
                 NucleusApplication.JumpOut(MainMenu)
             End If
+            PWC.Dispose()
             Application.UseWaitCursor = True
         End If
 
@@ -316,7 +317,8 @@ Partial Public Class NucleusGP
         EJELUser = Creds.Item1 : EJELPwd = Creds.Item2
 
         ' Only the first character of the stored work-place code is kept.
-        NucleusApp.AppConfig.Workplacecode = DirectCast(NucleusApp.DBConn.RunScalarQry("SELECT ConfigString FROM Config WHERE ConfigPar='WorkPlaceCode'"), String)(0)
+        Dim WorkPlaceCodeStr As String = TryCast(NucleusApp.DBConn.RunScalarQry("SELECT ConfigString FROM Config WHERE ConfigPar='WorkPlaceCode'"), String)
+        If Not String.IsNullOrEmpty(WorkPlaceCodeStr) Then NucleusApp.AppConfig.Workplacecode = WorkPlaceCodeStr(0)
 
         NucleusApp.ResMgr.AddPanel("VLapHDR", 1, IIf(NucleusApp.IsChildPraxis, My.Resources.Resources.VKartHDRGY, My.Resources.Resources.VKartHDRFV), NucleusApp.GUI.Colors)
         NucleusApp.ResMgr.AddPanel("MLHDR", 1, My.Resources.Resources.MLHDR, NucleusApp.GUI.Colors)

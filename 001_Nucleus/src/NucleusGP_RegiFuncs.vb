@@ -39,7 +39,7 @@ Partial Public Class NucleusGP
                         ' element is closed again at the write as "</List></Record>".
                         Dim rekXml As String = rek.XML.Replace(" />", "><List Name=""DIAGNOZIS"">")
                         For Each s1 As String In BNOList
-                            rekXml = rekXml & "<ListItem Flag="""" BNO_NEV=""" & Lists.GetBNOText(s1) & """ BNO=""" & s1 & """ ELL_OK=""3 - Gondozás"" />"
+                            rekXml = rekXml & "<ListItem Flag="""" BNO_NEV=""" & System.Security.SecurityElement.Escape(Lists.GetBNOText(s1)) & """ BNO=""" & System.Security.SecurityElement.Escape(s1) & """ ELL_OK=""3 - Gondozás"" />"
                         Next
                         ' The record type loses its trailing X. A second run's query therefore
                         ' skips rows that are already converted.
@@ -358,7 +358,7 @@ Partial Public Class NucleusGP
                         Dim txt As String = row("lelet").ToString
                         If Not txt.StartsWith("{\rtf") Then
                             Dim rtf As New RtfWriter.RtfDocument
-                            rtf.addParagraph.AddText(CStr(row("lelet")))
+                            rtf.addParagraph.AddText(txt)
                             txt = rtf.render
                         End If
                         sb.Append("<?xml version=""1.0"" encoding=""utf-8""?>")

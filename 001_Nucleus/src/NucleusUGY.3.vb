@@ -21,7 +21,7 @@ Partial Public Class NucleusUGY
 			' Returns one value per entry of FormFields, in the same order, or Nothing when
 			' the list is empty. Entries whose field only acts on the panel are left empty or
 			' Nothing.
-			Dim FormData(FormFields.Count) As String
+			Dim FormData(FormFields.Count - 1) As String
 
 			Dim FieldName As String
 			Dim aKartonId As Long = telroZo.Nucleus.Common.DataModel.Data.GetRoot(RootID)
@@ -155,7 +155,7 @@ Partial Public Class NucleusUGY
 								TermControl.Text = "Területi ellátásra NEM kötelezett"
 							End If
 						Else
-							CType(ReportPanel.Parent, RTFDocument).SetTextField("TEK", "Területi ellátásra NEM kötelezett")
+							CType(ReportPanel.FindForm, RTFDocument).SetTextField("TEK", "Területi ellátásra NEM kötelezett")
 						End If
 					Case "DIAG1"
 						FormData(ii) = GetAktualisFirstDiag(ParentID)
@@ -185,7 +185,7 @@ Partial Public Class NucleusUGY
 						Dim kNev As String = ""
 						Dim csNev As String = ""
 
-						If Not String.IsNullOrEmpty(OrvosAdatok.Nev) Then PosPont = OrvosAdatok.Nev.LastIndexOf(" ")
+						PosPont = If(String.IsNullOrEmpty(OrvosAdatok.Nev), -1, OrvosAdatok.Nev.LastIndexOf(" "))
 						' The name is split at its last space: "A B C" gives family name "A B"
 						' and given name "C".
 						If PosPont > -1 Then
@@ -283,11 +283,11 @@ Partial Public Class NucleusUGY
 		' Resetting to white first clears an earlier highlight once the value is corrected.
 		Ctl.BackColor = Color.White
 
-		' Text must have at least 4 characters or Substring throws. CLng rounds half to even
+		' At most the first 4 characters are checked. CLng rounds half to even
 		' before comparing, so a value rounding to 38 turns yellow and 39 or more turns red.
-		If IsNumeric(Ctl.Text.Substring(0, 4)) Then
-			If CLng(Ctl.Text.Substring(0, 4)) > 37 Then Ctl.BackColor = Color.Yellow
-			If CLng(Ctl.Text.Substring(0, 4)) > 38 Then Ctl.BackColor = Color.Red
+		If IsNumeric(Mid(Ctl.Text, 1, 4)) Then
+			If CLng(Mid(Ctl.Text, 1, 4)) > 37 Then Ctl.BackColor = Color.Yellow
+			If CLng(Mid(Ctl.Text, 1, 4)) > 38 Then Ctl.BackColor = Color.Red
 		End If
 
 	End Sub
@@ -295,19 +295,20 @@ Partial Public Class NucleusUGY
 	Friend Sub VernyomasChanged(Ctl As Control)
 
 		Ctl.BackColor = Color.White
-		' Expects a "SSS/DDD" layout of at least 7 characters, e.g. "150/085". Systolic above
-		' 140 or diastolic above 90 turns yellow.
-		If IsNumeric(Ctl.Text.Substring(0, 3)) And IsNumeric(Ctl.Text.Substring(4, 3)) Then
-			If CLng(Ctl.Text.Substring(0, 3)) > 140 Or CLng(Ctl.Text.Substring(4, 3)) > 90 Then Ctl.BackColor = Color.Yellow
+		' Expects a "SSS/DDD" layout, e.g. "150/085"; up to 3 characters are read after the
+		' separator, and text without both numeric parts stays white. Systolic above 140 or
+		' diastolic above 90 turns yellow.
+		If IsNumeric(Mid(Ctl.Text, 1, 3)) And IsNumeric(Mid(Ctl.Text, 5, 3)) Then
+			If CLng(Mid(Ctl.Text, 1, 3)) > 140 Or CLng(Mid(Ctl.Text, 5, 3)) > 90 Then Ctl.BackColor = Color.Yellow
 		End If
 	End Sub
 
 	Friend Sub PulzusChanged(Ctl As Control)
 		Ctl.BackColor = Color.White
-		' The first three characters are read as the pulse, e.g. "055". Anything outside 60–90
+		' Up to the first three characters are read as the pulse, e.g. "055". Anything outside 60–90
 		' turns red.
-		If IsNumeric(Ctl.Text.Substring(0, 3)) Then
-			If CLng(Ctl.Text.Substring(0, 3)) < 60 Or CLng(Ctl.Text.Substring(0, 3)) > 90 Then Ctl.BackColor = Color.Red
+		If IsNumeric(Mid(Ctl.Text, 1, 3)) Then
+			If CLng(Mid(Ctl.Text, 1, 3)) < 60 Or CLng(Mid(Ctl.Text, 1, 3)) > 90 Then Ctl.BackColor = Color.Red
 		End If
 	End Sub
 #End Region

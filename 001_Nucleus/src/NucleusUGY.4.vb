@@ -158,6 +158,7 @@ Partial Public Class NucleusUGY
                             End If
                         End If
 
+                        If kartForm IsNot Nothing Then
                         Dim tLabel As New Label
                         ' The label has the same top-left corner as the post-it. Its size scales
                         ' with KartScale, e.g. KartScale 10 gives 20 by 30 pixels.
@@ -174,7 +175,6 @@ Partial Public Class NucleusUGY
                         Else
                             PostitCT.Collapse()
                         End If
-                        If kartForm IsNot Nothing Then
                             kartForm.Initialized()
                         End If
                         Cursor.Current = Cursors.Arrow

@@ -305,9 +305,13 @@ Partial Public Class NucleusUGY
             QueryObj = NucleusApp.DBConn.RunScalarQry("SELECT ROOT FROM TAJ WHERE TAJ='" & Replace(TAJ, "'", "''") & "'")
             If QueryObj IsNot Nothing Then PersonID = CLng(QueryObj)
             If Not SkipSerieGeneration And FOPanel.RecordID = 0 Then
-                ' GenerateSerieNums returns True when no log number could be made, and that True
-                ' skips every panel save below.
+                ' GenerateSerieNums returns True when no log number could be made; the save then
+                ' stops here and writes nothing.
                 Ujbeteg = GenerateSerieNums(oForm, FOPanel)
+                If Ujbeteg Then
+                    Cursor.Current = Cursors.Arrow
+                    Exit Sub
+                End If
             End If
         End If
 
@@ -456,13 +460,13 @@ Partial Public Class NucleusUGY
             If CLng(NucleusApp.DBConn.RunScalarQry("SELECT ROOT FROM TAJ WHERE TAJ='" & Replace(TAJ, "'", "''") & "'")) = 0 Then
                 SubPanel = oForm.FindPanel("SZEMADATOK")
                 NucleusApp.DBConn.RunSqlCmd("DELETE FROM TAJ WHERE Root=" & SubPanel.RecordID)
-                If TAJ(0) <> "8" And TAJ(0) <> "7" And TAJ(0) <> "6" And TAJ <> "000 000 000" Then
+                If TAJ <> "" AndAlso (TAJ(0) <> "8" And TAJ(0) <> "7" And TAJ(0) <> "6" And TAJ <> "000 000 000") Then
                     NucleusApp.DBConn.RunSqlCmd("INSERT INTO TAJ (ROOT, TAJ) VALUES(" & SubPanel.RecordID & ",'" & Replace(TAJ, "'", "''") & "')")
                     PersonID = SubPanel.RecordID
                 Else
                     PersonID = -1 * SubPanel.RecordID
                 End If
-                NucleusApp.DBConn.RunSqlCmd("UPDATE Kartonok SET ExtraID=" & PersonID & " WHERE RecordID=" & JdRecID)
+                NucleusApp.DBConn.RunSqlCmd("UPDATE Kartonok SET ExtraID=" & PersonID & " WHERE RecordID=" & VizsgID)
             End If
         End If
 

@@ -45,7 +45,7 @@ Partial Public Class NucleusUGY
                             ' Only these two selected codes get the combined list from the two
                             ' list names. Any other selection, or another panel, gets the generic
                             ' 'Megjegyzés' list.
-                            If lView IsNot Nothing AndAlso (lView.SelectedItems(0).SubItems(0).Text = "43591" Or lView.SelectedItems(0).SubItems(0).Text = "43592") Then
+                            If lView IsNot Nothing AndAlso lView.SelectedItems.Count > 0 AndAlso (lView.SelectedItems(0).SubItems(0).Text = "43591" Or lView.SelectedItems(0).SubItems(0).Text = "43592") Then
                                 colList = NucleusApp.DBConn.RunSqlToList("SELECT Code + ' - ' + Value FROM LISTS WHERE Name='FluAB_OK210' or Name='Vaxi_OK2010' ORDER BY Code")
                             End If
                         End If
@@ -160,7 +160,7 @@ Partial Public Class NucleusUGY
 
         Dim theFields() As Object = NucleusApp.DBConn.RunSqlToRow("SELECT D1.XML, D1.LargeXml, D2.XML FROM Dokumentumok DC INNER JOIN Data D1 ON " &
                             "DC.ReportRecordID = D1.ID INNER JOIN Data D2 ON DC.FormDataRecID = D2.ID WHERE DC.Root = " & ReportForm.RootID &
-                            " AND DC.LastUpdated = '" & Replace(DateStr, "'", "''") & "' AND Description = '" & Replace(DocDesc, "'", "''") & "'")
+                            " AND Convert(nvarchar(10), DC.LastUpdated, 102) = '" & Replace(DateStr, "'", "''") & "' AND Description = '" & Replace(DocDesc, "'", "''") & "'")
 
         If theFields IsNot Nothing Then
             ' The report text is read from XML. LargeXml is used only when XML is empty.

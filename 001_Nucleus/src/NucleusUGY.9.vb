@@ -212,7 +212,9 @@ Partial Public Class NucleusUGY
         If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
             Dim DU As New DBUpdater
             Dim asm As Assembly = Assembly.GetExecutingAssembly()
-            NucleusApp.DBVersion = DU.ShowDialog(New System.IO.StreamReader(asm.GetManifestResourceStream("Nucleus.UGY_DBUpdateCommands.txt")))
+            Using SR As New System.IO.StreamReader(asm.GetManifestResourceStream("Nucleus.UGY_DBUpdateCommands.txt"))
+                NucleusApp.DBVersion = DU.ShowDialog(SR)
+            End Using
             DU.Dispose()
             If NucleusApp.DBVersion = "" Then NucleusApplication.JumpOut(MainMenu)
         End If
@@ -220,7 +222,7 @@ Partial Public Class NucleusUGY
         ' the program. A higher version exits only when the program is below the stored minimum.
         ' Otherwise the user is warned and startup goes on.
         If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
-            If NucleusApp.DBVersion < My.Resources.ExpectedDBVersion Then
+            If AutoUpdate.CompareVersions(My.Resources.ExpectedDBVersion, NucleusApp.DBVersion) = -1 Then
                 MsgBox("Az adatbázis verziószáma eltér a program által elvárt adatbázis verziótól." & vbCrLf &
                        "Valószínűleg hiba történt a legutóbbi frissítés közben." & vbCrLf &
                        "Kérjük vegye fel a kapcsolatot a telroZo Services Kft. Ügyfélszolálatával!", MsgBoxStyle.Critical, "Adatbázis verzió eltérés")

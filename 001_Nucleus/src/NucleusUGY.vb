@@ -116,7 +116,7 @@ Partial Public Class NucleusUGY
                     Case "GYSELIST"
                         If Not TypeOf QueueTbl.ActiveControl Is nedTextInput Then
                             Dim gdc = New GyogyszDetailCtl
-                            Dim NevKeres As String = CStr(IIf(QueueTbl.TableControl.SelectedItems.Count > 0, QueueTbl.TableControl.SelectedItems(0).SubItems(1).Text, ""))
+                            Dim NevKeres As String = If(QueueTbl.TableControl.SelectedItems.Count > 0, QueueTbl.TableControl.SelectedItems(0).SubItems(1).Text, "")
                             ' An empty name means no row was selected, so no popup is shown.
                             If NevKeres.Length > 0 Then
                                 gdc.UpdateContent(NevKeres)

@@ -66,9 +66,8 @@ Partial Public Class OSAP1021
     End Sub
 
     Private Sub BADDRENDELO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BADDRENDELO.Click
-        ' AppendTelepulesek cuts this text at fixed positions. It takes the first 4 characters as
-        ' the postal code and the text after the space as the locality, so the postal code must be
-        ' 4 characters. Duplicates are ignored.
+        ' AppendTelepulesek splits this text at the first space. It takes the text before it as
+        ' the postal code and the text after it as the locality. Duplicates are ignored.
         Dim s As String = RIRSZAM.Text & " " & RLIST.Text
         If Not RENDELO.Items.Contains(s) Then RENDELO.Items.Add(s)
     End Sub
@@ -341,6 +340,7 @@ Partial Public Class OSAP1021
         Dim mezo As Control()
 
         Dim xml As New StringBuilder(1024)
+        Try
         While Not s Is Nothing
             xml.Append(s)
             s = s.Trim
@@ -403,8 +403,10 @@ Partial Public Class OSAP1021
 
             s = reader.ReadLine
         End While
+        Finally
         reader.Close()
         reader.Dispose()
+        End Try
 
         FolderBrowserDialog1.RootFolder = Environment.SpecialFolder.MyComputer
         FolderBrowserDialog1.Description = "A generált XML file helye:"
@@ -455,9 +457,9 @@ Partial Public Class OSAP1021
 
             ' Sites with the same postal code as MF283 are left out. Checked sites get MF286 = 1
             ' and unchecked ones an empty value.
-            irszam = RENDELO.Items(i).ToString.Substring(0, 4)
+            irszam = RENDELO.Items(i).ToString.Split(" "c)(0)
             If irszam <> MF283.Text Then
-                telepules = RENDELO.Items(i).ToString.Substring(5)
+                telepules = RENDELO.Items(i).ToString.Substring(irszam.Length + 1)
                 res = String.Format("<row><data><identifier>VA08B2</identifier><value>{0}</value></data><data><identifier>VA08B1</identifier><value>{1}</value></data>", irszam, telepules)
                 res &= String.Format("<data><identifier>VA08B0</identifier><value>{0}</value></data><data><identifier>MF119</identifier><value></value></data>", RENDELO.Items(i))
                 res &= String.Format("<data><identifier>XMLD41</identifier><value>1</value></data><data><identifier>MF286</identifier><value>{0}</value></data></row>", rTag)

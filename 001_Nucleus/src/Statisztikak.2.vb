@@ -234,8 +234,8 @@ Partial Public Class Statisztikak
                     i += 1
                 End While
                 ' MEGJ is the per-day visit count from the GROUP BY.
-                limCount(i) = DirectCast(dr("MEGJ"), Integer)
-                limSum += limCount(i)
+                limCount(i) += DirectCast(dr("MEGJ"), Integer)
+                limSum += DirectCast(dr("MEGJ"), Integer)
             Next dr
             dt1.Clear()
             dt1.Dispose()
@@ -324,10 +324,11 @@ Partial Public Class Statisztikak
     End Sub
 
     Private Function GetKorcsop(szulido As String, refdate As Date) As Integer
-        ' DateDiff by month counts calendar month boundaries and ignores the day. Born 2020-06-30
-        ' with refdate 2021-06-01 gives 12 months, so age 1 although the first birthday has not
-        ' passed yet.
-        Dim korcs As Integer = CInt(DateDiff(DateInterval.Month, CDate(szulido), refdate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) \ 12)
+        ' DateDiff by month counts calendar month boundaries and ignores the day, so one month is
+        ' taken off when the day within the month has not been reached yet. Born 2020-06-30 with
+        ' refdate 2021-06-01 gives 11 months, so age 0.
+        Dim honap As Long = DateDiff(DateInterval.Month, CDate(szulido), refdate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        Dim korcs As Integer = CInt((honap - If(CDate(szulido).AddMonths(CInt(honap)) > refdate, 1, 0)) \ 12)
         Dim ret As Integer
         ' A birth date after refdate gives a negative value, which also falls in group 1. The
         ' result is always between 1 and 11.

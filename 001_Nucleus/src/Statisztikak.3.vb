@@ -13,7 +13,7 @@ Partial Public Class Statisztikak
         Dim Betegek As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT K.Root, D1.XML AS Xml1, D2.XML AS Xml2, D3.XML As Xml3 FROM Kartonok K INNER JOIN Data D1 ON K.Root = D1.Root AND D1.RecordType='SzemAdatok' LEFT OUTER JOIN Data D2 ON K.ROOT = D2.Root AND D2.RecordType='Gondozasok' LEFT OUTER JOIN Data D3 ON K.ROOT = D3.Root AND D3.RecordType='KronBetegs' WHERE K.Type like 'Törzskarton%'{0} AND K.DateClose is null AND (D2.XML like '%BNO=""[CD]%' OR D3.XML like '%BNO=""[CD]%')", IIf(NucleusApp.LoggedInUser.Praxis = 0, "", $" AND K.Prx={NucleusApp.LoggedInUser.Praxis}")))
         ' Exam sheets are joined to the patient through the shared Root. Their care list is stored
         ' under the sheet's own RecordID, not under the patient's Root.
-        Dim Vizsgalatok As DataTable = NucleusApp.DBConn.RunSqlToTable("SELECT K1.Root, D1.XML AS Xml1, D2.XML AS Xml2 FROM Kartonok K1 INNER JOIN Kartonok K2 ON K1.Root = K2. Root AND K2.Type='VizsgalatiLap' INNER JOIN Data D1 ON K1.Root=D1.Root AND D1.RecordType='SzemAdatok' INNER JOIN Data D2 ON K2.RecordID = D2.Root AND D2.RecordType='Gondozasok' WHERE K1.Type like 'Törzskarton%' AND K1.DateClose is null AND D2.XML like '%BNO=""[CD]%'")
+        Dim Vizsgalatok As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT K1.Root, D1.XML AS Xml1, D2.XML AS Xml2 FROM Kartonok K1 INNER JOIN Kartonok K2 ON K1.Root = K2. Root AND K2.Type='VizsgalatiLap' INNER JOIN Data D1 ON K1.Root=D1.Root AND D1.RecordType='SzemAdatok' INNER JOIN Data D2 ON K2.RecordID = D2.Root AND D2.RecordType='Gondozasok' WHERE K1.Type like 'Törzskarton%'{0} AND K1.DateClose is null AND D2.XML like '%BNO=""[CD]%'", IIf(NucleusApp.LoggedInUser.Praxis = 0, "", $" AND K1.Prx={NucleusApp.LoggedInUser.Praxis}")))
         Dim ListItems As DataTable
         Dim SzulDate As String
         Dim Nem As String
@@ -37,9 +37,9 @@ Partial Public Class Statisztikak
             For Each Beteg As DataRow In Betegek.Rows
                 ID = CLng(Beteg(0))
                 SzulDate = GetXMLAttribute(CStr(Beteg("Xml1")), "SZUL_IDO")
-                ' Age is whole calendar months divided by 12. For example, 779 months gives 64.92,
-                ' which still counts as under 65.
-                _K65 = (DateDiff(DateInterval.Month, CDate(SzulDate), Today()) / 12) < 65
+                ' Age is the number of whole years completed by today, so a patient counts as
+                ' under 65 until the 65th birthday.
+                _K65 = BetoltottEvek(CDate(SzulDate), Today) < 65
                 ' NEM must hold at least one character, since only its first one is read. "1" is
                 ' counted as male and any other value as female.
                 Nem = GetXMLAttribute(CStr(Beteg("Xml1")), "NEM")(0)
@@ -102,7 +102,7 @@ Partial Public Class Statisztikak
             For Each Beteg As DataRow In Vizsgalatok.Rows
                 ID = CLng(Beteg(0))
                 SzulDate = GetXMLAttribute(CStr(Beteg("Xml1")), "SZUL_IDO")
-                _K65 = (DateDiff(DateInterval.Month, CDate(SzulDate), Today()) / 12) < 65
+                _K65 = BetoltottEvek(CDate(SzulDate), Today) < 65
                 Nem = GetXMLAttribute(CStr(Beteg("Xml1")), "NEM")(0)
 
                 ListItems = GetXMLAllListItems(CStr(Beteg("Xml2")), "Gondozások")
@@ -397,7 +397,7 @@ Partial Public Class Statisztikak
                 Caption = "Betegség statisztika az influenza vonatkozásában fokozott kockázatnak kitett személyekről"
                 R1 = New RTFTable(ds.DefaultView, "Courier New", 9, NucleusApp.DefaultValues.A4P1 - 4)
                 With NucleusApp.DefaultValues
-                    R1.SetColumns({"Betegség csoport neve", "Férfi", "Nő", "Összesen"})
+                    R1.SetColumns({"Betegség csoport neve", "<65 év", "65 éves vagy több", "Összesen"})
                     R1.SetColumnsWidths({35, -7, -7, -7})
                     R1.RightMargin = 28
                 End With

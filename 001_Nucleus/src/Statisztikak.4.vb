@@ -49,11 +49,11 @@ Partial Public Class Statisztikak
                 ' they are counted.
                 If Sz1 <= szTime And (Sz2 >= szTime Or String.IsNullOrEmpty(Sz2)) Then
                     Dim sSzulIdo As String = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
-                    ' DateDiff counts month boundaries crossed, and \12 turns them into whole
-                    ' years. For example, 2010.03 to 2024.06 is 171 months, and 171\12 = 14. The
+                    ' The age is the number of whole years completed by the chosen date. For
+                    ' example, born 2010.03.20, on 2024.06.10 the age is 14. The
                     ' returned index is used directly as a row of the table below, so it must
                     ' point at one of the rows added above.
-                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(CInt(DateDiff(DateInterval.Month, CDate(sSzulIdo), DT_KARTYAK.Value) \ 12), 1)
+                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK.Value), 1)
                     Dim sOszlop As Integer
                     ' An empty NEM throws here on (0), as does an unparsable SZUL_IDO in CDate. A
                     ' first character of "1" goes to column 2, which is printed as "Férfi"
@@ -125,7 +125,7 @@ Partial Public Class Statisztikak
                     Dim sSzulIdo As String = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
                     ' Grouping mode 2 must return indexes 0 to 10. Index 11 is the "Összesen" row,
                     ' which every counted patient also increments.
-                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(CInt(DateDiff(DateInterval.Month, CDate(sSzulIdo), DT_KARTYAK.Value) \ 12), 2)
+                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK.Value), 2)
                     Dim sOszlop As Integer
                     If XmlFunctions.GetXMLAttribute(CStr(rw(1)), "NEM")(0) = "1" Then 'Férfi=2
                         sOszlop = 2
@@ -173,7 +173,7 @@ Partial Public Class Statisztikak
                     Telep = XmlFunctions.GetXMLAttribute(CStr(rw(2)), "HELYSEG").Split(" "c)(0)
                     ' Only ages above 18 go to the adult column, so an 18-year-old is counted in
                     ' "0-18 éves".
-                    If DateDiff(DateInterval.Month, CDate(Kohn), DT_KARTYAK3.Value) \ 12 > 18 Then
+                    If BetoltottEvek(CDate(Kohn), DT_KARTYAK3.Value) > 18 Then
                         Nem = 2
                     Else
                         Nem = 1
@@ -197,7 +197,7 @@ Partial Public Class Statisztikak
             rtf.SetColumnsWidths({61, -9, -8, -7})
             rtf.RightMargin = 28
             rtf.PrintRowDividers = True
-            NucleusApp.ExtCallBackHandler(Me, New nedEventArgs(EventTypes.RTFDocument, 0, rtf, $"Bejelentkezettek száma településenként {DT_KARTYAK.Text}.-(é)án."))
+            NucleusApp.ExtCallBackHandler(Me, New nedEventArgs(EventTypes.RTFDocument, 0, rtf, $"Bejelentkezettek száma településenként {DT_KARTYAK3.Text}.-(é)án."))
             .Clear() : .Dispose()
         End With
         Cursor.Current = Cursors.Arrow
@@ -320,4 +320,10 @@ Partial Public Class Statisztikak
     End Sub
 
 #End Region
+
+    Private Shared Function BetoltottEvek(szul As Date, ref As Date) As Integer
+        Dim ev As Integer = ref.Year - szul.Year
+        If ref.Date < szul.Date.AddYears(ev) Then ev -= 1
+        Return ev
+    End Function
 End Class

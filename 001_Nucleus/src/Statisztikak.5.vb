@@ -21,10 +21,10 @@ Partial Public Class Statisztikak
 
         Dim DateFrom As String = FROM_RCPT.Value.ToString("yyyy.MM.dd")
         Dim DateTo As String = TO_RCPT.Value.ToString("yyyy.MM.dd")
-        ' The LEFT JOIN keeps prescriptions without an RS row in EETD, so they can still match on
-        ' Printed. The OR counts a prescription when either its Printed or its EETD time falls in
-        ' the range. Each bound runs from 00:00 of the first day to 23:59 of the last.
-        Dim tbl_rcpt As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT Type,COUNT(ID) FROM Receptek R LEFT JOIN EETD E ON R.ID=E.REF AND E.ETY='RS' WHERE R.Printed BETWEEN '{0} 00:00' AND '{1} 23:59' OR E.DTM BETWEEN '{2} 00:00' AND '{3} 23:59' GROUP BY Type",
+        ' A prescription counts once when either its Printed time or the time of one of its RS
+        ' rows in EETD falls in the range. Each bound runs from 00:00 of the first day to 23:59
+        ' of the last.
+        Dim tbl_rcpt As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT Type,COUNT(ID) FROM Receptek WHERE Printed BETWEEN '{0} 00:00' AND '{1} 23:59' OR ID IN (SELECT REF FROM EETD WHERE ETY='RS' AND DTM BETWEEN '{2} 00:00' AND '{3} 23:59') GROUP BY Type",
                                                                                          DateFrom, DateTo, DateFrom, DateTo))
         If Not tbl_rcpt Is Nothing Then
             Dim IsR As Integer = 0
@@ -85,7 +85,7 @@ Partial Public Class Statisztikak
                 ' row with count 1. Letszam counts every card, so the total row equals the sum of
                 ' the groups. It is added last, so it stays at the bottom of the unsorted
                 ' DefaultView.
-                Dim St() As DataRow = tblstat.Select("Ellatas = '" + xml + "'")
+                Dim St() As DataRow = tblstat.Select("Ellatas = '" + Replace(xml, "'", "''") + "'")
                 If St.Length = 0 Then
                     tblstat.Rows.Add(xml, 1)
                 Else
@@ -157,12 +157,10 @@ Partial Public Class Statisztikak
                 szulido = XmlFunctions.GetXMLAttribute(CStr(DR(0)), "SZUL_IDO")
                 szuldate = CStr(DR(2))
 
-                ' Whole years are the month difference divided by 12 and truncated, and only a
-                ' result above 18 goes to the adult column 2. DateDiff by month counts
-                ' calendar-month boundaries and ignores the day, so 227 months gives 18.9, cut to
-                ' 18, and that patient still counts as 0-18. DateOpen is an eight-character
-                ' yyyyMMdd string, rebuilt as yyyy.MM.dd before CDate.
-                If CInt(Fix(DateAndTime.DateDiff(DateInterval.Month, CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / 12)) > 18 Then
+                ' The age is the number of whole years completed on the visit date, and only an
+                ' age above 18 goes to the adult column 2, so a patient of 18 still counts as 0-18.
+                ' DateOpen is an eight-character yyyyMMdd string, rebuilt as yyyy.MM.dd before CDate.
+                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
                     oszlopindex = 2
                     If ell_kp = "1" Then
                         '1.
@@ -216,8 +214,8 @@ Partial Public Class Statisztikak
 
         ' Second pass: referral documents whose RecordKey begins with Tovabbkuld, hanging under
         ' visit sheets opened in the same range. They land only in rows 6 to 8.
-        tbl_ell = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT D2.XML SZEMXML,D1.XML BEUTXML,K.DATEOPEN FROM Dokumentumok D INNER JOIN Data D1 ON D.FormDataRecID=D1.ID AND D1.RecordKey like 'Tovabbkuld%' INNER JOIN Data D2 ON D.ROOT=D2.ROOT AND D2.RecordType='Szemadatok' INNER JOIN Kartonok K ON D.Parent=K.RecordID WHERE K.Type='VizsgalatiLap' AND K.DateOpen BETWEEN '{0:yyyyMMdd}' AND '{1:yyyyMMdd}'",
-                                                  FROM_FORG.Value, TO_FORG.Value))
+        tbl_ell = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT D2.XML SZEMXML,D1.XML BEUTXML,K.DATEOPEN FROM Dokumentumok D INNER JOIN Data D1 ON D.FormDataRecID=D1.ID AND D1.RecordKey like 'Tovabbkuld%' INNER JOIN Data D2 ON D.ROOT=D2.ROOT AND D2.RecordType='Szemadatok' INNER JOIN Kartonok K ON D.Parent=K.RecordID WHERE K.Type='VizsgalatiLap' AND K.DateOpen BETWEEN '{0:yyyyMMdd}' AND '{1:yyyyMMdd}'{2}",
+                                                  FROM_FORG.Value, TO_FORG.Value, IIf(NucleusApp.LoggedInUser.Praxis = 0, "", String.Format(" AND K.Prx={0}", NucleusApp.LoggedInUser.Praxis))))
 
         If Not tbl_ell Is Nothing Then
 
@@ -237,7 +235,7 @@ Partial Public Class Statisztikak
 
                 ' Same age rule as for visit sheets, so a patient lands in the same column in both
                 ' passes.
-                If CInt(Fix(DateAndTime.DateDiff(DateInterval.Month, CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / 12)) > 18 Then
+                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
                     oszlopindex = 2
                 Else
                     oszlopindex = 1
@@ -312,7 +310,7 @@ Partial Public Class Statisztikak
                 Helys = XmlFunctions.GetXMLAttribute(CStr(DR(1)), "HELYSEG").Split(" "c)(0)
                 szuldate = CStr(DR(3))
                 ' Same age rule as in Forgalom1, so the age columns of the two statistics agree.
-                If CInt(Fix(DateAndTime.DateDiff(DateInterval.Month, CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / 12)) > 18 Then
+                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
                     currindex = 2
                 Else
                     currindex = 1
@@ -366,7 +364,7 @@ Partial Public Class Statisztikak
             Dim Letszam As Integer = 0
             For Each DR As DataRow In tbl_ell.Rows
                 Dim xml As String = XmlFunctions.GetXMLAttributesFormatted(CStr(DR(0)), "Record", "{0}, {1}", {"ELL_HELY", "ELL_TIP"})
-                Rs = tblstat.Select("Ellatas = '" + xml + "'")
+                Rs = tblstat.Select("Ellatas = '" + Replace(xml, "'", "''") + "'")
                 If Rs.Length = 0 Then
                     tblstat.Rows.Add(xml, 1)
                 Else
@@ -416,7 +414,7 @@ Partial Public Class Statisztikak
         ' The bounds are built by joining the texts, so the month needs two digits: a year
         ' followed by 03 gives ...0301 to ...0331. DateOpen is compared as a yyyyMMdd string, so
         ' day 31 also closes shorter months. Darab counts distinct Root values.
-        Dim sqlstr As String = String.Format("SELECT COUNT(1) FROM (SELECT DISTINCT Root FROM Kartonok WHERE Type='Nővérnapló' AND DateOpen BETWEEN '{0}{1}01' AND '{2}{3}31'{4}) T", ANAPL_EV.Text, ANAPL_HO.Text, ANAPL_EV.Text, ANAPL_HO.Text, IIf(NucleusApp.LoggedInUser.Praxis = 0, "", String.Format(" AND Prx={0}", NucleusApp.LoggedInUser.Praxis.ToString)))
+        Dim sqlstr As String = String.Format("SELECT COUNT(1) FROM (SELECT DISTINCT Root FROM Kartonok WHERE Type='Nővérnapló' AND DateOpen BETWEEN '{0}{1}01' AND '{2}{3}31'{4}) T", ANAPL_EV.Text, ANAPL_HO.Text.PadLeft(2, "0"c), ANAPL_EV.Text, ANAPL_HO.Text.PadLeft(2, "0"c), IIf(NucleusApp.LoggedInUser.Praxis = 0, "", String.Format(" AND Prx={0}", NucleusApp.LoggedInUser.Praxis.ToString)))
         Dim Darab As Integer = NucleusApp.DBConn.RunScalarQry(sqlstr)
 
 
@@ -427,7 +425,7 @@ Partial Public Class Statisztikak
         Dim pszigf_akktam As Integer = 0
         ' With no matching Root the template is never opened and no report appears.
         If Darab > 0 Then
-            Dim ANAPL_T As List(Of String) = NucleusApp.DBConn.RunSqlToList(String.Format("SELECT D.XML FROM Kartonok AS K INNER JOIN Data AS D ON K.RecordID = D.ID WHERE K.Type = 'Nővérnapló' AND DateOpen BETWEEN '{0}{1}01' AND '{2}{3}31'{4}", ANAPL_EV.Text, ANAPL_HO.Text, ANAPL_EV.Text, ANAPL_HO.Text, IIf(NucleusApp.LoggedInUser.Praxis = 0, "", String.Format(" AND K.Prx={0}", NucleusApp.LoggedInUser.Praxis.ToString))))
+            Dim ANAPL_T As List(Of String) = NucleusApp.DBConn.RunSqlToList(String.Format("SELECT D.XML FROM Kartonok AS K INNER JOIN Data AS D ON K.RecordID = D.ID WHERE K.Type = 'Nővérnapló' AND DateOpen BETWEEN '{0}{1}01' AND '{2}{3}31'{4}", ANAPL_EV.Text, ANAPL_HO.Text.PadLeft(2, "0"c), ANAPL_EV.Text, ANAPL_HO.Text.PadLeft(2, "0"c), IIf(NucleusApp.LoggedInUser.Praxis = 0, "", String.Format(" AND K.Prx={0}", NucleusApp.LoggedInUser.Praxis.ToString))))
             Dim ANAPL_HELY As String
             Dim ANAPL_TIP As String
             Dim Ell_Ossz As Integer = 0
@@ -439,7 +437,7 @@ Partial Public Class Statisztikak
                 ' Only the first letter of ELL_TIP picks a counter. Records starting with any
                 ' other letter raise only Ell_Ossz, so Ell_Ossz can exceed the four counters
                 ' together.
-                Select Case ANAPL_TIP.Substring(0, 1)
+                Select Case Microsoft.VisualBasic.Strings.Left(ANAPL_TIP, 1)
                     Case "A" : pszigf_fekv += 1
                     Case "K" : pszigf_szakr += 1
                     Case "G" : pszigf_tanacs += 1

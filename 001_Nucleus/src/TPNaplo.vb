@@ -435,8 +435,9 @@ Public Class TPNaplo
     Private Sub B_BETEGKERESES_Click(sender As Object, e As EventArgs) Handles B_BETEGKERESES.Click
 
 
-        PID = NucleusApp.AppForms.BetegKereso.ShowDlg(False)
-        If PID > 0 Then
+        Dim ujPID As Long = NucleusApp.AppForms.BetegKereso.ShowDlg(False)
+        If ujPID > 0 Then
+            PID = ujPID
             Call SetBetegNeve()
             RefreshDataView()
         End If

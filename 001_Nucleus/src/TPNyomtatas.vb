@@ -283,6 +283,7 @@ Public Class TPNyomtatas
         End If
         IDVEG.MinDate = IDKEZD.Value
         IDVEG.MaxDate = IDV
+        IDV = IDVEG.Value
 
         s = IDKEZD.Text
         ID1KEZDEV.Text = s.Substring(0, 4)

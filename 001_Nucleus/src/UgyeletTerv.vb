@@ -24,9 +24,12 @@ Public Class UgyeletTerv
     Private MPosY As Integer
 
     Public Sub New(ByVal inOrvosok As List(Of String), ByVal inNoverek As List(Of String))
-        EV = Today.Year.ToString
+        ' The week's Thursday gives the ISO year and week; DatePart alone can say 53 for late
+        ' December days that ISO counts as week 1 of the next year.
+        Dim csut As Date = Today.AddDays(3 - ((CInt(Today.DayOfWeek) + 6) Mod 7))
+        EV = csut.Year.ToString
         MONTH = DataModel.Lists.Honapok(Today.Month)
-        HET = Microsoft.VisualBasic.Strings.Right("00" & DatePart(DateInterval.WeekOfYear, Today, FirstDayOfWeek.Monday, _
+        HET = Microsoft.VisualBasic.Strings.Right("00" & DatePart(DateInterval.WeekOfYear, csut, FirstDayOfWeek.Monday, _
                     FirstWeekOfYear.FirstFourDays).ToString, 2)
 
         For Each dolgozo As String In inOrvosok
@@ -196,11 +199,12 @@ Public Class UgyeletTerv
     Handles DateSel.DateChanged
         Dim ACTEV As String = EV & HET
 
-        EV = DateSel.SelectionStart.Year.ToString
+        Dim csut As Date = DateSel.SelectionStart.AddDays(3 - ((CInt(DateSel.SelectionStart.DayOfWeek) + 6) Mod 7))
+        EV = csut.Year.ToString
         MONTH = DataModel.Lists.Honapok(DateSel.SelectionStart.Month)
         ' Week numbers are padded to two digits, so week 5 gives "005", then "05", and the record
         ' key for 2024 becomes "202405".
-        HET = Microsoft.VisualBasic.Strings.Right("00" & DatePart(DateInterval.WeekOfYear, DateSel.SelectionStart, FirstDayOfWeek.Monday, _
+        HET = Microsoft.VisualBasic.Strings.Right("00" & DatePart(DateInterval.WeekOfYear, csut, FirstDayOfWeek.Monday, _
                     FirstWeekOfYear.FirstFourDays).ToString, 2)
 
         DateLine.Text = EV & ". " & MONTH & " (" & HET & ". hét)"
@@ -242,15 +246,15 @@ Public Class UgyeletTerv
                     OLabel = DirectCast(Me.Controls.Find("O" & IDX1.ToString & IDX2.ToString, False)(0), Label)
                     NLabel = DirectCast(Me.Controls.Find("N" & IDX1.ToString & IDX2.ToString, False)(0), Label)
                     sb.Append("<ListItem PERIOD=""" & IDX1.ToString & IDX2.ToString() & _
-                         """ ORVOS=""" & OLabel.Text & """ NOVER=""" & _
-                         NLabel.Text & """ />")
+                         """ ORVOS=""" & System.Security.SecurityElement.Escape(OLabel.Text) & """ NOVER=""" & _
+                         System.Security.SecurityElement.Escape(NLabel.Text) & """ />")
                 End If
             Next
         Next
 
         ' O73/N73 fall outside the loop above and are written separately.
-        sb.Append("<ListItem PERIOD=""73"" ORVOS=""" & O73.Text & _
-                     """ NOVER=""" & N73.Text & """ />")
+        sb.Append("<ListItem PERIOD=""73"" ORVOS=""" & System.Security.SecurityElement.Escape(O73.Text) & _
+                     """ NOVER=""" & System.Security.SecurityElement.Escape(N73.Text) & """ />")
 
         sb.Append("</List></Record>")
 

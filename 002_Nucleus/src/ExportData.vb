@@ -58,7 +58,7 @@ Public Class ExportData
             If CB_Megjelent.Checked Then
                 ' DateOpen is compared as a yyyyMMdd string, and BETWEEN includes both ends, so
                 ' examinations on the DTTo day count.
-                SQLSTM &= " INNER JOIN Kartonok K2 ON K.Root=K2.Root AND K2.Type='Alkalmassagi' AND K2.DateOpen BETWEEN '" & DTFrom.Value.ToString("yyyyMMdd") & "' AND '" & DTTo.Value.ToString("yyyyMMdd") & "' "
+                SQLSTM &= " INNER JOIN (SELECT DISTINCT Root FROM Kartonok WHERE Type='Alkalmassagi' AND DateOpen BETWEEN '" & DTFrom.Value.ToString("yyyyMMdd") & "' AND '" & DTTo.Value.ToString("yyyyMMdd") & "') K2 ON K.Root=K2.Root "
             End If
             SQLSTM &= " WHERE K.Extraid=" & CType(Munkaltatok.SelectedItem, nedFormPanel.ComboItem).Value
             If CB_Aktualis.Checked Then

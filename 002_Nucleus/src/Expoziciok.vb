@@ -120,9 +120,9 @@ Public Class Expoziciok
             Dim PnlObj As Panel
             Dim panelname As String
 
-            ' A record counts as active when MEGSZUNT is missing or unparseable, or is today or
-            ' later. A record closed today by an earlier save therefore shows ticked again.
-            If Not Date.TryParse(CStr(Sor("MEGSZUNT")), dt) OrElse Date.Compare(dt, Today) >= 0 Then
+            ' A record counts as active when MEGSZUNT is missing or unparseable, or is later than
+            ' today. A record closed today by an earlier save therefore stays unticked.
+            If Not Date.TryParse(CStr(Sor("MEGSZUNT")), dt) OrElse Date.Compare(dt, Today) > 0 Then
                 ' Chemical and biological records are told apart only by the first two characters
                 ' of EXPOZICIOK.
                 Select Case Strings.Left(Sor("EXPOZICIOK").ToString.Trim, 2)
@@ -177,8 +177,13 @@ Public Class Expoziciok
     End Sub
 
     Private Sub SetListItemChecked(ByVal CLB As CheckedListBox, ByVal Item As String)
-        ' Items match on their first five characters only, and only the first list entry with that
-        ' prefix is ticked.
+        ' An exactly matching entry is ticked first. Otherwise items match on their first five
+        ' characters, and only the first list entry with that prefix is ticked.
+        Dim idx As Integer = CLB.Items.IndexOf(Item)
+        If idx >= 0 Then
+            CLB.SetItemCheckState(idx, CheckState.Checked)
+            Exit Sub
+        End If
         Dim fs As String = Strings.Left(Item, 5)
         For i = 0 To CLB.Items.Count - 1
             If DirectCast(CLB.Items(i), String).StartsWith(fs) Then
@@ -382,8 +387,10 @@ Public Class Expoziciok
     End Sub
 
     Private Function CheckListItemChecked(ByVal CLB As CheckedListBox, ByVal Item As String) As Boolean
-        ' Uses the same five-character prefix rule as SetListItemChecked, so ticking and reading
+        ' Uses the same exact-then-prefix rule as SetListItemChecked, so ticking and reading
         ' back stay consistent.
+        Dim idx As Integer = CLB.Items.IndexOf(Item)
+        If idx >= 0 Then Return CLB.CheckedIndices.Contains(idx)
         Dim fs As String = Strings.Left(Item, 5)
         For i = 0 To CLB.Items.Count - 1
             If DirectCast(CLB.Items(i), String).StartsWith(fs) Then

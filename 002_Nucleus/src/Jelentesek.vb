@@ -107,6 +107,8 @@ Public Class Jelentesek
     AddHandler BGWorker.RunWorkerCompleted, AddressOf WorkerCompleted
     AddHandler BGWorker.ProgressChanged, AddressOf ReportProgress
 
+    PrintReport = False
+
     If CTMRJEL.Checked AndAlso Not CTMRJELDone Then
 
       ProgressLabel.Text = "CT/MRI havijelentés készítése..."
@@ -175,6 +177,12 @@ Public Class Jelentesek
   Private PrintReport As Boolean
 
   Private Sub WorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+
+    If e.Error IsNot Nothing Then
+      MsgBox("Hiba a jelentés készítésekor:" & vbCrLf & e.Error.Message, MsgBoxStyle.Critical, "Jelentések")
+      HasErrors = True
+      PrintReport = False
+    End If
 
     If PrintReport Then
 
@@ -1270,7 +1278,8 @@ Public Class Jelentesek
   ''' </summary>
   Private Sub EV_OnLeave(sender As Object, e As EventArgs) Handles MOJEV.Leave, CTMREV.Leave
 
-    If CInt(sender.Text) < Today.Year - 1 Or CInt(sender.Text) > Today.Year Then
+    Dim evSzam As Integer
+    If Not Integer.TryParse(CStr(sender.Text), evSzam) OrElse evSzam < Today.Year - 1 OrElse evSzam > Today.Year Then
 
       MsgBox("A beírt év nem megfelelő!", MsgBoxStyle.Information, "Jelentések")
 
@@ -1282,7 +1291,8 @@ Public Class Jelentesek
 
   Private Sub HO_OnLeave(sender As Object, e As EventArgs) Handles MOJHO.Leave, CTMRHO.Leave
 
-    If CInt(sender.Text) > 12 Then
+    Dim hoSzam As Integer
+    If Not Integer.TryParse(CStr(sender.Text), hoSzam) OrElse hoSzam > 12 Then
 
       MsgBox("A beírt hónap nem megfelelő!", MsgBoxStyle.Information, "Jelentések")
 
@@ -1292,7 +1302,7 @@ Public Class Jelentesek
 
   End Sub
 
-  Private Sub JEL_CheckedChanged(sender As Object, e As EventArgs) Handles MOJJEL.CheckedChanged, CTMRJEL.CheckedChanged, EUJEL.CheckedChanged
+  Private Sub JEL_CheckedChanged(sender As Object, e As EventArgs) Handles MOJJEL.CheckedChanged, CTMRJEL.CheckedChanged, EUJEL.CheckedChanged, BFLIST.CheckedChanged
 
     MOJEV.Enabled = MOJJEL.Checked
     MOJHO.Enabled = MOJJEL.Checked
@@ -1308,7 +1318,7 @@ Public Class Jelentesek
     BFHO.Enabled = BFLIST.Checked
 
     ' The provider choice is needed by StartJelentesek, which stops when nothing is selected.
-    Szolgaltato.Enabled = CTMRJEL.Checked OrElse EUJEL.Checked
+    Szolgaltato.Enabled = MOJJEL.Checked OrElse CTMRJEL.Checked OrElse EUJEL.Checked OrElse BFLIST.Checked
 
   End Sub
 

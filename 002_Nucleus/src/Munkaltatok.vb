@@ -41,9 +41,9 @@ Public Class Munkaltatok
         Dim DT = NucleusApp.DBConn.RunSqlToTable(SQL)
         If DT IsNot Nothing Then
             Dim Values(3) As String
-            MNKSRCH.Text = ""
             MunkaltatokList.BeginUpdate()
             MunkaltatokList.Items.Clear()
+            MNKSRCH.Text = ""
             For Each DR As DataRow In DT.Rows
                 Values(0) = CStr(DR(0))
                 Values(1) = XmlFunctions.GetXMLAttribute(CStr(DR(2)), "ROV_NEV")

@@ -323,6 +323,7 @@ Partial Public Class NucleusCO
                 ' and for "A" only Nap is changed on rows with Status 0.
                 Dim s As Date = Gyogyszereles.TorolGyogyszFelir(RF.Recept.RecordID, RF.Recept.RecordRoot, RF.Recept.RecordParent)
                 If NucleusApp.DBConn.RunSqlUpdtRecord(RF.Recept.RecordID, "Recept", 1, RF.Recept.CreateKey, RF.Recept.RecordRoot, RF.Recept.RecordParent, R) > 0 Then
+                    RF.Recept.DataXML = R
 
                     If RF.Recept.RCPT_TYPE = "A" Then
                         NucleusApp.DBConn.RunSqlCmd($"UPDATE Receptek SET Nap={RF.Recept.ELLATOTT_NAPOK.ToString()} WHERE RecordID={RF.Recept.RecordID.ToString} AND Status=0")

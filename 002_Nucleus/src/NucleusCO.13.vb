@@ -117,8 +117,10 @@ Partial Public Class NucleusCO
         ' Splits a picked "code - name" entry. The code is always 5 characters and the name starts
         ' at character 9, e.g. "ABCD0 - name" gives "ABCD0" and "name".
         If Mid(Text, 6, 3) = " - " Then
-            Ctl.Text = Mid(Text, 1, 5)
-            Panel.SetControlValue("BNO_NEV", Mid(Text, 9))
+            vNev = Mid(Text, 9)
+            Text = Mid(Text, 1, 5)
+            Ctl.Text = Text
+            Panel.SetControlValue("BNO_NEV", vNev)
         Else
             ' A 4-character code is padded with "0" to 5 characters for the lookup, so "ABCD" is
             ' searched as "ABCD0".
@@ -154,7 +156,7 @@ Partial Public Class NucleusCO
 
         If TypeOf Panel.FindForm Is nedReportForm Then
             If (CType(Panel.FindForm, nedReportForm).GetReportElement("DIAG") IsNot Nothing) Then
-                If Text IsNot Nothing Then
+                If vNev IsNot Nothing Then
                     ' The report field takes at most 70 characters of the name.
                     CType(Panel.FindForm, nedReportForm).GetReportElement("DIAG").Text = Text & " - " & Left(vNev, 70)
                 Else
@@ -163,7 +165,7 @@ Partial Public Class NucleusCO
             End If
         End If
         If TypeOf Panel.FindForm Is RTFDocument Then
-            If Text IsNot Nothing Then
+            If vNev IsNot Nothing Then
                 CType(Panel.FindForm, RTFDocument).SetTextField("DIAG", Text & " - " & vNev)
             Else
                 CType(Panel.FindForm, RTFDocument).SetTextField("DIAG", "")
@@ -183,8 +185,10 @@ Partial Public Class NucleusCO
         ' Institution codes are 9 characters, and the name starts at character 13 of a picked
         ' "code - name" entry.
         If Mid(Text, 10, 3) = " - " Then
-            Panel.SetControlValue("KGY_KOD", Mid(Text, 1, 9))
-            Panel.SetControlValue("KGY_NEV", Mid(Text, 13))
+            vNev = Mid(Text, 13)
+            Text = Mid(Text, 1, 9)
+            Panel.SetControlValue("KGY_KOD", Text)
+            Panel.SetControlValue("KGY_NEV", vNev)
         Else
             If Verify Or (Len(Text) > 8) Then
                 If Len(Text) = 9 Then

@@ -360,15 +360,14 @@ Partial Public Class NucleusCO
     Else
       tStr = "Korlátozás nélkül"
     End If
-    ' NEXTDATE must hold at least 10 characters, because Substring(0, 10) throws
-    ' ArgumentOutOfRangeException on anything shorter, including an empty value. The result reads
+    ' NEXTDATE is cut to its first 10 characters; a shorter or empty value is printed as it is. The result reads
     ' "<ALK_VEL>. <restrictions>." followed by "Következő vizsgálat: <first 10 chars>." on a new
     ' line.
     tStr = String.Format("{0}. {1}. {2}Következő vizsgálat: {3}.", _
                          tPanel.GetControlValue("ALK_VEL"), _
                          tStr, _
                          vbNewLine, _
-                         tPanel.GetControlValue("NEXTDATE").Substring(0, 10) _
+                         Strings.Left(tPanel.GetControlValue("NEXTDATE"), 10) _
                          )
     ' The opinion text, restrictions and next date are all written to cell (7, 10, 1) in a single
     ' call.

@@ -477,9 +477,9 @@ Partial Public Class NucleusCO
                     LejarDate = CStr(AlkSor.Item("DateOpen"))
                     LejarDate = LejarDate.Substring(0, 4) & "." & LejarDate.Substring(4, 2) & "." & LejarDate.Substring(6, 2)
                 End If
-                ' Only values longer than 10 characters are cut to 10 and written; a value of
-                ' exactly 10 characters is skipped.
-                If LejarDate.Length > 10 Then
+                ' Only values of at least 10 characters are cut to 10 and written; shorter
+                ' values are skipped.
+                If LejarDate.Length >= 10 Then
                     LejarDate = LejarDate.Substring(0, 10)
                     ' The main card's XML is replaced by these three attributes alone, and its key
                     ' becomes the expiry date.

@@ -230,8 +230,8 @@ Partial Public Class NucleusCO
                                       "[RCR] datetime NOT NULL," &
                                       "[RCH] datetime NOT NULL" &
                                       ")" & SAdat)
-        ' Unlike the other indexes in this method, this one gets the table suffix.
-        If Not SErr Then SErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & SAdat)
+        ' Like the other indexes in this method, this one gets the index suffix.
+        If Not SErr Then SErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & SIndex)
         If Not SErr Then SErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_ANT_REF] ON [ANAM] (" &
                                       "[ANT]," &
                                       "[REF]" &

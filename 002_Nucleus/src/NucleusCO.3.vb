@@ -594,10 +594,10 @@ Partial Public Class NucleusCO
                     ' Dokumentum mentése
                     Dim rForm As RTFDocument = CType(sender, RTFDocument)
                     Dim doctypes As New List(Of String) From {"Alkalmassági", "Egyéb dokumentum"}
-                    ' Only "SaveReport" deletes the earlier archived record, and it does so before
-                    ' the new file is archived. "SaveReportCopy" keeps the old record next to the
-                    ' new one.
-                    If arg.Message = "SaveReport" AndAlso rForm.RecordID > 0 Then NucleusApp.DokDelete(Nothing, rForm.RecordID)
+                    ' Only "SaveReport" deletes the earlier archived record, and it does so only
+                    ' after the new file has been archived. "SaveReportCopy" keeps the old record
+                    ' next to the new one.
+                    Dim oldRecordID As Long = rForm.RecordID
                     ' Only rtfAlk is filed as "Alkalmassági" with a fixed title. Every other
                     ' document is filed as "Egyéb dokumentum" with its own title.
                     If rForm.DocName = "rtfAlk" Then
@@ -611,6 +611,7 @@ Partial Public Class NucleusCO
                     rForm.RecordID = NucleusApp.AddFileToArchive(rForm.RootID, rForm.ParentID, arg.Source, rForm.DocumentType, rForm.DocumentTitle, Today.ToString("yyyy.MM.dd"), 0)
 
                     If (rForm.RecordID > 0) Then
+                        If arg.Message = "SaveReport" AndAlso oldRecordID > 0 Then NucleusApp.DokDelete(Nothing, oldRecordID)
                         File.Delete(arg.Source)
                         NucleusApplication.ShowInfo("A dokumentum elmentésre került.", CType(sender, Form))
                     Else

@@ -47,7 +47,9 @@ Partial Public Class NucleusCO
     If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
       Dim updater As New telroZo.Nucleus.Common.DBUpdater
       Dim thisExe As Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-      NucleusApp.DBVersion = updater.ShowDialog(New StreamReader(thisExe.GetManifestResourceStream("Nucleus.CO_DBUpdateCommands.txt")))
+      Using SR As New StreamReader(thisExe.GetManifestResourceStream("Nucleus.CO_DBUpdateCommands.txt"))
+        NucleusApp.DBVersion = updater.ShowDialog(SR)
+      End Using
       updater.Dispose()
       ' An empty result from the updater dialog means no update was applied, so the program
       ' exits.
@@ -56,7 +58,7 @@ Partial Public Class NucleusCO
     ' Still mismatched after the updater means a lower database version stops the program. A
     ' higher one only stops it when CompareVersions returns -1 and otherwise just warns.
     If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
-      If NucleusApp.DBVersion < My.Resources.ExpectedDBVersion Then
+      If AutoUpdate.CompareVersions(My.Resources.ExpectedDBVersion, NucleusApp.DBVersion) = -1 Then
         MsgBox("Az adatbázis verziószáma eltér a program által elvárt adatbázis verziótól." & vbCrLf & "Valószínűleg hiba történt a legutóbbi frissítés közben." & vbCrLf & _
 "Kérjük vegye fel a kapcsolatot a telroZo Services Kft. Ügyfélszolálatával!", MsgBoxStyle.Critical, "Adatbázis verzió eltérés")
         NucleusApplication.JumpOut(MainMenu)
@@ -123,8 +125,8 @@ Partial Public Class NucleusCO
       ' The archive header and the copied child rows share one transaction, so a failed copy
       ' rolls back the header as well.
       NucleusApp.DBConn.BeginTransaction()
-      ' Rows(0) assumes the record exists. An empty table throws here, after the transaction has
-      ' been opened.
+      ' Rows(0) exists here: a missing record gives Nothing (RunSqlToTable) and is refused by the
+      ' Else below.
       Root = CType(iDT.Rows(0).Item("Root"), Long)
       ID = CType(iDT.Rows(0).Item("ID"), Long)
       ' Parent receives the new archive record ID. A value of 0 or less counts as failure and
@@ -143,6 +145,11 @@ Partial Public Class NucleusCO
       Else
         Errs = True
       End If
+    Else
+      If showMsg Then
+        MsgBox("A törzslap arhíválása során hiba történt!", MsgBoxStyle.Critical, "Törzslap arhíválási hiba")
+      End If
+      Exit Sub
     End If
 
     If Errs Then

@@ -12,7 +12,7 @@ Partial Public Class NucleusCO
     ''' </summary>
     Friend Function CollectFormData(ByVal ReportPanel As nedFormPanel, ByVal FormFields As List(Of String), ByVal Title As String, ByVal RecordID As Long, RootID As Long, ParentID As Long) As Object
         If FormFields.Count > 0 Then
-            Dim R(FormFields.Count) As String
+            Dim R(FormFields.Count - 1) As String
             Dim Field As String
             ' The person is loaded once and shared by every person-based key below.
             Dim Person = Common.DataModel.Person.GetPerson(RootID, True)
@@ -126,9 +126,9 @@ Partial Public Class NucleusCO
                     Case "ORV_NEVE"
                         ' Users at level 2 print their own doctor data. Everyone else gets
                         ' OrvosAdatok, which must be set before this runs.
-                        R(i) = IIf(NucleusApp.LoggedInUser.UserLevel = 2, NucleusApp.LoggedInUser.OrvosInfo.Nev, OrvosAdatok.Nev)
+                        R(i) = If(NucleusApp.LoggedInUser.UserLevel = 2, NucleusApp.LoggedInUser.OrvosInfo.Nev, OrvosAdatok.Nev)
                     Case "ORV_BELYEG", "VIZSG_ORV"
-                        R(i) = IIf(NucleusApp.LoggedInUser.UserLevel = 2, NucleusApp.LoggedInUser.OrvosInfo.PecsetSzam, OrvosAdatok.PecsetSzam)
+                        R(i) = If(NucleusApp.LoggedInUser.UserLevel = 2, NucleusApp.LoggedInUser.OrvosInfo.PecsetSzam, OrvosAdatok.PecsetSzam)
                     Case "INT_AGAZATI_AZON"
                         R(i) = NucleusApp.SzolgaltatoAdatok.Azonosito
                     Case "INT_ANTSZ_ENG"
@@ -206,7 +206,7 @@ Partial Public Class NucleusCO
         Ctl.BackColor = Color.White
         ' Expects a "SSS/DDD" layout of at least 7 characters, with systolic in positions 0-2 and
         ' diastolic in 4-6. "And" evaluates both sides. For example, "150/085" turns yellow.
-        If IsNumeric(Ctl.Text.Substring(0, 3)) And IsNumeric(Ctl.Text.Substring(4, 3)) Then
+        If Ctl.Text.Length >= 7 AndAlso (IsNumeric(Ctl.Text.Substring(0, 3)) And IsNumeric(Ctl.Text.Substring(4, 3))) Then
             If CLng(Ctl.Text.Substring(0, 3)) > 140 Or CLng(Ctl.Text.Substring(4, 3)) > 90 Then Ctl.BackColor = Color.Yellow
         End If
     End Sub
@@ -214,8 +214,8 @@ Partial Public Class NucleusCO
     Friend Sub PulzusChanged(ByVal Ctl As Control)
         Ctl.BackColor = Color.White
         ' Pulse is read from the first three characters. Below 60 or above 90 turns red.
-        If IsNumeric(Ctl.Text.Substring(0, 3)) Then
-            If CLng(Ctl.Text.Substring(0, 3)) < 60 Or CLng(Ctl.Text.Substring(0, 3)) > 90 Then Ctl.BackColor = Color.Red
+        If IsNumeric(Ctl.Text.Substring(0, Math.Min(3, Ctl.Text.Length))) Then
+            If CLng(Ctl.Text.Substring(0, Math.Min(3, Ctl.Text.Length))) < 60 Or CLng(Ctl.Text.Substring(0, Math.Min(3, Ctl.Text.Length))) > 90 Then Ctl.BackColor = Color.Red
         End If
     End Sub
 

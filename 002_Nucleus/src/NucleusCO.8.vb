@@ -99,8 +99,8 @@ Partial Public Class NucleusCO
 
     Dim dt As DataTable
 
-    ' The join yields one row per matching K2 record, so a karton can appear more than once.
-    dt = NucleusApp.DBConn.RunSqlToTable("SELECT K1.RecordID FROM Kartonok K1 INNER JOIN Kartonok K2 ON K1.Root=K2.Root AND K1.Type='Alkalmassagi' AND K2.ExtraID=" & munkaltato.ToString)
+    ' The join yields one row per matching K2 record, so DISTINCT keeps each karton only once.
+    dt = NucleusApp.DBConn.RunSqlToTable("SELECT DISTINCT K1.RecordID FROM Kartonok K1 INNER JOIN Kartonok K2 ON K1.Root=K2.Root AND K1.Type='Alkalmassagi' AND K2.ExtraID=" & munkaltato.ToString)
     If Not dt Is Nothing Then
       Dim kar As DataRow
       Dim Form As nedForms.nedForm

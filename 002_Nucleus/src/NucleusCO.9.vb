@@ -46,9 +46,10 @@ Partial Public Class NucleusCO
         End If
 
         ' Serial numbers are generated only for a record not yet in the database. A True
-        ' result skips panel saving and the new-employee close step.
+        ' result (no number could be made) stops the save here, before anything is written.
         If (Not SkipSerieGeneration) And (ePanel.RecordID = 0) Then
             skipDiagAndDelete = GenerateSerieNums(oForm, ePanel)
+            If skipDiagAndDelete Then Exit Sub
         End If
 
 
@@ -156,8 +157,8 @@ Partial Public Class NucleusCO
             Case "REGISZTER"
                 kRID = ePanel.RecordID
                 oPanel = oForm.FindPanel("DOLGMUNKAHELY")
-                ' This ID is stored as the card's ExtraID. The BEOSZTAS step reads it back as
-                ' the root for job titles.
+                ' This ID is stored as the card's ExtraID. The BEOSZTAS step reads it back, or
+                ' uses it directly before the card row exists, as the root for job titles.
                 TorzsID = CLng(oPanel.Tag)
 
                 oPanel = oForm.FindPanel("TORZSKARTON")
@@ -180,7 +181,8 @@ Partial Public Class NucleusCO
                 oPanel = oForm.FindPanel("BEOSZTAS")
                 If oPanel IsNot Nothing AndAlso NucleusApp.GlobalOptions.AddMunkakorok Then
                     Dim _mkor As String = oPanel.GetControlValue("BEOSZTAS")
-                    Dim _mkorRoot As Long = CLng(NucleusApp.DBConn.RunScalarQry("SELECT ExtraID FROM Kartonok WHERE RecordID=" & selfRoot.ToString))
+                    Dim _mkorRootVal As Object = NucleusApp.DBConn.RunScalarQry("SELECT ExtraID FROM Kartonok WHERE RecordID=" & selfRoot.ToString)
+                    Dim _mkorRoot As Long = If(_mkorRootVal Is Nothing, TorzsID, CLng(_mkorRootVal))
 
                     ' A job title is added only if none with the same key exists under that
                     ' root. Replace renames every "BEOSZTAS" in the XML, values included.

@@ -15,6 +15,7 @@ Public Class NucleusComm
     Private _Valid As Boolean = False
     Private _HasNew As Boolean = False
     Private _FirstRun As Boolean = True
+    Private _CloseAfterRun As Boolean = False
     Private _Lab As Dictionary(Of String, String) = Nothing
 
     Private Sub InitLabKodok()
@@ -43,6 +44,9 @@ Public Class NucleusComm
     Private Sub NucleusComm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         If BGWorker.IsBusy Then
             BGWorker.CancelAsync()
+            _CloseAfterRun = True
+            e.Cancel = True
+            Return
         End If
         BGWorker.Dispose()
         If Not POP3Clnt Is Nothing Then
@@ -108,7 +112,7 @@ Public Class NucleusComm
                 CommStatus.Text = "Inicializálva"
             End If
         End If
-        If _HasNew Then
+        If _HasNew AndAlso Not BGWorker.IsBusy Then
             Cursor.Current = Cursors.WaitCursor
             ShowDocs()
             _HasNew = False
@@ -126,7 +130,10 @@ Public Class NucleusComm
         _HasNew = False
         If Not POP3Clnt Is Nothing Then
             msgType = "Mail"
-            POP3Clnt.Connect()
+            If Not POP3Clnt.Connect() Then
+                e.Result = POP3Clnt.ErrMsg
+                Return
+            End If
             Dim headers = POP3Clnt.GetMailHeaders()
             prog = headers.Length
             Do While (Not sender.CancellationPending) AndAlso (prog > 0) AndAlso (Not [error])
@@ -183,6 +190,9 @@ Public Class NucleusComm
                     prog -= 1
                 End If
             Loop
+            If sender.CancellationPending Then
+                e.Cancel = True
+            End If
             POP3Clnt.DisConnect()
             If Not [error] Then
                 e.Result = "Adatok fogadása kész"
@@ -241,8 +251,8 @@ Public Class NucleusComm
     Private Function DecodeBase64ToFile(base64string As String, filename As String) As Boolean
         Dim res As Boolean = True, buf() As Byte = Nothing, ostream As FileStream = Nothing
         Try
-            ostream = New FileStream(filename, FileMode.Create)
             buf = Convert.FromBase64String(base64string.Replace(vbCrLf & vbCrLf & ".", "").Replace(vbCrLf, ""))
+            ostream = New FileStream(filename, FileMode.Create)
         Catch ex As Exception
             res = False
         End Try
@@ -260,8 +270,14 @@ Public Class NucleusComm
     End Sub
 
     Private Sub CommCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BGWorker.RunWorkerCompleted
+        If _CloseAfterRun Then
+            Close()
+            Return
+        End If
         If e.Cancelled Then
             CommStatus.Text = "Végrehajtás leállítva"
+        ElseIf e.Error IsNot Nothing Then
+            CommStatus.Text = e.Error.Message
         Else
             CommStatus.Text = e.Result.ToString
         End If
@@ -353,7 +369,11 @@ Public Class NucleusComm
         fn = TempFilePath(fileName)
         If fn IsNot Nothing AndAlso DecodeBase64ToFile(b64, fn) Then
             If display Then
-                Process.Start(fn)
+                If String.Equals(Path.GetExtension(fn), ".pdf", StringComparison.OrdinalIgnoreCase) Then
+                    Process.Start(fn)
+                Else
+                    NucleusApplication.ShowWarrning("A kijelelölt üzenethez ez a funkció nem használható!", Me)
+                End If
             Else
                 If root = 0 Then
                     content = PdfToText.ReadAllToText(ReceivedDocs, fn)

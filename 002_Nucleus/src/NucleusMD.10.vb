@@ -266,7 +266,9 @@ Partial Public Class NucleusMD
                         csp.LoadAkutGyogyszerLista(sControl.GetControl("_AKT_GYOGYSZ", False))
                     End If
                     sControl = sForm.FindPanel("DOKUMENTUMOK")
-                    csp.LoadDokumentumok(sControl.GetControl("_DOKUMENTUMOK", False), "A vizs")
+                    If Not sControl Is Nothing Then
+                        csp.LoadDokumentumok(sControl.GetControl("_DOKUMENTUMOK", False), "A vizs")
+                    End If
 
                     sForm.Initialized()
                     sForm.Refresh()

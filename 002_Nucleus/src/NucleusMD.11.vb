@@ -192,6 +192,7 @@ Partial Public Class NucleusMD
         ' The wait cursor stays on for the whole web service exchange, including disposal of the
         ' client.
         Application.UseWaitCursor = True
+        Try
         Using eRad As New eRADWebServiceClient(url, Cfgpar.Resource, Cfgpar.ConfigString)
             Dim leletids As eRADWebService.FieldIDValuePairType() = Nothing
             Dim status As String = Nothing
@@ -237,7 +238,9 @@ Partial Public Class NucleusMD
                 MessageBox.Show(status)
             End If
         End Using
+        Finally
         Application.UseWaitCursor = False
+        End Try
     End Sub
     Private Sub VisszaMenolegesVizsgalat(oPanel As nedFormPanel, ExactTime As Boolean)
         ' Works only on a panel that has not been saved yet.

@@ -37,7 +37,7 @@ Partial Public Class NucleusMD
                     Case "Megjegyzés"
                         If nfp.Name = "OENO_LISTA" OrElse nfp.Name = "VIZSGADATOK" Then
                             LV = CType(nfp.GetControl("OENOList", False), nedListView)
-                            If LV IsNot Nothing Then
+                            If LV IsNot Nothing AndAlso LV.SelectedItems.Count > 0 Then
                                 Dim OO As String = LV.SelectedItems(0).SubItems(0).Text
                                 If NucleusApp.DBConn.OENOEXTExists Then
                                     Lla = NucleusApp.DBConn.RunSqlToList($"EXEC GetOENOExt '{Replace(OO, "'", "''")}','{NucleusApp.SzolgaltatoAdatok.Azonosito}','{NucleusApp.LoggedInUser.OrvosInfo.PecsetSzam}'")
@@ -66,7 +66,7 @@ Partial Public Class NucleusMD
                         Lla = NucleusApp.DBConn.RunSqlToList("SELECT Megnevezes FROM rAnyCikkek WHERE Megnevezes LIKE '" & Replace(Keresett, "'", "''") & "%' ORDER BY Megnevezes")
                     Case "LOT"
                         LV = CType(nfp.GetControl("AFELH", False), nedListView)
-                        If LV IsNot Nothing Then
+                        If LV IsNot Nothing AndAlso LV.SelectedItems.Count > 0 Then
                             Lla = NucleusApp.DBConn.RunSqlToList("SELECT LOT FROM rAnyCikkek C INNER JOIN rAnyKeszlet K ON C.ID=K.CikkId And C.Megnevezes='" & Replace(LV.SelectedItems(0).SubItems(0).Text, "'", "''") & "'")
                         End If
                     Case "KGY_KOD"

@@ -383,7 +383,9 @@ Partial Public Class NucleusMD
         If Not (Verify And BNOText = "") Then
             If Mid(BNOText, 6, 3) = " - " Then
                 Ctl.Text = Mid(BNOText, 1, 5)
-                Panel.SetControlValue("BNO_NEV", Mid(BNOText, 9))
+                NevText = Mid(BNOText, 9)
+                BNOText = Ctl.Text
+                Panel.SetControlValue("BNO_NEV", NevText)
             Else
                 ' A four-character BNO is padded with "0", so "A000" is looked up as "A0000".
                 If BNOText.Length = 4 Then BNOText = BNOText & "0"
@@ -422,7 +424,7 @@ Partial Public Class NucleusMD
             End If
 
             If TypeOf (Panel.FindForm()) Is nedReportForm AndAlso CType(Panel.FindForm(), nedReportForm).GetReportElement("DIAG") IsNot Nothing Then
-                If BNOText IsNot Nothing Then
+                If NevText IsNot Nothing Then
                     ' The report's DIAG field takes at most 70 characters of the name. The RTF
                     ' document below takes the full name.
                     CType(Panel.FindForm(), nedReportForm).GetReportElement("DIAG").Text = BNOText & " - " & Strings.Left(NevText, 70)
@@ -432,7 +434,7 @@ Partial Public Class NucleusMD
             End If
 
             If TypeOf (Panel.FindForm()) Is RTFDocument Then
-                If BNOText IsNot Nothing Then
+                If NevText IsNot Nothing Then
                     CType(Panel.FindForm(), RTFDocument).SetTextField("DIAG", BNOText & " - " & NevText)
                 Else
                     CType(Panel.FindForm(), RTFDocument).SetTextField("DIAG", "")
@@ -483,7 +485,7 @@ Partial Public Class NucleusMD
             End If
         End If
 
-        Return True
+        Return ret
     End Function
 
     Private Sub ProcessListViewOENO(NLV As nedListView, e As nedEventArgs)

@@ -39,7 +39,7 @@ Partial Public Class NucleusMD
       Next
 
       ' Groups the digits in threes separated by spaces, so 12345 shows as "12 345".
-      CType(ctl.Parent, nedFormPanel).SetControlValue("_PONTOK", sum.ToString("### ### ### ###"))
+      CType(ctl.Parent, nedFormPanel).SetControlValue("_PONTOK", sum.ToString("N0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = " "}))
     End If
 
   End Sub

@@ -143,6 +143,9 @@ Partial Public Class NucleusMD
                 Else
                     nErr = True
                 End If
+            Else
+                MsgBox("A törzslap arhíválása során hiba történt!", MsgBoxStyle.Critical, "Törzslap arhíválási hiba")
+                Exit Sub
             End If
 
             ' A failure rolls back both archive inserts, so no partial archive stays behind. The
@@ -390,7 +393,7 @@ Partial Public Class NucleusMD
                                                                 "[CER] NCHAR(1) NULL," & _
                                                                 "[RCR] datetime NOT NULL," & _
                                                                 "[RCH] datetime NOT NULL)" & RrwyepDB)    'Anamnézis adatokat tartalmazó tábla
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & RrwyepDB)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & RrwyepDBi)
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_ANT_REF] ON [ANAM] ([ANT],[REF])" & RrwyepDBi)
 
         If nErr Then

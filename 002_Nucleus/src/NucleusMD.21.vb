@@ -318,6 +318,7 @@ Partial Public Class NucleusMD
                 'first time 
                 Dim passw As New telroZo.Nucleus.Common.PwdChange(pwdLogin)
                 Dim Result As DialogResult = passw.ShowDialog()
+                passw.Dispose()
                 If Result = Windows.Forms.DialogResult.Abort Then
                     MsgBox("A jelszó nélküli használat nem engedélyezett!", MsgBoxStyle.Critical, "Bejelentkezés")
                     LoginScrn.Dispose()
@@ -372,7 +373,8 @@ Partial Public Class NucleusMD
             End If
         End If
         ' Only the first character of the setting is kept.
-        NucleusApp.AppConfig.Workplacecode = NucleusApp.DBConn.GetConfig("WorkPlaceCode")(0)
+        Dim wpCode As String = NucleusApp.DBConn.GetConfig("WorkPlaceCode")
+        If Not String.IsNullOrEmpty(wpCode) Then NucleusApp.AppConfig.Workplacecode = wpCode(0)
 
         NucleusApp.ResMgr.AddPanel("VLapHDR", 1, My.Resources.VKartHDR, NucleusApp.GUI.Colors)
         NucleusApp.UserOptions = NucleusApp.DBConn.GetConfig(OrvosAdatok.PecsetSzam)

@@ -351,7 +351,7 @@ Partial Public Class NucleusMD
                             Dim ctl As Object = New GyogyszDetailCtl
                             ' The detail popup opens only when no text input is active and the
                             ' selected row has a non-empty second column.
-                            Dim s As String = IIf(CType(tV.TableControl, ListView).SelectedItems.Count > 0, CType(tV.TableControl, ListView).SelectedItems(0).SubItems(1).Text, "")
+                            Dim s As String = If(CType(tV.TableControl, ListView).SelectedItems.Count > 0, CType(tV.TableControl, ListView).SelectedItems(0).SubItems(1).Text, "")
                             If s.Length > 0 Then
                                 ctl.UpdateContent(s)
                                 ShowPopup(ctl, tV)

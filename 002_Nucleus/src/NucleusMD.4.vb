@@ -91,7 +91,9 @@ Partial Public Class NucleusMD
 		End If
 		If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
 			Dim UpdateDlg As New telroZo.Nucleus.Common.DBUpdater
-			NucleusApp.DBVersion = UpdateDlg.ShowDialog(New StreamReader(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Nucleus.MD_DBUpdateCommands.txt")))
+			Using SR As New StreamReader(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Nucleus.MD_DBUpdateCommands.txt"))
+				NucleusApp.DBVersion = UpdateDlg.ShowDialog(SR)
+			End Using
 			UpdateDlg.Dispose()
 			' An empty version from the updater dialog ends the program.
 			If NucleusApp.DBVersion = "" Then
@@ -102,7 +104,7 @@ Partial Public Class NucleusMD
 		' newer one stops it only when CompareVersions returns -1; otherwise it only warns and
 		' goes on.
 		If NucleusApp.DBVersion <> My.Resources.ExpectedDBVersion Then
-			If NucleusApp.DBVersion < My.Resources.ExpectedDBVersion Then
+			If AutoUpdate.CompareVersions(My.Resources.ExpectedDBVersion, NucleusApp.DBVersion) = -1 Then
 				MsgBox("Az adatbázis verziószáma eltér a program által elvárt adatbázis verziótól." & vbCrLf & "Valószínűleg hiba történt a legutóbbi frissítés közben." & vbCrLf & "Kérjük vegye fel a kapcsolatot a telroZo Services Kft. Ügyfélszolálatával!", vbCritical, "Adatbázis verzió eltérés")
 				NucleusApplication.JumpOut(MainMenu)
 			Else
@@ -237,7 +239,7 @@ Partial Public Class NucleusMD
 					End If
 				End If
 			Else
-				RootID = nForm?.ExtraID
+				RootID = If(nForm?.ExtraID, 0L)
 				SourceID = 0
 			End If
 		End If

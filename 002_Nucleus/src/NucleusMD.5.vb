@@ -429,12 +429,12 @@ Partial Public Class NucleusMD
                         pos1 = megj.IndexOf(":", pos1)
                         ' When at least 12 characters follow the colon, the 10 after the colon and
                         ' one space are read as a date, e.g. "Ellátva: 2021.04.09." gives
-                        ' "2021.04.09". A day count is taken only when 5 to 11 characters follow.
+                        ' "2021.04.09". A day count is taken only when 6 to 11 characters follow.
                         ' It is the first word of the next five characters, e.g. "Ellátva: 3 nap"
                         ' gives "3".
                         If pos1 > -1 AndAlso megj.Length > pos1 + 12 Then
                             ell = megj.Substring(pos1 + 2, 10)
-                        ElseIf pos1 > -1 AndAlso megj.Length > pos1 + 5 Then
+                        ElseIf pos1 > -1 AndAlso megj.Length > pos1 + 6 Then
                             nap = megj.Substring(pos1 + 2, 5).Split(" "c)(0)
                         End If
                     End If
@@ -514,6 +514,9 @@ Partial Public Class NucleusMD
                 Else
                     Failed = True
                 End If
+            Else
+                MsgBox("A törzslap arhíválása során hiba történt!", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Törzslap arhíválási hiba")
+                Exit Sub
             End If
 
             If Failed Then

@@ -243,27 +243,27 @@ Partial Public Class NucleusMD
 
     Friend Sub LazChanged(Ctl As Control)
         Ctl.BackColor = Color.White
-        ' Text must have at least 4 characters. The second check runs after the first, so
+        ' At most the first 4 characters are checked. The second check runs after the first, so
         ' above 38 red replaces yellow.
-        If IsNumeric(Ctl.Text.Substring(0, 4)) Then
-            If CLng(Ctl.Text.Substring(0, 4)) > 37 Then Ctl.BackColor = Color.Yellow
-            If CLng(Ctl.Text.Substring(0, 4)) > 38 Then Ctl.BackColor = Color.Red
+        If IsNumeric(Mid(Ctl.Text, 1, 4)) Then
+            If CLng(Mid(Ctl.Text, 1, 4)) > 37 Then Ctl.BackColor = Color.Yellow
+            If CLng(Mid(Ctl.Text, 1, 4)) > 38 Then Ctl.BackColor = Color.Red
         End If
     End Sub
     Friend Sub VernyomasChanged(Ctl As Control)
         Ctl.BackColor = Color.White
-        ' Expects "SSS/DDD" text of at least 7 characters. And evaluates both Substring calls,
-        ' so shorter text throws even if the first part is not numeric. Yellow when systolic >
+        ' Expects "SSS/DDD" text; up to 3 characters are read after the separator, and text
+        ' without both numeric parts stays white. Yellow when systolic >
         ' 140 or diastolic > 90; the separator character is not checked.
-        If IsNumeric(Ctl.Text.Substring(0, 3)) And IsNumeric(Ctl.Text.Substring(4, 3)) Then
-            If CLng(Ctl.Text.Substring(0, 3)) > 140 Or CLng(Ctl.Text.Substring(4, 3)) > 90 Then Ctl.BackColor = Color.Yellow
+        If IsNumeric(Mid(Ctl.Text, 1, 3)) And IsNumeric(Mid(Ctl.Text, 5, 3)) Then
+            If CLng(Mid(Ctl.Text, 1, 3)) > 140 Or CLng(Mid(Ctl.Text, 5, 3)) > 90 Then Ctl.BackColor = Color.Yellow
         End If
     End Sub
     Friend Sub PulzusChanged(Ctl As Control)
         Ctl.BackColor = Color.White
-        If IsNumeric(Ctl.Text.Substring(0, 3)) Then
+        If IsNumeric(Mid(Ctl.Text, 1, 3)) Then
             ' Red outside 60..90; 60 and 90 themselves stay white.
-            If CLng(Ctl.Text.Substring(0, 3)) < 60 Or CLng(Ctl.Text.Substring(0, 3)) > 90 Then Ctl.BackColor = Color.Red
+            If CLng(Mid(Ctl.Text, 1, 3)) < 60 Or CLng(Mid(Ctl.Text, 1, 3)) > 90 Then Ctl.BackColor = Color.Red
         End If
     End Sub
 

@@ -281,7 +281,7 @@ Partial Public Class NucleusMD
                                 End If
                             End If
                         End If
-                        If (dokTitle = "SZURES1") Then
+                        If (dokTitle = "SZURES1") AndAlso nForm IsNot Nothing Then
                             nForm.Content = New VizsgalatiLap(RecID, RootID)
                             dPanel = nForm.FindPanel("SZURNAPLO")
                             If dPanel IsNot Nothing Then
@@ -310,7 +310,7 @@ Partial Public Class NucleusMD
                             End If
                         End If
 
-                        If dokTitle = "Nővérnapló" Then
+                        If dokTitle = "Nővérnapló" AndAlso nForm IsNot Nothing Then
                             nForm.Content = New ApolasiLap(RecID, RootID)
                             nForm.ExtraID = RootID
                             dPanel = nForm.FindPanel("NOVERNAPLO")

@@ -376,7 +376,7 @@ Partial Public Class NucleusMD
     If Not r Is Nothing Then
       Dim formname = "FormData"
       Dim reckey = "Tovabbkuldes"
-      Dim tovdata As New DataXml($"<Record BNO=""{bno}"" BNO_NEV=""{bnonev}"" NNK6=""{oth}"" NNK9=""{egyseg}"" />")
+      Dim tovdata As New DataXml($"<Record BNO=""{System.Security.SecurityElement.Escape(bno)}"" BNO_NEV=""{System.Security.SecurityElement.Escape(bnonev)}"" NNK6=""{System.Security.SecurityElement.Escape(oth)}"" NNK9=""{System.Security.SecurityElement.Escape(egyseg)}"" />")
 
       ' r(3) is the existing form data record. 0 means none exists, so one is added and linked to
       ' the document; otherwise it is overwritten.

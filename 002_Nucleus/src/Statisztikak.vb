@@ -90,7 +90,7 @@ Public Class Statisztikak
 
             For Each R As DataRow In DBData.Rows
                 DBDataFormatted = XmlFunctions.GetXMLAttributesFormatted(CStr(R(0)), "Record", "{0} ({1})", "ELL_TIP", "ELL_OK")
-                Dim O = DBDataAgregated.Select("Ellatas = '" & DBDataFormatted & "'")
+                Dim O = DBDataAgregated.Select("Ellatas = '" & Replace(CStr(DBDataFormatted), "'", "''") & "'")
                 If O.Length = 0 Then
                     DBDataAgregated.Rows.Add(DBDataFormatted, 1)
                 Else
@@ -138,7 +138,7 @@ Public Class Statisztikak
                 DBDataFormatted = XmlFunctions.GetXMLAttributesFormatted(CStr(R(0)), "Record", "{0} ({1})", "ELL_TIP", "ELL_OK")
                 DBDataEredmenyFormatted = XmlFunctions.GetXMLAttribute(CStr(R(1)), "Record", "ALK_VEL")
 
-                Dim O = DBDataAgregated.Select($"Ellatas='{DBDataFormatted}' AND Eredmeny='{DBDataEredmenyFormatted}'")
+                Dim O = DBDataAgregated.Select($"Ellatas='{Replace(CStr(DBDataFormatted), "'", "''")}' AND Eredmeny='{Replace(CStr(DBDataEredmenyFormatted), "'", "''")}'")
                 If O.Length = 0 Then
                     DBDataAgregated.Rows.Add(DBDataFormatted, DBDataEredmenyFormatted, 1)
                 Else
@@ -156,7 +156,7 @@ Public Class Statisztikak
                 DBDataFormatted = R(0)
                 DBDataEredmenyFormatted = XmlFunctions.GetXMLAttribute(CStr(R(1)), "Record", "ALKVEL")
 
-                Dim O = DBDataAgregated.Select($"Ellatas='{DBDataFormatted}' AND Eredmeny='{DBDataEredmenyFormatted}'")
+                Dim O = DBDataAgregated.Select($"Ellatas='{Replace(DBDataFormatted.ToString, "'", "''")}' AND Eredmeny='{Replace(CStr(DBDataEredmenyFormatted), "'", "''")}'")
                 If O.Length = 0 Then
                     DBDataAgregated.Rows.Add(DBDataFormatted, DBDataEredmenyFormatted, 1)
                 Else
@@ -231,7 +231,7 @@ Public Class Statisztikak
                         End If
 
                         If ValueIsOK Then
-                            Dim O = DBDataAgregated.Select($"Foglbet='{DataRow(2)}'")
+                            Dim O = DBDataAgregated.Select($"Foglbet='{Replace(DataRow(2).ToString, "'", "''")}'")
                             If O.Length = 0 Then
                                 DBDataAgregated.Rows.Add(DataRow(2), 1)
                             Else
@@ -298,14 +298,14 @@ Public Class Statisztikak
                 End If
 
                 Dim GondozasKezdete As Date
-                If ValueIsOK AndAlso Date.TryParse(GondozasDatumai(1), GondozasKezdete) Then
+                If ValueIsOK AndAlso GondozasDatumai.Length > 1 AndAlso Date.TryParse(GondozasDatumai(1), GondozasKezdete) Then
                     If GondozasKezdete <= Kezdet Then
                         ValueIsOK = False
                     End If
                 End If
 
                 If ValueIsOK Then
-                    Dim O = DBDataAgregated.Select($"Gondozas = '{GondozasDatumai(0)}'")
+                    Dim O = DBDataAgregated.Select($"Gondozas = '{Replace(GondozasDatumai(0), "'", "''")}'")
                     If O.Length = 0 Then
                         DBDataAgregated.Rows.Add(GondozasDatumai(0), 1)
                     Else
@@ -617,7 +617,7 @@ Public Class Statisztikak
                 Dim Letszam As Object = R(1)
 
                 Select Case True
-                    Case (Letszam > 250) OrElse Meret = "4"
+                    Case (Letszam >= 250) OrElse Meret = "4"
                         I4 += 1
                         J4 += Letszam
                     Case (Letszam > 49) OrElse Meret = "3"
@@ -695,7 +695,7 @@ Public Class Statisztikak
                         Dim O = $"{OltasDatum}.{R(2)}"
                         If OltasDatum.Length > 0 AndAlso Not OltasHash.Contains(O) Then
                             OltasHash.Add(O)
-                            Dim DataRow1 = DBDataAgregated.Select($"Oltas='{OltasDatum}'")
+                            Dim DataRow1 = DBDataAgregated.Select($"Oltas='{Replace(CStr(OltasDatum), "'", "''")}'")
                             If DataRow1.Length = 0 Then
                                 DBDataAgregated.Rows.Add(OltasDatum, 1)
                             Else
@@ -788,7 +788,7 @@ Public Class Statisztikak
                         End If
 
                         If ValueIsOK Then
-                            Dim O = DBDataAgregated.Select($"Exp='{DataRow(3)}: {DataRow(4)}'")
+                            Dim O = DBDataAgregated.Select($"Exp='{Replace(DataRow(3).ToString, "'", "''")}: {Replace(DataRow(4).ToString, "'", "''")}'")
                             If O.Length = 0 Then
                                 'The same CODE: NAME doesn't exist. Add a new row
                                 DBDataAgregated.Rows.Add($"{DataRow(3)}: {DataRow(4)}", IIf(NoiDolgozo, 0, 1), IIf(NoiDolgozo, 1, 0), 1)
@@ -868,7 +868,7 @@ Public Class Statisztikak
                                 MutatoszamMezo = CStr(DataRow(3))
                             End If
 
-                            Dim O = DBDataAgregated.Select($"Szures='{MutatoszamMezo}'")
+                            Dim O = DBDataAgregated.Select($"Szures='{Replace(MutatoszamMezo, "'", "''")}'")
                             If O.Length = 0 Then
                                 'The same Class/Code/Name doesn't exist. Add a new row
                                 DBDataAgregated.Rows.Add(MutatoszamMezo, 1)

@@ -252,7 +252,7 @@ Public Class StatisztikakMD
 
         ' A prescription counts if it was printed in the range or has an RS event in the range.
         ' The end bound is 23:59 of the last day.
-        Dim DT As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT Type,COUNT(ID) FROM Receptek R LEFT JOIN EETD E ON R.ID=E.REF AND E.ETY='RS' WHERE R.Printed BETWEEN '{0} 00:00' AND '{1} 23:59' OR E.DTM BETWEEN '{2} 00:00' AND '{3} 23:59' GROUP BY Type", V1, V2, V1, V2))
+        Dim DT As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT Type,COUNT(ID) FROM Receptek WHERE Printed BETWEEN '{0} 00:00' AND '{1} 23:59' OR ID IN (SELECT REF FROM EETD WHERE ETY='RS' AND DTM BETWEEN '{2} 00:00' AND '{3} 23:59') GROUP BY Type", V1, V2, V1, V2))
 
         If Not DT Is Nothing Then
             Dim aCnt As Integer = 0
@@ -297,11 +297,12 @@ Public Class StatisztikakMD
         Dim datumList As New List(Of String)
         ' Entries are split on commas, stripped of spaces and quotes, kept only if all digits,
         ' then re-quoted. For example, " '123', 4a5 ,678" gives '123','678'. If nothing qualifies,
-        ' the IN list is empty.
+        ' the IN list holds only NULL, which matches no row.
         For Each datum As String In DATUMOK.Text.Split(","c)
             Dim tisztaDatum As String = datum.Trim().Trim("'"c).Trim()
             If tisztaDatum.Length > 0 AndAlso tisztaDatum.All(Function(ch) Char.IsDigit(ch)) Then datumList.Add("'" & tisztaDatum & "'")
         Next
+        If datumList.Count = 0 Then datumList.Add("NULL")
 
         Dim DT As DataTable = NucleusApp.DBConn.RunSqlToTable(String.Format("SELECT XML FROM Data WHERE Root in (SELECT RecordID FROM Kartonok where DateOpen in ({0}) AND Type='SZURES1') AND RecordType='SUMMARY'", String.Join(",", datumList)))
 

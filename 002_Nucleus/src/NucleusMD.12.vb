@@ -12,8 +12,8 @@ Partial Public Class NucleusMD
     ''' <summary>
     ''' Saves the form: first the root panel, then the other panels in parent-before-child order. It
     ''' then registers the card in Kartonok and, for a new patient, closes the form and opens the
-    ''' follow-up form picked by _CallerID. When serial numbers are generated, the panel saves and
-    ''' the new-patient steps are skipped.
+    ''' follow-up form picked by _CallerID. When a serial number cannot be generated, the save
+    ''' stops and nothing is saved.
     ''' </summary>
     Private Sub SaveForm(ByVal oForm As nedForm, ByVal ToDateTime As String, ByVal SkipSerieGeneration As Boolean)
         Dim SerieGenerated As Boolean = False
@@ -81,6 +81,7 @@ Partial Public Class NucleusMD
 
         If Not SkipSerieGeneration Then
             If oPanel.RecordID = 0 Then SerieGenerated = GenerateSerieNums(oForm, oPanel)
+            If SerieGenerated Then Return
         End If
         oForm.Content?.RootPanelChanged(False)
         If Not SerieGenerated Then

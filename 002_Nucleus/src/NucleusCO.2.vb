@@ -290,7 +290,7 @@ Partial Public Class NucleusCO
                         If TypeOf tblv.ActiveControl IsNot nedTextInput Then
                             ' Declared As Object, so UpdateContent is resolved at run time.
                             Dim gdc As Object = New GyogyszDetailCtl
-                            Dim id As String = IIf(DirectCast(CType(sender, nedTableView).TableControl, ListView).SelectedItems.Count > 0, DirectCast(CType(sender, nedTableView).TableControl, ListView).SelectedItems(0).SubItems(1).Text, "")
+                            Dim id As String = If(DirectCast(CType(sender, nedTableView).TableControl, ListView).SelectedItems.Count > 0, DirectCast(CType(sender, nedTableView).TableControl, ListView).SelectedItems(0).SubItems(1).Text, "")
                             ' An empty ID means no row is selected, so no popup is shown.
                             If id.Length > 0 Then
                                 gdc.UpdateContent(id)

@@ -1079,11 +1079,9 @@ Partial Public Class NucleusMD
               Dim rtips As New List(Of String) From {"Vizsgálati lap"}
 
               ' Lementett fájl esetén el kell távolításra kerülnie
-              If nevent.Message = "SaveReport" Then
-                ' SaveReport removes the previously archived copy before archiving again, while
-                ' SaveReportCopy keeps it.
-                If doc.RecordID > 0 Then Call NucleusApp.DokDelete(Nothing, doc.RecordID)
-              End If
+              ' SaveReport removes the previously archived copy, but only after the new file has
+              ' been archived, while SaveReportCopy keeps it.
+              Dim oldID As Long = doc.RecordID
 
               If doc.DocumentTitle = "" Then
                 ' Ha nincs tartalmi beállítás akkor itt az alapértelmezett
@@ -1092,6 +1090,7 @@ Partial Public Class NucleusMD
               ' nevent.Source is the path of the written file.
               doc.RecordID = NucleusApp.AddFileToArchive(doc.RootID, doc.ParentID, nevent.Source, doc.DocumentType, doc.DocumentTitle, Date.Today.ToString("yyyy.MM.dd"), 0)
               If doc.RecordID > 0 Then
+                If nevent.Message = "SaveReport" AndAlso oldID > 0 Then NucleusApp.DokDelete(Nothing, oldID)
                 ' The file is deleted only after the archive returned a positive ID. Any other
                 ' result leaves RecordID at 0.
                 System.IO.File.Delete(nevent.Source)

@@ -105,7 +105,7 @@ Partial Public Class NucleusGP
                         If TypeOf ctl.ActiveControl Is nedTextInput Then Exit Sub
 
                         Dim pct As New GyogyszDetailCtl
-                        Dim mak As String = CStr(IIf(ctl.TableControl.SelectedItems.Count > 0, ctl.TableControl.SelectedItems(0).SubItems(1).Text, ""))
+                        Dim mak As String = If(ctl.TableControl.SelectedItems.Count > 0, ctl.TableControl.SelectedItems(0).SubItems(1).Text, "")
                         ' The popup is shown only when column 1 of the selected row holds a
                         ' non-empty code.
                         If mak.Length > 0 Then

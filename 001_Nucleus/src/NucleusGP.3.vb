@@ -1204,14 +1204,13 @@ Partial Public Class NucleusGP
                 Case "SaveReport", "SaveReportCopy"
                     With CType(sender, Common.RTFDocument)
                         Dim template As New List(Of String) From {"Egyéb dokumentum"}
-                        ' SaveReport replaces the archived entry by deleting the old one first,
-                        ' while SaveReportCopy always adds a new entry.
-                        If Arg.Message = "SaveReport" AndAlso .RecordID > 0 Then
-                            NucleusApp.DokDelete(Nothing, .RecordID)
-                        End If
+                        ' SaveReport replaces the archived entry by deleting the old one only
+                        ' after the new one is archived, while SaveReportCopy always adds a new entry.
+                        Dim oldID As Long = .RecordID
                         .SetDocProperties(template, "Egyéb dokumentum", .Title)
                         .RecordID = NucleusApp.AddFileToArchive(.RootID, .ParentID, Arg.Source, .DocumentType, .DocumentTitle, Today.ToString("yyyy.MM.dd"), 0)
                         If .RecordID > 0 Then
+                            If Arg.Message = "SaveReport" AndAlso oldID > 0 Then NucleusApp.DokDelete(Nothing, oldID)
                             ' The source file is deleted only after the archive returns a positive
                             ' ID. If archiving fails, the file is kept and RecordID goes back to
                             ' 0.

@@ -522,15 +522,14 @@ Partial Public Class NucleusUGY
                     Case "SaveReport", "SaveReportCopy"
                         Dim rd As RTFDocument = CType(sender, RTFDocument)
                         Dim tod As New List(Of String) From {"Vizsgálati lap"}
-                        ' SaveReport removes the previously archived record before adding the new
-                        ' one, so the archive keeps one version. SaveReportCopy skips the delete
+                        ' SaveReport removes the previously archived record once the new one is
+                        ' archived, so the archive keeps one version. SaveReportCopy skips the delete
                         ' and adds another record.
-                        If ea.Message = "SaveReport" AndAlso rd.RecordID > 0 Then
-                            NucleusApp.DokDelete(Nothing, rd.RecordID)
-                        End If
+                        Dim oldID As Long = rd.RecordID
                         rd.SetDocProperties(tod, "Vizsgálati lap", "Szakorvosi vizsgálati lelet")
                         rd.RecordID = NucleusApp.AddFileToArchive(rd.RootID, rd.ParentID, ea.Source, rd.DocumentType, rd.DocumentTitle, Today.ToString("yyyy.MM.dd"), 0)
                         If rd.RecordID > 0 Then
+                            If ea.Message = "SaveReport" AndAlso oldID > 0 Then NucleusApp.DokDelete(Nothing, oldID)
                             ' The source file is deleted only after archiving returned a positive
                             ' record ID. On failure the file stays on disk and RecordID is set to
                             ' 0.

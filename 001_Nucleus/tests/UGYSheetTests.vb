@@ -143,6 +143,11 @@ Public Class UGYSheetTests
         Assert.Equal(Drawing.Color.White, v.GetControl("LAZ").BackColor)
         v.SetControlValue("LAZ", "39,4")
         Assert.Equal(Drawing.Color.Red, v.GetControl("LAZ").BackColor)
+        ' Typed key by key, each partial value is checked too; the last one gives the colour.
+        For Each typed In {"PULZUS|7", "PULZUS|72", "VERNYOMAS|1", "VERNYOMAS|120/80", "LAZ|3"}
+            v.SetControlValue(typed.Split("|"c)(0), typed.Split("|"c)(1))
+        Next
+        Assert.Equal({Drawing.Color.White, Drawing.Color.White, Drawing.Color.White}, {"PULZUS", "VERNYOMAS", "LAZ"}.Select(Function(c) v.GetControl(c).BackColor))
         ' A double click on a medical aid shows its data from the drug database.
         App.DBConn.RunSqlCmd("INSERT INTO GYOGYSZ (OEP_TTT, OEP_NEV) VALUES ('100000001', 'JÁRÓKERET ALUMÍNIUM')")
         Dim gyse = CType(f.FindPanel("GYSE").GetControl("GYSELIST"), Controls.nedTableView).TableControl

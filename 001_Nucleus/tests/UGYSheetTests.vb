@@ -82,6 +82,14 @@ Public Class UGYSheetTests
                        End Sub)
         Press(visit, "_KORMEGJ")
         Assert.Equal(2, visits)
+
+        ' A sheet of a patient without a TAJ number, opened again and saved again, stays the patient's.
+        visit.Dispose()
+        Press(NewSheet(ugy, "", "Névtelen", "Nándor", "1970.03.03"), "BtnSave")
+        ugy.CallBack(Nothing, New nedEventArgs(EventTypes.EditValue, App.DBConn.RunScalarQry("SELECT RecordID FROM Kartonok WHERE ExtraID<0")))
+        Dim noTaj = Application.OpenForms.OfType(Of nedForm)().Last()
+        Press(noTaj, "BtnSave")
+        Assert.Equal(-noTaj.FindPanel("SZEMADATOK").RecordID, CLng(App.DBConn.RunScalarQry("SELECT ExtraID FROM Kartonok WHERE ExtraID<0")))
     End Sub
 
     <Fact>

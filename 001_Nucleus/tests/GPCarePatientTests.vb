@@ -18,6 +18,10 @@ Public Class GPCarePatientTests
         Assert.Equal("Minta", card.GetControlValue("SZEMADAT", "CSALADI_NEV"))
         Assert.Equal("1011", card.GetControlValue("ALL_CIM", "IR_SZAM"))
         card.Close()
+        ' Without a TAJ number the patient is registered too: the card row is written with no opening date.
+        Dim noTaj = NewPatient(gp, "Teszt", "Tamás", "1960.02.02", "1 - Férfi", "")
+        Assert.Equal("00000000", App.DBConn.RunScalarQry($"SELECT DateOpen FROM Kartonok WHERE Root={CType(noTaj.Content, Torzskarton).Root}"))
+        noTaj.Close()
     End Sub
 
     <Fact>

@@ -112,6 +112,13 @@ Public Class GPCareWindowsTests
         Assert.True(ownGroups)                                        ' the settings open the practice's own groups, none yet
         Assert.Contains(Dialogs.Messages, Function(m) m.Contains("A beírt BNO kód hibás!"))
         Assert.Matches("Emlődaganat \(C50\)\s+0\s+1\s+1\s", docs(7))     ' men, women, together
+        ' Visits on the Saturday and the Sunday of a week (2020's 10th: March 7 and 8) both count on its weekend row.
+        Dim visits = App.DBConn.RunSqlToList("SELECT RecordID FROM Kartonok WHERE Type='VizsgalatiLap' ORDER BY RecordID")
+        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET DateOpen='20200307' WHERE RecordID={visits(0)}")
+        App.DBConn.RunSqlCmd($"UPDATE Kartonok SET DateOpen='20200308' WHERE RecordID={visits(1)}")
+        Dialogs.Answer(Sub(f) Later(f, Sub() report(f, "RB_InfluHeti", {"INFL_EV", "2020", "INFL_HET", "10"}), Sub() f.Close()))
+        Click(gp.MainMenu, "Btn0104")
+        Assert.Matches("Hétvége:\s+2\s+2\s+1\s", docs(8))
     End Sub
 
     <Fact>

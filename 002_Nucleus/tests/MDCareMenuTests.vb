@@ -86,7 +86,7 @@ Public Class MDCareMenuTests
                                                 f.Close()
                                             End Sub)
                              Click(md.MainMenu, "Btn0104")
-                             Dim doc = App.FormMgr.Forms.OfType(Of RTFDocument).Last()
+                             Dim doc = Application.OpenForms.OfType(Of RTFDocument).Last()   ' the prescriptions' report is shown outside the form manager
                              Assert.StartsWith(title, doc.Text)
                              Return Box(doc).Lines.Select(Function(l) String.Join(" ", l.Split({ControlChars.Tab, " "c}, StringSplitOptions.RemoveEmptyEntries))).ToList()
                          End Function
@@ -97,6 +97,12 @@ Public Class MDCareMenuTests
             lines = report("RB_SzurStat", "Szűrés statisztika")
             Assert.Contains("E6690 Obésité, sans précision 1", lines)
             Assert.Contains("Összes elvégzett szűrések száma: 1", lines)
+            ' One acute prescription sent to EESZT twice today (two RS events) counts once.
+            Dim rx = App.DBConn.DBClient.RunSqlCmdID("INSERT INTO Receptek (RecordID, Root, Parent, Type, Status) VALUES (0, @R, 0, 'T', 1)", "@R", root)
+            For i = 1 To 2
+                App.DBConn.DBClient.RunSqlCmdID("INSERT INTO EETD (ETY, REF, DTM, STA) VALUES ('RS', @R, @D, 1)", "@R", rx, "@D", Now)
+            Next
+            Assert.Contains("Összesen: 1", report("RB_Receptek", "Kiállított receptek"))
         Finally
             CloseAll(md.MainMenu)
         End Try

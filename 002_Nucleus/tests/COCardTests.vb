@@ -199,6 +199,14 @@ Public Class COCardTests
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)
+        ' A fit opinion without a next exam date prints its exam sheet with the date left empty.
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
+        alk.SetControlValue("ALK_VELEMENY", "NEXTDATE", "")
+        App.GlobalOptions.PrintAlkVizsg = True
+        Dialogs.Answer(Sub(d) Press(d, "OPT1"))
+        Press(alk, "BtnPrint")
+        App.GlobalOptions.PrintAlkVizsg = False
+        Assert.Contains("Következő vizsgálat: .", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         alk.Close()
     End Sub
 

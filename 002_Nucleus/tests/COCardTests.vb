@@ -237,6 +237,25 @@ Public Class COCardTests
         Assert.Contains("Tűz- és robbanásveszéllyel járó munka", xml)
         Assert.Contains("Benzol", chemical)
         Assert.Contains("Hepatitis B vírus", xml)
+        ' Hepatitis C ticked in place of B (same first five letters) is the one ticked when the survey is reopened.
+        Dim ticked As String() = Nothing
+        For Each tick In {"Hepatitis C vírus", ""}
+            master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+            Dialogs.Answer(Sub(f)
+                               Dim bio = CType(f.Controls.Find("CLB_BIOLOGIAI", True).Single(), CheckedListBox)
+                               ticked = bio.CheckedItems.Cast(Of String).ToArray()
+                               If tick <> "" Then
+                                   bio.SetItemChecked(bio.Items.IndexOf("Hepatitis B vírus"), False)
+                                   bio.SetItemChecked(bio.Items.IndexOf(tick), True)
+                                   Press(f, "B_OK")
+                               End If
+                               f.Close()
+                           End Sub)
+            Press(master, "_EXPFELM")
+            Press(master, "BtnSave")
+            master.Close()
+        Next
+        Assert.Equal({"Hepatitis C vírus"}, ticked)
     End Sub
 
     <Fact>

@@ -407,6 +407,9 @@ Public Class COCard2Tests
         Verify(panel, "BNO", "M5450")
         Assert.Equal("Lombalgie basse", panel.GetControlValue("BNO_NEV"))
         Assert.Contains("Diagnózis: M5450 - Lombalgie basse", Box(beu).Text)
+        panel.GetControl("BNO").Text = "M5450 - Lombalgie basse"      ' picked from the list as "code - name", the box not yet left
+        Assert.Equal({"M5450", "M5450 - Lombalgie basse"}, {panel.GetControlValue("BNO"), beu.GetTextField("DIAG")})
+        Assert.DoesNotContain("basse - ", Box(beu).Text)
         ' The doctor's referral template, chosen from the document's template menu, is filled for the patient.
         PickMenu(beu, "Sablonok", "Kardiológia")
         Assert.Contains("Kérem Kiss Éva kardiológiai kivizsgálását.", Box(beu).Text)

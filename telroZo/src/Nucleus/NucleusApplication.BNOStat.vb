@@ -18,7 +18,7 @@ Namespace telroZo.Nucleus
         ''' the chronic diseases (DIAG, DGT 'K') falls in the group's range. The range takes in
         ''' every code that starts with a code from KEZD_BNO to VEG_BNO (E10-E14 holds E1490); a
         ''' group without VEG_BNO holds the codes starting with KEZD_BNO. Age in whole years
-        ''' today, counted in months like the practice headcount; sex from SzemAdatok NEM ("1"
+        ''' completed today, like the practice headcount; sex from SzemAdatok NEM ("1"
         ''' man, anything else woman). Nothing without a database.
         ''' </summary>
         ''' <param name="version">The table: 0 the practice's own list, 1 and 2 the KSH lists for
@@ -66,7 +66,8 @@ Namespace telroZo.Nucleus
                     If Not counted.Add(CLng(d(0))) Then Continue For
                     Dim born As Date
                     If Not TryParseDate(XmlAttr(AsString(d(1)), "SZUL_IDO"), born) Then Continue For
-                    Dim age = CInt(DateDiff(DateInterval.Month, born, Today) \ 12)
+                    Dim age = Today.Year - born.Year
+                    If Today < born.AddYears(age) Then age -= 1
                     Dim row = If(XmlAttr(AsString(d(1)), "NEM").StartsWith("1"), rowF, rowN)
                     ' The band index of the headcount table: 0-3 children, 5-11 adults.
                     Dim idx = GetKorcsopIdx(age, 1)

@@ -199,6 +199,14 @@ Public Class COCardTests
         Assert.Contains("NEM ALKALMAS", opinion)
         Assert.Contains("Szédülés", opinion, StringComparison.Ordinal)
         Assert.Contains("Gyár Kft.", opinion)
+        ' A fit opinion without a next exam date prints its exam sheet with the date left empty.
+        alk.SetControlValue("ALK_VELEMENY", "ALK_VEL", "ALKALMAS")
+        alk.SetControlValue("ALK_VELEMENY", "NEXTDATE", "")
+        App.GlobalOptions.PrintAlkVizsg = True
+        Dialogs.Answer(Sub(d) Press(d, "OPT1"))
+        Press(alk, "BtnPrint")
+        App.GlobalOptions.PrintAlkVizsg = False
+        Assert.Contains("Következő vizsgálat: .", Box(Application.OpenForms.OfType(Of RTFDocument).Last()).Text)
         alk.Close()
     End Sub
 
@@ -229,6 +237,25 @@ Public Class COCardTests
         Assert.Contains("Tűz- és robbanásveszéllyel járó munka", xml)
         Assert.Contains("Benzol", chemical)
         Assert.Contains("Hepatitis B vírus", xml)
+        ' Hepatitis C ticked in place of B (same first five letters) is the one ticked when the survey is reopened.
+        Dim ticked As String() = Nothing
+        For Each tick In {"Hepatitis C vírus", ""}
+            master = COData.OpenFor(co, "Btn02", "Kiss", "Törzskarton")
+            Dialogs.Answer(Sub(f)
+                               Dim bio = CType(f.Controls.Find("CLB_BIOLOGIAI", True).Single(), CheckedListBox)
+                               ticked = bio.CheckedItems.Cast(Of String).ToArray()
+                               If tick <> "" Then
+                                   bio.SetItemChecked(bio.Items.IndexOf("Hepatitis B vírus"), False)
+                                   bio.SetItemChecked(bio.Items.IndexOf(tick), True)
+                                   Press(f, "B_OK")
+                               End If
+                               f.Close()
+                           End Sub)
+            Press(master, "_EXPFELM")
+            Press(master, "BtnSave")
+            master.Close()
+        Next
+        Assert.Equal({"Hepatitis C vírus"}, ticked)
     End Sub
 
     <Fact>

@@ -28,8 +28,8 @@ Partial Public Class NucleusMD
             Dim sTAJSzam As String = oForm.GetControlValue("SZEMADAT", "TAJSZAM")
             ' A TAJ row for this number blocks the new card. Single quotes are doubled to keep the
             ' SQL literal intact.
-            Dim issues = NucleusApp.DBConn.RunScalarQry($"SELECT ROOT FROM TAJ WHERE TAJ='{sTAJSzam?.Replace("'", "''")}'")
-            If issues IsNot Nothing Then
+            Dim oRoot = NucleusApp.DBConn.RunScalarQry($"SELECT ROOT FROM TAJ WHERE TAJ='{sTAJSzam?.Replace("'", "''")}'")
+            If oRoot IsNot Nothing Then
                 MsgBox("A megadott TAJ szám aktívan szerepel az adatbázisban! Az új karton elmentése nem lehetséges!", MsgBoxStyle.Exclamation, "Új beteg")
                 Return
             End If

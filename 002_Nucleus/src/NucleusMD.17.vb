@@ -234,22 +234,22 @@ Partial Public Class NucleusMD
     End If
     ' Only an 11-character TAJ is processed. Other lengths are ignored without a message.
     If Len(TempTAJ) = 11 Then
-      Dim Brd As DataModel.Person = DataModel.Person.GetPerson(DataModel.Person.GetID(TempTAJ), True)
+      Dim oRec As DataModel.Person = DataModel.Person.GetPerson(DataModel.Person.GetID(TempTAJ), True)
       'ha van találat......
-      If Brd IsNot Nothing AndAlso Brd.Nev <> "" Then
+      If oRec IsNot Nothing AndAlso oRec.Nev <> "" Then
         ' Every control other than ANYA_TAJ fills the father's fields.
         If Ctl.Name = "ANYA_TAJ" Then
-          oPanel.SetControlValue("ANYA_TAJ", Brd.TAJ)
-          oPanel.SetControlValue("ANYA_NEVE", Brd.Nev)
-          oPanel.SetControlValue("ANYA_LAKCIM", Brd.Lakcim)
-          oPanel.SetControlValue("ANYA_FOGL", Brd.Foglalkozas)
-          oPanel.SetControlValue("ANYA_SZULIDO", Brd.SzulIdo)
+          oPanel.SetControlValue("ANYA_TAJ", oRec.TAJ)
+          oPanel.SetControlValue("ANYA_NEVE", oRec.Nev)
+          oPanel.SetControlValue("ANYA_LAKCIM", oRec.Lakcim)
+          oPanel.SetControlValue("ANYA_FOGL", oRec.Foglalkozas)
+          oPanel.SetControlValue("ANYA_SZULIDO", oRec.SzulIdo)
         Else
-          oPanel.SetControlValue("APA_TAJ", Brd.TAJ)
-          oPanel.SetControlValue("APA_NEVE", Brd.Nev)
-          oPanel.SetControlValue("APA_LAKCIM", Brd.Lakcim)
-          oPanel.SetControlValue("APA_FOGL", Brd.Foglalkozas)
-          oPanel.SetControlValue("APA_SZULIDO", Brd.SzulIdo)
+          oPanel.SetControlValue("APA_TAJ", oRec.TAJ)
+          oPanel.SetControlValue("APA_NEVE", oRec.Nev)
+          oPanel.SetControlValue("APA_LAKCIM", oRec.Lakcim)
+          oPanel.SetControlValue("APA_FOGL", oRec.Foglalkozas)
+          oPanel.SetControlValue("APA_SZULIDO", oRec.SzulIdo)
         End If
       Else
         ' When no person with a name is found, the TAJ check runs instead of filling the fields.
@@ -267,10 +267,10 @@ Partial Public Class NucleusMD
     ' first.
     Dim cal As New PraxisCalendar(If(NucleusApp.UseACLs, OrvosAdatok.PecsetSzam, Nothing))
     Dim cc As New CalendarCtl(cal, 10)
-    Dim juhu As Date = Today
+    Dim dt As Date = Today
     ' Falls back to today when VISSZA_DATUM holds no valid date.
-    If IsDate(tPanel.GetControlValue("VISSZA_DATUM")) Then juhu = CDate(tPanel.GetControlValue("VISSZA_DATUM"))
-    cc.SetDate(juhu)
+    If IsDate(tPanel.GetControlValue("VISSZA_DATUM")) Then dt = CDate(tPanel.GetControlValue("VISSZA_DATUM"))
+    cc.SetDate(dt)
     cc.UpdateEventsList()
     cc.TargetCtr = tPanel.GetControl("VISSZA_DATUM", False)
     NucleusApplication.ShowPopup(cc, tCtl)
@@ -373,7 +373,7 @@ Partial Public Class NucleusMD
 
     ' The row within table 3 that the next section is written to. Each filled section moves it on.
     Dim tRow As Integer = 2 ' dinamikus!!!
-    Dim mqIdx = 0
+    Dim Appended = 0
 
     ' An unloaded document is disposed before it is registered with FormMgr or shown.
     If Not mrtf.Loaded Then
@@ -405,30 +405,30 @@ Partial Public Class NucleusMD
     mrtf.AddCellText(2, 4, 2, tForm.GetControlValue("SZURNAPLO", "SZURDAT") & " " & tForm.GetControlValue("SZURNAPLO", "SZURTIME"))
     mrtf.AddCellText(2, 4, 4, tForm.GetControlValue("SZURNAPLO", "SZURESSORSZAM"))
 
-    Dim fmgPanel As nedFormPanel = tForm.FindPanel("CT")
-    If fmgPanel IsNot Nothing Then
-      Dim ft As nedFormattedTextBox = fmgPanel.GetControl("CTLELET", False)
+    Dim ctPanel As nedFormPanel = tForm.FindPanel("CT")
+    If ctPanel IsNot Nothing Then
+      Dim ft As nedFormattedTextBox = ctPanel.GetControl("CTLELET", False)
       If Not ft.IsEmpty Then
         mrtf.FormatCellText(3, tRow, 1, telroZo.Nucleus.Common.RTFDocument.FontStyle.bold)
         mrtf.AddCellText(3, tRow, 1, "CT vizsgálat:" & vbCrLf)
         mrtf.AddCellText(3, tRow, 1, ft.Rtf, True, False)
         tRow += 1
       End If
-      If Not CType(fmgPanel.GetControl("CTDIAG", False), nedListView).IsEmpty Then
+      If Not CType(ctPanel.GetControl("CTDIAG", False), nedListView).IsEmpty Then
         mrtf.AddCellText(3, tRow, 1, "Diagnózis:" & vbCrLf)
-        mrtf.AddCellText(3, tRow, 1, fmgPanel.GetListViewContentFormatted("CTDIAG", "{0} - {1}", vbCrLf), False, False)
-        ' The diagnosis and the reporter share one row. mqIdx records that the row received text.
-        mqIdx = 1
+        mrtf.AddCellText(3, tRow, 1, ctPanel.GetListViewContentFormatted("CTDIAG", "{0} - {1}", vbCrLf), False, False)
+        ' The diagnosis and the reporter share one row. Appended records that the row received text.
+        Appended = 1
       End If
-      Dim tempString As String = fmgPanel.GetControlValue("LELETEZO")
+      Dim tempString As String = ctPanel.GetControlValue("LELETEZO")
       If Not String.IsNullOrEmpty(tempString) Then
         ' A blank line separates the reporter from the diagnosis when both are present.
-        mrtf.AddCellText(3, tRow, 1, IIf(mqIdx = 1, vbCrLf, "") & "Leletezte: " & tempString & vbCrLf, False, False)
-        mqIdx = 1
+        mrtf.AddCellText(3, tRow, 1, IIf(Appended = 1, vbCrLf, "") & "Leletezte: " & tempString & vbCrLf, False, False)
+        Appended = 1
       End If
       ' Advances one row only if the diagnosis or the reporter was written.
-      tRow += mqIdx
-      mqIdx = 0
+      tRow += Appended
+      Appended = 0
     End If
   End Sub
 

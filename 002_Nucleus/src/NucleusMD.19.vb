@@ -231,14 +231,14 @@ Partial Public Class NucleusMD
     ''' </summary>
     Private Sub Upgrade1()
         Dim nErr As Boolean
-        Dim RrwyepDB As String = ""
-        Dim RrwyepDBi As String = ""
+        Dim SAdat As String = ""
+        Dim SIndex As String = ""
 
         ' When the separate index file exists, tables go to [Adat] and indexes to [Index].
         ' Otherwise both suffixes stay empty and the default placement applies.
         If NucleusApp.DBConn.IndexDBFileExists Then
-            RrwyepDB = " ON [Adat]"
-            RrwyepDBi = " ON [Index]"
+            SAdat = " ON [Adat]"
+            SIndex = " ON [Index]"
         End If
 
         'Tranzakció indítása
@@ -252,11 +252,11 @@ Partial Public Class NucleusMD
                                                "[PRI] NCHAR(1) NULL," & _
                                                "[TXT] NVARCHAR(2000) NOT NULL," & _
                                                "[RCR] datetime NOT NULL," & _
-                                               "[RCH] datetime NOT NULL)" & RrwyepDB)    'Kontextus függő szöveges adat az egyes lapokkal kpcsolatban
+                                               "[RCH] datetime NOT NULL)" & SAdat)    'Kontextus függő szöveges adat az egyes lapokkal kpcsolatban
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_TEXTD_PID_TTY] ON [TEXTD] ([PID],[TTY])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_TEXTD_PID_TTY] ON [TEXTD] ([PID],[TTY])" & SIndex)
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_TEXTD_PID_REF_TTY] ON [TEXTD] ([PID],[REF],[TTY])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_TEXTD_PID_REF_TTY] ON [TEXTD] ([PID],[REF],[TTY])" & SIndex)
 
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE XMLSD ([XID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1), " & _
                                                                 "[PID] BIGINT NOT NULL, " & _
@@ -265,11 +265,11 @@ Partial Public Class NucleusMD
                                                                 "[KEY] NVARCHAR(50) NOT NULL, " & _
                                                                 "[XML] NTEXT NOT NULL, " & _
                                                                 "[RCR] datetime NOT NULL, " & _
-                                                                "[RCH] datetime NOT NULL)" & RrwyepDB)    'XML formátumú adatok struktúrált adatok az egyes lapokkal kpcsolatban
+                                                                "[RCH] datetime NOT NULL)" & SAdat)    'XML formátumú adatok struktúrált adatok az egyes lapokkal kpcsolatban
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_XMLSD_PID_XTY] ON [XMLSD] ([PID],[XTY])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_XMLSD_PID_XTY] ON [XMLSD] ([PID],[XTY])" & SIndex)
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_XMLSD_PID_XTY_REF] ON [XMLSD] ([PID],[XTY],[REF])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_XMLSD_PID_XTY_REF] ON [XMLSD] ([PID],[XTY],[REF])" & SIndex)
 
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [DIAG] ([DID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1)," & _
                                                                 "[PID] BIGINT NOT NULL," & _
@@ -281,27 +281,27 @@ Partial Public Class NucleusMD
                                                                 "[RCD] NCHAR(1) NULL," & _
                                                                 "[CMT] NVARCHAR(200) NULL," & _
                                                                 "[RCR] datetime NOT NULL," & _
-                                                                "[RCH] datetime NOT NULL)" & RrwyepDB)    'Diagnosztika adatokat tartalmazó tábla
+                                                                "[RCH] datetime NOT NULL)" & SAdat)    'Diagnosztika adatokat tartalmazó tábla
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_DIAG_PID_DGT] ON [DIAG] ([PID],[DGT])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_DIAG_PID_DGT] ON [DIAG] ([PID],[DGT])" & SIndex)
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_DIAG_PID_DGT_REF] ON [DIAG] ([PID],[DGT],[REF])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_DIAG_PID_DGT_REF] ON [DIAG] ([PID],[DGT],[REF])" & SIndex)
 
         'EESZT rekord
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE EETD ([EED] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1),[ETY] NCHAR(2) NOT NULL,[REF] BIGINT NOT NULL,[DTM] DATETIME NOT NULL,[STA] INT NOT NULL,[EEP] BIGINT NULL,[EID] NVARCHAR(30) NULL,[EVS] BIGINT NULL,[GID] NVARCHAR(30) NULL,[EDT] DATETIME NULL)" & RrwyepDB)    'EESZT adat
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_STA] ON [EETD] ([STA])" & RrwyepDBi)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_ETY_REF] ON [EETD] ([ETY],[REF])" & RrwyepDBi)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_EID_EVS] ON [EETD] ([EID],[EVS])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE EETD ([EED] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1),[ETY] NCHAR(2) NOT NULL,[REF] BIGINT NOT NULL,[DTM] DATETIME NOT NULL,[STA] INT NOT NULL,[EEP] BIGINT NULL,[EID] NVARCHAR(30) NULL,[EVS] BIGINT NULL,[GID] NVARCHAR(30) NULL,[EDT] DATETIME NULL)" & SAdat)    'EESZT adat
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_STA] ON [EETD] ([STA])" & SIndex)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_ETY_REF] ON [EETD] ([ETY],[REF])" & SIndex)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETD_EID_EVS] ON [EETD] ([EID],[EVS])" & SIndex)
 
         '9. Eesz napló
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE EETL ([EEL] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1),[EED] BIGINT NOT NULL,[UID] NVARCHAR(15) NOT NULL,[ECD] INT,[RES] INT,[BCN] NVARCHAR(1000),[ERR] NVARCHAR(1000),[DTM] DATETIME NULL)" & RrwyepDB)    'EESZT adat
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETL_EED] ON [EETL] ([EED])" & RrwyepDBi)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETL_DTM] ON [EETL] ([DTM])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE EETL ([EEL] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1),[EED] BIGINT NOT NULL,[UID] NVARCHAR(15) NOT NULL,[ECD] INT,[RES] INT,[BCN] NVARCHAR(1000),[ERR] NVARCHAR(1000),[DTM] DATETIME NULL)" & SAdat)    'EESZT adat
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETL_EED] ON [EETL] ([EED])" & SIndex)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_EETL_DTM] ON [EETL] ([DTM])" & SIndex)
 
         'Képek
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [IMGD] ([IID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1)," & _
                                                                 "[IMG] IMAGE NOT NULL," & _
-                                                                "[RCR] datetime NOT NULL)" & RrwyepDB)    'Képek
+                                                                "[RCR] datetime NOT NULL)" & SAdat)    'Képek
 
         'Antszint beállítások
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [ANTSZINT] ([ID] INT IDENTITY (1, 1) NOT NULL, " & _
@@ -309,9 +309,9 @@ Partial Public Class NucleusMD
                                                                 "[INT_KOD] NCHAR(4) NOT NULL, " & _
                                                                 "[EGYSKOD] NCHAR(9) NULL, " & _
                                                                 "[OTH_KOD] NCHAR(6) NOT NULL, " & _
-                                                                "[SZAKKOD] NVARCHAR(4) NULL)" & RrwyepDB)
+                                                                "[SZAKKOD] NVARCHAR(4) NULL)" & SAdat)
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANTSZINT_KGY] ON [ANTSZINT] ([KGY_KOD])" & RrwyepDBi)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANTSZINT_KGY] ON [ANTSZINT] ([KGY_KOD])" & SIndex)
 
         ' A single failed statement discards the whole upgrade.
         If nErr Then
@@ -333,19 +333,19 @@ Partial Public Class NucleusMD
     ''' </summary>
     Private Sub Upgrade2()
         Dim nErr As Boolean
-        Dim RrwyepDB As String = ""
-        Dim RrwyepDBi As String = ""
+        Dim SAdat As String = ""
+        Dim SIndex As String = ""
 
         If NucleusApp.DBConn.IndexDBFileExists Then
-            RrwyepDB = " ON [Adat]"
-            RrwyepDBi = " ON [Index]"
+            SAdat = " ON [Adat]"
+            SIndex = " ON [Index]"
         End If
 
         'Tranzakció indítása
         NucleusApp.DBConn.BeginTransaction()
 
         'Új táblák
-        nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [Users] ([UserType] nchar(1) NOT NULL, [UserKod] [nchar](7) NOT NULL, [UserNev] nvarchar(50) NOT NULL, [Provider] nchar(9) NOT NULL DEFAULT 000000000, [RecId] bigint NOT NULL, [VizsgLapVersion] int NOT NULL DEFAULT 0, [Aktiv] bit NOT NULL, [GoogleCalId] nvarchar(100) NULL, CONSTRAINT [PK_Users] PRIMARY KEY ([UserType],[UserKod],[RecID],[Provider]))" & RrwyepDB)
+        nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [Users] ([UserType] nchar(1) NOT NULL, [UserKod] [nchar](7) NOT NULL, [UserNev] nvarchar(50) NOT NULL, [Provider] nchar(9) NOT NULL DEFAULT 000000000, [RecId] bigint NOT NULL, [VizsgLapVersion] int NOT NULL DEFAULT 0, [Aktiv] bit NOT NULL, [GoogleCalId] nvarchar(100) NULL, CONSTRAINT [PK_Users] PRIMARY KEY ([UserType],[UserKod],[RecID],[Provider]))" & SAdat)
 
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [PERS] ([PID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1), " &
                                                                 "[NMF] NVARCHAR(31) NOT NULL, " &
@@ -372,11 +372,11 @@ Partial Public Class NucleusMD
                                                                 "[REG] NCHAR(5) NOT NULL, " &
                                                                 "[STA] NCHAR(1) NOT NULL, " &
                                                                 "[RCR] DATETIME NOT NULL, " &
-                                                                "[RCH] DATETIME NOT NULL)" & RrwyepDB)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_PERS_TAJ] ON [PERS] ([TAJ])" & RrwyepDBi)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_PERS_DOB] ON [PERS] ([DOB])" & RrwyepDBi)
+                                                                "[RCH] DATETIME NOT NULL)" & SAdat)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_PERS_TAJ] ON [PERS] ([TAJ])" & SIndex)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_PERS_DOB] ON [PERS] ([DOB])" & SIndex)
 
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [ECRD] ([IDN] NVARCHAR(25) NOT NULL PRIMARY KEY, [COU] NCHAR(2) NOT NULL, [STA] int NOT NULL, [VTO] datetime NOT NULL, [EDT] NVARCHAR(229) NOT NULL, [RCR] datetime NOT NULL, [RCH] datetime NOT NULL)" & RrwyepDB)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [ECRD] ([IDN] NVARCHAR(25) NOT NULL PRIMARY KEY, [COU] NCHAR(2) NOT NULL, [STA] int NOT NULL, [VTO] datetime NOT NULL, [EDT] NVARCHAR(229) NOT NULL, [RCR] datetime NOT NULL, [RCH] datetime NOT NULL)" & SAdat)
 
         '9. számú task: anamnézis tábla
         If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE TABLE [ANAM] ([AID] BIGINT NOT NULL PRIMARY KEY IDENTITY(1,1)," & _
@@ -392,9 +392,9 @@ Partial Public Class NucleusMD
                                                                 "[PRI] NCHAR(1) NULL," & _
                                                                 "[CER] NCHAR(1) NULL," & _
                                                                 "[RCR] datetime NOT NULL," & _
-                                                                "[RCH] datetime NOT NULL)" & RrwyepDB)    'Anamnézis adatokat tartalmazó tábla
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & RrwyepDBi)
-        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_ANT_REF] ON [ANAM] ([ANT],[REF])" & RrwyepDBi)
+                                                                "[RCH] datetime NOT NULL)" & SAdat)    'Anamnézis adatokat tartalmazó tábla
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_PID] ON [ANAM] ([PID])" & SIndex)
+        If Not nErr Then nErr = Not NucleusApp.DBConn.RunSqlCmd("CREATE INDEX [IX_ANAM_ANT_REF] ON [ANAM] ([ANT],[REF])" & SIndex)
 
         If nErr Then
             NucleusApp.DBConn.RollbackTransaction()

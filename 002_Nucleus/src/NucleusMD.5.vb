@@ -372,7 +372,7 @@ Partial Public Class NucleusMD
         Dim nap As String
         Dim kiv_date As DateTime
         Dim ell_date As DateTime
-        Dim vlikp As Integer
+        Dim Kiad As Integer
         Dim pos1 As Integer
         Dim nRec As nedRecept
 
@@ -409,7 +409,7 @@ Partial Public Class NucleusMD
                     ' 2021.02.26. (--: Kiváltható, --: Ellátva: nem hozta)
                     ' 2020.12.09. (--: Kiváltható, --: Ellátva: --)
                     '2020.07.03.(--: Kiváltható, --: Ellátva: 2020.07.09)
-                    vlikp = 0
+                    Kiad = 0
 
                     megj = rw("megj")
                     kiv = "--"
@@ -440,11 +440,11 @@ Partial Public Class NucleusMD
                     End If
 
                     If Date.TryParse(ell, ell_date) Then
-                        vlikp = 1
-                    ElseIf Date.TryParse(kiv, kiv_date) AndAlso Int32.TryParse(nap, vlikp) Then
-                        ell_date = kiv_date.AddDays(vlikp)
+                        Kiad = 1
+                    ElseIf Date.TryParse(kiv, kiv_date) AndAlso Int32.TryParse(nap, Kiad) Then
+                        ell_date = kiv_date.AddDays(Kiad)
                     Else
-                        vlikp = 0
+                        Kiad = 0
                     End If
 
                     If nRec.RCPT_TYPE = "M" Then

@@ -323,11 +323,11 @@ Partial Public Class NucleusMD
                                     cPanasz.Enabled = True
                                 End If
                                 dt = CDate(NucleusApp.DBConn.RunScalarQry("SELECT Created FROM Data WHERE ID=" & RecID))
-                                Dim obkh As String = NucleusApp.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE Root=" & RootID & " AND RecordType='SzemAdatok'")
-                                dPanel.SetControlValue("_BETEG_ADATAI", obkh)
+                                Dim patName As String = NucleusApp.DBConn.RunScalarQry("SELECT RecordKey FROM Data WHERE Root=" & RootID & " AND RecordType='SzemAdatok'")
+                                dPanel.SetControlValue("_BETEG_ADATAI", patName)
                                 dPanel.HideControl("_BT2")
                                 dPanel.SetControlValue("_TIME", dt.ToString("HH:mm"))
-                                nForm.Text = obkh & " : " & dt.ToString("yyyy.MM.dd HH:mm")
+                                nForm.Text = patName & " : " & dt.ToString("yyyy.MM.dd HH:mm")
 
                                 nForm.Refresh()
                             End If

@@ -293,12 +293,12 @@ Partial Public Class NucleusMD
     ' The provider key is the first nine characters of the chosen entry, so this relies on
     ' Azonosito being the leading nine characters of the "{0} - {1} ({2}, {3})" text. That
     ' record's Version becomes the practice number.
-    Dim neurugh As Integer = NucleusApp.DBConn.RunScalarQry($"SELECT Version FROM Data WHERE RecordType='Szolgltato' And Recordkey='{rs(idx - 1).Substring(0, 9).Replace("'", "''")}'")
+    Dim version As Integer = NucleusApp.DBConn.RunScalarQry($"SELECT Version FROM Data WHERE RecordType='Szolgltato' And Recordkey='{rs(idx - 1).Substring(0, 9).Replace("'", "''")}'")
 
     ' With no panel, the switch is global: the user's practice and provider data change, and the
     ' invoice window and the NAV online tasks are closed.
     If panel Is Nothing Then
-      NucleusApp.LoggedInUser.Praxis = neurugh
+      NucleusApp.LoggedInUser.Praxis = version
       NucleusApp.SzolgaltatoAdatok = New Common.Szolgaltato(NucleusApp.LoggedInUser.Praxis, Rendel(idx - 1)) With {.Megye = NucleusApp.DBConn.GetConfig("Megye")}
 
       NucleusApp.AppForms.Szamlak?.Close()
@@ -307,14 +307,14 @@ Partial Public Class NucleusMD
     Else
       ' With a panel, only this record's practice changes. The card row is updated only once the
       ' record is saved (RecID > 0).
-      panel.Tag = neurugh
-      panel.SetControlValue("_RENDELES", NucleusApp.GetRendeles(neurugh))
+      panel.Tag = version
+      panel.SetControlValue("_RENDELES", NucleusApp.GetRendeles(version))
 
       Dim RID As Long = CType(panel.FindForm, nedForm).RecID
-      If RID > 0 Then NucleusApp.DBConn.RunSqlCmd($"UPDATE KARTONOK SET EXTRAID={neurugh} WHERE RECORDID={RID}")
+      If RID > 0 Then NucleusApp.DBConn.RunSqlCmd($"UPDATE KARTONOK SET EXTRAID={version} WHERE RECORDID={RID}")
 
       ' The OEPFIN controls show only when an OJOTE setting exists for the chosen practice.
-      If NucleusApp.DBConn.GetConfig($"OJOTE_{neurugh}").Length > 0 Then
+      If NucleusApp.DBConn.GetConfig($"OJOTE_{version}").Length > 0 Then
         panel.HideControl("OEPFIN", False)
       Else
         panel.HideControl("OEPFIN", True)

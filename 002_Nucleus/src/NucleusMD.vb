@@ -333,53 +333,53 @@ Partial Public Class NucleusMD
     End Sub
 
     Private Sub EESZTQueueBEUReSend(table As nedTableView)
-        Dim bearat As TovkuldesRec = table.SelectedRecord
-        If bearat IsNot Nothing Then
-            If bearat.EESZT.Value.ToString = "!" Then
-                EESZTService.ReStartFailedTask("BS", bearat.ID)
-            ElseIf bearat.EESZT.Value.ToString = "" Then
-                EESZTService.QueueTask("BS", bearat.ID, 0)
+        Dim trec As TovkuldesRec = table.SelectedRecord
+        If trec IsNot Nothing Then
+            If trec.EESZT.Value.ToString = "!" Then
+                EESZTService.ReStartFailedTask("BS", trec.ID)
+            ElseIf trec.EESZT.Value.ToString = "" Then
+                EESZTService.QueueTask("BS", trec.ID, 0)
             End If
             ' The marker is set to "+" for every status before the row is refreshed, so the table
             ' shows the send as started.
-            bearat.EESZT.Value = "+"
-            table.RefreshTableRow(bearat)
+            trec.EESZT.Value = "+"
+            table.RefreshTableRow(trec)
             ProcessTasks()
         End If
     End Sub
 
     Private Sub EESZTQueueKatReSend(table As nedTableView)
-        Dim bearat As MegjelenesRec = table.SelectedRecord
-        If bearat IsNot Nothing Then
-            If bearat.EESZT.Value.ToString = "!" Then
-                EESZTService.ReStartFailedTask("KS", bearat.ID)
-            ElseIf bearat.EESZT.Value.ToString = "" Then
-                EESZTService.QueueTask("KS", bearat.ID, 0)
+        Dim mrec As MegjelenesRec = table.SelectedRecord
+        If mrec IsNot Nothing Then
+            If mrec.EESZT.Value.ToString = "!" Then
+                EESZTService.ReStartFailedTask("KS", mrec.ID)
+            ElseIf mrec.EESZT.Value.ToString = "" Then
+                EESZTService.QueueTask("KS", mrec.ID, 0)
             End If
             ' An "X" record neither restarts nor requeues "KS". It gets a "KE" task and keeps its
             ' "X" marker.
-            If bearat.EESZT.Value.ToString = "X" Then
-                EESZTService.QueueTask("KE", bearat.ID, 0)
+            If mrec.EESZT.Value.ToString = "X" Then
+                EESZTService.QueueTask("KE", mrec.ID, 0)
             Else
-                bearat.EESZT.Value = "+"
+                mrec.EESZT.Value = "+"
             End If
-            table.RefreshTableRow(bearat)
+            table.RefreshTableRow(mrec)
             ProcessTasks()
         End If
     End Sub
 
     Private Sub EESZTStarteHRDelete(table As nedTableView)
-        Dim bearat As MegjelenesRec = table.SelectedRecord
+        Dim mrec As MegjelenesRec = table.SelectedRecord
         ' Unlike KD, eHR delete does not depend on the record's marker.
-        If bearat IsNot Nothing AndAlso IsEESZTOK(False) Then EESZT.StartAsyncTask("ED", Nothing, bearat.ID, table, False)
+        If mrec IsNot Nothing AndAlso IsEESZTOK(False) Then EESZT.StartAsyncTask("ED", Nothing, mrec.ID, table, False)
     End Sub
 
     Private Sub EESZTStartKatDelete(table As nedTableView)
-        Dim award As MegjelenesRec = table.SelectedRecord
-        If award IsNot Nothing Then
+        Dim mrec As MegjelenesRec = table.SelectedRecord
+        If mrec IsNot Nothing Then
             ' KD is started only for records marked "X".
-            If award.EESZT.Value.ToString = "X" Then
-                If IsEESZTOK(False) Then EESZT.StartAsyncTask("KD", Nothing, award.ID, table, False)
+            If mrec.EESZT.Value.ToString = "X" Then
+                If IsEESZTOK(False) Then EESZT.StartAsyncTask("KD", Nothing, mrec.ID, table, False)
             End If
         End If
     End Sub

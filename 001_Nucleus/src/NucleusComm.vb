@@ -497,7 +497,7 @@ Public Class NucleusComm
                 If row("Source").ToString = "NucleusCom" Then
                     Dim kezd As String
                     Dim taj11 As String
-                    Dim ajson As String()
+                    Dim subjParts As String()
                     Dim intezm As String
 
                     DocStr = Nothing
@@ -505,23 +505,23 @@ Public Class NucleusComm
                         Case "LAB"
                             DocRecord(3) = "Laboreredmény"
 
-                            ajson = row("Subject").ToString.Split("|")
-                            If ajson.Length > 1 Then
-                                DocStr = CStr(NucleusApp.DBConn.RunScalarQry("SELECT D2.RecordKey FROM Data D1 INNER JOIN Data D2 ON D1.Root=D2.Root AND D2.RecordType='SzemAdatok' WHERE D1.ID=" + Val(ajson(1)).ToString))
+                            subjParts = row("Subject").ToString.Split("|")
+                            If subjParts.Length > 1 Then
+                                DocStr = CStr(NucleusApp.DBConn.RunScalarQry("SELECT D2.RecordKey FROM Data D1 INNER JOIN Data D2 ON D1.Root=D2.Root AND D2.RecordType='SzemAdatok' WHERE D1.ID=" + Val(subjParts(1)).ToString))
                             End If
 
                         Case "DOC"
-                            ajson = row("Subject").ToString.Split("|")
-                            If ajson.Length > 3 Then
-                                taj11 = TAJ.ToTaj11(ajson(1))
+                            subjParts = row("Subject").ToString.Split("|")
+                            If subjParts.Length > 3 Then
+                                taj11 = TAJ.ToTaj11(subjParts(1))
                                 kezd = CStr(NucleusApp.DBConn.RunScalarQry("SELECT D.RecordKey FROM TAJ T INNER JOIN Data D ON T.Root=D.Root AND D.RecordType='SzemAdatok' WHERE T.TAJ='" + taj11.Replace("'", "''") + "'"))
 
-                                intezm = CStr(NucleusApp.DBConn.RunScalarQry("SELECT INTEZMENY+', '+KGY_NEV FROM Intezmenyek WHERE KGY_KOD='" + ajson(2).Replace("'", "''") + "'"))
+                                intezm = CStr(NucleusApp.DBConn.RunScalarQry("SELECT INTEZMENY+', '+KGY_NEV FROM Intezmenyek WHERE KGY_KOD='" + subjParts(2).Replace("'", "''") + "'"))
 
                                 DocStr = kezd + " - " + intezm
 
-                                If ajson(3).Length > 2 Then
-                                    Select Case ajson(3).Substring(0, 2)
+                                If subjParts(3).Length > 2 Then
+                                    Select Case subjParts(3).Substring(0, 2)
                                         Case "CS"
                                             DocRecord(3) = "Ambulánslap"
                                         Case "C1"
@@ -1182,10 +1182,10 @@ Public Class NucleusComm
         Dim root As Object
         Dim context As Object = Nothing
         Dim sb As System.Text.StringBuilder
-        Dim dectopid As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat().CurrencyDecimalSeparator
+        Dim decSep As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat().CurrencyDecimalSeparator
         Dim vizsgdat As String = Nothing
         Dim ocode As String
-        Dim proj As String
+        Dim vizsgNev As String
 
         If msg.Substring(0, 3) = "LAB" Then
 
@@ -1210,12 +1210,12 @@ Public Class NucleusComm
                         If vizsgdat IsNot Nothing AndAlso dummy.Length > 10 AndAlso dummy.Substring(0, 3) = "OBX" Then
                             doc = dummy.Split("|")
                             ocode = doc(3).Split("^")(0)
-                            If Not _MedSolLab.TryGetValue(ocode, proj) Then
-                                proj = "?" + ocode
-                                _MedSolLab.Add(ocode, proj)
-                                NucleusApp.DBConn.RunSqlCmd("INSERT INTO [Lists] ([Name],[ListType],[Code],[Value]) VALUES('MedSolLab','Dictionary','" + ocode.Replace("'", "''") + "','" + proj.Replace("'", "''") + "')")
+                            If Not _MedSolLab.TryGetValue(ocode, vizsgNev) Then
+                                vizsgNev = "?" + ocode
+                                _MedSolLab.Add(ocode, vizsgNev)
+                                NucleusApp.DBConn.RunSqlCmd("INSERT INTO [Lists] ([Name],[ListType],[Code],[Value]) VALUES('MedSolLab','Dictionary','" + ocode.Replace("'", "''") + "','" + vizsgNev.Replace("'", "''") + "')")
                             End If
-                            sb.Append("<ListItem VIZSGALAT=""" + proj + """ ERTEK=""" + StrToXmlStr(doc(5).Replace(".", dectopid)) +
+                            sb.Append("<ListItem VIZSGALAT=""" + vizsgNev + """ ERTEK=""" + StrToXmlStr(doc(5).Replace(".", decSep)) +
                                       """ MEGYS=""" + doc(6) + """ />")
                         End If
                     End If
@@ -1238,7 +1238,7 @@ Public Class NucleusComm
 
             docs = DecodeBase64(CStr(NucleusApp.DBConn.RunScalarQry("SELECT Message FROM Communicator WHERE ID=" + id)), System.Text.Encoding.UTF8).Split("|")
             If docs.Length > 3 Then
-                proj = ""
+                vizsgNev = ""
                 filename = IO.Path.GetTempFileName
                 File.Delete(filename)
                 filename &= ".tiff"
@@ -1254,9 +1254,9 @@ Public Class NucleusComm
                         Else
                             msgdate = Today.ToString("yyyy.MM.dd")
                         End If
-                        proj = doc(3)
-                        If proj.Length > 0 Then
-                            Select Case proj.Substring(0, 2)
+                        vizsgNev = doc(3)
+                        If vizsgNev.Length > 0 Then
+                            Select Case vizsgNev.Substring(0, 2)
                                 Case "CS"
                                     docclass = "Ambulánslap"
                                 Case "C1"
@@ -1282,7 +1282,7 @@ Public Class NucleusComm
 
                         If NucleusApp.AddFileToArchive(Convert.ToInt64(context), 0, filename, docclass, orvint, msgdate, Document.DocStates.Scanned) > 0 Then
                             NucleusApp.DBConn.RunSqlCmd("DELETE FROM Communicator WHERE ID=" + id)
-                            NucleusApp.DBConn.RunSqlCmd("UPDATE Eletut SET Type='_DOC' WHERE Title='" + proj.Replace("'", "''") + "'")
+                            NucleusApp.DBConn.RunSqlCmd("UPDATE Eletut SET Type='_DOC' WHERE Title='" + vizsgNev.Replace("'", "''") + "'")
                         End If
                         File.Delete(filename)
                     Else
@@ -1315,7 +1315,7 @@ Public Class NucleusComm
         Dim SelNum As Integer = 0
         Dim ActNum As Integer = 0
         Dim mailrow As Object()
-        Dim danceinfo As Hashtable
+        Dim attribs As Hashtable
         Dim actsex As String
         Dim acttaj As String
         Dim taj11num As String
@@ -1341,27 +1341,27 @@ Public Class NucleusComm
 
                         mailrow = NucleusApp.DBConn.RunSqlToRow("SELECT D1.Xml, D2.Xml, D3.Xml FROM Data D1 INNER JOIN Data D2 ON D1.Root=D2.Root AND D2.RecordType='SzemAdatok' INNER JOIN Data D3 ON D1.Root=D3.Root AND D3.RecordKey='Állandó lakcím' WHERE D1.ID=" + LI.SubItems(1).Text)
                         If mailrow IsNot Nothing Then
-                            danceinfo = GetXMLAttributes(CStr(mailrow(1)), "Record")
+                            attribs = GetXMLAttributes(CStr(mailrow(1)), "Record")
 
-                            If danceinfo("NEM").ToString = "2 - Nő" Then
+                            If attribs("NEM").ToString = "2 - Nő" Then
                                 actsex = "F"
                             Else
                                 actsex = "M"
                             End If
-                            acttaj = CStr(danceinfo("TAJSZAM"))
+                            acttaj = CStr(attribs("TAJSZAM"))
                             taj11num = acttaj.Substring(0, 3) + acttaj.Substring(4, 3) + acttaj.Substring(8, 3)
 
-                            sb.Append(danceinfo("CSALADI_NEV").ToString + "|" + danceinfo("KERESZTNEV").ToString + "|" + danceinfo("SZUL_IDO").ToString + "|" + actsex + "|" + taj11num)
+                            sb.Append(attribs("CSALADI_NEV").ToString + "|" + attribs("KERESZTNEV").ToString + "|" + attribs("SZUL_IDO").ToString + "|" + actsex + "|" + taj11num)
 
-                            danceinfo = GetXMLAttributes(CStr(mailrow(2)), "Record")
-                            sb.Append("|HUN|" + danceinfo("IR_SZAM").ToString + "|" + danceinfo("HELYSEG").ToString + "|" + danceinfo("CIMSOR1").ToString)
+                            attribs = GetXMLAttributes(CStr(mailrow(2)), "Record")
+                            sb.Append("|HUN|" + attribs("IR_SZAM").ToString + "|" + attribs("HELYSEG").ToString + "|" + attribs("CIMSOR1").ToString)
 
-                            danceinfo = GetXMLAttributes(CStr(mailrow(0)), "Record")
-                            sb.Append("|" + danceinfo("NAPLOSZAM").ToString.Substring(1) + "|" + LI.SubItems(1).Text)
+                            attribs = GetXMLAttributes(CStr(mailrow(0)), "Record")
+                            sb.Append("|" + attribs("NAPLOSZAM").ToString.Substring(1) + "|" + LI.SubItems(1).Text)
 
-                            For Each dance As DictionaryEntry In danceinfo
-                                If dance.Value.ToString = "X" Then
-                                    sb.Append("|" + dance.Key.ToString)
+                            For Each attr As DictionaryEntry In attribs
+                                If attr.Value.ToString = "X" Then
+                                    sb.Append("|" + attr.Key.ToString)
                                 End If
                             Next
 

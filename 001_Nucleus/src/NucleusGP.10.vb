@@ -316,8 +316,8 @@ Partial Public Class NucleusGP
                 If TypeOf myObject Is nedReportForm Then sReport = DirectCast(myObject, nedReportForm)
 
                 If sReport IsNot Nothing Then
-                    Dim fronts As String() = CollectFormData(sReport.GetReportPanel, sReport.GetFormFields(), sReport.Title, sReport.RecordID, sReport.RootID, sReport.ParentID)
-                    If fronts IsNot Nothing Then sReport.PopulateFormFields(fronts)
+                    Dim repData As String() = CollectFormData(sReport.GetReportPanel, sReport.GetFormFields(), sReport.Title, sReport.RecordID, sReport.RootID, sReport.ParentID)
+                    If repData IsNot Nothing Then sReport.PopulateFormFields(repData)
                 End If
                 ' Returns True even when OpenReport gives no nedReportForm.
                 Return True

@@ -51,22 +51,22 @@ Partial Public Class NucleusGP
         Dim sndctl As Control = e.Details(0)
         Dim RepForm As nedReportForm = sndctl.FindForm()
         Dim colp As String = e.Details(2)
-        Dim robbj As String
+        Dim receptXml As String
         sndctl.Text = colp
         ' The record key is the nine characters after the first one, so "X123456789abc" gives
         ' "123456789". A selection shorter than ten characters throws.
         Dim key As String = colp.Substring(1, 9)
         ' With ORDER BY ID DESC, the scalar query returns the newest Recept record for that key.
-        robbj = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT XML FROM Data WHERE Root={0} AND RecordType='Recept' AND RecordKey='{1}' ORDER BY ID DESC", RepForm.RootID, SqlStr(key)))
-        Dim sds As String = XmlFunctions.GetXMLAttribute(robbj, "KIALLDAT")
+        receptXml = NucleusApp.DBConn.RunScalarQry(String.Format("SELECT XML FROM Data WHERE Root={0} AND RecordType='Recept' AND RecordKey='{1}' ORDER BY ID DESC", RepForm.RootID, SqlStr(key)))
+        Dim sds As String = XmlFunctions.GetXMLAttribute(receptXml, "KIALLDAT")
         ' An eight-character KIALLDAT is read as yyyyMMdd and dotted, so "12345678" becomes
         ' "1234.56.78". Any other length is shown unchanged.
         If sds.Length = 8 Then
             sds = String.Format("{0}.{1}.{2}", sds.Substring(0, 4), sds.Substring(4, 2), sds.Substring(6, 2))
         End If
         RepForm.GetReportElement("VENY_KIALL_DAT").Text = sds
-        RepForm.GetReportElement("ADAGOLAS").Text = XmlFunctions.GetXMLAttribute(robbj, "DOZIS")
-        RepForm.GetReportElement("ALK_MENNY").Text = XmlFunctions.GetXMLAttribute(robbj, "MENNYISEG")
+        RepForm.GetReportElement("ADAGOLAS").Text = XmlFunctions.GetXMLAttribute(receptXml, "DOZIS")
+        RepForm.GetReportElement("ALK_MENNY").Text = XmlFunctions.GetXMLAttribute(receptXml, "MENNYISEG")
     End Sub
 
     Private Sub OrsziF1(ByVal sender As Object, ByVal e As nedEventArgs)

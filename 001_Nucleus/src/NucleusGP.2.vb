@@ -442,17 +442,17 @@ Partial Public Class NucleusGP
             Case EventTypes.TreeItemClick
                 If e.Refer = "VL" Then UjVizsgalatiLap(e.Id)
             Case EventTypes.ListViewEnter
-                Dim lint As ListView = CType(e.Content, ListView)
-                If lint.Name = "DokList" AndAlso lint.SelectedItems.Count > 0 Then
-                    OpenDocument(lint, CLng(lint.SelectedItems(0).SubItems(0).Text), 0)
+                Dim lV As ListView = CType(e.Content, ListView)
+                If lV.Name = "DokList" AndAlso lV.SelectedItems.Count > 0 Then
+                    OpenDocument(lV, CLng(lV.SelectedItems(0).SubItems(0).Text), 0)
                 End If
-                If lint.Name = "ResultList" AndAlso lint.SelectedItems.Count > 0 Then
+                If lV.Name = "ResultList" AndAlso lV.SelectedItems.Count > 0 Then
                     ' Column 0 holds the ID. A type in column 3 ending in "karton" opens the root
                     ' card, and anything else opens the single record.
-                    If lint.SelectedItems(0).SubItems(3).Text.EndsWith("karton") Then
-                        OpenTorzsKartonByRoot(CLng(lint.SelectedItems(0).SubItems(0).Text))
+                    If lV.SelectedItems(0).SubItems(3).Text.EndsWith("karton") Then
+                        OpenTorzsKartonByRoot(CLng(lV.SelectedItems(0).SubItems(0).Text))
                     Else
-                        OpenKarton(CLng(lint.SelectedItems(0).SubItems(0).Text))
+                        OpenKarton(CLng(lV.SelectedItems(0).SubItems(0).Text))
                     End If
                 End If
 

@@ -100,13 +100,13 @@ Partial Public Class NucleusGP
                 Case "DelRec"
                     Dim frm As nedForm = CType(oPanel.FindForm(), nedForm)
                     If TypeOf frm.Content Is Common.DataModel.Kartonok.Torzskarton Then
-                        Dim keret As Common.DataModel.Kartonok.Torzskarton = CType(frm.Content, Common.DataModel.Kartonok.Torzskarton)
-                        If ShowYesNoQuestion("Törlés", "Biztos, hogy törli a munkahely/jogviszony adatait?", frm) Then keret.DelMunkahely()
+                        Dim kar As Common.DataModel.Kartonok.Torzskarton = CType(frm.Content, Common.DataModel.Kartonok.Torzskarton)
+                        If ShowYesNoQuestion("Törlés", "Biztos, hogy törli a munkahely/jogviszony adatait?", frm) Then kar.DelMunkahely()
                     End If
                 Case "PrevRec", "NextRec"
                     Dim frm As nedForm = CType(oPanel.FindForm(), nedForm)
                     If TypeOf frm.Content Is Common.DataModel.Kartonok.Torzskarton Then
-                        Dim keret As Common.DataModel.Kartonok.Torzskarton = CType(frm.Content, Common.DataModel.Kartonok.Torzskarton)
+                        Dim kar As Common.DataModel.Kartonok.Torzskarton = CType(frm.Content, Common.DataModel.Kartonok.Torzskarton)
                         If oPanel.Name = "MUNKAHELY" Then
                             ' JV is the position of the current workplace record. Previous stops
                             ' at 1. Next is allowed only when the current record has a positive
@@ -114,10 +114,10 @@ Partial Public Class NucleusGP
                             Dim jv = CInt(oPanel.GetControlValue("JV"))
                             If Arg.Message = "PrevRec" Then
                                 If jv <= 1 Then Exit Sub
-                                keret.SetMunkahely(keret.Munkahely, jv - 1)
+                                kar.SetMunkahely(kar.Munkahely, jv - 1)
                             Else
-                                If keret.Munkahely.RecordID <= 0 Then Exit Sub
-                                keret.SetMunkahely(keret.Munkahely, jv + 1)
+                                If kar.Munkahely.RecordID <= 0 Then Exit Sub
+                                kar.SetMunkahely(kar.Munkahely, jv + 1)
                             End If
                         Else
                             Dim filt As String
@@ -126,13 +126,13 @@ Partial Public Class NucleusGP
                             ' timestamps sort in time order as text. Previous uses "<" with DESC
                             ' so the first row is the nearest earlier one, and Next uses ">" with
                             ' ASC.
-                            Dim ido As String = Replace(keret.StatuszLap.GetControlValue("ALAPSTATUS_IDO"), "'", "''")
+                            Dim ido As String = Replace(kar.StatuszLap.GetControlValue("ALAPSTATUS_IDO"), "'", "''")
                             If Arg.Message = "PrevRec" Then
                                 filt = " And [KEY]<'" & ido & "' ORDER BY [KEY] DESC"
                             Else
                                 filt = " AND [KEY]>'" & ido & "' ORDER BY [KEY] ASC"
                             End If
-                            keret.SetStatuszLap(keret.StatuszLap, Nothing, Nothing, "", filt)
+                            kar.SetStatuszLap(kar.StatuszLap, Nothing, Nothing, "", filt)
                         End If
                     End If
                 Case "SearchIdo"

@@ -418,9 +418,9 @@ Partial Public Class NucleusUGY
                     ' The first subitem holds the report ID. A selected row is required, or
                     ' SelectedItems(0) throws.
                     Dim ReportID As Long = CLng(CType(ea.Target, ListView).SelectedItems(0).SubItems(0).Text)
-                    Dim bjnt As Object = NucleusApp.OpenReport(ReportID, -1, False)
-                    If Not TypeOf bjnt Is RTFDocument Then Exit Select
-                    CType(bjnt, RTFDocument).ConfigureMenuItems(False, True, False)
+                    Dim RF As Object = NucleusApp.OpenReport(ReportID, -1, False)
+                    If Not TypeOf RF Is RTFDocument Then Exit Select
+                    CType(RF, RTFDocument).ConfigureMenuItems(False, True, False)
                 Case "MegjDblClicked"
                     Dim KartonId As Integer = CInt(CType(ea.Target, ListView).SelectedItems(0).SubItems(0).Text)
                     OpenKarton(KartonId)

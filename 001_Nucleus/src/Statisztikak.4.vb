@@ -161,19 +161,19 @@ Partial Public Class Statisztikak
             .Columns.Add("GyermFiatal", GetType(Integer))
             .Columns.Add("Felnott", GetType(Integer))
             .Columns.Add("Osszesen", GetType(Integer))
-            Dim Sz1, Sz2, Kohn, Telep As String
+            Dim Sz1, Sz2, sSzulIdo, Telep As String
             Dim Nem As Integer
             For Each rw As DataRow In Tbl.Rows
                 Sz1 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "BEJELENT_IDO")
                 Sz2 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "KIJELENT_IDO")
                 If Sz1 <= szTime And (Sz2 >= szTime Or String.IsNullOrEmpty(Sz2)) Then
-                    Kohn = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
+                    sSzulIdo = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
                     ' Only the first space-separated word of HELYSEG is used as the town, so "Alfa
                     ' Béta" and "Alfa Gamma" share one row.
                     Telep = XmlFunctions.GetXMLAttribute(CStr(rw(2)), "HELYSEG").Split(" "c)(0)
                     ' Only ages above 18 go to the adult column, so an 18-year-old is counted in
                     ' "0-18 éves".
-                    If BetoltottEvek(CDate(Kohn), DT_KARTYAK3.Value) > 18 Then
+                    If BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK3.Value) > 18 Then
                         Nem = 2
                     Else
                         Nem = 1
@@ -216,12 +216,12 @@ Partial Public Class Statisztikak
             .Columns.Add("Ellátott", GetType(Integer))
             .Columns.Add("Beoltott", GetType(Integer))
             .Columns.Add("Átoltottság [%]", GetType(Double))
-            Dim Sz1, Sz2, Kohn, Telep As String
+            Dim Sz1, Sz2, sSzulIdo, Telep As String
             For Each rw As DataRow In Tbl.Rows
                 Sz1 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "BEJELENT_IDO")
                 Sz2 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "KIJELENT_IDO")
                 If Sz1 <= szTime And (Sz2 >= szTime Or String.IsNullOrEmpty(Sz2)) Then
-                    Kohn = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
+                    sSzulIdo = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
                     Telep = XmlFunctions.GetXMLAttribute(CStr(rw(2)), "HELYSEG").Split(" "c)(0)
                     Dim rws() As DataRow = .Select("Település='" & Telep.Replace("'", "''") & "'")
                     Dim Rr As DataRow
@@ -260,7 +260,7 @@ Partial Public Class Statisztikak
         ' yyyy.MM.dd form used for the registration comparison.
         Dim szTime As String = HMAP_EV.Text & ".12.31"
         Dim Tbl As DataTable = NucleusApp.DBConn.RunSqlToTable($"SELECT D1.XML,D2.XML FROM Data D1 INNER JOIN Data D2 ON D1.ID = D2.ROOT AND D1.RecordType='Regiszter' AND D2.RecordType='Szemadatok'{IIf(NucleusApp.LoggedInUser.Praxis = 0, " AND D1.RecordKey<>'Ambuláns'", $" INNER JOIN Kartonok K ON K.Root=D1.ID AND K.Type like 'Törzs%' AND K.Prx={NucleusApp.LoggedInUser.Praxis}")}")
-        Dim Sz1, Sz2, Kohn As String
+        Dim Sz1, Sz2, sSzulIdo As String
         Dim KCsop, Nem As Integer
         Dim Res As DataTable
         ' Unlike the other reports, a Nothing result still reaches the cursor reset below.
@@ -294,8 +294,8 @@ Partial Public Class Statisztikak
                 Sz1 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "BEJELENT_IDO")
                 Sz2 = XmlFunctions.GetXMLAttribute(CStr(rw(0)), "KIJELENT_IDO")
                 If Sz1 <= szTime And (Sz2 >= szTime Or String.IsNullOrEmpty(Sz2)) Then
-                    Kohn = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
-                    KCsop = GetKorcsopIdx3(Kohn, szTime)
+                    sSzulIdo = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
+                    KCsop = GetKorcsopIdx3(sSzulIdo, szTime)
                     ' Every age group past the last one is folded into row index 17, "80 - ..
                     ' éves".
                     If KCsop > 17 Then KCsop = 17

@@ -124,14 +124,14 @@ Partial Public Class Statisztikak
 
     Private Sub ShowStat(title As String, paramline As String, content As String, landscape As Boolean)
         Dim napp = NucleusApplication.NucleusApp
-        Dim SzamlaYPD As New Common.RTFDocument(napp.GUI.DPIScale, False, False, napp.ExtCallBackHandler)
-        SzamlaYPD.LoadContent(title, paramline, content)
-        SzamlaYPD.Show()
+        Dim RTFDoc As New Common.RTFDocument(napp.GUI.DPIScale, False, False, napp.ExtCallBackHandler)
+        RTFDoc.LoadContent(title, paramline, content)
+        RTFDoc.Show()
         If landscape Then
-            SzamlaYPD.SetToA4L()
+            RTFDoc.SetToA4L()
         End If
-        SzamlaYPD.HideSaveButton = True
-        SzamlaYPD.HideMenu = True
+        RTFDoc.HideSaveButton = True
+        RTFDoc.HideMenu = True
     End Sub
 
 

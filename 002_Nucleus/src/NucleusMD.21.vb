@@ -6,7 +6,6 @@ Imports telroZo.Nucleus
 Imports System.Xml
 Imports System.IO
 Imports Nucleus.Extensions
-Imports telroZo.Common.needForms
 Imports System.Windows.Forms
 Imports System.Drawing
 Imports telroZo.Nucleus.Common.AutoUpdate

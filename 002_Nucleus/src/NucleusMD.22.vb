@@ -1,8 +1,6 @@
 Imports DevComponents.DotNetBar
 Imports telroZo.Common
-Imports telroZo.Common.nedFormEnums
 Imports telroZo.Common.nedForms
-Imports telroZo.Common.nedFortypes
 Imports telroZo.Common.nedReports
 Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel

@@ -1,5 +1,4 @@
 Imports telroZo.Nucleus.nedRecept
-Imports DevComponents.DotNetBar2
 Imports telroZo.Nucleus.Common
 Imports telroZo.Nucleus.Common.DataModel
 Imports telroZo.Nucleus.Common.DataModel.Kartonok

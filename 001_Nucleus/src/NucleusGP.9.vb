@@ -253,7 +253,7 @@ Partial Public Class NucleusGP
             If FieldValue <> "" Then
                 ReportPanel.SetControlValue("KGY_KOD", FieldValue)
             End If
-            Dim rdoc As New RtfWriter.RtfDocument(RtfWriter.PaperSize.A4, RtfWriter.PaperOrientation.Portrait, 1038, "Courier New", 10)
+            Dim rdoc As New RtfWriter.RtfDocument(RtfWriter.PaperSize.A4, RtfWriter.PaperOrientation.Portrait, RtfWriter.Lcid.HUHU, "Courier New", 10)
             Dim par As RtfWriter.RtfParagraph
             fTNR = rdoc.createFont("Courier New")
 

@@ -23,7 +23,7 @@ Partial Public Class NucleusCO
     tReport = NewReport(tForm, "2EmptyPages", 1, True, "Törzskarton")
     If tReport Is Nothing Then Exit Sub
 
-    RTF = New telroZo.Common.nedReports.RtfWriter.RtfDocument(, , 1038)
+    RTF = New telroZo.Common.nedReports.RtfWriter.RtfDocument(, , telroZo.Common.nedReports.RtfWriter.Lcid.HUHU)
     HelyList = CType(tReport.GetReportElement("TEXT1"), RichTextBox)
     tReport.HideSaveButton(True)
 
@@ -165,7 +165,7 @@ Partial Public Class NucleusCO
     tReport = NewReport(tForm, "Vizsglap", 1, True, "Vizsgálati Lap")
     If tReport Is Nothing Then Exit Sub
 
-    RTF = New telroZo.Common.nedReports.RtfWriter.RtfDocument(, , 1038)
+    RTF = New telroZo.Common.nedReports.RtfWriter.RtfDocument(, , telroZo.Common.nedReports.RtfWriter.Lcid.HUHU)
     HelyList = CType(tReport.GetReportElement("Szöveg"), RichTextBox)
     tReport.HideSaveButton(True)
 

@@ -78,7 +78,7 @@ Partial Public Class NucleusGP
                 End If
                 ' The name and Latin text are refreshed only for a non-empty code other than
                 ' "000000000".
-                If nRecept.TTT.Length > 0 AndAlso nRecept.TTT <> "000000000" Then
+                If nRecept.TTT.Length > 0 AndAlso nRecept.TTT <> nedRecept.MagisztralisTTT Then
                     nRecept.UpdateName(NucleusApp.DBConn.DBClient)
                     nRecept.UpdateLatinStr()
                 End If
@@ -194,7 +194,7 @@ Partial Public Class NucleusGP
         If NewRecept Then nRecept.SetHeader(Person, "1")
 
         Dim RFrm As New nedReceptForm("Gyógyszer felírása", NucleusApp.GUI.DPIScale, NewRecept, nRecept, nForm, True)
-        If NewRecept AndAlso nRecept.TTT <> "" AndAlso nRecept.TTT <> "000000000" Then
+        If NewRecept AndAlso nRecept.TTT <> "" AndAlso nRecept.TTT <> nedRecept.MagisztralisTTT Then
             nRecept.UpdateName(NucleusApp.DBConn.DBClient)
         End If
 

@@ -140,7 +140,7 @@ Partial Public Class NucleusGP
 
         ' A TTT of "000000000" with no GYSECDE is handled as a compounded medicine. The user may
         ' store it as a template, and MAGISZT_NEV changes only when a non-empty name comes back.
-        If Dialog.Recept.TTT = "000000000" AndAlso Dialog.Recept.GYSECDE Is Nothing Then
+        If Dialog.Recept.TTT = nedRecept.MagisztralisTTT AndAlso Dialog.Recept.GYSECDE Is Nothing Then
             Dim NName As String = SaveMagisztr(Dialog.Recept.MAGISZT_NEV, Dialog.Recept.MAGISTR)
             If NName.Length > 0 Then Dialog.Recept.MAGISZT_NEV = NName
         End If

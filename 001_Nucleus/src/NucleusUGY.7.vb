@@ -215,7 +215,7 @@ Partial Public Class NucleusUGY
 		Dim Form As nedReceptForm = CType(CType(sender, Control).FindForm(), nedReceptForm)
 		Dim NewXML As String, n As String
 
-		If Form.Recept.TTT = "000000000" AndAlso Form.Recept.GYSECDE Is Nothing Then
+		If Form.Recept.TTT = nedRecept.MagisztralisTTT AndAlso Form.Recept.GYSECDE Is Nothing Then
 			' A non-empty returned template name replaces MAGISZT_NEV.
 			Dim s = SaveMagisztr(Form.Recept.MAGISZT_NEV, Form.Recept.MAGISTR)
 			If s <> "" Then Form.Recept.MAGISZT_NEV = s

@@ -305,7 +305,7 @@ Partial Public Class NucleusCO
         Dim MAG As String
         ' A TTT of all zeros with no GYSECDE is saved as a magistral preparation, and its
         ' returned name replaces MAGISZT_NEV only when it is non-empty.
-        If RF.Recept.TTT = "000000000" AndAlso RF.Recept.GYSECDE Is Nothing Then
+        If RF.Recept.TTT = nedRecept.MagisztralisTTT AndAlso RF.Recept.GYSECDE Is Nothing Then
             MAG = SaveMagisztr(RF.Recept.MAGISZT_NEV, RF.Recept.MAGISTR)
             If MAG <> "" Then
                 RF.Recept.MAGISZT_NEV = MAG

@@ -381,7 +381,7 @@ Partial Public Class NucleusCO
 
         Dim DBReceptForm As New nedReceptForm("Gyógyszer felírása", NucleusApp.GUI.DPIScale, today, DBRecept, KartonForm, True)
 
-        If today AndAlso DBRecept.TTT <> "" AndAlso DBRecept.TTT <> "000000000" Then DBRecept.UpdateName(NucleusApp.DBConn.DBClient)
+        If today AndAlso DBRecept.TTT <> "" AndAlso DBRecept.TTT <> nedRecept.MagisztralisTTT Then DBRecept.UpdateName(NucleusApp.DBConn.DBClient)
 
         DBReceptForm.PopulateData()
 

@@ -150,7 +150,7 @@ Partial Public Class NucleusMD
 
         ' A recipe whose TTT is nine zeros and which has no GYSECDE goes down the
         ' compounded-preparation path, and the user is offered to keep its text as a template.
-        If tmpForm.Recept.TTT = "000000000" AndAlso tmpForm.Recept.GYSECDE Is Nothing Then
+        If tmpForm.Recept.TTT = nedRecept.MagisztralisTTT AndAlso tmpForm.Recept.GYSECDE Is Nothing Then
             NewPanel = SaveMagisztr(tmpForm.Recept.MAGISZT_NEV, tmpForm.Recept.MAGISTR)
             ' An empty result means nothing was stored, so the recipe keeps its original
             ' preparation name.

@@ -113,7 +113,7 @@ Partial Public Class NucleusMD
                         End If
                     End If
                 End If
-                If recept.TTT <> "" AndAlso recept.TTT <> "000000000" Then
+                If recept.TTT <> "" AndAlso recept.TTT <> nedRecept.MagisztralisTTT Then
                     recept.UpdateName(NucleusApp.DBConn.DBClient)
                     recept.UpdateLatinStr()
                 End If

@@ -407,7 +407,7 @@ Partial Public Class NucleusMD
             Dim FR As New nedRecept.nedReceptForm("Gyógyszer felírása", NucleusApp.GUI.DPIScale, Torles, RCPDoc, myForm, True)
             If Torles Then
                 ' The name update is skipped when TTT is empty or all zeros.
-                If RCPDoc.TTT <> "" AndAlso RCPDoc.TTT <> "000000000" Then
+                If RCPDoc.TTT <> "" AndAlso RCPDoc.TTT <> nedRecept.nedRecept.MagisztralisTTT Then
                     RCPDoc.UpdateName(NucleusApp.DBConn.DBClient)
                 End If
             End If

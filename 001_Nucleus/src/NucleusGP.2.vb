@@ -460,7 +460,7 @@ Partial Public Class NucleusGP
                 Dim form As nedFormPanel = CType(sender, nedFormPanel)
                 Select Case form.Name
                     Case "ORVOSIVELEMENY"
-                        With CType(CType(form.GetControl("DIAGNOZIS", False), nedTableView), nedTableView)
+                        With CType(form.GetControl("DIAGNOZIS", False), nedTableView)
                             Call .ShowToolBar("Régebbi vizsgálati lapok", Nothing, False, Nothing, Nothing, Nothing)
                         End With
                     Case "GOMBOK"

@@ -215,7 +215,6 @@ Partial Public Class NucleusMD
                             Case "IADT"
                                 dat = idp.Value
                             Case "ITAN"
-                                Dim foo = idp.Value
                         End Select
                     Next
                     ' The form is filled only for approved reports.

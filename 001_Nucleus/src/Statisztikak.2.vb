@@ -324,11 +324,8 @@ Partial Public Class Statisztikak
     End Sub
 
     Private Function GetKorcsop(szulido As String, refdate As Date) As Integer
-        ' DateDiff by month counts calendar month boundaries and ignores the day, so one month is
-        ' taken off when the day within the month has not been reached yet. Born 2020-06-30 with
-        ' refdate 2021-06-01 gives 11 months, so age 0.
-        Dim honap As Long = DateDiff(DateInterval.Month, CDate(szulido), refdate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        Dim korcs As Integer = CInt((honap - If(CDate(szulido).AddMonths(CInt(honap)) > refdate, 1, 0)) \ 12)
+        ' The age in completed years on refdate: born 2020-06-30, on 2021-06-01 the age is 0.
+        Dim korcs As Integer = DataModel.Person.CalcEletkor(CDate(szulido), refdate, DataModel.DateIntervals.Years)
         Dim ret As Integer
         ' A birth date after refdate gives a negative value, which also falls in group 1. The
         ' result is always between 1 and 11.

@@ -39,7 +39,7 @@ Partial Public Class Statisztikak
                 SzulDate = GetXMLAttribute(CStr(Beteg("Xml1")), "SZUL_IDO")
                 ' Age is the number of whole years completed by today, so a patient counts as
                 ' under 65 until the 65th birthday.
-                _K65 = BetoltottEvek(CDate(SzulDate), Today) < 65
+                _K65 = DataModel.Person.CalcEletkor(CDate(SzulDate), Today, DataModel.DateIntervals.Years) < 65
                 ' NEM must hold at least one character, since only its first one is read. "1" is
                 ' counted as male and any other value as female.
                 Nem = GetXMLAttribute(CStr(Beteg("Xml1")), "NEM")(0)
@@ -102,7 +102,7 @@ Partial Public Class Statisztikak
             For Each Beteg As DataRow In Vizsgalatok.Rows
                 ID = CLng(Beteg(0))
                 SzulDate = GetXMLAttribute(CStr(Beteg("Xml1")), "SZUL_IDO")
-                _K65 = BetoltottEvek(CDate(SzulDate), Today) < 65
+                _K65 = DataModel.Person.CalcEletkor(CDate(SzulDate), Today, DataModel.DateIntervals.Years) < 65
                 Nem = GetXMLAttribute(CStr(Beteg("Xml1")), "NEM")(0)
 
                 ListItems = GetXMLAllListItems(CStr(Beteg("Xml2")), "Gondozások")

@@ -53,7 +53,7 @@ Partial Public Class Statisztikak
                     ' example, born 2010.03.20, on 2024.06.10 the age is 14. The
                     ' returned index is used directly as a row of the table below, so it must
                     ' point at one of the rows added above.
-                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK.Value), 1)
+                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(DataModel.Person.CalcEletkor(CDate(sSzulIdo), DT_KARTYAK.Value, DataModel.DateIntervals.Years), 1)
                     Dim sOszlop As Integer
                     ' An empty NEM throws here on (0), as does an unparsable SZUL_IDO in CDate. A
                     ' first character of "1" goes to column 2, which is printed as "Férfi"
@@ -125,7 +125,7 @@ Partial Public Class Statisztikak
                     Dim sSzulIdo As String = XmlFunctions.GetXMLAttribute(CStr(rw(1)), "SZUL_IDO")
                     ' Grouping mode 2 must return indexes 0 to 10. Index 11 is the "Összesen" row,
                     ' which every counted patient also increments.
-                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK.Value), 2)
+                    Dim KCsop As Integer = NucleusApplication.GetKorcsopIdx(DataModel.Person.CalcEletkor(CDate(sSzulIdo), DT_KARTYAK.Value, DataModel.DateIntervals.Years), 2)
                     Dim sOszlop As Integer
                     If XmlFunctions.GetXMLAttribute(CStr(rw(1)), "NEM")(0) = "1" Then 'Férfi=2
                         sOszlop = 2
@@ -173,7 +173,7 @@ Partial Public Class Statisztikak
                     Telep = XmlFunctions.GetXMLAttribute(CStr(rw(2)), "HELYSEG").Split(" "c)(0)
                     ' Only ages above 18 go to the adult column, so an 18-year-old is counted in
                     ' "0-18 éves".
-                    If BetoltottEvek(CDate(sSzulIdo), DT_KARTYAK3.Value) > 18 Then
+                    If DataModel.Person.CalcEletkor(CDate(sSzulIdo), DT_KARTYAK3.Value, DataModel.DateIntervals.Years) > 18 Then
                         Nem = 2
                     Else
                         Nem = 1
@@ -320,10 +320,4 @@ Partial Public Class Statisztikak
     End Sub
 
 #End Region
-
-    Private Shared Function BetoltottEvek(szul As Date, ref As Date) As Integer
-        Dim ev As Integer = ref.Year - szul.Year
-        If ref.Date < szul.Date.AddYears(ev) Then ev -= 1
-        Return ev
-    End Function
 End Class

@@ -160,7 +160,7 @@ Partial Public Class Statisztikak
                 ' The age is the number of whole years completed on the visit date, and only an
                 ' age above 18 goes to the adult column 2, so a patient of 18 still counts as 0-18.
                 ' DateOpen is an eight-character yyyyMMdd string, rebuilt as yyyy.MM.dd before CDate.
-                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
+                If DataModel.Person.CalcEletkor(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), DataModel.DateIntervals.Years) > 18 Then
                     oszlopindex = 2
                     If ell_kp = "1" Then
                         '1.
@@ -235,7 +235,7 @@ Partial Public Class Statisztikak
 
                 ' Same age rule as for visit sheets, so a patient lands in the same column in both
                 ' passes.
-                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
+                If DataModel.Person.CalcEletkor(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), DataModel.DateIntervals.Years) > 18 Then
                     oszlopindex = 2
                 Else
                     oszlopindex = 1
@@ -310,7 +310,7 @@ Partial Public Class Statisztikak
                 Helys = XmlFunctions.GetXMLAttribute(CStr(DR(1)), "HELYSEG").Split(" "c)(0)
                 szuldate = CStr(DR(3))
                 ' Same age rule as in Forgalom1, so the age columns of the two statistics agree.
-                If BetoltottEvek(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2)))) > 18 Then
+                If DataModel.Person.CalcEletkor(CDate(szulido), CDate(String.Format("{0}.{1}.{2}", szuldate.Substring(0, 4), szuldate.Substring(4, 2), szuldate.Substring(6, 2))), DataModel.DateIntervals.Years) > 18 Then
                     currindex = 2
                 Else
                     currindex = 1

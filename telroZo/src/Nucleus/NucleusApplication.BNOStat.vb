@@ -66,8 +66,7 @@ Namespace telroZo.Nucleus
                     If Not counted.Add(CLng(d(0))) Then Continue For
                     Dim born As Date
                     If Not TryParseDate(XmlAttr(AsString(d(1)), "SZUL_IDO"), born) Then Continue For
-                    Dim age = Today.Year - born.Year
-                    If Today < born.AddYears(age) Then age -= 1
+                    Dim age = DataModel.Person.CalcEletkor(born, Today, DataModel.DateIntervals.Years)
                     Dim row = If(XmlAttr(AsString(d(1)), "NEM").StartsWith("1"), rowF, rowN)
                     ' The band index of the headcount table: 0-3 children, 5-11 adults.
                     Dim idx = GetKorcsopIdx(age, 1)

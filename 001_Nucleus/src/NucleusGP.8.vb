@@ -84,7 +84,12 @@ Partial Public Class NucleusGP
             Dim NeptunID As String = NucleusApp.GetTAJ(PID)
             ' Spaces are removed from the TAJ before it is used as the login ID.
             NeptunID = NeptunID.Replace(" ", "")
-            RecID = NucleusApp.DBConn.RunSqlAddRecord("WebLogin", 0, NeptunID, PID, PID, "1234")
+            ' Each login gets its own random password, which the operator hands to the patient.
+            Dim JelszoBajtok(5) As Byte
+            Security.Cryptography.RandomNumberGenerator.Create().GetBytes(JelszoBajtok)
+            Dim Jelszo As String = BitConverter.ToString(JelszoBajtok).Replace("-", "")
+            RecID = NucleusApp.DBConn.RunSqlAddRecord("WebLogin", 0, NeptunID, PID, PID, Jelszo)
+            MsgBox("A webes felhasználó (" & NeptunID & ") jelszava: " & Jelszo, MsgBoxStyle.Information, "Webes rendelő")
             ' The new row is added to the open dialog so its list shows the user without
             ' reloading.
             WebRendel.AddNewUser(RecID, NevString, NeptunID)

@@ -151,7 +151,7 @@ Partial Public Class NucleusGP
     End Function
 
     ''' <summary>
-    ''' Same sender rules as NewReport, except that a panel sender is not resolved to its form.
+    ''' Same sender rules as NewReport.
     ''' Returns Nothing when the sheet is unsaved or the launch fails.
     ''' </summary>
     Friend Function NewRtfDoc(sender As Object, RName As String, RVersion As Int32, VizsglapNeeded As Boolean, ReportTitle As String) As RTFDocument
@@ -171,7 +171,7 @@ Partial Public Class NucleusGP
             If TypeOf sender Is nedForm Then
                 nForm = sender
             Else
-                nForm = Nothing
+                nForm = DirectCast(CType(sender, nedFormPanel).FindForm, nedForm)
             End If
 
             If VizsglapNeeded And nForm IsNot Nothing Then

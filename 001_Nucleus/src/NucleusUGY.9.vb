@@ -261,7 +261,7 @@ Partial Public Class NucleusUGY
             If TypeOf (sender) Is nedForm Then
                 PForm = DirectCast(sender, nedForm)
             Else
-                PForm = Nothing
+                PForm = DirectCast(CType(sender, nedFormPanel).FindForm, nedForm)
             End If
             ' When a visit sheet is needed, it must already be saved so its RecordID can become
             ' the document's parent.

@@ -48,9 +48,10 @@ Public Class GPAdminNetTests
         Dialogs.Answer(DialogResult.OK)       ' the patient search: the patient
         Click(gp.MainMenu, "NUCWEB")
         Assert.Equal({"Minta Mária (1950.01.01);111111110"}, users)
+        Dim jelszo = Dialogs.Messages.Single(Function(m) m.Contains("(111111110) jelszava: ")).Split(" "c).Last()   ' the login's own password, shown to hand on
         Using room As New WebRendelo.WebRendeloServer(0, App.AppConfig.DBFile), wc As New WebClient
-            wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234")
-            Dim refused = Assert.Throws(Of WebException)(Sub() wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=rossz"))
+            wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=" & jelszo)
+            Dim refused = Assert.Throws(Of WebException)(Sub() wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234"))
             Assert.Equal(HttpStatusCode.Unauthorized, CType(refused.Response, HttpWebResponse).StatusCode)
             ' The patient asks for her two permanent drugs: closing the newest exam sheet offers the request; taken, they are the
             ' sheet's prescriptions, listed and printed from it.
@@ -60,8 +61,8 @@ Public Class GPAdminNetTests
             For Each drug In {("200000011", "ALGOPYRIN 500 MG TABLETTA"), ("200000035", "NO-SPA 40 MG TABLETTA")}
                 Prescribe(sheet, "UjAllGyszer", ("TTT", drug.Item1), ("GYOGYSZER_NEV", drug.Item2), ("MENNYISEG", "1 doboz"), ("DOZIS", "1x1"))
             Next
-            Dim ids = wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=1234").Split(ChrW(10)).Select(Function(l) "&recordid=" & l.Split(";"c)(0))
-            Assert.Equal("OK 2", wc.UploadString(room.Url & "igeny", "login=111111110&jelszo=1234" & String.Concat(ids)))
+            Dim ids = wc.DownloadString(room.Url & "gyogyszerek?login=111111110&jelszo=" & jelszo).Split(ChrW(10)).Select(Function(l) "&recordid=" & l.Split(";"c)(0))
+            Assert.Equal("OK 2", wc.UploadString(room.Url & "igeny", "login=111111110&jelszo=" & jelszo & String.Concat(ids)))
             Dialogs.Answer(DialogResult.Yes)  ' take the patient's drugs?
             sheet.Close()
             Assert.Contains(Dialogs.Messages, Function(m) m.Contains("beállította gyógyszerigényét"))

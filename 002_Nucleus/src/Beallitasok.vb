@@ -323,8 +323,8 @@ Public Class Beallitasok
             MsgBox("Állítsa be az adatbázishozzáférés adatait!", MsgBoxStyle.Information, "Konfiguráció")
             Exit Sub
         End If
-        ' If the test fails, the dialog stays open and nothing below runs.
-        If NucleusApp.DBConn.TestConnection() Then
+        ' If there is no connection yet or the test fails, the dialog stays open and nothing below runs.
+        If NucleusApp.DBConn IsNot Nothing AndAlso NucleusApp.DBConn.TestConnection() Then
             ' The new doctor is stored in CO.OrvosAdatok before SavePraxisData, so the praxis
             ' record is saved with it. The user list is updated only afterwards.
             If UserMgt.PrimaryUserChanged Then

@@ -51,14 +51,14 @@ Partial Public Class NucleusCO
           ' Groups flagged FCS or ACS are left out, so only selectable codes are offered.
           If Len(e.Target.Text) > 3 Then datalist = NucleusApp.DBConn.RunSqlToList("SELECT BNO + ' - ' + NEV FROM BNO WHERE NEV like '%" & Replace(e.Target.Text, "'", "''") & "%' AND JEL<>'FCS' AND JEL<>'ACS' ORDER BY BNO")
         Case "BNO", "BNO_V"
-          ' With 3 or more characters the code is searched. Otherwise the BNO search control
-          ' opens. Either way the sub exits, so the popup below never shows for these fields.
+          ' With 3 or more characters the code is searched and the matches shown below. Otherwise
+          ' the BNO search control opens and the sub exits.
           If Len(e.Target.Text) > 2 Then
             datalist = NucleusApp.DBConn.RunSqlToList("SELECT BNO + ' - ' + NEV FROM BNO WHERE BNO like '%" & Replace(e.Target.Text, "'", "''") & "%' AND JEL<>'FCS' AND JEL<>'ACS' ORDER BY BNO")
           Else
             BNO_F1(e.Target, New KeyEventArgs(Keys.F1))
+            Exit Sub
           End If
-          Exit Sub
         Case "S_NEV", "S_KOD"
           datalist = NucleusApp.DBConn.RunSqlToList("SELECT S_KOD + ' - ' + S_NEV FROM SZURESEK ORDER BY S_KOD")
 

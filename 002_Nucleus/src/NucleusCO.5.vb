@@ -188,17 +188,16 @@ Partial Public Class NucleusCO
 
 
     ''' <summary>
-    ''' Text must have at least four characters. The first four are compared as a whole number after
-    ''' CLng.
+    ''' At most the first four characters are compared as a whole number after CLng.
     ''' </summary>
     Friend Sub LazChanged(ByVal Ctl As Control)
         ' Each handler resets to white first, so an earlier highlight clears when the value
         ' returns to normal.
         Ctl.BackColor = Color.White
-        If IsNumeric(Ctl.Text.Substring(0, 4)) Then
+        If IsNumeric(Mid(Ctl.Text, 1, 4)) Then
             ' Above 38 the second test overrides yellow with red.
-            If CLng(Ctl.Text.Substring(0, 4)) > 37 Then Ctl.BackColor = Color.Yellow
-            If CLng(Ctl.Text.Substring(0, 4)) > 38 Then Ctl.BackColor = Color.Red
+            If CLng(Mid(Ctl.Text, 1, 4)) > 37 Then Ctl.BackColor = Color.Yellow
+            If CLng(Mid(Ctl.Text, 1, 4)) > 38 Then Ctl.BackColor = Color.Red
         End If
     End Sub
 

@@ -404,6 +404,10 @@ Public Class COCard2Tests
         Assert.Contains("Intézmény kód hiba: A beírt intézmény kód hibás!", Dialogs.Messages)
         Assert.Equal({"", ""}, {panel.GetControlValue("BNO"), panel.GetControlValue("KGY_KOD")})
         Assert.DoesNotContain("A0860", Box(beu).Text)                 ' nor in the referral's diagnosis
+        panel.GetControl("BNO").Text = "M54"                         ' F1 on three characters lists the codes that hold them
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(panel.GetControl("BNO"), {New KeyEventArgs(Keys.F1)})
+        Assert.Contains("M5450 - Lombalgie basse", OpenPopup().Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        OpenPopup().Close()
         Verify(panel, "BNO", "M5450")
         Assert.Equal("Lombalgie basse", panel.GetControlValue("BNO_NEV"))
         Assert.Contains("Diagnózis: M5450 - Lombalgie basse", Box(beu).Text)

@@ -34,6 +34,18 @@ Public Class COToolsSettingsTests
             Assert.Equal(arch, XDocument.Load(Path.Combine(App.AppDataFolder, "Nucleus.config")).Root.Element("ArchFolder").Value)
             Assert.Equal(arch, App.ArchiveFolder)
             Assert.Contains("06 1 234 5678", App.DBConn.GetSzolgXml(1))
+            ' Before any connection (a first start), OK keeps the dialog open for the database's settings.
+            Dim conn = App.DBConn
+            App.DBConn = Nothing
+            Try
+                Using f As New Global.Nucleus.Beallitasok
+                    f.Show()
+                    Press(f, "OK_Button")
+                    Assert.True(f.Visible)
+                End Using
+            Finally
+                App.DBConn = conn
+            End Try
         Finally
             App.AppConfig.ArchFolder = "" : App.AppConfig.ColorScheme = "default" : App.GUI.Colors = "default"
         End Try
